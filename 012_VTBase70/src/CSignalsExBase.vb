@@ -1,0 +1,43 @@
+Partial Public MustInherit Class CSignalsExBase
+    Inherits CSignalsBase
+    Implements VTBase70.IOTSignalsEx
+
+    Public MustOverride ReadOnly Property NumberOfSignals() As Integer Implements IOTSignalsEx.NumberOfSignals
+
+    Public MustOverride ReadOnly Property ArrPlotAtValues() As Single() Implements IOTSignalsEx.ArrPlotAtValues
+
+    Public MustOverride ReadOnly Property ArrRecordNumbers() As Integer() Implements IOTSignalsEx.ArrRecordNumbers
+
+    Public MustOverride ReadOnly Property ArrSignals() As enuSignals() Implements IOTSignalsEx.ArrSignals
+
+    Public MustOverride ReadOnly Property ArrZone() As enuPCDChartZone() Implements IOTSignalsEx.ArrZone
+
+    ''' <summary>
+    ''' These private explicit implementations forward IOTSignalsEx calls to members that also serve
+    ''' IOTSignals. A derived class overrides each operation once for both interfaces.
+    ''' </summary>
+    Private Sub IOTSignalsEx_AddSignal(ByVal nSignal As enuSignals, ByVal nRec As Integer) Implements IOTSignalsEx.AddSignal
+        AddSignal(nSignal, nRec)
+    End Sub
+
+    Private Sub IOTSignalsEx_AddSignalToPlot(ByVal nSignal As enuSignals, ByVal nRec As Integer, ByVal fPlotAtValue As Single, ByVal nZone As enuPCDChartZone) Implements IOTSignalsEx.AddSignalToPlot
+        AddSignalToPlot(nSignal, nRec, fPlotAtValue, nZone)
+    End Sub
+
+    Private Function IOTSignalsEx_GetNextTradeEx(ByVal nStartRec As Integer, ByRef nEntryRec As Integer, ByRef nExitRec As Integer, ByRef nNextEntryRec As Integer, ByRef nLastExitRec As Integer, ByRef fEntryValue As Single, ByRef bLong As Boolean) As Boolean Implements IOTSignalsEx.GetNextTradeEx
+        ' ByRef arguments pass straight through, so outputs written by the override reach the
+        ' interface caller.
+        IOTSignalsEx_GetNextTradeEx = GetNextTradeEx(nStartRec, nEntryRec, nExitRec, nNextEntryRec, nLastExitRec, fEntryValue, bLong)
+    End Function
+
+    Private ReadOnly Property IOTSignalsEx_LastSignal() As enuSignals Implements IOTSignalsEx.LastSignal
+        Get
+            IOTSignalsEx_LastSignal = LastSignal
+        End Get
+    End Property
+
+    Private Sub IOTSignalsEx_Reset() Implements IOTSignalsEx.Reset
+        Reset()
+    End Sub
+
+End Class

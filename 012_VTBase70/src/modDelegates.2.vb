@@ -1,0 +1,2 @@
+Partial Public Module modDelegates
+End Module

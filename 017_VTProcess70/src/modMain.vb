@@ -1,0 +1,61 @@
+Option Strict On
+
+''' <summary>
+''' Process-wide shared objects and settings. Fields declared without New start as Nothing until
+''' something assigns them.
+''' </summary>
+Public Module modMain
+    Friend Const PROJECT_NAME As String = "Process Library"
+    Friend Const PROJECT_NAME_SHORT As String = "Process"
+    Friend Const PROJECT_NAMESPACE As String = "VTProcess70"
+    '--Analyze workspace objects
+    Public goAnalyzeServer As CAnalyzeServer
+
+    Public Const NATIVEDATASOURCE As String = "Dalriza"
+    Public goOmniScans As FenreTec.COmniScans
+
+    Public goDataSymbolObject As CSymbol
+
+    Friend goCOTData As CCOTData
+    Friend goSeasonality As CSeasonality
+    Public goGraphicalObjects As CGraphicalObjects
+    Friend goSecurity As CSecurity
+    Public goUserInterface As VTBase70.IVTUserInterface
+
+    Public Const COMPRESSION_LOADDATA As Short = 1 'provide DP
+
+
+    Friend gbTraceData As Boolean = False
+    ''' <summary>
+    ''' The level comes from a DebugRealTime entry in the application config. Without that entry the
+    ''' switch stays Off.
+    ''' </summary>
+    Friend gtsDebugRealTime As New System.Diagnostics.TraceSwitch("DebugRealTime", "RealTime Tracing")
+
+    Public Const ALLSTRATEGIES As String = "All Strategies"
+
+    ''' <summary>
+    ''' Built on first access to any member of this module, since module field initializers run at
+    ''' that point.
+    ''' </summary>
+    Public goSymbolMgr As New CSymbolMgr
+
+    Public Const PAT_STATS_TABLE As String = "PatternStats"
+    Public Const INI_SECT_TASK_LIST As String = "To Do List"
+    Public Const INI_ITEM_DATE_LAST_TESTSYSTEMS As String = "LastTestSystems Date"
+
+    ''' <summary>
+    ''' VB date literals are always month/day/year, so this is 1 January 1970 whatever the locale.
+    ''' </summary>
+    Public Const RootDate As Date = #1/1/1970#
+    Public Const DEF_DATE As Date = #1/1/1998#
+
+
+    ''' <summary>
+    ''' Both paths start with a backslash. Appending one to a folder that already ends in a
+    ''' separator gives a doubled separator.
+    ''' </summary>
+    Friend Const COTDATABASE As String = "\Database\cot32.otd"
+    Friend Const SEASONALITYDATABASE As String = "\Database\season32.otd"
+
+End Module

@@ -1,0 +1,45 @@
+Public Class CDrawsettingsFibonacciArc
+    Inherits VTBase70.CDrawSettingsLineBase
+
+    Private Const CURRENT_VERSION As Short = 3
+    Friend nPeriod As VTBase70.enuPeriodicity
+    Friend nRealLine As Byte
+    Friend lTag As Integer
+    Friend nChartZone As VTBase70.enuPCDChartZone
+    Friend nCompression As Short
+
+    Protected Overrides Sub FromBinary(ByVal oReader As System.IO.BinaryReader)
+        MyBase.FromBinary(oReader)
+
+        ' Same 14-byte layout as the other line tools: periodicity byte, real line byte, zero pad,
+        ' tag, zone, compression; keep in step with ToBinary.
+        nPeriod = ByteToPeriodicity(oReader.ReadByte)
+        nRealLine = oReader.ReadByte
+        oReader.ReadInt16()
+        lTag = oReader.ReadInt32
+        nChartZone = oReader.ReadInt32
+        nCompression = oReader.ReadInt16
+    End Sub
+
+    Protected Overrides Sub ToBinary(ByVal oWriter As System.IO.BinaryWriter)
+        MyBase.ToBinary(oWriter)
+
+        oWriter.Write(PeriodicityToByte(nPeriod))
+        oWriter.Write(nRealLine)
+        oWriter.Write(CShort(0))
+        oWriter.Write(lTag)
+        oWriter.Write(CInt(nChartZone))
+        oWriter.Write(nCompression)
+    End Sub
+
+    Protected Overrides Function CheckGraphType() As Boolean
+        Return (mnGraphType = VTBase70.enuGraphType.gtFibonacciArc)
+    End Function
+
+    ''' <summary>
+    ''' FromBinary reads every version with one layout; only the version number changes.
+    ''' </summary>
+    Protected Overrides Sub ConvertSettings()
+        mnVersion = CURRENT_VERSION
+    End Sub
+End Class

@@ -1,0 +1,768 @@
+Option Compare Text
+
+Imports C1.Win.C1TrueDBGrid
+Imports VTBase70
+Imports VTUtility70
+Imports VTBrokerageUtility70
+
+Partial Public Class ctlTradePlanEditor
+    Inherits ctlBase
+
+    Public Event OnRefreshChart As OnRefreshChartEventHandler
+
+    'Trade Plan Data
+
+    'Virtual Stop Data
+    Private mdtStopOptions As DataTable
+    Private mcolStopParams As SortedList
+    Private mcolStopOptions As SortedList
+
+    'Order Data
+    Private mcolOrderLegs As SortedList(Of Int32, String)
+    Private mlistOrderContols As List(Of ctlOrder)
+
+    'Internal use
+    Private mnAllowedClass As IOrder.enuOrderClass
+    Private mbLockEditing As Boolean
+
+    Friend WithEvents fraVirtuals As GroupBox
+    Friend WithEvents fraStopParams As GroupBox
+
+#Region " Public properties and methods "
+
+    Friend Sub EditTradePlan(ByRef oTradePlan As ITradePlan, ByVal nSelectedStep As Int32, ByVal nSelectedCondition As Int32, ByVal bReApply As Boolean, ByVal bLockEditing As Boolean)
+        ' mbInit stays True while the plan is loaded, so UpdateCondition, UpdateOrder and
+        ' ConditionDataChanged return at once if they are reached during setup. The Finally
+        ' clears it even when setup throws.
+        mbInit = True
+
+        Try
+            moTradePlan = oTradePlan
+            mbLockEditing = bLockEditing
+
+            tdbTPView.SelectedRows.Clear()
+            tdbVirtuals.SelectedRows.Clear()
+
+            ' Step0 plans take entry orders, Step1 plans take ExitA orders, and any other
+            ' target takes ExitB orders.
+            If moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Step0 Then
+                mnAllowedClass = IOrder.enuOrderClass.Entry
+            ElseIf moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Step1 Then
+                mnAllowedClass = IOrder.enuOrderClass.ExitA
+            Else
+                mnAllowedClass = IOrder.enuOrderClass.ExitB
+            End If
+
+            mnuStartStep.Visible = bReApply
+            mnuStartStep.Enabled = bReApply
+
+            'Step params and options
+            Dim nStep As Int32
+            Dim oStep As ITradeStep
+            Dim nCondition As Int32
+            Dim sKey As String
+
+            mcolStopParams.Clear()
+            mcolStopOptions.Clear()
+            For nStep = 0 To moTradePlan.NumSteps - 1
+                oStep = moTradePlan.Steps(nStep)
+                For nCondition = 0 To oStep.NumConditions - 1
+                    ' The key has the form "step_condition". For example, step 2, condition 0
+                    ' gives "2_0". The same format is built in SetupTabs, AddCondition and
+                    ' AddTradeStep and must stay identical.
+                    sKey = CStr(nStep) & "_" & CStr(nCondition)
+                    ' Each condition gets its own copy of the base tables, so edits to one
+                    ' condition's stop parameters never reach another.
+                    mcolStopParams.Add(sKey, mdtStopParamsBase.Copy)
+                    mcolStopOptions.Add(sKey, mdtStopOptionsBase.Copy)
+                Next nCondition
+            Next
+
+            flpOrders.Controls.Clear()
+            mlistOrderContols.Clear()
+
+            CVBAUtils.DeleteAllVBAFiles(enuMode.Actuate, "VBA_EDIT_PLAN", "", "", enuSymbolType.None)
+
+        Finally
+            mbInit = False
+        End Try
+
+        ' This runs after the Finally, so mbInit is already False. Handlers reached from the
+        ' row selection work normally.
+        DisplayTradePlan(moTradePlan, COrderUtils.DefaultRoute, nSelectedStep, nSelectedCondition)
+
+        ' The Next column is read-only whenever the plan is opened with editing locked.
+        tdbTPView.Splits(0).DisplayColumns.Item("Next").Locked = mbLockEditing
+    End Sub
+
+    Friend Sub GetCurrentSelections(ByRef nStep As Int32, ByRef nCondition As Int32, ByRef bLocked As Boolean)
+        Dim nIndex As Int32
+
+        If tdbTPView.SelectedRows.Count > 0 Then
+            nIndex = tdbTPView.SelectedRows(0)
+
+            nStep = CType(tdbTPView.Columns.Item("StepNumber").CellValue(nIndex), Int32)
+            nCondition = CType(tdbTPView.Columns.Item("ConditionNumber").CellValue(nIndex), Int32)
+            bLocked = CType(tdbTPView.Columns.Item("Locked").CellValue(nIndex), Boolean)
+        Else
+            ' Both indexes are -1 when nothing is selected. A step header row yields a step of
+            ' 0 or more with a condition of -1, and callers use this to tell the two kinds of
+            ' row apart.
+            nStep = -1
+            nCondition = -1
+            bLocked = False
+        End If
+    End Sub
+
+    Friend Sub SetSelectedStep(ByVal nStep As Integer)
+        moGridTradePlan.SelectRow(nStep)
+    End Sub
+
+    Friend Sub UpdateCondition(ByVal nStep As Int32, ByVal nCondition As Int32)
+
+        Dim oCondition As ITradeCondition
+        Dim nSelectedStep As Int32
+        Dim nSelectedCondition As Int32
+        Dim bLocked As Boolean
+
+        If moTradePlan Is Nothing Then Exit Sub
+        If mbInit Then Exit Sub
+
+        mbInit = True
+
+        Try
+            GetCurrentSelections(nSelectedStep, nSelectedCondition, bLocked)
+            ' Exit Sub inside the Try still runs the Finally, so mbInit is reset on this path
+            ' too.
+            If (nStep < 0) Or (nCondition < 0) Then Exit Sub
+
+            'Get the condition
+            oCondition = moTradePlan.Steps(nStep).Conditions(nCondition)
+
+            ' The detail panes are refreshed only when the changed condition is the one on
+            ' screen. Other conditions get just their grid row updated.
+            If (nStep = nSelectedStep) And (nCondition = nSelectedCondition) Then
+                'Make sure we have all rows in params
+                EnsureConditionType(oCondition)
+
+                'Show the condition
+                ShowVirtualData(oCondition, nStep, bLocked)
+            End If
+
+            ' This calls the five-argument overload, which only rewrites the grid row and is
+            ' not guarded by mbInit. It is not a recursive call.
+            UpdateCondition(nStep, nCondition, oCondition.ConditionSummary, oCondition.OrdersSummary(False, 0, Nothing, -1, False), oCondition.NextStep)
+
+        Finally
+            mbInit = False
+        End Try
+    End Sub
+
+    Friend Sub UpdateOrder(ByVal nStep As Int32, ByVal nCondition As Int32, ByVal nOrderIndex As Int32)
+        Dim oCondition As ITradeCondition
+        Dim oOrder As ITradePlanOrder
+        Dim nSelectedStep As Int32
+        Dim nSelectedCondition As Int32
+        Dim ctlOrder As ctlOrder
+        Dim bLocked As Boolean
+
+        If moTradePlan Is Nothing Then Exit Sub
+        If mbInit Then Exit Sub
+
+        mbInit = True
+
+        Try
+            GetCurrentSelections(nSelectedStep, nSelectedCondition, bLocked)
+
+            'Get the condition
+            oCondition = moTradePlan.Steps(nStep).Conditions(nCondition)
+
+            ' The Orders.Count check comes before any indexing into the orders or their
+            ' controls.
+            If (nStep = nSelectedStep) And (nCondition = nSelectedCondition) AndAlso oCondition.Orders.Count > 0 Then
+                'Make sure we have all rows in params
+                EnsureConditionType(oCondition)
+
+                'Show the condition
+                ShowVirtualData(oCondition, nStep, bLocked)
+
+                'Update the order
+                oOrder = oCondition.Orders()(nOrderIndex)
+                ' The order controls must be kept in the same order as oCondition.Orders,
+                ' because both are read with the same index.
+                ctlOrder = mlistOrderContols(nOrderIndex)
+
+                ctlOrder.SetValues(nSelectedStep, oOrder)
+            End If
+
+            UpdateCondition(nStep, nCondition, oCondition.ConditionSummary, oCondition.OrdersSummary(False, 0, Nothing, -1, False), oCondition.NextStep)
+
+        Finally
+            mbInit = False
+        End Try
+    End Sub
+
+#End Region
+
+#Region " Grid Related "
+
+    Private Sub DisplayTradePlan(ByVal oTradePlan As ITradePlan, ByVal sDefaultRoute As String, ByVal nSelectStep As Int32, ByVal nSelectCondition As Int32)
+        Dim bLocked As Boolean
+        Dim bOrdersLocked As Boolean
+        Dim nCondition As Int32 = 0
+        Dim nStepNum As Int32 = 0
+        Dim nRow As Int32
+        Dim oCondition As ITradeCondition
+        Dim oStep As ITradeStep
+
+        If oTradePlan Is Nothing Then Exit Sub
+        If mdtTradePlan Is Nothing Then Exit Sub
+
+        mdtTradePlan.Clear()
+
+        moGridTradePlan.ClearRowSelections()
+
+        For Each oStep In oTradePlan.Steps
+            ' Steps before the plan's current step are locked. For example, with CurrentStep =
+            ' 2, steps 0 and 1 and all their conditions are locked.
+            bOrdersLocked = oTradePlan.CurrentStep > nStepNum
+            ' Every step emits one header row with ConditionNumber -1, followed by one row per
+            ' condition. Step 0's header always shows the fixed "Initial Order" text.
+            If nStepNum > 0 Then
+                AddTradePlanRow(nStepNum, -1, moTradePlan.GetStepSummary(nStepNum), "", -1, bOrdersLocked)
+            Else
+                AddTradePlanRow(nStepNum, -1, TL("Initial Order"), "", -1, bOrdersLocked)
+            End If
+
+
+            For Each oCondition In oStep.Conditions
+                ' A condition locks itself only once it has submitted orders and
+                ' HasAdjustableOrders is True. Otherwise it inherits only the step lock.
+                If oCondition.SubmittedOrders.Count > 0 Then
+                    bLocked = oCondition.HasAdjustableOrders
+                Else
+                    bLocked = False
+                End If
+                AddTradePlanRow(nStepNum, nCondition, oCondition.ConditionSummary, oCondition.OrdersSummary(False, 0, Nothing, -1, False), oCondition.NextStep, bLocked Or bOrdersLocked)
+
+                nCondition += 1
+            Next oCondition
+
+            nStepNum += 1
+            nCondition = 0
+        Next oStep
+
+        ' A nSelectCondition of -1 selects the step header row. If nothing matches, no row
+        ' stays selected, because selections were cleared above.
+        For nRow = 0 To mdtTradePlan.Rows.Count - 1
+            If CInt(mdtTradePlan.Rows(nRow)("StepNumber")) = nSelectStep And CInt(mdtTradePlan.Rows(nRow)("ConditionNumber")) = nSelectCondition Then
+                moGridTradePlan.SelectRow(nRow)
+                Exit For
+            End If
+        Next
+    End Sub
+
+    Private Sub SetupTabs()
+
+        Dim oCondition As ITradeCondition
+        Dim nStep As Int32
+        Dim nCondition As Int32
+        Dim bLocked As Boolean
+        Dim sKey As String
+        Dim dictLegs As Dictionary(Of Int32, IOrderClassInfo)
+        Dim OrderClass As IOrderClassInfo
+
+        GetCurrentSelections(nStep, nCondition, bLocked)
+
+        ' With a step header selected, virtual and stop editing is disabled. Only adding a
+        ' condition stays possible.
+        If nStep > -1 And nCondition = -1 Then
+            fraVirtuals.Enabled = False
+            fraStopParams.Enabled = fraVirtuals.Enabled
+            mnuAddCondition.Enabled = Not mbLockEditing
+            mnuRemoveCondition.Enabled = False
+            ShowHideOrders(False)
+            cmdOrderAdd.Enabled = False
+            RaiseEvent OnRefreshChart()
+        ElseIf nCondition > -1 Then
+            oCondition = moTradePlan.Steps(nStep).Conditions(nCondition)
+            If tabCondition.SelectedTab Is tpVirtual Then
+                fraVirtuals.Enabled = Not mbLockEditing
+                fraStopParams.Enabled = fraVirtuals.Enabled
+                tdbVirtuals.SelectedRows.Clear()
+                tdbStopParams.SelectedRows.Clear()
+
+                'Step params and options
+                sKey = CStr(nStep) & "_" & CStr(nCondition)
+                ' Both lists are rebuilt together so they always hold the same keys.
+                ' SortedList.Remove ignores a missing key, and Add would throw if the key were
+                ' still present.
+                If Not mcolStopParams.Contains(sKey) OrElse Not mcolStopOptions.Contains(sKey) Then
+                    mcolStopParams.Remove(sKey)
+                    mcolStopOptions.Remove(sKey)
+
+                    mcolStopParams.Add(sKey, mdtStopParamsBase.Copy)
+                    mcolStopOptions.Add(sKey, mdtStopOptionsBase.Copy)
+                End If
+
+                mdtStopParams = CType(mcolStopParams(sKey), DataTable)
+                mdvStopParams = New DataView(mdtStopParams)
+                ' A new sorted view is bound each time, so the grid shows the selected
+                ' condition's parameters ordered by parameter number.
+                mdvStopParams.Sort = "[Parameter Num] Asc"
+
+                mdtStopOptions = CType(mcolStopOptions(sKey), DataTable)
+                mdvStopOptions = New DataView(mdtStopOptions)
+
+                tdbStopParams.SetDataBinding(mdvStopParams, "", True)
+
+                'Show the condition
+                ShowVirtualData(oCondition, nStep, bLocked)
+            Else
+                mcolOrderLegs.Clear()
+                dictLegs = moTradePlan.GetExpectedLegs(nStep, Nothing, -1)
+                For Each OrderClass In dictLegs.Values
+                    mcolOrderLegs.Add(OrderClass.LegID, String.Format("Leg {0}", CTradePlanUtils.LegIDToAlpha(OrderClass.LegID)))
+                Next
+
+                DisplayOrders(nStep, oCondition, bLocked)
+            End If
+
+            ConditionDataChanged(False)
+
+            mnuAddCondition.Enabled = Not mbLockEditing
+            mnuRemoveCondition.Enabled = Not mbLockEditing
+            ' Orders can be added only when editing is unlocked and no strategy-wizard
+            ' parameter delegate is set. Outside Step1 plans, the condition must also have no
+            ' orders yet.
+            cmdOrderAdd.Enabled = Not mbLockEditing AndAlso mdelAddParam Is Nothing AndAlso (moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Step1 OrElse oCondition.Orders.Count = 0)
+        End If
+    End Sub
+
+    Private Sub ConditionDataChanged(ByVal bUpdateDescription As Boolean)
+
+        Dim oCondition As ITradeCondition
+        Dim nStep As Int32
+        Dim nCondition As Int32
+        Dim oTestCondition As ITradeCondition
+        Dim nTestStep As Int32
+        Dim nTestCondition As Int32
+        Dim bLocked As Boolean
+
+        If mbInit Then Exit Sub
+        mbInit = True
+
+        Try
+            GetCurrentSelections(nStep, nCondition, bLocked)
+            ' Exit Sub here still runs the Finally, which clears mbInit.
+            If (nStep < 0) Or (nCondition < 0) Then Exit Sub
+
+            oCondition = moTradePlan.Steps(nStep).Conditions(nCondition)
+            EnsureConditionType(oCondition)
+
+            NextStepUpdated(nStep, nCondition, bUpdateDescription)
+
+            ' In later steps, conditions whose NextStep is 0 have their descriptions
+            ' rewritten. With bUpdateDescription False this loop changes nothing.
+            For nTestStep = nStep + 1 To moTradePlan.NumSteps - 1
+                For nTestCondition = 0 To moTradePlan.Steps(nTestStep).NumConditions - 1
+                    oTestCondition = moTradePlan.Steps(nTestStep).Conditions(nTestCondition)
+                    If oTestCondition.NextStep = 0 Then
+                        If bUpdateDescription Then UpdateCondition(nTestStep, nTestCondition, oTestCondition.ConditionSummary, oTestCondition.OrdersSummary(False, 0, Nothing, -1, False), oTestCondition.NextStep)
+                    End If
+                Next nTestCondition
+            Next nTestStep
+
+            If bUpdateDescription Then
+                UpdateCondition(nStep, nCondition, oCondition.ConditionSummary, oCondition.OrdersSummary(False, 0, Nothing, -1, False), oCondition.NextStep)
+            End If
+
+            RaiseEvent OnRefreshChart()
+
+        Finally
+            mbInit = False
+        End Try
+    End Sub
+
+    Private Sub AddStrategyWizardOrderParam(ByVal nOrderIndex As Int32, ByVal sField As String)
+        If mdelAddParam Is Nothing Or mbInit Then Exit Sub
+
+        Dim nStep As Int32
+        Dim nCondition As Int32
+        Dim bLocked As Boolean
+        ' The array holds seven entries, indexes 0 to 6, and the first three are left empty.
+        ' The labels are 1-based, so step index 0 is sent as "Step 1".
+        Dim asDescriptions(6) As String
+
+        GetCurrentSelections(nStep, nCondition, bLocked)
+
+        If (nStep < 0) Or (nCondition < 0) Then Exit Sub
+
+        asDescriptions(0) = Nothing
+        asDescriptions(1) = Nothing
+        asDescriptions(2) = Nothing
+        asDescriptions(3) = "Step " & (nStep + 1).ToString
+        asDescriptions(4) = "Condition " & (nCondition + 1).ToString
+        asDescriptions(5) = "Order " & (nOrderIndex + 1).ToString
+        asDescriptions(6) = sField
+
+        mdelAddParam(asDescriptions, enuFieldType.Long, False, 0, 0, 0)
+    End Sub
+
+    Private Sub AddTradePlanRow(ByVal nStepNumber As Int32, ByVal nConditionNumber As Int32, ByVal sConditionDesc As String, ByVal sOrderDesc As String, ByVal nNextStep As Int32, ByVal bLocked As Boolean)
+        Dim dtRow As DataRow
+
+        dtRow = mdtTradePlan.NewRow
+        ' The Step column is always 0. Rows are identified only by StepNumber and
+        ' ConditionNumber, and -1 in ConditionNumber marks a step header.
+        dtRow.Item("Step") = 0
+        dtRow.Item("Condition") = sConditionDesc
+        dtRow.Item("OrdersSummary") = sOrderDesc
+        dtRow.Item("Next") = nNextStep
+        dtRow.Item("StepNumber") = nStepNumber
+        dtRow.Item("ConditionNumber") = nConditionNumber
+        dtRow.Item("Locked") = bLocked
+        mdtTradePlan.Rows.Add(dtRow)
+    End Sub
+
+#End Region
+
+#Region " Trade Plan Functionality "
+
+    Private Function CurrentSelectedType() As enuTradePlanSelection
+        Dim nStepIndex As Int32
+        Dim nConditionIndex As Int32
+        Dim bLocked As Boolean
+
+        GetCurrentSelections(nStepIndex, nConditionIndex, bLocked)
+        If nConditionIndex > -1 Then
+            Return enuTradePlanSelection.enuTradeCondition
+        ElseIf nStepIndex > -1 Then
+            Return enuTradePlanSelection.enuTradeStep
+        Else
+            Return enuTradePlanSelection.enuNone
+        End If
+    End Function
+
+    Private Function NextStep(ByVal nStepIndex As Int32, ByVal nConditionIndex As Int32) As Int32
+        Dim dv As DataView
+
+        dv = New DataView(mdtTradePlan)
+        dv.RowFilter = "[StepNumber] = " & nStepIndex & " AND [ConditionNumber] = " & nConditionIndex
+        If dv.Count > 0 Then
+            Return CType(dv(0)("Next"), Int32)
+        Else
+            dv.Dispose()
+            ' When no row matches, Return Nothing gives 0 for an Int32.
+            Return Nothing
+        End If
+    End Function
+
+    Private Sub UpdateStep(ByVal nStepIndex As Int32, ByVal sDescription As String)
+        Dim bUpdated As Boolean
+        Dim dv As DataView
+
+        dv = New DataView(mdtTradePlan)
+        dv.RowFilter = "[StepNumber] = " & nStepIndex & " And [ConditionNumber] = -1"
+        If dv.Count > 0 Then
+            ' Option Compare Text makes StrComp ignore case, so a description that differs
+            ' only in case is not written and the grid is not refreshed.
+            If StrComp(CType(dv(0)("Condition"), String), sDescription) <> 0 Then
+                dv(0)("Condition") = sDescription
+                bUpdated = True
+            End If
+        End If
+        dv.Dispose()
+
+        If bUpdated Then
+            tdbTPView.Refresh()
+        End If
+    End Sub
+
+    Private Sub UpdateCondition(ByVal nStepIndex As Int32, ByVal nConditionIndex As Int32, ByVal sVirtualDesc As String, ByVal sOrderDesc As String, ByVal nNextStep As Int32)
+        Dim dv As DataView
+
+        dv = New DataView(mdtTradePlan)
+        dv.RowFilter = "[StepNumber] = " & nStepIndex & " And [ConditionNumber] = " & nConditionIndex
+
+        If dv.Count > 0 Then
+            dv(0)("Condition") = sVirtualDesc
+            dv(0)("OrdersSummary") = sOrderDesc
+            dv(0)("Next") = nNextStep
+            ' AcceptChanges applies to the whole table and marks every row unchanged.
+            mdtTradePlan.AcceptChanges()
+        End If
+
+        dv.Dispose()
+    End Sub
+
+    Private Sub InsertTradeStep(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim SubName As String = String.Empty
+
+        Dim bLocked As Boolean
+        Dim nStepIndex As Int32
+        Dim nConditionIndex As Int32
+        Try
+            GetCurrentSelections(nStepIndex, nConditionIndex, bLocked)
+            AddTradeStep(nStepIndex)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
+        End Try
+    End Sub
+
+    Private Sub DeleteTradeStep(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim SubName As String = String.Empty
+
+        Dim bLocked As Boolean
+        Dim nStepIndex As Int32
+        Dim nConditionIndex As Int32
+        Try
+            GetCurrentSelections(nStepIndex, nConditionIndex, bLocked)
+            If nStepIndex < 0 Then
+                MsgBox(TL("Please select a step to remove before trying to remove a step."), MsgBoxStyle.Information, TL("No Step Selected"))
+                Exit Sub
+            End If
+
+            ' For a step header row, the locked flag is the step lock from DisplayTradePlan,
+            ' which covers steps before the current step.
+            If bLocked Then
+                MsgBox(TL("The selected step is locked due to an order being submitted or filled within in it."), MsgBoxStyle.Information, TL("Selected Step Locked"))
+                Exit Sub
+            End If
+
+            RemoveTradeStep(nStepIndex)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
+        End Try
+    End Sub
+
+    Private Sub StartTradeStep(ByVal sender As Object, ByVal e As EventArgs)
+        Dim SubName As String = String.Empty
+
+        Dim bLocked As Boolean
+        Dim nStepIndex As Int32
+        Dim nConditionIndex As Int32
+        Try
+            GetCurrentSelections(nStepIndex, nConditionIndex, bLocked)
+            If nStepIndex < 0 Then
+                MsgBox(TL("Please select a step to start from."), MsgBoxStyle.Information, TL("No Step Selected"))
+                Exit Sub
+            End If
+
+            If moTradePlan.Steps(nStepIndex).Completed Then
+                MsgBox(TL("You cannot start from this step as it has already completed or been used."), MsgBoxStyle.Information, TL("Invalid Start Step"))
+                Exit Sub
+            End If
+
+            ' The plan is redisplayed after moving CurrentStep so the step lock flags are
+            ' computed again.
+            moTradePlan.CurrentStep = nStepIndex
+            DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nStepIndex, nConditionIndex)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
+        End Try
+    End Sub
+
+    Private Sub AddCondition(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim SubName As String = String.Empty
+
+        Dim bLocked As Boolean
+        Dim nStepIndex As Int32
+        Dim nConditionIndex As Int32
+        Dim oCondition As ITradeCondition
+        Dim oStep As ITradeStep
+        Dim sKey As String
+
+        Try
+            GetCurrentSelections(nStepIndex, nConditionIndex, bLocked)
+            If nStepIndex < 0 Then
+                MsgBox(TL("Please selected a step to add the condition under before trying to add a condition."), MsgBoxStyle.Information, TL("No Step Selected"))
+                Exit Sub
+            End If
+
+            If bLocked Then
+                MsgBox(TL("You cannot add a condition to this trade step as it already has completed."), MsgBoxStyle.Information, TL("Step Completed"))
+                Exit Sub
+            End If
+
+            oStep = moTradePlan.Steps(nStepIndex)
+
+            oCondition = New CTradeCondition
+            oCondition.ConditionType = ITradeCondition.enuConditionType.Order
+            ' A condition added to step 0 points to step 1. Elsewhere Nothing sets NextStep to
+            ' 0.
+            If nStepIndex = 0 Then
+                oCondition.NextStep = 1
+            Else
+                oCondition.NextStep = Nothing
+            End If
+            oStep.AddCondition(oCondition)
+
+            ' The key uses the last condition index, the same index that DisplayTradePlan is
+            ' asked to select below.
+            sKey = CStr(nStepIndex) & "_" & CStr(oStep.NumConditions - 1)
+            If Not mcolStopParams.Contains(sKey) Then
+                mcolStopParams.Add(sKey, mdtStopParamsBase.Copy)
+                mcolStopOptions.Add(sKey, mdtStopOptionsBase.Copy)
+            End If
+
+            DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nStepIndex, oStep.NumConditions - 1)
+
+            ConditionDataChanged(True)
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
+        End Try
+    End Sub
+
+    Private Sub RemoveCondition(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim SubName As String = String.Empty
+
+        Dim bLocked As Boolean
+        Dim nStepIndex As Int32
+        Dim nConditionIndex As Int32
+        Dim oStep As ITradeStep
+        Dim oCondition As ITradeCondition
+
+        Try
+            If CurrentSelectedType() = enuTradePlanSelection.enuTradeCondition Then
+                GetCurrentSelections(nStepIndex, nConditionIndex, bLocked)
+                If bLocked Then
+                    MsgBox(TL("The current condition cannot be edited due to an order in it being submitted or filled."), MsgBoxStyle.Information, TL("Condition Locked"))
+                    Exit Sub
+                End If
+
+                oStep = moTradePlan.Steps(nStepIndex)
+                oCondition = oStep.Conditions(nConditionIndex)
+                oStep.RemoveCondition(oCondition)
+
+                ' After a removal, the previous condition is selected, or the step header if
+                ' the first condition was removed. ConditionDataChanged is skipped in that
+                ' case because it returns at once for a header row.
+                If nConditionIndex > 0 Then
+                    DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nStepIndex, nConditionIndex - 1)
+                    ConditionDataChanged(True)
+                Else
+                    DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nStepIndex, -1)
+                End If
+            Else
+                MsgBox(TL("Please select the condition you want to remove from the plan view before trying to remove a condition."), MsgBoxStyle.Information, TL("No Condition Selected"))
+            End If
+        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
+        End Try
+    End Sub
+
+    Private Sub AddTradeStep(ByVal nSelectedStep As Int32)
+
+        Dim i As Int32
+        Dim nStepIndex As Int32
+        Dim oStep As ITradeStep
+        Dim oCondition As ITradeCondition
+        Dim oTestCondition As ITradeCondition
+        Dim sKey As String
+
+        ' With no selection the step is placed at index 0. Otherwise it goes just after the
+        ' selected step, so selecting step 2 inserts at 3.
+        If nSelectedStep < 0 Then
+            nStepIndex = 0
+        Else
+            nStepIndex = nSelectedStep + 1
+        End If
+
+        'Create new step
+        oStep = New CTradeStep
+        'Create new condition
+        oCondition = New CTradeCondition
+        oCondition.ConditionType = ITradeCondition.enuConditionType.Order
+
+        If nSelectedStep < 0 Then
+            oCondition.NextStep = 1
+        Else
+            oCondition.NextStep = Nothing
+        End If
+        oStep.AddCondition(oCondition)
+
+        sKey = CStr(nStepIndex) & "_" & CStr(oStep.NumConditions - 1)
+        If Not mcolStopParams.Contains(sKey) Then
+            mcolStopParams.Add(sKey, mdtStopParamsBase.Copy)
+            mcolStopOptions.Add(sKey, mdtStopOptionsBase.Copy)
+        End If
+
+        'Insert step at this point
+        If nSelectedStep < 0 Then
+            moTradePlan.AddTradeStep(oStep)
+        Else
+            moTradePlan.InsertTradeStep(nStepIndex, oStep)
+        End If
+
+        'Adjust all conditions after that to increment next step
+        For i = nStepIndex + 1 To moTradePlan.NumSteps - 1
+            For Each oTestCondition In moTradePlan.Steps(i).Conditions
+                ' A nonzero NextStep counts as True, so a target of 0 is left alone. Any other
+                ' target moves up one, for example 4 becomes 5.
+                If oTestCondition.NextStep Then oTestCondition.NextStep += 1
+            Next oTestCondition
+        Next
+
+        'Add a default order based on what type of plan this is
+        AddOrderToCondition(oCondition, nStepIndex)
+
+        ' nSelectedStep + 1 is the new step's index, and 0 is its only condition.
+        DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nSelectedStep + 1, 0)
+        ConditionDataChanged(True)
+    End Sub
+
+    Private Sub RemoveTradeStep(ByVal nStepIndex As Int32)
+
+        Dim i As Int32
+        Dim oCondition As ITradeCondition
+
+        moTradePlan.RemoveTradeStep(nStepIndex)
+
+        'Adjust all conditions after that to decrement next step
+        For i = nStepIndex To moTradePlan.NumSteps - 1
+            For Each oCondition In moTradePlan.Steps(i).Conditions
+                ' A NextStep of 0 is left alone. Any other target drops by one, for example 3
+                ' becomes 2.
+                If oCondition.NextStep Then oCondition.NextStep -= 1
+            Next oCondition
+        Next
+
+        ' The step that now holds the removed index is selected, or the previous step when the
+        ' last step was removed.
+        If moTradePlan.NumSteps > nStepIndex Then
+            DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nStepIndex, -1)
+        Else
+            DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nStepIndex - 1, -1)
+        End If
+    End Sub
+
+    Private Sub NextStepUpdated(ByVal nStepIndex As Int32, ByVal nConditionIndex As Int32, ByVal bUpdateDescription As Boolean)
+
+        Dim nNextStep As Int32
+        Dim oCondition As ITradeCondition
+        Dim oStep As ITradeStep
+
+        If (nStepIndex >= 0) And (nConditionIndex >= 0) Then
+
+            'Figure out the next step
+            nNextStep = NextStep(nStepIndex, nConditionIndex)
+
+            'Update the condition
+            moTradePlan.UpdateNextStep(nStepIndex, nConditionIndex, nNextStep)
+
+            oStep = moTradePlan.Steps(nStepIndex)
+            oCondition = oStep.Conditions(nConditionIndex)
+            If bUpdateDescription Then UpdateCondition(nStepIndex, nConditionIndex, oCondition.ConditionSummary, oCondition.OrdersSummary(False, 0, Nothing, -1, False), oCondition.NextStep)
+
+            'See if we need to add a description to any steps
+            If (nNextStep > 0) And (nNextStep <= moTradePlan.NumSteps - 1) Then
+                oStep = moTradePlan.Steps(nNextStep)
+                UpdateStep(nNextStep, moTradePlan.GetStepSummary(nNextStep))
+            End If
+        End If
+    End Sub
+
+#End Region
+
+End Class

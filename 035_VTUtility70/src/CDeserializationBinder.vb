@@ -1,0 +1,35 @@
+Imports System.Runtime.Serialization
+Imports System.Reflection
+
+''' <summary>
+''' Redirects types saved by older library assemblies to the running VTUtility70 assembly when a
+''' binary stream is deserialized.
+''' </summary>
+Friend NotInheritable Class CDeserializationBinder
+
+    Inherits SerializationBinder
+
+    Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+        Dim typeToDeserialize As Type = Nothing
+        Dim sAssemblyName As String
+
+        sAssemblyName = Assembly.GetExecutingAssembly().FullName
+
+        ' VELVALIA types are rebound by swapping the first namespace part, e.g. "VELVALIA.CFoo"
+        ' becomes "VTUtility70.CFoo"; typeName must contain a dot.
+        If Not (assemblyName.ToUpper.StartsWith("VTUtility70".ToUpper)) AndAlso (assemblyName.ToUpper.StartsWith("VELVALIA".ToUpper)) Then
+            assemblyName = sAssemblyName
+            typeName = typeName.Substring(typeName.IndexOf("."))
+            typeName = "VTUtility70" & typeName
+        ElseIf assemblyName.ToUpper.StartsWith("VTUtility70".ToUpper) Then
+            ' Any saved VTUtility70 version binds to the running version.
+            assemblyName = sAssemblyName
+        End If
+
+        'The following line of code returns the type.
+        typeToDeserialize = Type.GetType(String.Format("{0}, {1}", _
+            typeName, assemblyName))
+
+        Return typeToDeserialize
+    End Function 'BindToType
+End Class
