@@ -143,4 +143,17 @@ Public MustInherit Class CNSDPBase
     Public MustOverride ReadOnly Property SupportsOptions() As Boolean Implements INSDP.SupportsOptions
 #End Region
 
+#Region " Series Description "
+    Public MustOverride ReadOnly Property NumRec() As Integer
+    Public MustOverride ReadOnly Property Periodicity() As enuPeriodicity
+    Public MustOverride ReadOnly Property Compression() As Short
+    Public MustOverride ReadOnly Property Symbol() As String
+    Public MustOverride ReadOnly Property SymbolType() As enuSymbolType
+    Public MustOverride ReadOnly Property Country() As String
+    Public MustOverride ReadOnly Property Exchange() As String
+    Public MustOverride ReadOnly Property TickSize() As Double
+    Public MustOverride ReadOnly Property Open(ByVal nRec As Integer) As Single
+    Public MustOverride Property ProfitData() As IProfitData
+#End Region
+
 End Class

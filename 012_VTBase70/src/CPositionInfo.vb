@@ -37,6 +37,11 @@ Partial Public Class CPositionInfo
     Private mfPairWt1 As Single
     Private mfPairWt2 As Single
 
+    Public Sub New(ByVal oDP As CNSDPBase, ByVal bHistorical As Boolean)
+        moDP = oDP
+        mbHistorical = bHistorical
+    End Sub
+
     ''' <summary>
     ''' Builds a new leg with the same data provider and historical flag, then copies the fields
     ''' through the property setters. Returns Nothing if an exception is handled below.
@@ -297,8 +302,8 @@ Partial Public Class CPositionInfo
                 oContract = moDP.OptionData.GetOptionContract(msSymbol)
             End If
 
-            ' nDailyRec is passed through unchecked, so any range rule belongs to Last.
-            OptionLast = oContract.Last(moDP, nDailyRec)
+            ' nDailyRec is passed through unchecked, so any range rule belongs to HistClose.
+            OptionLast = oContract.HistClose(moDP, nDailyRec)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
@@ -320,7 +325,7 @@ Partial Public Class CPositionInfo
                 oContract = oDP.OptionData.GetOptionContract(msSymbol)
             End If
 
-            OptionLast = oContract.Last(oDP, nRec)
+            OptionLast = oContract.HistClose(oDP, nRec)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try

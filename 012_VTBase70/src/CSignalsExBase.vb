@@ -11,6 +11,7 @@ Partial Public MustInherit Class CSignalsExBase
     Public MustOverride ReadOnly Property ArrSignals() As enuSignals() Implements IOTSignalsEx.ArrSignals
 
     Public MustOverride ReadOnly Property ArrZone() As enuPCDChartZone() Implements IOTSignalsEx.ArrZone
+    Public MustOverride ReadOnly Property LastSignal() As enuSignals
 
     ''' <summary>
     ''' These private explicit implementations forward IOTSignalsEx calls to members that also serve

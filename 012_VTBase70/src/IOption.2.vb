@@ -3,7 +3,7 @@ Option Explicit On
 
 
 #Region "OptionType interface"
-Public Interface IOption
+Partial Public Interface IOption
 
     Enum enuCallPut
 

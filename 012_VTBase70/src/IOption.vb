@@ -8,7 +8,7 @@ Imports System.IO
 ''' IComparable supplies the default ordering, which sorts of option arrays or lists use when no
 ''' comparer is given.
 ''' </summary>
-Public Interface IOption
+Partial Public Interface IOption
     Inherits IComparable
 
     ' Deep copy of the option.

@@ -49,7 +49,7 @@ Public Interface IOrderCollection
     ''' Finds an order by its Token, which is a separate string from the order number.
     ''' </summary>
     Function OrderByToken(ByVal sOrderToken As String) As IOrder
-    Function OrdersBySymbol(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As Generic.List(Of IOrder)
+    Overloads Function OrdersBySymbol(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As Generic.List(Of IOrder)
     ''' <summary>
     ''' This overload leaves out exchange and symbol type and matches on account, symbol and
     ''' country only.

@@ -10,3 +10,11 @@ Public Enum ScrollDirection
 End Enum
 
 Public Delegate Sub ScrollbarEventHandler(ByVal sender As Object, ByVal e As ScrollbarEventArgs)
+
+''' <summary>
+''' Arguments of ScrollbarEventHandler.
+''' </summary>
+Public Class ScrollbarEventArgs
+    Inherits EventArgs
+
+End Class
