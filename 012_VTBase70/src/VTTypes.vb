@@ -639,6 +639,8 @@ Public Enum enuMode 'Mode when the Research Mode is in
     REMOTE_MODE
     SIMULATION_MODE
     HOT_STRATEGY_FINDER_MODE
+    EOD_PROFILE_MODE
+    INTRADAY_PROFILE_MODE
 End Enum
 
 ''' <summary>

@@ -274,6 +274,7 @@ Public Enum enuReleaseType
     AUTOBUILD
     PRERELEASE
     OFFICIALRELEASE
+    EVALRELEASE
 End Enum
 <System.Runtime.InteropServices.Guid("E2B7B76B-0DB5-4C38-A640-2504D4A3E4C2")> _
 Public Enum enuReportTypes

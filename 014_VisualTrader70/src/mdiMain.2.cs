@@ -551,4 +551,602 @@ public partial class mdiMain : frmDirectX, IVTMDIMainUI
             ProjectData.ClearProjectError();
         }
     }
+
+    public void mnuViewPlaybackFeature_Click(object eventSender, EventArgs eventArgs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            modMain.goConverted.mnuViewPlaybackFeatureClick();
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
+    public void mnuViewPatternsFeature_Click(object eventSender, EventArgs eventArgs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            modMain.goConverted.mnuViewPatternsFeatureClick();
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
+    public void mnuViewReset_Click(object eventSender, EventArgs eventArgs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            modMain.goConverted.mnuViewResetClick();
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
+    //***************************************************************************************
+    //IVTMDIMainUI METHODS
+
+    public void CloseMe()
+    {
+        Close();
+    }
+
+    /// <summary>
+    /// The charts are the Direct3D windows that CreateDirectXForm opened inside this window.
+    /// </summary>
+    public void CloseAllFloatingCharts()
+    {
+        foreach (Form oForm in MdiChildren)
+        {
+            if (oForm is frmDirectX)
+            {
+                oForm.Close();
+            }
+        }
+    }
+
+    /// <summary>
+    /// Opens a new Direct3D window inside this one, with the core's window id on every event it
+    /// forwards.
+    /// </summary>
+    public IWindowInfo CreateDirectXForm(short nWindowID, string sTitle)
+    {
+        frmDirectX oForm = new frmDirectX();
+        oForm.WindowID = nWindowID;
+        oForm.Text = sTitle;
+        oForm.MdiParent = this;
+        oForm.Show();
+        return oForm;
+    }
+
+    public void CloseForm(IWindowInfo oFrm)
+    {
+        oFrm.Close();
+    }
+
+    public void KillTheApp()
+    {
+        Environment.Exit(0);
+    }
+
+    public IWindowInfo GetIWindowInfo()
+    {
+        return this;
+    }
+
+    /// <summary>
+    /// This window holds no recent-file list, so there is nothing to update.
+    /// </summary>
+    public void UpdateRecentFileList(string sProfilePath)
+    {
+    }
+
+    /// <summary>
+    /// Only one of the two geometry server items shows: Disable while the server runs, Enable
+    /// while it does not. This window has no Fulcrum, club or MoneyZone items for the other flags.
+    /// </summary>
+    public void UpdateMenuStatus(bool bGeometryServer, bool bFulcrum, bool bNClub, bool bMoneyZone)
+    {
+        mnuToolsEnableGeometryServer.Visible = !bGeometryServer;
+        mnuToolsDisableGeometryServer.Visible = bGeometryServer;
+    }
+
+    /// <summary>
+    /// Puts one item under Help, Manuals for each file in the Manuals folder of the program's
+    /// folder. Its caption is the file name and its Tag the path that mnuHelpManual_Click passes
+    /// on. mnuHelpManual0 takes the first file, as the first element of the item array.
+    /// </summary>
+    public void InitializeManuals()
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            // Items from an earlier call go first, so the list is rebuilt, not added to.
+            for (int nIndex = mnuHelpManuals.DropDownItems.Count - 1; nIndex >= 0; nIndex--)
+            {
+                if (!ReferenceEquals(mnuHelpManuals.DropDownItems[nIndex], mnuHelpManual0))
+                {
+                    mnuHelpManuals.DropDownItems.RemoveAt(nIndex);
+                }
+            }
+
+            string[] asFiles = new string[0];
+            string sFolder = System.IO.Path.Combine(Application.StartupPath, "Manuals");
+            if (System.IO.Directory.Exists(sFolder))
+            {
+                asFiles = System.IO.Directory.GetFiles(sFolder);
+                Array.Sort(asFiles, StringComparer.OrdinalIgnoreCase);
+            }
+
+            for (int nIndex = 0; nIndex < asFiles.Length; nIndex++)
+            {
+                ToolStripMenuItem oItem = mnuHelpManual0;
+                if (nIndex > 0)
+                {
+                    oItem = new ToolStripMenuItem();
+                    oItem.Name = "mnuHelpManual" + Conversions.ToString(nIndex);
+                    oItem.Click += new EventHandler(mnuHelpManual_Click);
+                    mnuHelpManuals.DropDownItems.Add(oItem);
+                }
+                oItem.Text = System.IO.Path.GetFileNameWithoutExtension(asFiles[nIndex]);
+                oItem.Tag = asFiles[nIndex];
+            }
+            mnuHelpManual0.Visible = asFiles.Length > 0;
+            mnuHelpManuals.Visible = asFiles.Length > 0;
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
+    /// <summary>
+    /// This window holds no symbol-list items, so there is nothing to fill.
+    /// </summary>
+    public void InitializeSymbolLists(bool bOmniScansInitialized)
+    {
+    }
+
+    /// <summary>
+    /// This window holds no profile items, so there is nothing to fill.
+    /// </summary>
+    public void InitializeProfileList()
+    {
+    }
+
+    /// <summary>
+    /// Puts one item under Test, Measurements for each ProgID, below the separator. Its caption is
+    /// the ProgID, which mnuTestMeasurementSpecific_Click passes on.
+    /// </summary>
+    public void InitializeTestMenus(ref string[] asProgIDs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            // Items from an earlier call go first, so the list is rebuilt, not added to.
+            int nFirst = mnuTestMeasurements.DropDownItems.IndexOf(mnuTestMeasurementsSeparator) + 1;
+            while (mnuTestMeasurements.DropDownItems.Count > nFirst)
+            {
+                mnuTestMeasurements.DropDownItems.RemoveAt(nFirst);
+            }
+
+            if (asProgIDs != null)
+            {
+                foreach (string sProgID in asProgIDs)
+                {
+                    if (!string.IsNullOrEmpty(sProgID))
+                    {
+                        ToolStripMenuItem oItem = new ToolStripMenuItem();
+                        oItem.Name = "mnuTestMeasurementSpecific" + Conversions.ToString(mnuTestMeasurements.DropDownItems.Count - nFirst);
+                        oItem.Text = sProgID;
+                        oItem.Click += new EventHandler(mnuTestMeasurementSpecific_Click);
+                        mnuTestMeasurements.DropDownItems.Add(oItem);
+                    }
+                }
+            }
+            mnuTestMeasurementsSeparator.Visible = mnuTestMeasurements.DropDownItems.Count > nFirst;
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
+    /// <summary>
+    /// Starts or stops the timers that keep the charts and data going. tmrTesting and tmrExit are
+    /// left alone: they run only when their own Enabled properties ask for them.
+    /// </summary>
+    public void EnableTimers(bool bEnable)
+    {
+        tmrProcessCmds.Enabled = bEnable;
+        tmrRender.Enabled = bEnable;
+        tmrEODUpdate.Enabled = bEnable;
+        tmrAnimation.Enabled = bEnable;
+        tmrProcessSymbol.Enabled = bEnable;
+    }
+
+    /// <summary>
+    /// Sets every menu and every item under it, so enabling again brings back the submenus too.
+    /// This window has no Pro or EliteTrader items for the other two flags.
+    /// </summary>
+    public void EnableMenus(bool bEnable, bool bPro, bool bEliteTrader)
+    {
+        EnableMenuItems(mnuMain.Items, bEnable);
+    }
+
+    public void EnableMenusForLabmode(bool bEnable)
+    {
+        EnableMenuItems(mnuMain.Items, bEnable);
+    }
+
+    private void EnableMenuItems(ToolStripItemCollection oItems, bool bEnable)
+    {
+        foreach (ToolStripItem oItem in oItems)
+        {
+            oItem.Enabled = bEnable;
+            if (oItem is ToolStripMenuItem)
+            {
+                EnableMenuItems(((ToolStripMenuItem)oItem).DropDownItems, bEnable);
+            }
+        }
+    }
+
+    // The caption the window starts with, the program's name.
+    private string msCaption;
+
+    /// <summary>
+    /// The window's caption names the open profile; with none open it is the program's name
+    /// alone.
+    /// </summary>
+    public void SetProfileCaption(string sProfile, string sProfilePath, bool bOpen)
+    {
+        if (bOpen && !string.IsNullOrEmpty(sProfile))
+        {
+            Text = msCaption + " - " + sProfile;
+        }
+        else
+        {
+            Text = msCaption;
+        }
+    }
+
+    //AUDIO
+    private System.Media.SoundPlayer moSoundPlayer;
+
+    public void PlayWAVFile(string sPath)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            StopWAVFile();
+            moSoundPlayer = new System.Media.SoundPlayer(sPath);
+            moSoundPlayer.Play();
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, false);
+            ProjectData.ClearProjectError();
+        }
+    }
+
+    public void StopWAVFile()
+    {
+        if (moSoundPlayer != null)
+        {
+            moSoundPlayer.Stop();
+            moSoundPlayer.Dispose();
+            moSoundPlayer = null;
+        }
+    }
+
+    //***************************************************************************************
+    //IVTMDIMainUI PROPERTIES
+    //The members whose names Form already uses are implemented explicitly.
+
+    /// <summary>
+    /// 0 normal, 1 minimized, 2 maximized: the same numbers as FormWindowState.
+    /// </summary>
+    int IVTMDIMainUI.WindowState
+    {
+        get => (int)WindowState;
+        set => WindowState = (FormWindowState)value;
+    }
+
+    string IVTMDIMainUI.Caption
+    {
+        get => Text;
+        set => Text = value;
+    }
+
+    void IVTMDIMainUI.Move(float fX, float fY)
+    {
+        Location = new System.Drawing.Point(checked((int)Math.Round(fX)), checked((int)Math.Round(fY)));
+    }
+
+    void IVTMDIMainUI.Size(float fWidth, float fHeight)
+    {
+        Size = new System.Drawing.Size(checked((int)Math.Round(fWidth)), checked((int)Math.Round(fHeight)));
+    }
+
+    /// <summary>
+    /// The scale is the pixel area that holds the child windows, with 0,0 at its top left.
+    /// </summary>
+    float IVTMDIMainUI.ScaleLeft => 0f;
+
+    float IVTMDIMainUI.ScaleTop => 0f;
+
+    float IVTMDIMainUI.ScaleWidth => ChildArea().Width;
+
+    float IVTMDIMainUI.ScaleHeight => ChildArea().Height;
+
+    private System.Drawing.Rectangle ChildArea()
+    {
+        foreach (Control oControl in Controls)
+        {
+            if (oControl is MdiClient)
+            {
+                return oControl.ClientRectangle;
+            }
+        }
+        return ClientRectangle;
+    }
+
+    float IVTMDIMainUI.ScaleX(float fX, short nFromScale, short nToScale)
+    {
+        return ConvertScale(fX, nFromScale, nToScale, false);
+    }
+
+    float IVTMDIMainUI.ScaleY(float fY, short nFromScale, short nToScale)
+    {
+        return ConvertScale(fY, nFromScale, nToScale, true);
+    }
+
+    /// <summary>
+    /// The scale codes are Visual Basic's ScaleMode numbers: 1 twips, 2 points, 3 pixels,
+    /// 4 characters, 5 inches, 6 millimeters, 7 centimeters, 8 himetric. This window's own scale
+    /// (0 user, 9 and 10 container) is pixels.
+    /// </summary>
+    private float ConvertScale(float fValue, short nFromScale, short nToScale, bool bVertical)
+    {
+        float fDpi;
+        using (System.Drawing.Graphics oGraphics = CreateGraphics())
+        {
+            fDpi = bVertical ? oGraphics.DpiY : oGraphics.DpiX;
+        }
+        return (float)(fValue / UnitsPerInch(nFromScale, bVertical, fDpi) * UnitsPerInch(nToScale, bVertical, fDpi));
+    }
+
+    private static double UnitsPerInch(short nScale, bool bVertical, float fDpi)
+    {
+        switch (nScale)
+        {
+            case 1:
+                return 1440.0;
+            case 2:
+                return 72.0;
+            case 4:
+                // A character is 120 twips wide and 240 twips high.
+                return bVertical ? 6.0 : 12.0;
+            case 5:
+                return 1.0;
+            case 6:
+                return 25.4;
+            case 7:
+                return 2.54;
+            case 8:
+                return 2540.0;
+            default:
+                return fDpi;
+        }
+    }
+
+    //------------------------------------------------------
+    //----SYMBOL FINDER
+    //------------------------------------------------------
+
+    /// <summary>
+    /// A key typed elsewhere goes into the symbol box as if typed there: Backspace takes off the
+    /// last character, a printable key is added at the end.
+    /// </summary>
+    public void txtSymbolKeyPress(short nKey)
+    {
+        if (nKey == 8)
+        {
+            if (txtSymbol.TextLength > 0)
+            {
+                txtSymbol.Text = txtSymbol.Text.Substring(0, txtSymbol.TextLength - 1);
+            }
+        }
+        else if (nKey >= 32)
+        {
+            txtSymbol.AppendText(Conversions.ToString(Strings.ChrW(nKey)));
+        }
+        txtSymbol.SelectionStart = txtSymbol.TextLength;
+        if (txtSymbol.Visible && txtSymbol.Enabled)
+        {
+            txtSymbol.Focus();
+        }
+    }
+
+    public void txtSymbolMove(float fX, float fY)
+    {
+        txtSymbol.Location = new System.Drawing.Point(checked((int)Math.Round(fX)), checked((int)Math.Round(fY)));
+    }
+
+    public void txtSymbolSize(float fWidth, float fHeight)
+    {
+        txtSymbol.Size = new System.Drawing.Size(checked((int)Math.Round(fWidth)), checked((int)Math.Round(fHeight)));
+    }
+
+    public bool mnuTestVisible
+    {
+        get => mnuTest.Visible;
+        set => mnuTest.Visible = value;
+    }
+
+    public bool mnuFileImportDataVisible
+    {
+        get => mnuFileImportData.Visible;
+        set => mnuFileImportData.Visible = value;
+    }
+
+    public bool mnuViewBrokerageChecked
+    {
+        get => mnuViewBrokerage.Checked;
+        set => mnuViewBrokerage.Checked = value;
+    }
+
+    public bool mnuViewPositionsChecked
+    {
+        get => mnuViewPositions.Checked;
+        set => mnuViewPositions.Checked = value;
+    }
+
+    public string mnuToolsInitializeDatafeedCaption
+    {
+        get => mnuToolsInitializeDatafeed.Text;
+        set => mnuToolsInitializeDatafeed.Text = value;
+    }
+
+    public bool mnuViewChartsChecked
+    {
+        get => mnuViewCharts.Checked;
+        set => mnuViewCharts.Checked = value;
+    }
+
+    public bool mnuViewListChecked
+    {
+        get => mnuViewList.Checked;
+        set => mnuViewList.Checked = value;
+    }
+
+    public bool mnuViewList2Checked
+    {
+        get => mnuViewList2.Checked;
+        set => mnuViewList2.Checked = value;
+    }
+
+    public bool mnuViewPlaybackFeatureChecked
+    {
+        get => mnuViewPlaybackFeature.Checked;
+        set => mnuViewPlaybackFeature.Checked = value;
+    }
+
+    public bool mnuViewPatternsFeatureChecked
+    {
+        get => mnuViewPatternsFeature.Checked;
+        set => mnuViewPatternsFeature.Checked = value;
+    }
+
+    public bool mnuTestLocaleResetToEnglishChecked
+    {
+        get => mnuTestLocaleResetToEnglish.Checked;
+        set => mnuTestLocaleResetToEnglish.Checked = value;
+    }
+
+    public bool mnuTestLocaleSetToInternationalChecked
+    {
+        get => mnuTestLocaleSetToInternational.Checked;
+        set => mnuTestLocaleSetToInternational.Checked = value;
+    }
+
+    public string txtSymbolText
+    {
+        get => txtSymbol.Text;
+        set => txtSymbol.Text = value;
+    }
+
+    public bool txtSymbolEnabled
+    {
+        get => txtSymbol.Enabled;
+        set => txtSymbol.Enabled = value;
+    }
+
+    public bool txtSymbolVisible
+    {
+        get => txtSymbol.Visible;
+        set => txtSymbol.Visible = value;
+    }
+
+    /// <summary>
+    /// An OLE color, as Visual Basic 6 kept it: red in the low byte.
+    /// </summary>
+    public int txtSymbolBackColor
+    {
+        get => System.Drawing.ColorTranslator.ToOle(txtSymbol.BackColor);
+        set => txtSymbol.BackColor = System.Drawing.ColorTranslator.FromOle(value);
+    }
+
+    public bool tmrProcessCmdsEnabled
+    {
+        get => tmrProcessCmds.Enabled;
+        set => tmrProcessCmds.Enabled = value;
+    }
+
+    public bool tmrRenderEnabled
+    {
+        get => tmrRender.Enabled;
+        set => tmrRender.Enabled = value;
+    }
+
+    public bool tmrEODUpdateEnabled
+    {
+        get => tmrEODUpdate.Enabled;
+        set => tmrEODUpdate.Enabled = value;
+    }
+
+    public bool tmrTestingEnabled
+    {
+        get => tmrTesting.Enabled;
+        set => tmrTesting.Enabled = value;
+    }
+
+    public string tmrTestingTag
+    {
+        get => Conversions.ToString(tmrTesting.Tag);
+        set => tmrTesting.Tag = value;
+    }
+
+    public int tmrTestingInterval
+    {
+        get => tmrTesting.Interval;
+        set => tmrTesting.Interval = value;
+    }
+
+    public bool tmrAnimationEnabled
+    {
+        get => tmrAnimation.Enabled;
+        set => tmrAnimation.Enabled = value;
+    }
+
+    public int tmrRenderInterval
+    {
+        get => tmrRender.Interval;
+        set => tmrRender.Interval = value;
+    }
+
+    public bool tmrProcessSymbolEnabled
+    {
+        get => tmrProcessSymbol.Enabled;
+        set => tmrProcessSymbol.Enabled = value;
+    }
+
+    public bool tmrExitEnabled
+    {
+        get => tmrExit.Enabled;
+        set => tmrExit.Enabled = value;
+    }
 }

@@ -537,5 +537,156 @@ namespace VisualTrader70
 				ProjectData.ClearProjectError();
 			}
 		}
+
+		public void mnuTools_Click(object eventSender, EventArgs eventArgs)
+		{
+			string text = string.Empty;
+			try
+			{
+				// Runs when the Tools menu itself is clicked, before its items drop down.
+				modMain.goConverted.mnuToolsClick();
+			}
+			catch (Exception exception) when (SetProjectErrorFilter(exception) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref text))
+			{
+				modOTError.LogError(exception, Information.Err().Number, Information.Err().Description, exception.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + text, true);
+				ProjectData.ClearProjectError();
+			}
+		}
+
+		public void mnuToolsImportPriorSettings_Click(object eventSender, EventArgs eventArgs)
+		{
+			string text = string.Empty;
+			try
+			{
+				modMain.goConverted.mnuToolsImportPriorSettingsClick();
+			}
+			catch (Exception exception) when (SetProjectErrorFilter(exception) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref text))
+			{
+				modOTError.LogError(exception, Information.Err().Number, Information.Err().Description, exception.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + text, true);
+				ProjectData.ClearProjectError();
+			}
+		}
+
+		public void mnuToolsOptions_Click(object eventSender, EventArgs eventArgs)
+		{
+			string text = string.Empty;
+			try
+			{
+				modMain.goConverted.mnuToolsOptionsClick();
+			}
+			catch (Exception exception) when (SetProjectErrorFilter(exception) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref text))
+			{
+				modOTError.LogError(exception, Information.Err().Number, Information.Err().Description, exception.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + text, true);
+				ProjectData.ClearProjectError();
+			}
+		}
+
+		public void mnuHelpDalrizaClub_Click(object eventSender, EventArgs eventArgs)
+		{
+			string text = string.Empty;
+			try
+			{
+				modMain.goConverted.mnuHelpDalrizaClubClick();
+			}
+			catch (Exception exception) when (SetProjectErrorFilter(exception) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref text))
+			{
+				modOTError.LogError(exception, Information.Err().Number, Information.Err().Description, exception.StackTrace + "\r\n\r\nNATIVE EXCEPTION INFO/STACK:\r\n" + text, true);
+				ProjectData.ClearProjectError();
+			}
+		}
+
+		//***************************************************************************************
+		//IVTEXE
+
+		/// <summary>
+		/// Keeps the application core for every handler of this window; it is set before
+		/// CreateMainForm, so the form events that come with creating the window reach it.
+		/// </summary>
+		public void Init(IVTMDIMain oConverted)
+		{
+			modMain.goConverted = oConverted;
+		}
+
+		/// <summary>
+		/// The main window is this object itself.
+		/// </summary>
+		public IVTMDIMainUI CreateMainForm()
+		{
+			return this;
+		}
+
+		//***************************************************************************************
+		//INSMouseForm
+
+		private enuMousePointers mnMousePointer = enuMousePointers.enuDefault;
+		private stdole.IPictureDisp moMouseIcon;
+
+		/// <summary>
+		/// Shows the pointer shape on this window. enuCustom would show MouseIcon, which has no
+		/// Windows Forms cursor here, so it shows the default pointer.
+		/// </summary>
+		public enuMousePointers MousePointer
+		{
+			get => mnMousePointer;
+			set
+			{
+				mnMousePointer = value;
+				switch (value)
+				{
+					case enuMousePointers.enuArrow:
+						Cursor = Cursors.Arrow;
+						break;
+					case enuMousePointers.enuCrossHair:
+						Cursor = Cursors.Cross;
+						break;
+					case enuMousePointers.enuIBeam:
+						Cursor = Cursors.IBeam;
+						break;
+					case enuMousePointers.enuSizePointer:
+					case enuMousePointers.enuSizeAll:
+						Cursor = Cursors.SizeAll;
+						break;
+					case enuMousePointers.enuSizeNESW:
+						Cursor = Cursors.SizeNESW;
+						break;
+					case enuMousePointers.enuSizeNS:
+						Cursor = Cursors.SizeNS;
+						break;
+					case enuMousePointers.enuSizeNWSE:
+						Cursor = Cursors.SizeNWSE;
+						break;
+					case enuMousePointers.enuSizeWE:
+						Cursor = Cursors.SizeWE;
+						break;
+					case enuMousePointers.enuUpArrow:
+						Cursor = Cursors.UpArrow;
+						break;
+					case enuMousePointers.enuHourGlass:
+						Cursor = Cursors.WaitCursor;
+						break;
+					case enuMousePointers.enuNoDrop:
+						Cursor = Cursors.No;
+						break;
+					case enuMousePointers.enuArrowHourGlass:
+						Cursor = Cursors.AppStarting;
+						break;
+					case enuMousePointers.enuArrowQuestion:
+						Cursor = Cursors.Help;
+						break;
+					default:
+						Cursor = Cursors.Default;
+						break;
+				}
+			}
+		}
+
+		/// <summary>
+		/// Held for the window that takes over the pointer when a move is started here.
+		/// </summary>
+		public stdole.IPictureDisp MouseIcon
+		{
+			get => moMouseIcon;
+			set => moMouseIcon = value;
+		}
 	}
 }

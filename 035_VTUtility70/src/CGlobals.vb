@@ -1252,7 +1252,7 @@ Imports VTBase70
             Dim sNativeInfo As String = String.Empty
             Try
                 ' Fixed value; nothing in this class reads it from settings.
-                RELEASE_TYPE = VTBase70.enuReleaseType.RELEASE_EVAL
+                RELEASE_TYPE = VTBase70.enuReleaseType.EVALRELEASE
             Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 ' Report error.
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -1538,12 +1538,12 @@ Imports VTBase70
             ' LabModeBegin is tested first, so lab mode wins over any Mode value, including
             ' MODE_GAME.
             GetTestingEnvironment = enuTestingEnvironment.enuTestingEnvironmentLab
-        ElseIf (goGlobals.Mode = enuMode.MODE_GAME) Then
+        ElseIf (goGlobals.Mode = enuMode.GAME_MODE) Then
             ' Game mode is reached only when lab mode has not begun.
             GetTestingEnvironment = enuTestingEnvironment.enuTestingEnvironmentGame
-        ElseIf ((goGlobals.Mode = enuMode.MODE_EOD_PROFILE Or goGlobals.Mode = enuMode.MODE_INTRADAY_PROFILE) And Not goProfile Is Nothing) Then
+        ElseIf ((goGlobals.Mode = enuMode.EOD_PROFILE_MODE Or goGlobals.Mode = enuMode.INTRADAY_PROFILE_MODE) And Not goProfile Is Nothing) Then
             ' goProfile is known to be set here, since the enclosing condition requires it.
-            If goProfile.ProfileMode = enuProfileMode.PROFILE_MODE_TEST Then
+            If goProfile.ProfileMode = enuProfileMode.enuTest Then
                 GetTestingEnvironment = enuTestingEnvironment.enuTestingEnvironmentTestProfile
             Else
                 GetTestingEnvironment = enuTestingEnvironment.enuTestingEnvironmentDefault

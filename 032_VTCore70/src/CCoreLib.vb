@@ -1,0 +1,832 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports VTBase70
+Imports VTUtility70
+
+''' <summary>
+''' The application core. Main hands it the program's folder (PreInit) and then the main window
+''' (LaunchVT); every menu and form event of the main window reaches it as an IVTMDIMain call
+''' through modMain.goConverted.
+''' </summary>
+<ComClass(CCoreLibClassID, CCoreLibInterfaceID)> _
+Public Class CCoreLib
+    Implements IVTLaunch
+    Implements IVTMDIMain
+
+    Private Const LOG_FILE_NAME As String = "VisualTrader.log"
+    Private Const INI_TABLE As String = "INI"
+
+    Private msAppPath As String
+    Private msCommandArgs As String
+    Private moMainUI As IVTMDIMainUI
+    Private mbInitialized As Boolean
+    Private ReadOnly mcolNotJoined As New Generic.HashSet(Of String)
+
+#Region " IVTLaunch "
+
+    ''' <summary>
+    ''' Sets up the program's folder, the error log, the globals and the settings database.
+    ''' </summary>
+    Public Sub PreInit(ByVal sAppPath As String, ByVal sCommandArgs As String) Implements IVTLaunch.PreInit
+        msAppPath = sAppPath
+        msCommandArgs = sCommandArgs
+        modOTError.InitError(sAppPath, LOG_FILE_NAME)
+
+        Dim sNativeInfo As String = String.Empty
+        Try
+            goGlobals = New CGlobals
+            goGlobals.goIni = New CIni(sAppPath & OTMDB, INI_TABLE)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Joins the main window to this core, loads and shows it, and runs it until the program
+    ''' ends.
+    ''' </summary>
+    Public Function LaunchVT(ByVal oLib As IVTEXE) As Boolean Implements IVTLaunch.LaunchVT
+        Dim sNativeInfo As String = String.Empty
+        Try
+            oLib.Init(Me)
+            moMainUI = oLib.CreateMainForm()
+            goGlobals.goMainWindow = moMainUI.GetIWindowInfo()
+            moMainUI.InitializeManuals()
+            FormLoad()
+            moMainUI.Show()
+            mbInitialized = True
+            Application.Run(CType(moMainUI, Form))
+            LaunchVT = True
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
+        End Try
+    End Function
+
+#End Region
+
+#Region " IVTMDIMain, joined "
+
+    Public ReadOnly Property GetgoGlobals() As Object Implements IVTMDIMain.GetgoGlobals
+        Get
+            Return goGlobals
+        End Get
+    End Property
+
+    Public Sub VTStatus(ByRef bInitialized As Boolean, ByRef bExiting As Boolean) Implements IVTMDIMain.VTStatus
+        bInitialized = mbInitialized
+        bExiting = Not goGlobals Is Nothing AndAlso goGlobals.ExitStarted
+    End Sub
+
+    ''' <summary>
+    ''' Ends the program: closes the settings database and the main window, which ends its
+    ''' message loop. A second call while the first runs does nothing.
+    ''' </summary>
+    Public Sub CloseVT(ByVal nMethod As enumShutdownMethod) Implements IVTMDIMain.CloseVT
+        Dim sNativeInfo As String = String.Empty
+        Try
+            If goGlobals.ExitStarted Then Exit Sub
+            goGlobals.ExitStarted = True
+            modOTError.Log("CloseVT: {0}", nMethod)
+
+            goGlobals.goIni.Dispose()
+            goGlobals.gbExit = True
+            Application.Exit()
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Puts the main window where the last run left it.
+    ''' </summary>
+    Public Sub FormLoad() Implements IVTMDIMain.FormLoad
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Dim oForm As Form = CType(moMainUI, Form)
+            goGlobals.goIni.RestoreFormPosition(oForm, oForm.Location, oForm.Size)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The main window has saved its position before this is called.
+    ''' </summary>
+    Public Sub mnuFileExitClick() Implements IVTMDIMain.mnuFileExitClick
+        CloseVT(enumShutdownMethod.enuFileExit)
+    End Sub
+
+#End Region
+
+#Region " IVTMDIMain, not joined yet "
+
+    ''' <summary>
+    ''' Logs, once a member, that a call reached a member the core does not carry out yet.
+    ''' </summary>
+    Private Sub NotJoined(ByVal sMember As String)
+        SyncLock mcolNotJoined
+            If Not mcolNotJoined.Add(sMember) Then Exit Sub
+        End SyncLock
+        modOTError.Log("CCoreLib.{0}: not joined yet", sMember)
+    End Sub
+
+    Public Function RunSmokeTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single) As Boolean Implements IVTMDIMain.RunSmokeTest
+        NotJoined("RunSmokeTest")
+        Return Nothing
+    End Function
+
+    Public Function RunFullTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single, ByRef sCulpritsEmails As String) As Boolean Implements IVTMDIMain.RunFullTest
+        NotJoined("RunFullTest")
+        Return Nothing
+    End Function
+
+    Public Sub SubmitLogs() Implements IVTMDIMain.SubmitLogs
+        NotJoined("SubmitLogs")
+    End Sub
+
+    Public Sub HandleCreated(ByVal nWindowID As Short, ByVal hWnd As Integer) Implements IVTMDIMain.HandleCreated
+        NotJoined("HandleCreated")
+    End Sub
+
+    Public Sub PreventShadows(ByVal bRender As Boolean) Implements IVTMDIMain.PreventShadows
+        NotJoined("PreventShadows")
+    End Sub
+
+    Public Sub PresentDirectX() Implements IVTMDIMain.PresentDirectX
+        NotJoined("PresentDirectX")
+    End Sub
+
+    Public Sub DisplayChanged() Implements IVTMDIMain.DisplayChanged
+        NotJoined("DisplayChanged")
+    End Sub
+
+    Public Sub FormMove(ByVal nWindowID As Short) Implements IVTMDIMain.FormMove
+        NotJoined("FormMove")
+    End Sub
+
+    Public Sub FormResize(ByVal nWindowID As Short) Implements IVTMDIMain.FormResize
+        NotJoined("FormResize")
+    End Sub
+
+    Public Sub FormDblClick(ByVal nWindowID As Short) Implements IVTMDIMain.FormDblClick
+        NotJoined("FormDblClick")
+    End Sub
+
+    Public Sub FormMouseDown(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseDown
+        NotJoined("FormMouseDown")
+    End Sub
+
+    Public Sub FormMouseMove(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseMove
+        NotJoined("FormMouseMove")
+    End Sub
+
+    Public Sub FormMouseUp(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseUp
+        NotJoined("FormMouseUp")
+    End Sub
+
+    Public Sub FormMouseWheel(ByVal nWindowID As Short, ByVal nButton As Short, ByVal nShift As Short, ByVal nDelta As Integer, ByVal fX As Single, ByVal fY As Single) Implements IVTMDIMain.FormMouseWheel
+        NotJoined("FormMouseWheel")
+    End Sub
+
+    Public Sub FormMouseLeave(ByVal nWindowID As Short) Implements IVTMDIMain.FormMouseLeave
+        NotJoined("FormMouseLeave")
+    End Sub
+
+    Public Sub FormKeyDown(ByVal nWindowID As Short, ByRef nKeyAscii As Short, ByRef nShift As Short) Implements IVTMDIMain.FormKeyDown
+        NotJoined("FormKeyDown")
+    End Sub
+
+    Public Sub FormKeyPress(ByVal nWindowID As Short, ByRef nKeyAscii As Short) Implements IVTMDIMain.FormKeyPress
+        NotJoined("FormKeyPress")
+    End Sub
+
+    Public Function FormatSubscriptionsInfo() As String Implements IVTMDIMain.FormatSubscriptionsInfo
+        NotJoined("FormatSubscriptionsInfo")
+        Return Nothing
+    End Function
+
+    Public Sub mnuEditBrokerSettingsClick() Implements IVTMDIMain.mnuEditBrokerSettingsClick
+        NotJoined("mnuEditBrokerSettingsClick")
+    End Sub
+
+    Public Sub mnuEditTradePlansClick() Implements IVTMDIMain.mnuEditTradePlansClick
+        NotJoined("mnuEditTradePlansClick")
+    End Sub
+
+    Public Sub mnuEditPatternsClick() Implements IVTMDIMain.mnuEditPatternsClick
+        NotJoined("mnuEditPatternsClick")
+    End Sub
+
+    Public Sub mnuEditToDoListClick() Implements IVTMDIMain.mnuEditToDoListClick
+        NotJoined("mnuEditToDoListClick")
+    End Sub
+
+    Public Sub mnuEditEliteTraderClick() Implements IVTMDIMain.mnuEditEliteTraderClick
+        NotJoined("mnuEditEliteTraderClick")
+    End Sub
+
+    Public Sub mnuEditVotePCsClick() Implements IVTMDIMain.mnuEditVotePCsClick
+        NotJoined("mnuEditVotePCsClick")
+    End Sub
+
+    Public Sub mnuEditVBAClick() Implements IVTMDIMain.mnuEditVBAClick
+        NotJoined("mnuEditVBAClick")
+    End Sub
+
+    Public Sub mnuExchangeEditClick() Implements IVTMDIMain.mnuExchangeEditClick
+        NotJoined("mnuExchangeEditClick")
+    End Sub
+
+    Public Sub mnuFileImportDataClick() Implements IVTMDIMain.mnuFileImportDataClick
+        NotJoined("mnuFileImportDataClick")
+    End Sub
+
+    Public Sub mnuPopupAddSymbolClick() Implements IVTMDIMain.mnuPopupAddSymbolClick
+        NotJoined("mnuPopupAddSymbolClick")
+    End Sub
+
+    Public Sub mnuPopupEditTransformMultiplierClick() Implements IVTMDIMain.mnuPopupEditTransformMultiplierClick
+        NotJoined("mnuPopupEditTransformMultiplierClick")
+    End Sub
+
+    Public Sub mnuPopupPlaybackBookmarksClick() Implements IVTMDIMain.mnuPopupPlaybackBookmarksClick
+        NotJoined("mnuPopupPlaybackBookmarksClick")
+    End Sub
+
+    Public Sub mnuPopupPlaybackLabmodeClick() Implements IVTMDIMain.mnuPopupPlaybackLabmodeClick
+        NotJoined("mnuPopupPlaybackLabmodeClick")
+    End Sub
+
+    Public Sub mnuPopupPositionsClosePositionClick() Implements IVTMDIMain.mnuPopupPositionsClosePositionClick
+        NotJoined("mnuPopupPositionsClosePositionClick")
+    End Sub
+
+    Public Sub mnuPopupPositionsPropertiesClick() Implements IVTMDIMain.mnuPopupPositionsPropertiesClick
+        NotJoined("mnuPopupPositionsPropertiesClick")
+    End Sub
+
+    Public Sub mnuPrintReportsClick() Implements IVTMDIMain.mnuPrintReportsClick
+        NotJoined("mnuPrintReportsClick")
+    End Sub
+
+    Public Sub mnuToolsClick() Implements IVTMDIMain.mnuToolsClick
+        NotJoined("mnuToolsClick")
+    End Sub
+
+    Public Sub mnuHelpDalrizaClubClick() Implements IVTMDIMain.mnuHelpDalrizaClubClick
+        NotJoined("mnuHelpDalrizaClubClick")
+    End Sub
+
+    Public Sub mnuHolidayEditClick() Implements IVTMDIMain.mnuHolidayEditClick
+        NotJoined("mnuHolidayEditClick")
+    End Sub
+
+    Public Sub mnuViewBrokerageClick() Implements IVTMDIMain.mnuViewBrokerageClick
+        NotJoined("mnuViewBrokerageClick")
+    End Sub
+
+    Public Sub mnuViewPositionsClick() Implements IVTMDIMain.mnuViewPositionsClick
+        NotJoined("mnuViewPositionsClick")
+    End Sub
+
+    Public Sub mnuViewFulcrumManagerClick() Implements IVTMDIMain.mnuViewFulcrumManagerClick
+        NotJoined("mnuViewFulcrumManagerClick")
+    End Sub
+
+    Public Sub mnuFileDeleteClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileDeleteClick
+        NotJoined("mnuFileDeleteClick")
+    End Sub
+
+    Public Sub mnuFileNewClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileNewClick
+        NotJoined("mnuFileNewClick")
+    End Sub
+
+    Public Sub mnuFileOpenClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileOpenClick
+        NotJoined("mnuFileOpenClick")
+    End Sub
+
+    Public Sub mnuFileOpenProfileClick(ByVal sProfileName As String) Implements IVTMDIMain.mnuFileOpenProfileClick
+        NotJoined("mnuFileOpenProfileClick")
+    End Sub
+
+    Public Sub mnuFileImportListClick(ByVal sCaption As String) Implements IVTMDIMain.mnuFileImportListClick
+        NotJoined("mnuFileImportListClick")
+    End Sub
+
+    Public Sub mnuFileImportFromOtherProductsClick(ByVal bScans As Boolean, ByVal sFile As String) Implements IVTMDIMain.mnuFileImportFromOtherProductsClick
+        NotJoined("mnuFileImportFromOtherProductsClick")
+    End Sub
+
+    Public Sub mnuFileImportBrowseClick(ByVal sFile As String) Implements IVTMDIMain.mnuFileImportBrowseClick
+        NotJoined("mnuFileImportBrowseClick")
+    End Sub
+
+    Public Sub mnuFileSaveAsClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileSaveAsClick
+        NotJoined("mnuFileSaveAsClick")
+    End Sub
+
+    Public Sub mnuEditSymbolListClick() Implements IVTMDIMain.mnuEditSymbolListClick
+        NotJoined("mnuEditSymbolListClick")
+    End Sub
+
+    Public Sub mnuEditTransformClick() Implements IVTMDIMain.mnuEditTransformClick
+        NotJoined("mnuEditTransformClick")
+    End Sub
+
+    Public Sub mnuToolsOptionsClick() Implements IVTMDIMain.mnuToolsOptionsClick
+        NotJoined("mnuToolsOptionsClick")
+    End Sub
+
+    Public Sub mnuToolsImportPriorSettingsClick() Implements IVTMDIMain.mnuToolsImportPriorSettingsClick
+        NotJoined("mnuToolsImportPriorSettingsClick")
+    End Sub
+
+    Public Sub mnuToolsMoneyZoneClick() Implements IVTMDIMain.mnuToolsMoneyZoneClick
+        NotJoined("mnuToolsMoneyZoneClick")
+    End Sub
+
+    Public Sub mnuToolsInitializeDatafeedClick() Implements IVTMDIMain.mnuToolsInitializeDatafeedClick
+        NotJoined("mnuToolsInitializeDatafeedClick")
+    End Sub
+
+    Public Sub mnuToolsDisconnectClick() Implements IVTMDIMain.mnuToolsDisconnectClick
+        NotJoined("mnuToolsDisconnectClick")
+    End Sub
+
+    Public Sub mnuToolsEnableGeometryServerClick() Implements IVTMDIMain.mnuToolsEnableGeometryServerClick
+        NotJoined("mnuToolsEnableGeometryServerClick")
+    End Sub
+
+    Public Sub mnuToolsDisableGeometryServerClick() Implements IVTMDIMain.mnuToolsDisableGeometryServerClick
+        NotJoined("mnuToolsDisableGeometryServerClick")
+    End Sub
+
+    Public Sub mnuHelpManualClick(ByVal sPath As String) Implements IVTMDIMain.mnuHelpManualClick
+        NotJoined("mnuHelpManualClick")
+    End Sub
+
+    Public Sub mnuHelpContentsClick() Implements IVTMDIMain.mnuHelpContentsClick
+        NotJoined("mnuHelpContentsClick")
+    End Sub
+
+    Public Sub mnuHelpIndicatorsSystemsClick() Implements IVTMDIMain.mnuHelpIndicatorsSystemsClick
+        NotJoined("mnuHelpIndicatorsSystemsClick")
+    End Sub
+
+    Public Sub mnuWhatsNewClick() Implements IVTMDIMain.mnuWhatsNewClick
+        NotJoined("mnuWhatsNewClick")
+    End Sub
+
+    Public Sub mnuHelpTutorialsClick() Implements IVTMDIMain.mnuHelpTutorialsClick
+        NotJoined("mnuHelpTutorialsClick")
+    End Sub
+
+    Public Sub mnuHelpVisualTraderHomeClick() Implements IVTMDIMain.mnuHelpVisualTraderHomeClick
+        NotJoined("mnuHelpVisualTraderHomeClick")
+    End Sub
+
+    Public Sub mnuHelpTechnicalSupportClick() Implements IVTMDIMain.mnuHelpTechnicalSupportClick
+        NotJoined("mnuHelpTechnicalSupportClick")
+    End Sub
+
+    Public Sub mnuHelpForumClick() Implements IVTMDIMain.mnuHelpForumClick
+        NotJoined("mnuHelpForumClick")
+    End Sub
+
+    Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
+        NotJoined("mnuHelpRegistrationClick")
+    End Sub
+
+    Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
+        NotJoined("mnuHelpAboutClick")
+    End Sub
+
+    Public Sub mnuTestAllFullRunClick() Implements IVTMDIMain.mnuTestAllFullRunClick
+        NotJoined("mnuTestAllFullRunClick")
+    End Sub
+
+    Public Sub mnuTestAllShortRunClick() Implements IVTMDIMain.mnuTestAllShortRunClick
+        NotJoined("mnuTestAllShortRunClick")
+    End Sub
+
+    Public Sub mnuTestAlertsClick() Implements IVTMDIMain.mnuTestAlertsClick
+        NotJoined("mnuTestAlertsClick")
+    End Sub
+
+    Public Sub mnuTestChartBookClick() Implements IVTMDIMain.mnuTestChartBookClick
+        NotJoined("mnuTestChartBookClick")
+    End Sub
+
+    Public Sub mnuTestChartingClick() Implements IVTMDIMain.mnuTestChartingClick
+        NotJoined("mnuTestChartingClick")
+    End Sub
+
+    Public Sub mnuTestDataFeedsClick() Implements IVTMDIMain.mnuTestDataFeedsClick
+        NotJoined("mnuTestDataFeedsClick")
+    End Sub
+
+    Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
+        NotJoined("mnuTestSizingClick")
+    End Sub
+
+    Public Sub mnuTestSmokeClick() Implements IVTMDIMain.mnuTestSmokeClick
+        NotJoined("mnuTestSmokeClick")
+    End Sub
+
+    Public Sub mnuTestFullTestClick() Implements IVTMDIMain.mnuTestFullTestClick
+        NotJoined("mnuTestFullTestClick")
+    End Sub
+
+    Public Sub mnuTestTBOsClick() Implements IVTMDIMain.mnuTestTBOsClick
+        NotJoined("mnuTestTBOsClick")
+    End Sub
+
+    Public Sub mnuTestProfilesClick() Implements IVTMDIMain.mnuTestProfilesClick
+        NotJoined("mnuTestProfilesClick")
+    End Sub
+
+    Public Sub mnuTestLocaleSetToInternationalClick() Implements IVTMDIMain.mnuTestLocaleSetToInternationalClick
+        NotJoined("mnuTestLocaleSetToInternationalClick")
+    End Sub
+
+    Public Sub mnuTestLocaleResetToEnglishClick() Implements IVTMDIMain.mnuTestLocaleResetToEnglishClick
+        NotJoined("mnuTestLocaleResetToEnglishClick")
+    End Sub
+
+    Public Sub mnuTestEditListClick() Implements IVTMDIMain.mnuTestEditListClick
+        NotJoined("mnuTestEditListClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingSolvedClick
+        NotJoined("mnuTestErrorHandlingSolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingUnsolvedClick
+        NotJoined("mnuTestErrorHandlingUnsolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingExchangeMgrSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrSolvedClick
+        NotJoined("mnuTestErrorHandlingExchangeMgrSolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingExchangeMgrUnSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrUnSolvedClick
+        NotJoined("mnuTestErrorHandlingExchangeMgrUnSolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingGraphsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsSolvedClick
+        NotJoined("mnuTestErrorHandlingGraphsSolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingGraphsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsUnsolvedClick
+        NotJoined("mnuTestErrorHandlingGraphsUnsolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingIndicatorSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorSolvedClick
+        NotJoined("mnuTestErrorHandlingIndicatorSolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingIndicatorUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorUnsolvedClick
+        NotJoined("mnuTestErrorHandlingIndicatorUnsolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingMeasureSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureSolvedClick
+        NotJoined("mnuTestErrorHandlingMeasureSolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingMeasureUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureUnsolvedClick
+        NotJoined("mnuTestErrorHandlingMeasureUnsolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingLoadSaveSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveSolvedClick
+        NotJoined("mnuTestErrorHandlingLoadSaveSolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingLoadSaveUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveUnsolvedClick
+        NotJoined("mnuTestErrorHandlingLoadSaveUnsolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingControlsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsSolvedClick
+        NotJoined("mnuTestErrorHandlingControlsSolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingControlsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsUnsolvedClick
+        NotJoined("mnuTestErrorHandlingControlsUnsolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
+        NotJoined("mnuTestErrorHandlingReportingEngineSolvedClick")
+    End Sub
+
+    Public Sub mnuTestErrorHandlingReportingEngineUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineUnsolvedClick
+        NotJoined("mnuTestErrorHandlingReportingEngineUnsolvedClick")
+    End Sub
+
+    Public Sub mnuTestExchangeInfoClick() Implements IVTMDIMain.mnuTestExchangeInfoClick
+        NotJoined("mnuTestExchangeInfoClick")
+    End Sub
+
+    Public Sub mnuTestFileMenusClick() Implements IVTMDIMain.mnuTestFileMenusClick
+        NotJoined("mnuTestFileMenusClick")
+    End Sub
+
+    Public Sub mnuTestGraphicalObjectsClick() Implements IVTMDIMain.mnuTestGraphicalObjectsClick
+        NotJoined("mnuTestGraphicalObjectsClick")
+    End Sub
+
+    Public Sub mnuTestIndicatorsClick() Implements IVTMDIMain.mnuTestIndicatorsClick
+        NotJoined("mnuTestIndicatorsClick")
+    End Sub
+
+    Public Sub mnuTestLinksClick() Implements IVTMDIMain.mnuTestLinksClick
+        NotJoined("mnuTestLinksClick")
+    End Sub
+
+    Public Sub mnuTestTransformsClick() Implements IVTMDIMain.mnuTestTransformsClick
+        NotJoined("mnuTestTransformsClick")
+    End Sub
+
+    Public Sub mnuTestMeasurementsAllShortRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllShortRunClick
+        NotJoined("mnuTestMeasurementsAllShortRunClick")
+    End Sub
+
+    Public Sub mnuTestMeasurementsAllFullRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllFullRunClick
+        NotJoined("mnuTestMeasurementsAllFullRunClick")
+    End Sub
+
+    Public Sub mnuTestMeasurementSpecificClick(ByVal sMeasurement As String) Implements IVTMDIMain.mnuTestMeasurementSpecificClick
+        NotJoined("mnuTestMeasurementSpecificClick")
+    End Sub
+
+    Public Sub mnuTestUserInterfaceRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceRandomClick
+        NotJoined("mnuTestUserInterfaceRandomClick")
+    End Sub
+
+    Public Sub mnuTestUserInterfaceSpecificRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceSpecificRandomClick
+        NotJoined("mnuTestUserInterfaceSpecificRandomClick")
+    End Sub
+
+    Public Sub mnuTestPageUpDownClick() Implements IVTMDIMain.mnuTestPageUpDownClick
+        NotJoined("mnuTestPageUpDownClick")
+    End Sub
+
+    Public Sub tmrEODUpdateTimer() Implements IVTMDIMain.tmrEODUpdateTimer
+        NotJoined("tmrEODUpdateTimer")
+    End Sub
+
+    Public Sub tmrTestingTimer() Implements IVTMDIMain.tmrTestingTimer
+        NotJoined("tmrTestingTimer")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteClick() Implements IVTMDIMain.mnuPopupAlertsDeleteClick
+        NotJoined("mnuPopupAlertsDeleteClick")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteAllClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllClick
+        NotJoined("mnuPopupAlertsDeleteAllClick")
+    End Sub
+
+    Public Sub mnuPopupLoadAllDataClick() Implements IVTMDIMain.mnuPopupLoadAllDataClick
+        NotJoined("mnuPopupLoadAllDataClick")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteAllWatchlistItemsClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllWatchlistItemsClick
+        NotJoined("mnuPopupAlertsDeleteAllWatchlistItemsClick")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteAllAcknowledgedClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllAcknowledgedClick
+        NotJoined("mnuPopupAlertsDeleteAllAcknowledgedClick")
+    End Sub
+
+    Public Sub mnuPopupAlertsDeleteAllUnacknowledgedClick() Implements IVTMDIMain.mnuPopupAlertsDeleteAllUnacknowledgedClick
+        NotJoined("mnuPopupAlertsDeleteAllUnacknowledgedClick")
+    End Sub
+
+    Public Sub mnuPopupFLPlotClick() Implements IVTMDIMain.mnuPopupFLPlotClick
+        NotJoined("mnuPopupFLPlotClick")
+    End Sub
+
+    Public Sub mnuPopupFLPlotFloatingClick() Implements IVTMDIMain.mnuPopupFLPlotFloatingClick
+        NotJoined("mnuPopupFLPlotFloatingClick")
+    End Sub
+
+    Public Sub mnuPopupReloadClick() Implements IVTMDIMain.mnuPopupReloadClick
+        NotJoined("mnuPopupReloadClick")
+    End Sub
+
+    Public Sub mnuPopupReloadAllDataClick() Implements IVTMDIMain.mnuPopupReloadAllDataClick
+        NotJoined("mnuPopupReloadAllDataClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorPropertiesClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorPropertiesClick
+        NotJoined("mnuPopupLeadingIndicatorPropertiesClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorEnableClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableClick
+        NotJoined("mnuPopupLeadingIndicatorEnableClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorSilenceClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorSilenceClick
+        NotJoined("mnuPopupLeadingIndicatorSilenceClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorEnableAllClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableAllClick
+        NotJoined("mnuPopupLeadingIndicatorEnableAllClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorSilenceAllClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorSilenceAllClick
+        NotJoined("mnuPopupLeadingIndicatorSilenceAllClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorAddClockClick(ByVal sMap As String) Implements IVTMDIMain.mnuPopupLeadingIndicatorAddClockClick
+        NotJoined("mnuPopupLeadingIndicatorAddClockClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorNewClockClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorNewClockClick
+        NotJoined("mnuPopupLeadingIndicatorNewClockClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorRemoveClockClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorRemoveClockClick
+        NotJoined("mnuPopupLeadingIndicatorRemoveClockClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorEnableGeometryServerClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorEnableGeometryServerClick
+        NotJoined("mnuPopupLeadingIndicatorEnableGeometryServerClick")
+    End Sub
+
+    Public Sub mnuPopupLeadingIndicatorDisableGeometryServerClick() Implements IVTMDIMain.mnuPopupLeadingIndicatorDisableGeometryServerClick
+        NotJoined("mnuPopupLeadingIndicatorDisableGeometryServerClick")
+    End Sub
+
+    Public Sub mnuPopupPlaybackPropertiesClick() Implements IVTMDIMain.mnuPopupPlaybackPropertiesClick
+        NotJoined("mnuPopupPlaybackPropertiesClick")
+    End Sub
+
+    Public Sub mnuPopupPlaybackPauseClick() Implements IVTMDIMain.mnuPopupPlaybackPauseClick
+        NotJoined("mnuPopupPlaybackPauseClick")
+    End Sub
+
+    Public Sub mnuPopupPlaybackPlayClick() Implements IVTMDIMain.mnuPopupPlaybackPlayClick
+        NotJoined("mnuPopupPlaybackPlayClick")
+    End Sub
+
+    Public Sub mnuPopupPlaybackStopClick() Implements IVTMDIMain.mnuPopupPlaybackStopClick
+        NotJoined("mnuPopupPlaybackStopClick")
+    End Sub
+
+    Public Sub mnuPopupAddGroupClick() Implements IVTMDIMain.mnuPopupAddGroupClick
+        NotJoined("mnuPopupAddGroupClick")
+    End Sub
+
+    Public Sub mnuPopupAddToWatchListClick() Implements IVTMDIMain.mnuPopupAddToWatchListClick
+        NotJoined("mnuPopupAddToWatchListClick")
+    End Sub
+
+    Public Sub mnuPopupRenameGroupClick() Implements IVTMDIMain.mnuPopupRenameGroupClick
+        NotJoined("mnuPopupRenameGroupClick")
+    End Sub
+
+    Public Sub mnuPopupShowDataSourceClick() Implements IVTMDIMain.mnuPopupShowDataSourceClick
+        NotJoined("mnuPopupShowDataSourceClick")
+    End Sub
+
+    Public Sub mnuPopupViewOptionChainClick() Implements IVTMDIMain.mnuPopupViewOptionChainClick
+        NotJoined("mnuPopupViewOptionChainClick")
+    End Sub
+
+    Public Sub mnuRemoveGroupOrSymbolClick() Implements IVTMDIMain.mnuRemoveGroupOrSymbolClick
+        NotJoined("mnuRemoveGroupOrSymbolClick")
+    End Sub
+
+    Public Sub mnuPopupChartBookAddClick() Implements IVTMDIMain.mnuPopupChartBookAddClick
+        NotJoined("mnuPopupChartBookAddClick")
+    End Sub
+
+    Public Sub mnuPopupChartBookDeleteClick() Implements IVTMDIMain.mnuPopupChartBookDeleteClick
+        NotJoined("mnuPopupChartBookDeleteClick")
+    End Sub
+
+    Public Sub mnuPopupChartBookNewPageClick() Implements IVTMDIMain.mnuPopupChartBookNewPageClick
+        NotJoined("mnuPopupChartBookNewPageClick")
+    End Sub
+
+    Public Sub mnuPopupChartBookCopyLayoutClick() Implements IVTMDIMain.mnuPopupChartBookCopyLayoutClick
+        NotJoined("mnuPopupChartBookCopyLayoutClick")
+    End Sub
+
+    Public Sub mnuPopupChartBookRenameClick() Implements IVTMDIMain.mnuPopupChartBookRenameClick
+        NotJoined("mnuPopupChartBookRenameClick")
+    End Sub
+
+    Public Sub mnuPopupChartBookPrintClick() Implements IVTMDIMain.mnuPopupChartBookPrintClick
+        NotJoined("mnuPopupChartBookPrintClick")
+    End Sub
+
+    Public Sub mnuViewCheckSpeedClick() Implements IVTMDIMain.mnuViewCheckSpeedClick
+        NotJoined("mnuViewCheckSpeedClick")
+    End Sub
+
+    Public Sub mnuEditDataSettingsClick() Implements IVTMDIMain.mnuEditDataSettingsClick
+        NotJoined("mnuEditDataSettingsClick")
+    End Sub
+
+    Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
+        NotJoined("mnuEditBackupGroupsLocationClick")
+    End Sub
+
+    Public Sub mnuEditRestoreGroupsLocationClick() Implements IVTMDIMain.mnuEditRestoreGroupsLocationClick
+        NotJoined("mnuEditRestoreGroupsLocationClick")
+    End Sub
+
+    Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
+        NotJoined("mnuEditResetGroupsLocationClick")
+    End Sub
+
+    Public Sub mnuEditServerSettingsClick() Implements IVTMDIMain.mnuEditServerSettingsClick
+        NotJoined("mnuEditServerSettingsClick")
+    End Sub
+
+    Public Sub mnuViewChartsClick() Implements IVTMDIMain.mnuViewChartsClick
+        NotJoined("mnuViewChartsClick")
+    End Sub
+
+    Public Sub mnuViewListClick() Implements IVTMDIMain.mnuViewListClick
+        NotJoined("mnuViewListClick")
+    End Sub
+
+    Public Sub mnuViewList2Click() Implements IVTMDIMain.mnuViewList2Click
+        NotJoined("mnuViewList2Click")
+    End Sub
+
+    Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
+        NotJoined("mnuEditMapOptionsClick")
+    End Sub
+
+    Public Sub mnuEditChartOptionsClick() Implements IVTMDIMain.mnuEditChartOptionsClick
+        NotJoined("mnuEditChartOptionsClick")
+    End Sub
+
+    Public Sub mnuEditNewLeadingIndicatorClick() Implements IVTMDIMain.mnuEditNewLeadingIndicatorClick
+        NotJoined("mnuEditNewLeadingIndicatorClick")
+    End Sub
+
+    Public Sub mnuEditLeadingIndicatorClick() Implements IVTMDIMain.mnuEditLeadingIndicatorClick
+        NotJoined("mnuEditLeadingIndicatorClick")
+    End Sub
+
+    Public Sub mnuViewPlaybackFeatureClick() Implements IVTMDIMain.mnuViewPlaybackFeatureClick
+        NotJoined("mnuViewPlaybackFeatureClick")
+    End Sub
+
+    Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
+        NotJoined("mnuViewPatternsFeatureClick")
+    End Sub
+
+    Public Sub mnuViewResetClick() Implements IVTMDIMain.mnuViewResetClick
+        NotJoined("mnuViewResetClick")
+    End Sub
+
+    Public Sub txtSymbolKeyPress(ByVal sSymbol As String) Implements IVTMDIMain.txtSymbolKeyPress
+        NotJoined("txtSymbolKeyPress")
+    End Sub
+
+    Public Sub ReplaceChart(ByVal sSymbol As String, ByVal bRequireInProfile As Boolean, ByVal bAddIfNotInProfile As Boolean) Implements IVTMDIMain.ReplaceChart
+        NotJoined("ReplaceChart")
+    End Sub
+
+    Public Sub tmrRenderTimer() Implements IVTMDIMain.tmrRenderTimer
+        NotJoined("tmrRenderTimer")
+    End Sub
+
+    Public Sub tmrAnimationTimer() Implements IVTMDIMain.tmrAnimationTimer
+        NotJoined("tmrAnimationTimer")
+    End Sub
+
+    Public Sub tmrProcessSymbolTimer() Implements IVTMDIMain.tmrProcessSymbolTimer
+        NotJoined("tmrProcessSymbolTimer")
+    End Sub
+
+    Public Sub tmrProcessCmdsTimer() Implements IVTMDIMain.tmrProcessCmdsTimer
+        NotJoined("tmrProcessCmdsTimer")
+    End Sub
+
+    Public Sub mnuWindowHideShowChartsClick() Implements IVTMDIMain.mnuWindowHideShowChartsClick
+        NotJoined("mnuWindowHideShowChartsClick")
+    End Sub
+
+    Public Sub mnuWindowCloseAllChartsClick() Implements IVTMDIMain.mnuWindowCloseAllChartsClick
+        NotJoined("mnuWindowCloseAllChartsClick")
+    End Sub
+
+    Public Sub mnuWIndowTileHorizontalClick() Implements IVTMDIMain.mnuWIndowTileHorizontalClick
+        NotJoined("mnuWIndowTileHorizontalClick")
+    End Sub
+
+    Public Sub mnuWindowTileVerticalClick() Implements IVTMDIMain.mnuWindowTileVerticalClick
+        NotJoined("mnuWindowTileVerticalClick")
+    End Sub
+#End Region
+
+End Class
