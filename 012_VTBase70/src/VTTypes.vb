@@ -641,6 +641,7 @@ Public Enum enuMode 'Mode when the Research Mode is in
     HOT_STRATEGY_FINDER_MODE
     EOD_PROFILE_MODE
     INTRADAY_PROFILE_MODE
+    REPLAY_MODE
 End Enum
 
 ''' <summary>

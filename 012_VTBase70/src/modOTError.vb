@@ -14,6 +14,7 @@ Public Module modOTError
 
     Private msLogFile As String = String.Empty
     Private mbErrorOccurred As Boolean
+    Private mbShowingNotice As Boolean
     Private ReadOnly moFilterExceptions As New Generic.List(Of KeyValuePair(Of String, Integer))
     Private ReadOnly moLock As New Object
 
@@ -55,10 +56,16 @@ Public Module modOTError
         End SyncLock
         WriteToLog(sEntry)
 
-        If bShowUser AndAlso Application.OpenForms.Count > 0 Then
-            Using oNotice As New frmMsgBox
-                oNotice.Activate_Form(Application.ProductName, TL("Error %1: %2", nNumber, sDescription), ERROR_NOTICE_TIMEOUT)
-            End Using
+        ' A notice that fails logs with bShowUser too: it shows no second notice.
+        If bShowUser AndAlso Application.OpenForms.Count > 0 AndAlso Not mbShowingNotice Then
+            mbShowingNotice = True
+            Try
+                Using oNotice As New frmMsgBox
+                    oNotice.Activate_Form(Application.ProductName, TL("Error %1: %2", nNumber, sDescription), ERROR_NOTICE_TIMEOUT)
+                End Using
+            Finally
+                mbShowingNotice = False
+            End Try
         End If
     End Sub
 

@@ -528,6 +528,13 @@ Public Enum enuSymbolType
     enuSymbolTypeForex = 11
     enuSymbolTypeForexBase = 12
     enuSymbolTypeOptionableEquity = 13
+    enuSymbolTypeCash = 14
+    enuSymbolTypeBond = 15
+    enuSymbolTypeWarrantStock = 16
+    enuSymbolTypeWarrantIndex = 17
+    enuSymbolTypeWarrantOptionCall = 18
+    enuSymbolTypeWarrantOptionPut = 19
+    enuSymbolTypeFutureBoxSpread = 20
 End Enum
 
 <System.Runtime.InteropServices.Guid("081AA8C0-E37A-4197-9715-8F87D3146BC8")> _

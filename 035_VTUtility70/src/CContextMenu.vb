@@ -15,6 +15,8 @@ Private moDummyCtl As New System.Windows.Forms.Control
 Private moMenuItem As CMenuItem
 Private moContextMenu As System.Windows.Forms.ContextMenu
 
+Private Declare Function SetParent Lib "user32" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As IntPtr
+
 Public Sub Initialize(ByVal oMenu As CMenuItem)
 
   Const sPROC As String = "CContextMenu.Initialize"

@@ -79,11 +79,11 @@ Public Class CPeriod
                 Arg = CP1.Compression - CP2.Compression
                 Return Arg
             Else
-                If CP1.Periodicity <= VTBase70.enuPeriodicity.enuMInute Or CP2.Periodicity <= VTBase70.enuPeriodicity.enuMInute Then
+                If CP1.Periodicity <= VTBase70.enuPeriodicity.enuPeriodMinutes Or CP2.Periodicity <= VTBase70.enuPeriodicity.enuPeriodMinutes Then
                     Return CInt(CP1.Periodicity) - CInt(CP2.Periodicity)
                 Else
-                    oDayPeriod = goTradePeriodMgr(enuPeriodicity.enuDay, 1)
-                    oWeekPeriod = goTradePeriodMgr(enuPeriodicity.enuWeek, 1)
+                    oDayPeriod = goTradePeriodMgr(enuPeriodicity.enuPeriodDaily, 1)
+                    oWeekPeriod = goTradePeriodMgr(enuPeriodicity.enuPeriodWeekly, 1)
 
                     ' The number of daily bars spanned by one weekly bar before the reference date
                     ' becomes the unit for every period longer than a day. Abs keeps it
@@ -96,28 +96,28 @@ Public Class CPeriod
                     ' Round(5 * 4.4) = 22, quarter 5 * 13 = 65, year 5 * 52 = 260. So 3 WEEKS (15)
                     ' sorts before MONTHLY (22), and 2 MONTHS (44) before QUARTERLY (65). A
                     ' periodicity not listed here keeps a weight of 0.
-                    If CP1.Periodicity = VTBase70.enuPeriodicity.enuDay Then
+                    If CP1.Periodicity = VTBase70.enuPeriodicity.enuPeriodDaily Then
                         lArg1 = CP1.Compression
-                    ElseIf CP1.Periodicity = VTBase70.enuPeriodicity.enuWeek Then
+                    ElseIf CP1.Periodicity = VTBase70.enuPeriodicity.enuPeriodWeekly Then
                         lArg1 = nNumTradeDaysBetween * CP1.Compression
-                    ElseIf CP1.Periodicity = VTBase70.enuPeriodicity.enuMonth Then
+                    ElseIf CP1.Periodicity = VTBase70.enuPeriodicity.enuPeriodMonthly Then
                         ' 4.4 weeks per month. Math.Round rounds exact halves to even, and the
                         ' Double result is narrowed to Integer on assignment.
                         lArg1 = Math.Round(nNumTradeDaysBetween * 4.4) * CP1.Compression
-                    ElseIf CP1.Periodicity = VTBase70.enuPeriodicity.enuQuarter Then
+                    ElseIf CP1.Periodicity = VTBase70.enuPeriodicity.enuPeriodQuarterly Then
                         lArg1 = nNumTradeDaysBetween * 13 * CP1.Compression
-                    ElseIf CP1.Periodicity = VTBase70.enuPeriodicity.enuYear Then
+                    ElseIf CP1.Periodicity = VTBase70.enuPeriodicity.enuPeriodYearly Then
                         lArg1 = nNumTradeDaysBetween * 52 * CP1.Compression
                     End If
-                    If CP2.Periodicity = VTBase70.enuPeriodicity.enuDay Then
+                    If CP2.Periodicity = VTBase70.enuPeriodicity.enuPeriodDaily Then
                         lArg2 = CP2.Compression
-                    ElseIf CP2.Periodicity = VTBase70.enuPeriodicity.enuWeek Then
+                    ElseIf CP2.Periodicity = VTBase70.enuPeriodicity.enuPeriodWeekly Then
                         lArg2 = nNumTradeDaysBetween * CP2.Compression
-                    ElseIf CP2.Periodicity = VTBase70.enuPeriodicity.enuMonth Then
+                    ElseIf CP2.Periodicity = VTBase70.enuPeriodicity.enuPeriodMonthly Then
                         lArg2 = Math.Round(nNumTradeDaysBetween * 4.4) * CP2.Compression
-                    ElseIf CP2.Periodicity = VTBase70.enuPeriodicity.enuQuarter Then
+                    ElseIf CP2.Periodicity = VTBase70.enuPeriodicity.enuPeriodQuarterly Then
                         lArg2 = nNumTradeDaysBetween * 13 * CP2.Compression
-                    ElseIf CP2.Periodicity = VTBase70.enuPeriodicity.enuYear Then
+                    ElseIf CP2.Periodicity = VTBase70.enuPeriodicity.enuPeriodYearly Then
                         lArg2 = nNumTradeDaysBetween * 52 * CP2.Compression
                     End If
 
@@ -219,7 +219,7 @@ Public Class CPeriod
 
             ' Only range labels use the currency symbol. For every other periodicity it stays
             ' Nothing and is never read.
-            If nPeriodicity = CInt(enuPeriodicity.enuRS) Then
+            If nPeriodicity = CInt(enuPeriodicity.enuPeriodRange) Then
                 oCI = New System.Globalization.CultureInfo(System.Globalization.CultureInfo.CurrentCulture.Name)
                 sCurrencySymbol = oCI.NumberFormat.CurrencySymbol
             End If
@@ -227,25 +227,25 @@ Public Class CPeriod
             Select Case nFormat
                 Case enuCPeriodDescription.enuRegular
                     Select Case nPeriodicity
-                        Case enuPeriodicity.enuRS
+                        Case enuPeriodicity.enuPeriodRange
                             sRet = sCurrencySymbol & Format(nCompression) & " RANGE"
-                        Case enuPeriodicity.enuSH
+                        Case enuPeriodicity.enuPeriodVolume
                             sRet = Format(nCompression) & " SHARES"
-                        Case enuPeriodicity.enuTick
+                        Case enuPeriodicity.enuPeriodTicks
                             sRet = TIIf(nCompression <= 1, "TICK", Format(nCompression) & " TICKS")
-                        Case enuPeriodicity.enuMInute
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRet = TIIf(nCompression <= 1, "1 MINUTE", Format(nCompression) & " MINUTES")
-                        Case enuPeriodicity.enuDay
+                        Case enuPeriodicity.enuPeriodDaily
                             sRet = TIIf(nCompression <= 1, "DAILY", Format(nCompression) & " DAYS")
-                        Case enuPeriodicity.enuWeek
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRet = TIIf(nCompression <= 1, "WEEKLY", Format(nCompression) & " WEEKS")
-                        Case enuPeriodicity.enuMonth
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRet = TIIf(nCompression <= 1, "MONTHLY", Format(nCompression) & " MONTHS")
-                        Case enuPeriodicity.enuQuarter
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRet = TIIf(nCompression <= 1, "QUARTERLY", Format(nCompression) & " QUARTERS")
-                        Case enuPeriodicity.enuYear
+                        Case enuPeriodicity.enuPeriodYearly
                             sRet = TIIf(nCompression <= 1, "YEARLY", Format(nCompression) & " YEARS")
-                        Case enuPeriodicity.enuAllPeriodicities
+                        Case enuPeriodicity.enuPeriodAll
                             sRet = "ALL"
                         Case Else
                             sRet = "UNKNOWN"
@@ -256,25 +256,25 @@ Public Class CPeriod
                 ' from.
                 Case enuCPeriodDescription.enuRegularTL
                     Select Case nPeriodicity
-                        Case enuPeriodicity.enuRS
+                        Case enuPeriodicity.enuPeriodRange
                             sRet = sCurrencySymbol & TL("%1 RANGE", nCompression)
-                        Case enuPeriodicity.enuSH
+                        Case enuPeriodicity.enuPeriodVolume
                             sRet = TL("%1 SHARES", nCompression)
-                        Case enuPeriodicity.enuTick
+                        Case enuPeriodicity.enuPeriodTicks
                             sRet = TIIf(nCompression <= 1, TL("TICK"), TL("%1 TICKS", nCompression))
-                        Case enuPeriodicity.enuMInute
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRet = TIIf(nCompression <= 1, TL("1 MINUTE"), TL("%1 MINUTES", nCompression))
-                        Case enuPeriodicity.enuDay
+                        Case enuPeriodicity.enuPeriodDaily
                             sRet = TIIf(nCompression <= 1, TL("DAILY"), TL("%1 DAYS", nCompression))
-                        Case enuPeriodicity.enuWeek
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRet = TIIf(nCompression <= 1, TL("WEEKLY"), TL("%1 WEEKS", nCompression))
-                        Case enuPeriodicity.enuMonth
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRet = TIIf(nCompression <= 1, TL("MONTHLY"), TL("%1 MONTHS", nCompression))
-                        Case enuPeriodicity.enuQuarter
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRet = TIIf(nCompression <= 1, TL("QUARTERLY"), TL("%1 QUARTERS", nCompression))
-                        Case enuPeriodicity.enuYear
+                        Case enuPeriodicity.enuPeriodYearly
                             sRet = TIIf(nCompression <= 1, TL("YEARLY"), TL("%1 YEARS", nCompression))
-                        Case enuPeriodicity.enuAllPeriodicities
+                        Case enuPeriodicity.enuPeriodAll
                             sRet = TL("ALL")
                         Case Else
                             sRet = "UNKNOWN"
@@ -282,25 +282,25 @@ Public Class CPeriod
 
                 Case enuCPeriodDescription.enuNiceCaseTL
                     Select Case nPeriodicity
-                        Case enuPeriodicity.enuRS
+                        Case enuPeriodicity.enuPeriodRange
                             sRet = sCurrencySymbol & TL("%1 Range", nCompression)
-                        Case enuPeriodicity.enuSH
+                        Case enuPeriodicity.enuPeriodVolume
                             sRet = TL("%1 Shares", nCompression)
-                        Case enuPeriodicity.enuTick
+                        Case enuPeriodicity.enuPeriodTicks
                             sRet = TIIf(nCompression <= 1, TL("Tick"), TL("%1 Ticks", nCompression))
-                        Case enuPeriodicity.enuMInute
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRet = TIIf(nCompression <= 1, TL("1 Minute"), TL("%1 Minutes", nCompression))
-                        Case enuPeriodicity.enuDay
+                        Case enuPeriodicity.enuPeriodDaily
                             sRet = TIIf(nCompression <= 1, TL("Daily"), TL("%1 Days", nCompression))
-                        Case enuPeriodicity.enuWeek
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRet = TIIf(nCompression <= 1, TL("Weekly"), TL("%1 Weeks", nCompression))
-                        Case enuPeriodicity.enuMonth
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRet = TIIf(nCompression <= 1, TL("Monthly"), TL("%1 Months", nCompression))
-                        Case enuPeriodicity.enuQuarter
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRet = TIIf(nCompression <= 1, TL("Quarterly"), TL("%1 Quarters", nCompression))
-                        Case enuPeriodicity.enuYear
+                        Case enuPeriodicity.enuPeriodYearly
                             sRet = TIIf(nCompression <= 1, TL("Yearly"), TL("%1 Years", nCompression))
-                        Case enuPeriodicity.enuAllPeriodicities
+                        Case enuPeriodicity.enuPeriodAll
                             sRet = TL("All")
                         Case Else
                             sRet = "UNKNOWN"
@@ -310,25 +310,25 @@ Public Class CPeriod
                 ' distinct whole strings for GetTimeframe to tell them apart.
                 Case enuCPeriodDescription.enuShort
                     Select Case nPeriodicity
-                        Case enuPeriodicity.enuRS
+                        Case enuPeriodicity.enuPeriodRange
                             sRet = sCurrencySymbol & Format(nCompression) & " RN"
-                        Case enuPeriodicity.enuSH
+                        Case enuPeriodicity.enuPeriodVolume
                             sRet = Format(nCompression) & " SH"
-                        Case enuPeriodicity.enuTick
+                        Case enuPeriodicity.enuPeriodTicks
                             sRet = TIIf(nCompression <= 1, "T", Format(nCompression) & " T")
-                        Case enuPeriodicity.enuMInute
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRet = TIIf(nCompression <= 1, "1 M", Format(nCompression) & " M")
-                        Case enuPeriodicity.enuDay
+                        Case enuPeriodicity.enuPeriodDaily
                             sRet = TIIf(nCompression <= 1, "DAY", Format(nCompression) & " DAYS")
-                        Case enuPeriodicity.enuWeek
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRet = TIIf(nCompression <= 1, "WK", Format(nCompression) & " WK")
-                        Case enuPeriodicity.enuMonth
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRet = TIIf(nCompression <= 1, "MN", Format(nCompression) & " MN")
-                        Case enuPeriodicity.enuQuarter
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRet = TIIf(nCompression <= 1, "QT", Format(nCompression) & " QT")
-                        Case enuPeriodicity.enuYear
+                        Case enuPeriodicity.enuPeriodYearly
                             sRet = TIIf(nCompression <= 1, "YR", Format(nCompression) & " YR")
-                        Case enuPeriodicity.enuAllPeriodicities
+                        Case enuPeriodicity.enuPeriodAll
                             sRet = "ALL"
                         Case Else
                             sRet = "UNKNOWN"
@@ -336,25 +336,25 @@ Public Class CPeriod
 
                 Case enuCPeriodDescription.enuShortTL
                     Select Case nPeriodicity
-                        Case enuPeriodicity.enuRS
+                        Case enuPeriodicity.enuPeriodRange
                             sRet = sCurrencySymbol & TL("%1 RN", nCompression)
-                        Case enuPeriodicity.enuSH
+                        Case enuPeriodicity.enuPeriodVolume
                             sRet = TL("%1 SH", nCompression)
-                        Case enuPeriodicity.enuTick
+                        Case enuPeriodicity.enuPeriodTicks
                             sRet = TIIf(nCompression <= 1, TL("T"), TL("%1 T", nCompression))
-                        Case enuPeriodicity.enuMInute
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRet = TIIf(nCompression <= 1, TL("1 M"), TL("%1 M", nCompression))
-                        Case enuPeriodicity.enuDay
+                        Case enuPeriodicity.enuPeriodDaily
                             sRet = TIIf(nCompression <= 1, TL("DAY"), TL("%1 DAYS", nCompression))
-                        Case enuPeriodicity.enuWeek
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRet = TIIf(nCompression <= 1, TL("WK"), TL("%1 WK", nCompression))
-                        Case enuPeriodicity.enuMonth
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRet = TIIf(nCompression <= 1, TL("MN"), TL("%1 MN", nCompression))
-                        Case enuPeriodicity.enuQuarter
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRet = TIIf(nCompression <= 1, TL("QT"), TL("%1 QT", nCompression))
-                        Case enuPeriodicity.enuYear
+                        Case enuPeriodicity.enuPeriodYearly
                             sRet = TIIf(nCompression <= 1, TL("YR"), TL("%1 YR", nCompression))
-                        Case enuPeriodicity.enuAllPeriodicities
+                        Case enuPeriodicity.enuPeriodAll
                             sRet = TL("ALL")
                         Case Else
                             sRet = "UNKNOWN"
@@ -362,25 +362,25 @@ Public Class CPeriod
 
                 Case enuCPeriodDescription.enuXShort
                     Select Case nPeriodicity
-                        Case enuPeriodicity.enuRS
+                        Case enuPeriodicity.enuPeriodRange
                             sRet = sCurrencySymbol & Format(nCompression) & " R"
-                        Case enuPeriodicity.enuSH
+                        Case enuPeriodicity.enuPeriodVolume
                             sRet = Format(nCompression) & " S"
-                        Case enuPeriodicity.enuTick
+                        Case enuPeriodicity.enuPeriodTicks
                             sRet = TIIf(nCompression <= 1, "T", Format(nCompression) & " T")
-                        Case enuPeriodicity.enuMInute
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRet = TIIf(nCompression <= 1, "1 M", Format(nCompression) & " M")
-                        Case enuPeriodicity.enuDay
+                        Case enuPeriodicity.enuPeriodDaily
                             sRet = TIIf(nCompression <= 1, "D", Format(nCompression) & " D")
-                        Case enuPeriodicity.enuWeek
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRet = TIIf(nCompression <= 1, "W", Format(nCompression) & " W")
-                        Case enuPeriodicity.enuMonth
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRet = TIIf(nCompression <= 1, "MN", Format(nCompression) & " MN")
-                        Case enuPeriodicity.enuQuarter
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRet = TIIf(nCompression <= 1, "Q", Format(nCompression) & " Q")
-                        Case enuPeriodicity.enuYear
+                        Case enuPeriodicity.enuPeriodYearly
                             sRet = TIIf(nCompression <= 1, "Y", Format(nCompression) & " Y")
-                        Case enuPeriodicity.enuAllPeriodicities
+                        Case enuPeriodicity.enuPeriodAll
                             sRet = "A"
                         Case Else
                             sRet = "UNKNOWN"
@@ -388,25 +388,25 @@ Public Class CPeriod
 
                 Case enuCPeriodDescription.enuXShortTL
                     Select Case nPeriodicity
-                        Case enuPeriodicity.enuRS
+                        Case enuPeriodicity.enuPeriodRange
                             sRet = sCurrencySymbol & TL("%1 R", nCompression)
-                        Case enuPeriodicity.enuSH
+                        Case enuPeriodicity.enuPeriodVolume
                             sRet = TL("%1 S", nCompression)
-                        Case enuPeriodicity.enuTick
+                        Case enuPeriodicity.enuPeriodTicks
                             sRet = TIIf(nCompression <= 1, TL("T"), TL("%1 T", nCompression))
-                        Case enuPeriodicity.enuMInute
+                        Case enuPeriodicity.enuPeriodMinutes
                             sRet = TIIf(nCompression <= 1, TL("1 M"), TL("%1 M", nCompression))
-                        Case enuPeriodicity.enuDay
+                        Case enuPeriodicity.enuPeriodDaily
                             sRet = TIIf(nCompression <= 1, TL("D"), TL("%1 D", nCompression))
-                        Case enuPeriodicity.enuWeek
+                        Case enuPeriodicity.enuPeriodWeekly
                             sRet = TIIf(nCompression <= 1, TL("W"), TL("%1 W", nCompression))
-                        Case enuPeriodicity.enuMonth
+                        Case enuPeriodicity.enuPeriodMonthly
                             sRet = TIIf(nCompression <= 1, TL("MN"), TL("%1 MN", nCompression))
-                        Case enuPeriodicity.enuQuarter
+                        Case enuPeriodicity.enuPeriodQuarterly
                             sRet = TIIf(nCompression <= 1, TL("Q"), TL("%1 Q", nCompression))
-                        Case enuPeriodicity.enuYear
+                        Case enuPeriodicity.enuPeriodYearly
                             sRet = TIIf(nCompression <= 1, TL("Y"), TL("%1 Y", nCompression))
-                        Case enuPeriodicity.enuAllPeriodicities
+                        Case enuPeriodicity.enuPeriodAll
                             sRet = TL("A")
                         Case Else
                             sRet = "UNKNOWN"
@@ -437,7 +437,7 @@ Public Class CPeriod
 
             ' Both outputs are reset first, so values the caller passed in never survive a parse
             ' that matches nothing.
-            nPeriodicity = enuPeriodicity.enuNone
+            nPeriodicity = enuPeriodicity.enuPeriodInvalid
             nCompression = 1
 
             ' One pass only: double spaces are halved, not collapsed. Four spaces become two, and
@@ -460,48 +460,48 @@ Public Class CPeriod
                 ' Select Case True takes the first match. If two periodicities ever produce the
                 ' same label in a format, the one checked earlier wins. Example: '5 MINUTES' gives
                 ' count 5, and the minute label for 5 is exactly that text.
-                Case StrComp(GetDescription(enuPeriodicity.enuMInute, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuMInute
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodMinutes, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodMinutes
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuDay, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuDay
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodDaily, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodDaily
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuWeek, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuWeek
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodWeekly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodWeekly
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuMonth, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuMonth
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodMonthly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodMonthly
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuQuarter, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuQuarter
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodQuarterly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodQuarterly
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuYear, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuYear
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodYearly, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodYearly
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuTick, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuTick
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodTicks, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodTicks
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuSH, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuSH
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodVolume, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodVolume
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuRS, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuRS
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodRange, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodRange
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuAllPeriodicities, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuAllPeriodicities
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodAll, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodAll
                     Return
 
-                Case StrComp(GetDescription(enuPeriodicity.enuNone, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
-                    nPeriodicity = enuPeriodicity.enuNone
+                Case StrComp(GetDescription(enuPeriodicity.enuPeriodInvalid, nCompression, nFormat), sDescription, CompareMethod.Text) = 0
+                    nPeriodicity = enuPeriodicity.enuPeriodInvalid
                     Return
 
             End Select
@@ -523,7 +523,7 @@ Public Class CPeriod
 
         Try
 
-            lRet = CBool(nPeriodicity = VTBase70.enuPeriodicity.enuMInute Or nPeriodicity = VTBase70.enuPeriodicity.enuTick Or nPeriodicity = VTBase70.enuPeriodicity.enuSH Or nPeriodicity = VTBase70.enuPeriodicity.enuRS)
+            lRet = CBool(nPeriodicity = VTBase70.enuPeriodicity.enuPeriodMinutes Or nPeriodicity = VTBase70.enuPeriodicity.enuPeriodTicks Or nPeriodicity = VTBase70.enuPeriodicity.enuPeriodVolume Or nPeriodicity = VTBase70.enuPeriodicity.enuPeriodRange)
             Return lRet
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLocalString)
@@ -542,7 +542,7 @@ Public Class CPeriod
         Dim lRet As Integer
 
         Try
-            lRet = (nPeriodicity = VTBase70.enuPeriodicity.enuMInute Or nPeriodicity = VTBase70.enuPeriodicity.enuDay Or nPeriodicity = VTBase70.enuPeriodicity.enuWeek Or nPeriodicity = VTBase70.enuPeriodicity.enuMonth Or nPeriodicity = enuPeriodicity.enuQuarter Or nPeriodicity = VTBase70.enuPeriodicity.enuYear)
+            lRet = (nPeriodicity = VTBase70.enuPeriodicity.enuPeriodMinutes Or nPeriodicity = VTBase70.enuPeriodicity.enuPeriodDaily Or nPeriodicity = VTBase70.enuPeriodicity.enuPeriodWeekly Or nPeriodicity = VTBase70.enuPeriodicity.enuPeriodMonthly Or nPeriodicity = enuPeriodicity.enuPeriodQuarterly Or nPeriodicity = VTBase70.enuPeriodicity.enuPeriodYearly)
             Return lRet
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLocalString)
@@ -558,7 +558,7 @@ Public Class CPeriod
 
         Try
 
-            lRet = CBool(nPeriodicity = VTBase70.enuPeriodicity.enuTick Or nPeriodicity = VTBase70.enuPeriodicity.enuSH Or nPeriodicity = VTBase70.enuPeriodicity.enuRS)
+            lRet = CBool(nPeriodicity = VTBase70.enuPeriodicity.enuPeriodTicks Or nPeriodicity = VTBase70.enuPeriodicity.enuPeriodVolume Or nPeriodicity = VTBase70.enuPeriodicity.enuPeriodRange)
             Return lRet
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLocalString)
@@ -926,7 +926,7 @@ Public Class CPeriod
                 '* don't allow compression > 1000
                 If lCompression > 1000 Then lCompression = 1000
             End If
-            If lPeriodicity <> VTBase70.enuPeriodicity.enuMInute Then
+            If lPeriodicity <> VTBase70.enuPeriodicity.enuPeriodMinutes Then
                 lCompression = 1
             End If
 
@@ -965,38 +965,38 @@ Public Class CPeriod
 
         Try
             Dim lPos As Integer
-            lPeriodicity = enuPeriodicity.enuNone
+            lPeriodicity = enuPeriodicity.enuPeriodInvalid
 
             lPos = InStr(sDescription, "D", CompareMethod.Text)
             If lPos >= 1 And lPos <= 4 Then
-                lPeriodicity = enuPeriodicity.enuDay
+                lPeriodicity = enuPeriodicity.enuPeriodDaily
             End If
 
             lPos = InStr(sDescription, "W", CompareMethod.Text)
-            If lPeriodicity = enuPeriodicity.enuNone And lPos >= 1 And lPos <= 4 Then
-                lPeriodicity = enuPeriodicity.enuWeek
+            If lPeriodicity = enuPeriodicity.enuPeriodInvalid And lPos >= 1 And lPos <= 4 Then
+                lPeriodicity = enuPeriodicity.enuPeriodWeekly
             End If
 
             ' MN and MO are tested before the lone M below; otherwise '5 mn' and 'monthly' would
             ' be read as minutes.
             lPos = InStr(sDescription, "MN", CompareMethod.Text)
-            If lPeriodicity = enuPeriodicity.enuNone And lPos >= 1 And lPos <= 4 Then
-                lPeriodicity = enuPeriodicity.enuMonth
+            If lPeriodicity = enuPeriodicity.enuPeriodInvalid And lPos >= 1 And lPos <= 4 Then
+                lPeriodicity = enuPeriodicity.enuPeriodMonthly
             End If
 
             lPos = InStr(sDescription, "MO", CompareMethod.Text)
-            If lPeriodicity = enuPeriodicity.enuNone And lPos >= 1 And lPos <= 4 Then
-                lPeriodicity = enuPeriodicity.enuMonth
+            If lPeriodicity = enuPeriodicity.enuPeriodInvalid And lPos >= 1 And lPos <= 4 Then
+                lPeriodicity = enuPeriodicity.enuPeriodMonthly
             End If
 
             lPos = InStr(sDescription, "Q", CompareMethod.Text)
-            If lPeriodicity = enuPeriodicity.enuNone And lPos >= 1 And lPos <= 4 Then
-                lPeriodicity = enuPeriodicity.enuQuarter
+            If lPeriodicity = enuPeriodicity.enuPeriodInvalid And lPos >= 1 And lPos <= 4 Then
+                lPeriodicity = enuPeriodicity.enuPeriodQuarterly
             End If
 
             lPos = InStr(sDescription, "Y", CompareMethod.Text)
-            If lPeriodicity = enuPeriodicity.enuNone And lPos >= 1 And lPos <= 4 Then
-                lPeriodicity = enuPeriodicity.enuYear
+            If lPeriodicity = enuPeriodicity.enuPeriodInvalid And lPos >= 1 And lPos <= 4 Then
+                lPeriodicity = enuPeriodicity.enuPeriodYearly
             End If
 
             ' A later letter counts only when nothing earlier matched, so the T in 'minute' or the
@@ -1004,23 +1004,23 @@ Public Class CPeriod
             ' letter, as in '1500m'. The calendar letters allow only three, so '1500d' matches
             ' nothing.
             lPos = InStr(sDescription, "M", CompareMethod.Text)
-            If lPeriodicity = enuPeriodicity.enuNone And lPos >= 1 And lPos <= 5 Then
-                lPeriodicity = enuPeriodicity.enuMInute
+            If lPeriodicity = enuPeriodicity.enuPeriodInvalid And lPos >= 1 And lPos <= 5 Then
+                lPeriodicity = enuPeriodicity.enuPeriodMinutes
             End If
 
             lPos = InStr(sDescription, "T", CompareMethod.Text)
-            If lPeriodicity = enuPeriodicity.enuNone And lPos >= 1 And lPos <= 5 Then
-                lPeriodicity = enuPeriodicity.enuTick
+            If lPeriodicity = enuPeriodicity.enuPeriodInvalid And lPos >= 1 And lPos <= 5 Then
+                lPeriodicity = enuPeriodicity.enuPeriodTicks
             End If
 
             lPos = InStr(sDescription, "S", CompareMethod.Text)
-            If lPeriodicity = enuPeriodicity.enuNone And lPos >= 1 And lPos <= 5 Then
-                lPeriodicity = enuPeriodicity.enuSH
+            If lPeriodicity = enuPeriodicity.enuPeriodInvalid And lPos >= 1 And lPos <= 5 Then
+                lPeriodicity = enuPeriodicity.enuPeriodVolume
             End If
 
             lPos = InStr(sDescription, "R", CompareMethod.Text)
-            If lPeriodicity = enuPeriodicity.enuNone And lPos >= 1 And lPos <= 5 Then
-                lPeriodicity = enuPeriodicity.enuRS
+            If lPeriodicity = enuPeriodicity.enuPeriodInvalid And lPos >= 1 And lPos <= 5 Then
+                lPeriodicity = enuPeriodicity.enuPeriodRange
             End If
 
             ' Counts are read from the front, as in GetTimeframe. With no leading number, the
@@ -1035,7 +1035,7 @@ Public Class CPeriod
             If lCompression <= 0 Then lCompression = 1
             ' Only minutes keep a count: '5 days' becomes DAILY, and '10 shares' a share period
             ' with compression 1.
-            If lPeriodicity <> VTBase70.enuPeriodicity.enuMInute Then lCompression = 1
+            If lPeriodicity <> VTBase70.enuPeriodicity.enuPeriodMinutes Then lCompression = 1
 
             ' The fields are written only here, at the end, so a failure earlier leaves the
             ' previous period untouched.
@@ -1137,23 +1137,23 @@ Public Class CPeriod
             sRet = ""
 
             Select Case nPeriodicity
-                Case enuPeriodicity.enuYear
+                Case enuPeriodicity.enuPeriodYearly
                     sRet = "y"
-                Case enuPeriodicity.enuQuarter
+                Case enuPeriodicity.enuPeriodQuarterly
                     sRet = "q"
-                Case enuPeriodicity.enuMonth
+                Case enuPeriodicity.enuPeriodMonthly
                     sRet = "o"
-                Case enuPeriodicity.enuWeek
+                Case enuPeriodicity.enuPeriodWeekly
                     sRet = "w"
-                Case enuPeriodicity.enuDay
+                Case enuPeriodicity.enuPeriodDaily
                     sRet = "d"
-                Case enuPeriodicity.enuMInute
+                Case enuPeriodicity.enuPeriodMinutes
                     sRet = "m"
-                Case enuPeriodicity.enuTick
+                Case enuPeriodicity.enuPeriodTicks
                     sRet = "t"
-                Case enuPeriodicity.enuSH
+                Case enuPeriodicity.enuPeriodVolume
                     sRet = "s"
-                Case enuPeriodicity.enuRS
+                Case enuPeriodicity.enuPeriodRange
                     sRet = "r"
             End Select
 
@@ -1238,31 +1238,31 @@ Public Class CPeriod
             nCompression = 1
             Select Case sChar1
                 Case "y"
-                    nPeriodicity = enuPeriodicity.enuYear
+                    nPeriodicity = enuPeriodicity.enuPeriodYearly
                     fIsErr = True
                 Case "q"
-                    nPeriodicity = enuPeriodicity.enuQuarter
+                    nPeriodicity = enuPeriodicity.enuPeriodQuarterly
                     fIsErr = True
                 Case "o"
-                    nPeriodicity = enuPeriodicity.enuMonth
+                    nPeriodicity = enuPeriodicity.enuPeriodMonthly
                     fIsErr = True
                 Case "w"
-                    nPeriodicity = enuPeriodicity.enuWeek
+                    nPeriodicity = enuPeriodicity.enuPeriodWeekly
                     fIsErr = True
                 Case "d"
-                    nPeriodicity = enuPeriodicity.enuDay
+                    nPeriodicity = enuPeriodicity.enuPeriodDaily
                     fIsErr = True
                 Case "m"
-                    nPeriodicity = enuPeriodicity.enuMInute
+                    nPeriodicity = enuPeriodicity.enuPeriodMinutes
                     fIsErr = True
                 Case "t"
-                    nPeriodicity = enuPeriodicity.enuTick
+                    nPeriodicity = enuPeriodicity.enuPeriodTicks
                     fIsErr = True
                 Case "s"
-                    nPeriodicity = enuPeriodicity.enuSH
+                    nPeriodicity = enuPeriodicity.enuPeriodVolume
                     fIsErr = True
                 Case "r"
-                    nPeriodicity = enuPeriodicity.enuRS
+                    nPeriodicity = enuPeriodicity.enuPeriodRange
                     fIsErr = True
             End Select
             ' The longest digit run is tried first. For 'w100_x', a two-digit check would read 10
@@ -1346,17 +1346,17 @@ Public Class CPeriod
 
         Try
 
-            TestPC(enuPeriodicity.enuNone, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuTick, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuSH, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuRS, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuMInute, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuDay, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuWeek, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuMonth, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuQuarter, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuYear, nNumTests, nNumFailed)
-            TestPC(enuPeriodicity.enuAllPeriodicities, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodInvalid, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodTicks, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodVolume, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodRange, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodMinutes, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodDaily, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodWeekly, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodMonthly, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodQuarterly, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodYearly, nNumTests, nNumFailed)
+            TestPC(enuPeriodicity.enuPeriodAll, nNumTests, nNumFailed)
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sLocalString)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sLocalString, False)
@@ -1380,14 +1380,14 @@ Public Class CPeriod
             For nCompression = 1 To 15
                 Dim nTempPeriodicity As VTBase70.enuPeriodicity
                 sRet = GetDescription(nPeriodicity, nCompression, nFormat)
-                nTempPeriodicity = enuPeriodicity.enuNone
+                nTempPeriodicity = enuPeriodicity.enuPeriodInvalid
                 nRetCompression = -5
                 ' Labels are lower-cased before parsing so that GetTimeframe's case-insensitive
                 ' comparison is exercised.
                 GetTimeframe(LCase(sRet), nFormat, nTempPeriodicity, nRetCompression)
                 ' Labels for enuNone and enuAllPeriodicities carry no count, so for them only the
                 ' periodicity has to match.
-                If Not (nPeriodicity = nTempPeriodicity And (nCompression = nRetCompression Or nPeriodicity = enuPeriodicity.enuNone Or nPeriodicity = enuPeriodicity.enuAllPeriodicities)) Then
+                If Not (nPeriodicity = nTempPeriodicity And (nCompression = nRetCompression Or nPeriodicity = enuPeriodicity.enuPeriodInvalid Or nPeriodicity = enuPeriodicity.enuPeriodAll)) Then
                     nNumFailed = nNumFailed + 1
                 End If
             Next nCompression
@@ -1404,9 +1404,9 @@ Public Class CPeriod
         'Compression must be 1-15 for weeks
         '^^
         Select Case nPeriodicity
-            Case enuPeriodicity.enuMInute
-            Case enuPeriodicity.enuDay
-            Case enuPeriodicity.enuWeek
+            Case enuPeriodicity.enuPeriodMinutes
+            Case enuPeriodicity.enuPeriodDaily
+            Case enuPeriodicity.enuPeriodWeekly
                 If nCompression > 15 Then nCompression = 1
             Case Else
                 nCompression = 1

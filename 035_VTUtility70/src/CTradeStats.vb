@@ -29,7 +29,7 @@ Public Class CTradeStats
                     End If
                     aoPositions(j).EntryPrice = .fCurrentPrice
                     aoPositions(j).Quantity = .fQuantity
-                    If aoPositions(j).SymbolType = enuSymbolType.Option Then
+                    If aoPositions(j).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                         oContract = New VTBase70.COption
                         ParseOptionSymbol(aoPositions(j).Symbol, oContract.Call, sUnderlyer, oContract.ExpirationDate, oContract.StrikePrice)
                         aoPositions(j).Contract = oContract
@@ -89,7 +89,7 @@ Public Class CTradeStats
                             aoPositions(nCount1).Margin = .oTradeOnSymbolX.dblMargin
                             aoPositions(nCount1).StockPriceAtEntry = .fUnderlyerPrice
                         End If
-                        If aoPositions(nCount1).SymbolType = enuSymbolType.Option Then
+                        If aoPositions(nCount1).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                             oContract = New VTBase70.COption
                             ParseOptionSymbol(aoPositions(nCount1).Symbol, oContract.Call, sUnderlyer, oContract.ExpirationDate, oContract.StrikePrice)
                             aoPositions(nCount1).Contract = oContract
@@ -250,15 +250,15 @@ Public Class CTradeStats
 		Dim dOptionIntrinsics, dMarginPerShare, dComputedMargin1 As Double
 		With aoPositions(0)
 			Select Case .SymbolType
-				Case enuSymbolType.Undefined, enuSymbolType.Cash, enuSymbolType.Indexes, _
-						enuSymbolType.MutualFunds, enuSymbolType.Stock, enuSymbolType.WarrantStocks, enuSymbolType.WarrantIndexes
+				Case enuSymbolType.enuSymbolTypeInvalid, enuSymbolType.enuSymbolTypeCash, enuSymbolType.enuSymbolTypeIndex, _
+						enuSymbolType.enuSymbolTypeFund, enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeWarrantStock, enuSymbolType.enuSymbolTypeWarrantIndex
 					' Stock-like holdings are charged price divided by leverage. A price of 50
 					' with leverage 2 gives 25 per share.
 					dMarginPerShare = .EntryPrice / fStockLeverage
-				Case enuSymbolType.Bonds, enuSymbolType.Spreads, enuSymbolType.FuturesStaticSpreads, enuSymbolType.FuturesBoxSpreads, enuSymbolType.Futures
+				Case enuSymbolType.enuSymbolTypeBond, enuSymbolType.enuSymbolTypeStockSpread, enuSymbolType.enuSymbolTypeFutureSpread, enuSymbolType.enuSymbolTypeFutureBoxSpread, enuSymbolType.enuSymbolTypeFuture
 					' These types carry their own per-unit margin, taken from the order.
 					dMarginPerShare = .Margin
-				Case enuSymbolType.Option, enuSymbolType.WarrantOptionCall, enuSymbolType.WarrantOptionPut
+				Case enuSymbolType.enuSymbolTypeOption, enuSymbolType.enuSymbolTypeWarrantOptionCall, enuSymbolType.enuSymbolTypeWarrantOptionPut
 					If .Quantity >= 0 Then
 						' A long option is charged its full premium.
 						dMarginPerShare = .EntryPrice
@@ -286,10 +286,10 @@ Public Class CTradeStats
 		' into equal lots first.
 		If Math.Abs(aoPositions(0).Quantity) <> Math.Abs(aoPositions(1).Quantity) Then Return False
 		Dim oPositionStock, oPositionOption As VTBase70.CPositionInfo
-		If aoPositions(0).SymbolType <> enuSymbolType.Option AndAlso aoPositions(1).SymbolType = enuSymbolType.Option Then
+		If aoPositions(0).SymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso aoPositions(1).SymbolType = enuSymbolType.enuSymbolTypeOption Then
 			oPositionStock = aoPositions(0)
 			oPositionOption = aoPositions(1)
-		ElseIf aoPositions(1).SymbolType <> enuSymbolType.Option AndAlso aoPositions(0).SymbolType = enuSymbolType.Option Then
+		ElseIf aoPositions(1).SymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso aoPositions(0).SymbolType = enuSymbolType.enuSymbolTypeOption Then
 			oPositionStock = aoPositions(1)
 			oPositionOption = aoPositions(0)
 		End If
@@ -322,7 +322,7 @@ Public Class CTradeStats
 			End If
 		End If
 		Dim oPos0, oPos1 As VTBase70.CPositionInfo
-		If aoPositions(0).SymbolType = enuSymbolType.Option AndAlso aoPositions(1).SymbolType = enuSymbolType.Option Then
+		If aoPositions(0).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso aoPositions(1).SymbolType = enuSymbolType.enuSymbolTypeOption Then
 			If aoPositions(0).Contract.UnderlyingSymbol <> aoPositions(1).Contract.UnderlyingSymbol Then Return False
 			If aoPositions(0).Contract.Call AndAlso aoPositions(1).Contract.Call Then
 				If aoPositions(0).Quantity > 0 AndAlso aoPositions(1).Quantity < 0 OrElse _
@@ -387,11 +387,11 @@ Public Class CTradeStats
 		Dim oPositionStock As VTBase70.CPositionInfo
 		Dim oPositionLong, oPositionShort As VTBase70.CPositionInfo
 		' The non-option may sit in any slot. The two options keep their relative order.
-		If aoPositions(0).SymbolType <> enuSymbolType.Option AndAlso aoPositions(1).SymbolType = enuSymbolType.Option AndAlso aoPositions(2).SymbolType = enuSymbolType.Option Then
+		If aoPositions(0).SymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso aoPositions(1).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso aoPositions(2).SymbolType = enuSymbolType.enuSymbolTypeOption Then
 			oPositionStock = aoPositions(0) : oPositionLong = aoPositions(1) : oPositionShort = aoPositions(2)
-		ElseIf aoPositions(0).SymbolType = enuSymbolType.Option AndAlso aoPositions(1).SymbolType <> enuSymbolType.Option AndAlso aoPositions(2).SymbolType = enuSymbolType.Option Then
+		ElseIf aoPositions(0).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso aoPositions(1).SymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso aoPositions(2).SymbolType = enuSymbolType.enuSymbolTypeOption Then
 			oPositionStock = aoPositions(1) : oPositionLong = aoPositions(0) : oPositionShort = aoPositions(2)
-		ElseIf aoPositions(0).SymbolType = enuSymbolType.Option AndAlso aoPositions(1).SymbolType = enuSymbolType.Option AndAlso aoPositions(2).SymbolType <> enuSymbolType.Option Then
+		ElseIf aoPositions(0).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso aoPositions(1).SymbolType = enuSymbolType.enuSymbolTypeOption AndAlso aoPositions(2).SymbolType <> enuSymbolType.enuSymbolTypeOption Then
 			oPositionStock = aoPositions(2) : oPositionLong = aoPositions(0) : oPositionShort = aoPositions(1)
 		Else : Return False
 		End If
@@ -423,8 +423,8 @@ Public Class CTradeStats
 	Private Shared Function MarginEx4(ByVal aoPositions() As VTBase70.CPositionInfo, ByVal fStockLeverage As Single, ByRef dMargin As Double) As Boolean
 		dMargin = Nothing
 		' All four legs must be options with one expiry and one underlying.
-		If aoPositions(0).SymbolType <> enuSymbolType.Option OrElse aoPositions(1).SymbolType <> enuSymbolType.Option OrElse _
-				aoPositions(2).SymbolType <> enuSymbolType.Option OrElse aoPositions(3).SymbolType <> enuSymbolType.Option Then _
+		If aoPositions(0).SymbolType <> enuSymbolType.enuSymbolTypeOption OrElse aoPositions(1).SymbolType <> enuSymbolType.enuSymbolTypeOption OrElse _
+				aoPositions(2).SymbolType <> enuSymbolType.enuSymbolTypeOption OrElse aoPositions(3).SymbolType <> enuSymbolType.enuSymbolTypeOption Then _
 			Return False
 		If aoPositions(0).Contract.ExpirationDate <> aoPositions(1).Contract.ExpirationDate OrElse _
 				aoPositions(0).Contract.ExpirationDate <> aoPositions(2).Contract.ExpirationDate OrElse _
@@ -557,15 +557,15 @@ Public Class CTradeStats
 			dDate = oDP.Date(nRec)
 			' In simulation or replay, the date is held at the simulated now, so no later record
 			' is used.
-			If goGlobals.Mode = enuMode.Simulation OrElse goGlobals.Mode = enuMode.Replay Then
+			If goGlobals.Mode = enuMode.SIMULATION_MODE OrElse goGlobals.Mode = enuMode.REPLAY_MODE Then
 				If dDate > goGlobals.OT_Now Then dDate = goGlobals.OT_Now
 			End If
-			oDPCustom = oDP.GetDP(enuDPConfirmation.Raw, enuPeriodicity.Daily, 1)
+			oDPCustom = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
 			nRecX = oDPCustom.FindRecordByDate(dDate)
 			If nRec < 0 Then Return 0.0#
 			For i As Integer = 0 To aoPositions.Length - 1
 				o = aoPositions(i)
-				If o.SymbolType = enuSymbolType.Option Then
+				If o.SymbolType = enuSymbolType.enuSymbolTypeOption Then
 					d = d + (o.Quantity * o.OptionLast(oDPCustom, nRecX))
 				ElseIf oDP.Symbol = aoPositions(i).Symbol Then
 					d = d + (o.Quantity * oDP.Close(nRec))
@@ -586,17 +586,17 @@ Public Class CTradeStats
 
 		Try
 			If aoPositions Is Nothing Then Return 0.0#
-			Dim oDPCustom As CNSDPBase = oDP.GetDP(enuDPConfirmation.Raw, enuPeriodicity.Daily, 1)
+			Dim oDPCustom As CNSDPBase = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
 			nRecX = oDPCustom.FindRecordByDate(dDate)
 			' The record for the clamped date replaces the one found above. The option price
 			' itself still uses dDate.
-			If goGlobals.Mode = enuMode.Simulation OrElse goGlobals.Mode = enuMode.Replay Then
+			If goGlobals.Mode = enuMode.SIMULATION_MODE OrElse goGlobals.Mode = enuMode.REPLAY_MODE Then
 				If dDate > goGlobals.OT_Now Then nRecX = oDPCustom.FindRecordByDate(goGlobals.OT_Now)
 			End If
 			If nRecX < 0 Then Return 0.0#
 			For i As Integer = 0 To aoPositions.Length - 1
 				Dim po As VTBase70.CPositionInfo = aoPositions(i)
-				If po.SymbolType = enuSymbolType.Option Then
+				If po.SymbolType = enuSymbolType.enuSymbolTypeOption Then
 					' Options are repriced at the given underlying price, using the stored rate
 					' and volatility of the found record.
 					CalculateOptionValue(po.Contract.Call, fPrice, po.Contract.StrikePrice, po.Interest(nRecX), po.IV(nRecX), dDate, po.Contract.ExpirationDate, fOptionPrice)
@@ -620,7 +620,7 @@ Public Class CTradeStats
 			If fCommissionsPerContract <> 0 Then fOptionCommissions = CalcOptionCommissions(aoPositions, fCommissionsPerContract)
 			For i As Integer = 0 To aoPositions.Length - 1
 				Dim po As VTBase70.CPositionInfo = aoPositions(i)
-				If po.SymbolType = enuSymbolType.Option Then
+				If po.SymbolType = enuSymbolType.enuSymbolTypeOption Then
 					' The multiplier is a relative change. 0.1 prices options at 110% of the
 					' stored volatility, and 0 uses it unchanged.
 					fIV = po.IV(nDPRec) * (1.0F + fIVMultiplier)
@@ -674,7 +674,7 @@ Public Class CTradeStats
 
 		Try
 			For i As Integer = 0 To aoPositions.Length - 1
-				If aoPositions(i).SymbolType = enuSymbolType.Option Then
+				If aoPositions(i).SymbolType = enuSymbolType.enuSymbolTypeOption Then
 					' CInt rounds to even, so 50 shares count as 0 contracts, 150 as 2, and 250 as
 					' 2. Non-option positions add no commission.
 					nContracts = nContracts + CInt(Math.Abs(aoPositions(i).Quantity) / 100.0F)

@@ -8,7 +8,7 @@ Option Explicit On
 Public Module modUtilityMain
 
     Public goGlobals As CGlobals
-    Public goMouse As CBusy
+    Public goMouse As New CBusy
     Public goWorld As VTBase70.IWorld
     ''' <summary>
     ''' The open profile: IsEODProfile, MarketDate, FixedMarketDate, ProfileMode.

@@ -14,9 +14,17 @@ Public Class StartTests
         Dim oCore As New CCoreLib
         Dim oMain As New mdiMain
 
+        Dim oGiveUp As New Timer With {.Interval = 60000}
+
         oCore.PreInit(sAppPath, String.Empty)
-        AddHandler oMain.Shown, Sub() oMain.BeginInvoke(aOnShown, oMain)
+        ' Ends the run should the window not close by itself, so that the test fails, not hangs.
+        AddHandler oGiveUp.Tick, Sub() Application.Exit()
+        AddHandler oMain.Shown, Sub()
+                                    oGiveUp.Start()
+                                    oMain.BeginInvoke(aOnShown, oMain)
+                                End Sub
         Assert.True(oCore.LaunchVT(oMain))
+        oGiveUp.Dispose()
     End Sub
 
     Private Shared Function FindItem(ByVal colItems As ToolStripItemCollection, ByVal sName As String) As ToolStripMenuItem
