@@ -28,7 +28,7 @@ Partial Public Class CTradePeriodPCNT
         ' single reference.
         If mo1MinPC Is Nothing Then
             mo1MinPC = goTradePeriodMgr.GetReference(Nothing, oTradePeriod.Country, oTradePeriod.Exchange, _
-                        VTBase70.enuPeriodicity.Minute, 1, moTradePeriod.CalculatedTimeZone, Nothing)
+                        VTBase70.enuPeriodicity.enuPeriodMinutes, 1, moTradePeriod.CalculatedTimeZone, Nothing)
         End If
         ' This is sent after the one-minute calendar is in place, so clients can query it while
         ' handling Initialized.
@@ -125,7 +125,7 @@ Partial Public Class CTradePeriodPCNT
         End Get
     End Property
 
-    Public ReadOnly Property TickSize() As Double
+    Public ReadOnly Property TickSize() As Double Implements VTBase70.INSTradePeriodPC.TickSize
         Get
             Dim sNativeInfo As String = String.Empty
             ' Only exceptions accepted by FilterNativeException are caught and logged, and others
@@ -133,18 +133,18 @@ Partial Public Class CTradePeriodPCNT
             ' or an empty Date). The same holds for every wrapper below.
             Try
                 TickSize = moTradePeriod.TickSize
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
-    Public ReadOnly Property PriceModifier() As Double
+    Public ReadOnly Property PriceModifier() As Double Implements VTBase70.INSTradePeriodPC.PriceModifier
         Get
             Dim sNativeInfo As String = String.Empty
             Try
                 PriceModifier = moTradePeriod.PriceModifier
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -190,40 +190,40 @@ Partial Public Class CTradePeriodPCNT
         Return mo1MinPC.IsDuringDST(dDate)
     End Function
 
-    Public Function IsHoliday(ByVal dDate As Date) As Boolean
+    Public Function IsHoliday(ByVal dDate As Date) As Boolean Implements VTBase70.INSTradePeriodPC.IsHoliday
         Dim sNativeInfo As String = String.Empty
         Try
             ' Holidays come from the trade period itself. The other calendar queries go through
             ' the one-minute calendar.
             IsHoliday = moTradePeriod.IsHoliday(dDate)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function InSession(ByVal dDate As Date) As Boolean
+    Public Function InSession(ByVal dDate As Date) As Boolean Implements VTBase70.INSTradePeriodPC.InSession
         Dim sNativeInfo As String = String.Empty
         Try
             InSession = mo1MinPC.InSession(dDate)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function AdjustDailyDate(ByVal dDate As Date, ByVal bLocalTime As Boolean, ByRef dAdjustDate As Date) As Boolean
+    Public Function AdjustDailyDate(ByVal dDate As Date, ByVal bLocalTime As Boolean, ByRef dAdjustDate As Date) As Boolean Implements VTBase70.INSTradePeriodPC.AdjustDailyDate
         Dim sNativeInfo As String = String.Empty
         Try
             AdjustDailyDate = mo1MinPC.AdjustDailyDate(dDate, bLocalTime, dAdjustDate)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function AdjustDateDST(ByVal dDate As Date, bReverse As Boolean) As Date
+    Public Function AdjustDateDST(ByVal dDate As Date, bReverse As Boolean) As Date Implements VTBase70.INSTradePeriodPC.AdjustDateDST
         Dim sNativeInfo As String = String.Empty
         Try
             AdjustDateDST = mo1MinPC.AdjustDateDST(dDate, bReverse)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -233,7 +233,7 @@ Partial Public Class CTradePeriodPCNT
             Dim sNativeInfo As String = String.Empty
             Try
                 SessionOpen = mo1MinPC.SessionOpen(dWeekDate, nSession)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -244,7 +244,7 @@ Partial Public Class CTradePeriodPCNT
             Dim sNativeInfo As String = String.Empty
             Try
                 SessionClose = mo1MinPC.SessionClose(dWeekDate, nSession)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
@@ -255,24 +255,24 @@ Partial Public Class CTradePeriodPCNT
             Dim sNativeInfo As String = String.Empty
             Try
                 SessionNumber = mo1MinPC.SessionNumber(dDate)
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
-    Public ReadOnly Property NumBarsPerYear() As Integer
+    Public ReadOnly Property NumBarsPerYear() As Integer Implements VTBase70.INSTradePeriodPC.NumBarsPerYear
         Get
             Dim sNativeInfo As String = String.Empty
             Try
                 NumBarsPerYear = mo1MinPC.NumBarsPerYear
-            Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
             End Try
         End Get
     End Property
 
-    Public Function ConvertDateToTBO(ByVal dDate As Date) As Integer
+    Public Function ConvertDateToTBO(ByVal dDate As Date) As Integer Implements VTBase70.INSTradePeriodPC.ConvertDateToTBO
         Dim sNativeInfo As String = String.Empty
         Try
             Dim lRecNum As Integer
@@ -305,12 +305,12 @@ Partial Public Class CTradePeriodPCNT
             Else
                 ConvertDateToTBO = moDP.TBO(lRecNum)
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function ConvertTBOToDate(ByVal lTBO As Integer) As Date
+    Public Function ConvertTBOToDate(ByVal lTBO As Integer) As Date Implements VTBase70.INSTradePeriodPC.ConvertTBOToDate
         Dim sNativeInfo As String = String.Empty
         Try
             Dim lRecNum As Integer
@@ -345,12 +345,12 @@ Partial Public Class CTradePeriodPCNT
             Else
                 ConvertTBOToDate = moDP.Date(lRecNum)
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function MakeTradeDate(ByVal dDate As Date) As Date
+    Public Function MakeTradeDate(ByVal dDate As Date) As Date Implements VTBase70.INSTradePeriodPC.MakeTradeDate
         Dim sNativeInfo As String = String.Empty
         Try
             If moDP Is Nothing Then
@@ -360,12 +360,12 @@ Partial Public Class CTradePeriodPCNT
             ' The round trip snaps dDate to the date of the bar its position resolves to. Without
             ' price data dDate is returned unchanged.
             MakeTradeDate = ConvertTBOToDate(ConvertDateToTBO(dDate))
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function DateBarsAfter(ByVal dDate As Date, ByVal lNumBars As Integer) As Date
+    Public Function DateBarsAfter(ByVal dDate As Date, ByVal lNumBars As Integer) As Date Implements VTBase70.INSTradePeriodPC.DateBarsAfter
         Dim sNativeInfo As String = String.Empty
         Try
             ' Without price data, bars are counted on the one-minute calendar instead of by loaded
@@ -377,30 +377,30 @@ Partial Public Class CTradePeriodPCNT
             ' Example: a date at TBO 10 and lNumBars 3 give the date of TBO 13. Results beyond the
             ' data end are clamped as in ConvertTBOToDate.
             DateBarsAfter = ConvertTBOToDate(ConvertDateToTBO(dDate) + lNumBars)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function NextTradeDate(ByVal dDate As Date) As Date
+    Public Function NextTradeDate(ByVal dDate As Date) As Date Implements VTBase70.INSTradePeriodPC.NextTradeDate
         Dim sNativeInfo As String = String.Empty
         Try
             NextTradeDate = ConvertTBOToDate(ConvertDateToTBO(dDate) + 1)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function PrevTradeDate(ByVal dDate As Date) As Date
+    Public Function PrevTradeDate(ByVal dDate As Date) As Date Implements VTBase70.INSTradePeriodPC.PrevTradeDate
         Dim sNativeInfo As String = String.Empty
         Try
             PrevTradeDate = ConvertTBOToDate(ConvertDateToTBO(dDate) - 1)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function NumTradeBarsBetween(ByVal dDate1 As Date, ByVal dDate2 As Date) As Integer
+    Public Function NumTradeBarsBetween(ByVal dDate1 As Date, ByVal dDate2 As Date) As Integer Implements VTBase70.INSTradePeriodPC.NumTradeBarsBetween
         Dim sNativeInfo As String = String.Empty
         Try
             Dim lTBO1 As Integer
@@ -413,41 +413,41 @@ Partial Public Class CTradePeriodPCNT
             ' position past either end, the count cannot reach far beyond the loaded bars.
             ' Example: TBO 10 and 14 give 4.
             NumTradeBarsBetween = lTBO2 - lTBO1
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function MakeOpenDate(ByVal dDate As Date) As Date
+    Public Function MakeOpenDate(ByVal dDate As Date) As Date Implements VTBase70.INSTradePeriodPC.MakeOpenDate
         Dim sNativeInfo As String = String.Empty
         Try
             MakeOpenDate = mo1MinPC.MakeOpenDate(dDate)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Function MakeCloseDate(ByVal dDate As Date) As Date
+    Public Function MakeCloseDate(ByVal dDate As Date) As Date Implements VTBase70.INSTradePeriodPC.MakeCloseDate
         Dim sNativeInfo As String = String.Empty
         Try
             MakeCloseDate = mo1MinPC.MakeCloseDate(dDate)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
-    Public Sub GetDateBounds(ByRef dMinDate As Date, ByRef dMaxDate As Date)
+    Public Sub GetDateBounds(ByRef dMinDate As Date, ByRef dMaxDate As Date) Implements VTBase70.INSTradePeriodPC.GetDateBounds
         Dim sNativeInfo As String = String.Empty
         Try
             ' The date limits are those of the one-minute calendar, not the range of the loaded
             ' price data.
             mo1MinPC.GetDateBounds(dMinDate, dMaxDate)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
 
-    Public Function IsValidDate(ByVal dDate As Date) As Boolean
+    Public Function IsValidDate(ByVal dDate As Date) As Boolean Implements VTBase70.INSTradePeriodPC.IsValidDate
         Dim sNativeInfo As String = String.Empty
         Try
             If Not moDP Is Nothing AndAlso moDP.NumRec > 0 Then
@@ -459,13 +459,13 @@ Partial Public Class CTradePeriodPCNT
                 End If
             End If
             IsValidDate = mo1MinPC.IsValidDate(dDate)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
 
     Public Function ValidateDate(ByVal dDate As Date, ByVal nRec As Integer, _
-                                 ByRef dValidDate As Date, ByRef lTBO As Integer) As Boolean
+                                 ByRef dValidDate As Date, ByRef lTBO As Integer) As Boolean Implements VTBase70.INSTradePeriodPC.ValidateDate
         Dim sNativeInfo As String = String.Empty
         Try
             ' Only the one-minute calendar decides validity here. On a rejected date, dValidDate
@@ -486,7 +486,7 @@ Partial Public Class CTradePeriodPCNT
             ' order.
             lTBO = lTBO + 1
             ValidateDate = True
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function

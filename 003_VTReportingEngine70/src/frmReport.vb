@@ -52,7 +52,7 @@ Friend Class frmReport
 				.Dispose()
 			End With
 			
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sMsg)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 		End Try
 	End Sub
@@ -73,7 +73,7 @@ Friend Class frmReport
 				.Dispose()
 			End With
 			
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sMsg)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 		End Try
 	End Sub
@@ -83,7 +83,7 @@ Friend Class frmReport
 		
 		Try
 			Call DoSort()
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sMsg)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 		End Try
 	End Sub
@@ -93,7 +93,7 @@ Friend Class frmReport
 		
 		Try
 			Call DoSort()
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sMsg)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sMsg)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sMsg, True)
 		End Try
 	End Sub

@@ -94,7 +94,7 @@ Public Class CTexturedSquare
             Dim sNativeStack As String = String.Empty
             Try
                 Return mnBitmapSize
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 
@@ -110,7 +110,7 @@ Public Class CTexturedSquare
             Dim sNativeStack As String = String.Empty
             Try
                 Return mfTU1
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 
@@ -123,7 +123,7 @@ Public Class CTexturedSquare
             Dim sNativeStack As String = String.Empty
             Try
                 Return mfTV1
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 
@@ -136,7 +136,7 @@ Public Class CTexturedSquare
             Dim sNativeStack As String = String.Empty
             Try
                 Return mfTU2
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 
@@ -149,7 +149,7 @@ Public Class CTexturedSquare
             Dim sNativeStack As String = String.Empty
             Try
                 Return mfTV2
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 
@@ -162,7 +162,7 @@ Public Class CTexturedSquare
             Dim sNativeStack As String = String.Empty
             Try
                 Return mfTU3
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 
@@ -175,7 +175,7 @@ Public Class CTexturedSquare
             Dim sNativeStack As String = String.Empty
             Try
                 Return mfTV3
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 
@@ -188,7 +188,7 @@ Public Class CTexturedSquare
             Dim sNativeStack As String = String.Empty
             Try
                 Return mfTU4
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 
@@ -201,7 +201,7 @@ Public Class CTexturedSquare
             Dim sNativeStack As String = String.Empty
             Try
                 Return mfTV4
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 

@@ -15,7 +15,7 @@ Public Class CVTControlsLib
             ' that call fails.
             gsAppPath = sAppPath
             modOTError.InitError(sAppPath, sLogFileName)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
         End Try
 
@@ -24,7 +24,7 @@ Public Class CVTControlsLib
         Dim sNativeStack As String = String.Empty
         Try
             ErrorOccurred = modOTError.ErrorOccurred()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
         End Try
 
@@ -41,7 +41,7 @@ Public Class CVTControlsLib
                 Err.Raise(TIIf(bErrorHasBeenSolved, -1, -2), "CVTControls.TestErrorHandling", "Testing error handling")
             Catch ex As Exception
             End Try
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
         End Try
 
@@ -106,7 +106,7 @@ Public Class CVTControlsLib
                 .mfTU4 = (nTU4 + 0.5F) / nBitmapSize
                 .mfTV4 = (nTV4 + 0.5F) / nBitmapSize
             End With
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
         End Try
 
@@ -121,7 +121,7 @@ Public Class CVTControlsLib
             Dim sNativeStack As String = String.Empty
             Try
                 Return gaoTexture(nIndex)
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
             End Try
 

@@ -71,7 +71,7 @@ Public Class COrder
 
             Return Nothing
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace) = True
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace) = True
             ' The When filter runs before the stack unwinds, which is the only point where
             ' Marshal.GetExceptionPointers still describes the throw. Exceptions the filter
             ' rejects propagate without being logged.
@@ -249,7 +249,7 @@ Public Class COrder
 
             Return nReturn
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sStackTrace) = True
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace) = True
             ' If the filter accepts the exception, it is logged and the function falls through to
             ' return 0, so the orders compare as equal.
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)

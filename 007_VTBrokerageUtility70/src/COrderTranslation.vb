@@ -19,7 +19,7 @@ Public Class COrderTranslation
                 mcolOrderTranslations.Add(sKey, New TypeBrokerOrder() With {.nBrokerOrderType = nBrokerOrderType, .nBrokerTIF = nBrokerTIF})
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
 
@@ -44,7 +44,7 @@ Public Class COrderTranslation
                 nBrokerTIF = Translation.nBrokerTIF
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
 
@@ -57,7 +57,7 @@ Public Class COrderTranslation
 
             mcolOrderTranslations.Clear()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sStack)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sStack)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStack, False)
         End Try
 

@@ -90,7 +90,7 @@ Public Class frmGARun
                 mbStop = True
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, True)
         End Try
@@ -107,7 +107,7 @@ Public Class frmGARun
             ' Only the stop flag is set, so the rules and tables found so far are kept.
             mbStop = True
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, True)
         End Try
@@ -127,7 +127,7 @@ Public Class frmGARun
                 txtProfit.Text = "0"
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, True)
         End Try
@@ -145,7 +145,7 @@ Public Class frmGARun
                 txtAPR.Text = "0"
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, True)
         End Try
@@ -163,7 +163,7 @@ Public Class frmGARun
                 txtRewardRisk.Text = "0"
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, True)
         End Try
@@ -182,7 +182,7 @@ Public Class frmGARun
                 txtHits.Text = "1"
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, True)
         End Try
@@ -205,7 +205,7 @@ Public Class frmGARun
                 txtMinProfit.Text = "0"
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, True)
         End Try
@@ -217,7 +217,7 @@ Public Class frmGARun
 
         Try
             ShowResults()
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, True)
         End Try
     End Sub
@@ -239,7 +239,7 @@ Public Class frmGARun
                 mbQuit = True
                 mbStop = True
             End If
-        Catch oEx As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch oEx As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(oEx, Err.Number, Err.Description, oEx.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, True)
         End Try
     End Sub
@@ -519,7 +519,7 @@ Public Class frmGARun
                 goProcess.PauseQueue(False)
             End Try
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sASCIIExceptionInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & _
                        "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sASCIIExceptionInfo, False)
         End Try

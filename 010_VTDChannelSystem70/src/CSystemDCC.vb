@@ -31,7 +31,7 @@ Public Class CSystemDCC
             'just map the parameter to the event parameter
             '
             Return CInt(ParameterValue(0))
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strTrace)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                                                       "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & strTrace, False)
         End Try
@@ -52,7 +52,7 @@ Public Class CSystemDCC
             RunSignals(lStartRec, lEndRec, CInt(ParameterValue(0)), ParameterValue(1), oDP, oSignals, oIndicators, Nothing, False, _
                        manLineColor, manLineStyle, manLineWidth)
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strTrace)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                                                       "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & strTrace, False)
         End Try
@@ -73,7 +73,7 @@ Public Class CSystemDCC
             RunSignals(0, oDP.NumRec - 1, CInt(ParameterValue(0)), ParameterValue(1), oDP, oSignals, oIndicators, oPlot, True, _
                        manLineColor, manLineStyle, manLineWidth)
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), strTrace)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strTrace)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & _
                                                       "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & strTrace, False)
         End Try

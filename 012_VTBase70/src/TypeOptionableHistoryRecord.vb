@@ -26,7 +26,7 @@ Public Structure TypeOptionableHistoryRecord
                 CompareTo = [Date].CompareTo(DirectCast(obj, Date))
             End If
             Exit Function
-        Catch exNative As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exNative As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(exNative, Err.Number, Err.Description, exNative.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
 

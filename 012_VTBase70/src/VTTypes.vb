@@ -9,6 +9,7 @@ Option Explicit On
 <System.Runtime.InteropServices.Guid("3A46D759-4BFE-4B48-845F-6EEC40420A94")> _
 Public Enum enuPeriodicity
     enuPeriodInvalid = -100
+    enuPeriodNoChange = -99
     enuPeriodRange = -2
     enuPeriodVolume = -1
     enuPeriodTicks = 0

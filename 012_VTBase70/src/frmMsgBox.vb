@@ -95,7 +95,7 @@ Public Class frmMsgBox
             Catch ex As Exception
                 LogError(ex, Err.Number, Err.Description, True)
             End Try
-        Catch exNative As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exNative As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(exNative, Err.Number, Err.Description, exNative.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -116,7 +116,7 @@ Public Class frmMsgBox
                 LogError(exOuter, Err.Number, Err.Description, True)
                 Exit Sub
             End Try
-        Catch exNative As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exNative As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(exNative, Err.Number, Err.Description, exNative.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub
@@ -150,7 +150,7 @@ Public Class frmMsgBox
                 LogError(exOuter, Err.Number, Err.Description, True)
                 Exit Sub
             End Try
-        Catch exNative As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch exNative As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(exNative, Err.Number, Err.Description, exNative.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
     End Sub

@@ -535,6 +535,8 @@ Public Enum enuSymbolType
     enuSymbolTypeWarrantOptionCall = 18
     enuSymbolTypeWarrantOptionPut = 19
     enuSymbolTypeFutureBoxSpread = 20
+    enuSymbolTypeBasketIndex = 21
+    enuSymbolTypePairTrader = 22
 End Enum
 
 <System.Runtime.InteropServices.Guid("081AA8C0-E37A-4197-9715-8F87D3146BC8")> _

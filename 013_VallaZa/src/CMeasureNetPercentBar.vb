@@ -20,7 +20,7 @@ Public Class CMeasureNetPercentBar
 
             Try
                 DisplayName = TL("Net Percent (Bar)")
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
                 Exit Property
             End Try
@@ -41,7 +41,7 @@ Public Class CMeasureNetPercentBar
                     Parameter = mnNumBars
                     Exit Property
                 End If
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
             End Try
         End Get
@@ -62,7 +62,7 @@ Public Class CMeasureNetPercentBar
 
             Try
                 PositiveThreshold = 0
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
                 Exit Property
             End Try
@@ -76,7 +76,7 @@ Public Class CMeasureNetPercentBar
 
             Try
                 NegativeThreshold = 0
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
                 Exit Property
             End Try
@@ -149,7 +149,7 @@ Public Class CMeasureNetPercentBar
                     Transform = True
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
             Exit Function
         End Try
@@ -182,7 +182,7 @@ Public Class CMeasureNetPercentBar
             Next i
 
             TransformAll = True
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
             Exit Function
         End Try
@@ -202,7 +202,7 @@ Public Class CMeasureNetPercentBar
                 Call oPlot.PlotFullIndicator(1, oDP.NumRec - 1, afValues, System.Drawing.ColorTranslator.ToWin32(LineColor(0)), LineStyle(0), LineWidth(0), afValues, afValues)
                 Call oPlot.PlotFullScaleAuto(afValues, afValues)
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
             Exit Sub
         End Try

@@ -19,7 +19,7 @@ Public Class CMeasureNetPercentSession
 
             Try
                 DisplayName = TL("Net Percent (Session)")
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
                 Exit Property
             End Try
@@ -37,7 +37,7 @@ Public Class CMeasureNetPercentSession
                     Parameter = mnNumBars
                     Exit Property
                 End If
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
             End Try
         End Get
@@ -58,7 +58,7 @@ Public Class CMeasureNetPercentSession
 
             Try
                 PositiveThreshold = 0
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
                 Exit Property
             End Try
@@ -72,7 +72,7 @@ Public Class CMeasureNetPercentSession
 
             Try
                 NegativeThreshold = 0
-            Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+            Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
                 Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
                 Exit Property
             End Try
@@ -140,7 +140,7 @@ Public Class CMeasureNetPercentSession
                     Transform = True
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
             Exit Function
         End Try
@@ -181,7 +181,7 @@ Public Class CMeasureNetPercentSession
             Next i
 
             TransformAll = True
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
             Exit Function
         End Try
@@ -200,7 +200,7 @@ Public Class CMeasureNetPercentSession
                 Call oPlot.PlotFullIndicator(0, oDP.NumRec - 1, afValues, System.Drawing.ColorTranslator.ToWin32(LineColor(0)), LineStyle(0), LineWidth(0), afValues, afValues)
                 Call oPlot.PlotFullScaleAuto(afValues, afValues)
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sKey)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sKey)
             Call modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sKey, False)
             Exit Sub
         End Try

@@ -39,7 +39,7 @@ Partial Public Module _modIndicators
 			' Nothing.
 			VerticalHorizontalFilter = afResults
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			' The final False is passed the same way in every handler in this module. After this
 			' log call, the function returns Nothing.
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
@@ -60,7 +60,7 @@ Partial Public Module _modIndicators
 			' that Nothing on unchanged.
 			VolatilityBreakout = VolatilityBreakout(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods1, nPeriods2)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -92,7 +92,7 @@ Partial Public Module _modIndicators
 
 			VolatilityBreakout = afResults
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -110,7 +110,7 @@ Partial Public Module _modIndicators
 			' fPercent is passed positionally into the overload's fRange parameter.
 			VolatilityBreakoutLower = VolatilityBreakoutLower(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fPercent)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -145,7 +145,7 @@ Partial Public Module _modIndicators
 
 			VolatilityBreakoutLower = afLower
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -162,7 +162,7 @@ Partial Public Module _modIndicators
 
 			VolatilityBreakoutUpper = VolatilityBreakoutUpper(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fRange)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -195,7 +195,7 @@ Partial Public Module _modIndicators
 
 			VolatilityBreakoutUpper = afUpper
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -213,7 +213,7 @@ Partial Public Module _modIndicators
 
 			VolatilityPriceRatio = VolatilityPriceRatio(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods1, nPeriods2)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -245,7 +245,7 @@ Partial Public Module _modIndicators
 
 			VolatilityPriceRatio = afResults
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -262,7 +262,7 @@ Partial Public Module _modIndicators
 
 			VolatilityRatio = VolatilityRatio(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -292,7 +292,7 @@ Partial Public Module _modIndicators
 
 			VolatilityRatio = afResults
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -309,7 +309,7 @@ Partial Public Module _modIndicators
 
 			VolumeAccumulation = VolumeAccumulation(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -343,7 +343,7 @@ Partial Public Module _modIndicators
 
 			VolumeAccumulation = afResults
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -362,7 +362,7 @@ Partial Public Module _modIndicators
 			' Only the volume series is used. Price arrays play no part in this oscillator.
 			VolumeOscillator = VolumeOscillator(SymbolData.ArrVolume, nPeriods1, nPeriods2)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -392,7 +392,7 @@ Partial Public Module _modIndicators
 
 			VolumeOscillator = afResults
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -409,7 +409,7 @@ Partial Public Module _modIndicators
 
 			VolumePriceTrend = VolumePriceTrend(SymbolData.ArrClose, SymbolData.ArrVolume, nPeriods)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -440,7 +440,7 @@ Partial Public Module _modIndicators
 
 			VolumePriceTrend = afResults
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -458,7 +458,7 @@ Partial Public Module _modIndicators
 
 			WeightedClose = WeightedClose(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -489,7 +489,7 @@ Partial Public Module _modIndicators
 
 			WeightedClose = afResults
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 
@@ -508,7 +508,7 @@ Partial Public Module _modIndicators
 
 			WildersVolatility = WildersVolatility(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function
@@ -540,7 +540,7 @@ Partial Public Module _modIndicators
 
 			WildersVolatility = afResults
 
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), strNativeException)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), strNativeException)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & strNativeException, False)
 		End Try
 	End Function

@@ -42,7 +42,7 @@ Partial Public Module _modIndicators
             ' Unlike the Single results below, this Int32 output is never passed through
             ' CleanData.
             GetInt = anInt
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             ' The When filter runs before the stack unwinds, which is why GetExceptionPointers can
             ' still read the native exception context. Inside the Catch, Err.Number and
             ' Err.Description are filled from ex. Exceptions the filter rejects propagate to the
@@ -80,7 +80,7 @@ Partial Public Module _modIndicators
             End If
 
             Logarithm = afLOG
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -111,7 +111,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
                 End If
             End If
             Logarithm10 = afLOG10
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -138,7 +138,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             afMID = MidPoint(SymbolData.ArrClose(), nPeriods)
 
             Return afMID
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -171,7 +171,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
                 End If
             End If
             MidPoint = afMID
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -196,7 +196,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             afMODE = Mode(SymbolData.ArrClose(), nPeriods, nType)
 
             Return afMODE
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -229,7 +229,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
                 End If
             End If
             Mode = afMODE
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -264,7 +264,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             End If
 
             Power = afPOWER
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -297,7 +297,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             End If
 
             Round = afROUND
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -332,7 +332,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             End If
 
             Sine = afSIN
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -364,7 +364,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             End If
 
             SineH = afSINH
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -398,7 +398,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             End If
 
             SquareRoot = afSQRT
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -425,7 +425,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             afSUM = Summation(SymbolData.ArrClose(), nPeriods)
 
             Return afSUM
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -458,7 +458,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             End If
 
             Summation = afSUM
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -492,7 +492,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             End If
 
             Tangent = afTAN
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -523,7 +523,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             End If
 
             Tangenth = afTANH
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -549,7 +549,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             ' New Single(0) declares an upper bound of 0, which means one element. The bound must
             ' match the initializer count or the code won't compile.
             Return PluginData("TB Indicator", True, New Single(0) {nPeriod})
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -565,7 +565,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             ' The Integer arguments are widened to Single. They stay exact up to 16,777,216
             ' (2^24); beyond that, 16,777,217 for example becomes 16,777,216.
             Return PluginData("Price Retracement", True, New Single(1) {nPoint, nPriceType})
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -581,7 +581,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             ' Argument order in the array is positional. Swapping nTerm and nPoint here changes
             ' what the plugin receives.
             Return PluginData("Retracement", True, New Single(1) {nTerm, nPoint})
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -597,7 +597,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             ' Upper bound 3 means four elements. fTILevel is already Single; the three periods are
             ' widened.
             Return PluginData("Tradability Index Filter", True, New Single(3) {nLookbackPeriod, nShortPeriod, nLongPeriod, fTILevel})
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -613,7 +613,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             ' Upper bound 5 means six elements, in the order of the parameters: four ROC periods,
             ' then two SMA periods.
             Return PluginData("Know Sure Thing", True, New Single(5) {nROCPeriod1, nROCPeriod2, nROCPeriod3, nROCPeriod4, nSMAPeriod1, nSMAPeriod2})
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -629,7 +629,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             ' Upper bound 7 means eight elements: the six KST arguments in the same order as
             ' KnowSureThing, then the two histogram periods.
             Return PluginData("Know Sure Thing Histogram", True, New Single(7) {nROCPeriod1, nROCPeriod2, nROCPeriod3, nROCPeriod4, nSMAPeriod1, nSMAPeriod2, nHistPeriod1, nHistPeriod2})
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
     End Function
@@ -644,7 +644,7 @@ Public Function Logarithm10(ByVal afData() As Single) As Single()
             ' No parameter array is passed, since this script function takes no arguments.
             Return PluginData("GAMS Oscillator", True)
 
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStack)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack)
         End Try
 

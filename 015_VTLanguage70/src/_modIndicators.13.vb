@@ -25,7 +25,7 @@ Partial Public Module _modIndicators
             ' The Integer periods are widened to Single. They stay exact up to 16,777,216, but
             ' 16,777,217 would arrive as 16,777,216.
             Return PluginData("GA Separation", True, New Single() {nPeriod1, nPeriod2, nPeriod3})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             ' The When filter runs before the stack unwinds, which is why the native exception
             ' pointers can still be read there. sErrDetails is declared before Try so that both
             ' the filter and this block can use it. If the filter returns False, the exception
@@ -47,7 +47,7 @@ Partial Public Module _modIndicators
         Try
             Return PluginData("GMMAD Indicator", True)
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -61,7 +61,7 @@ Partial Public Module _modIndicators
             ' of True.
             Return PluginData("GMMAD Indicator", False)
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -73,7 +73,7 @@ Partial Public Module _modIndicators
 
         Try
             Return PluginData("GMMA Oscillator", True, New Single() {nPeriod})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -84,7 +84,7 @@ Partial Public Module _modIndicators
 
         Try
             Return PluginData("GMMA", True)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -96,7 +96,7 @@ Partial Public Module _modIndicators
 
         Try
             Return PluginData("Darvas Box Dalriza", True, New Single() {fWarningLinePercent})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -108,7 +108,7 @@ Partial Public Module _modIndicators
 
         Try
             Return PluginData("Darvas Box Classic", True, New Single() {fWarningLinePercent})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -122,7 +122,7 @@ Partial Public Module _modIndicators
             ' part of the plugin name.
             Return PluginData("Darvas Box Classic Support\Resistance", True, New Single() {fWarningLinePercent})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -136,7 +136,7 @@ Partial Public Module _modIndicators
             ' plugin name differs.
             Return PluginData("Darvas Box Classic Resistance", False, New Single() {fWarningLinePercent})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -148,7 +148,7 @@ Partial Public Module _modIndicators
         Try
             Return PluginData("Darvas Box Classic Support", False, New Single() {fWarningLinePercent})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -160,7 +160,7 @@ Partial Public Module _modIndicators
 
         Try
             Return PluginData("FVE Oscillator", False, New Single() {nPeriods})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -172,7 +172,7 @@ Partial Public Module _modIndicators
 
         Try
             Return PluginData("Woodies CCI", False, New Single() {nCCIPeriods, nTrendPeriods, nLSMAPeriods, nTCCIPeriods})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -189,7 +189,7 @@ Partial Public Module _modIndicators
             ' always -1.0. This calls IndicatorData with a class name rather than PluginData with
             ' a plugin name.
             Return IndicatorData("VTIndi70.CFloorPivot", False, New Single() {nLevel, True})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -203,7 +203,7 @@ Partial Public Module _modIndicators
             ' This uses the same level mapping and argument layout as FloorPivot, but with the
             ' daily calculator class.
             Return IndicatorData("VTIndi70.CFloorPivotDaily", False, New Single() {nLevel, True})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -218,7 +218,7 @@ Partial Public Module _modIndicators
             ' this function's filter.
             Return CamPivot(nLevel, False, False)
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -236,7 +236,7 @@ Partial Public Module _modIndicators
             ' receives them in the order level, current, first/second.
             Return PluginData("CamPivot", False, New Single() {nLevel, bShowCurrent, bShowFirstSecond})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -250,7 +250,7 @@ Partial Public Module _modIndicators
             ' differ only in plugin name.
             Return PluginData("Turtle Trade Long Indicator", False, New Single() {nEntryPeriods, nExitPeriods, fStopLevel, nATRPeriods})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -262,7 +262,7 @@ Partial Public Module _modIndicators
         Try
             Return PluginData("Turtle Trade Short Indicator", False, New Single() {nEntryPeriods, nExitPeriods, fStopLevel, nATRPeriods})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -281,7 +281,7 @@ Partial Public Module _modIndicators
             ' is sent.
             Return PluginData("Developing Value Line", True, New Single() {fSize, CInt(nUnit), nLookbackEOD, nLookbackRT})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -295,7 +295,7 @@ Partial Public Module _modIndicators
             ' Keep the array length matched to what each plugin reads.
             Return PluginData("Value Line", True, New Single() {fSize, CInt(nUnit), nLookbackEOD, nLookbackRT, 1})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -308,7 +308,7 @@ Partial Public Module _modIndicators
             ' DevelopingMoneyZone_Upper and DevelopingMoneyZone_Lower call the same plugin with
             ' the same four arguments. They differ only in the Boolean and the Longs/Shorts tag.
             Return PluginData("Developing Money Zone", True, New Single() {fSize, CInt(nUnit), nLookbackEOD, nLookbackRT})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -319,7 +319,7 @@ Partial Public Module _modIndicators
 
         Try
             Return PluginData("Developing Money Zone", False, New Single() {fSize, CInt(nUnit), nLookbackEOD, nLookbackRT})
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -333,7 +333,7 @@ Partial Public Module _modIndicators
             ' _Lower variants differ only in the Boolean flag.
             Return PluginData("Money Zone", True, New Single() {fSize, CInt(nUnit), nLookbackEOD, nLookbackRT, 1})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function
@@ -345,7 +345,7 @@ Partial Public Module _modIndicators
         Try
             Return PluginData("Money Zone", False, New Single() {fSize, CInt(nUnit), nLookbackEOD, nLookbackRT, 1})
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sErrDetails)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sErrDetails)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sErrDetails, False)
         End Try
     End Function

@@ -18,7 +18,7 @@ Partial Public Module _modIndicators
 
          Return PluginData("Volume Weighted MACD", True, New Single() {nShortPeriods, nLongPeriods})
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -32,7 +32,7 @@ Partial Public Module _modIndicators
 
          Return PluginData("Guppy CBL", True, New Single() {nCount})
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -157,7 +157,7 @@ Partial Public Module _modIndicators
          _SetVBAFailure(True)
          Return New Single(0 To SymbolData.NumRec - 1) {}
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -188,7 +188,7 @@ Partial Public Module _modIndicators
          Next
          Return adFilter
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -210,7 +210,7 @@ Partial Public Module _modIndicators
             End If
          Next
          Return adFilter
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -244,7 +244,7 @@ Partial Public Module _modIndicators
          Next
          Return adTradeOpen
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -276,7 +276,7 @@ Partial Public Module _modIndicators
          Next
          Return adTradeClose
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -296,7 +296,7 @@ Partial Public Module _modIndicators
          Next
          Return adFilter
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -316,7 +316,7 @@ Partial Public Module _modIndicators
          Next
          Return adFilter
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -336,7 +336,7 @@ Partial Public Module _modIndicators
          Next
          Return adFilter
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -357,7 +357,7 @@ Partial Public Module _modIndicators
          Next
          Return adFilter
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -378,7 +378,7 @@ Partial Public Module _modIndicators
          Next
          Return adFilter
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -399,7 +399,7 @@ Partial Public Module _modIndicators
          Next
          Return adFilter
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -419,7 +419,7 @@ Partial Public Module _modIndicators
          Next
          Return adFilter
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try
@@ -458,7 +458,7 @@ Partial Public Module _modIndicators
             Return adFilter
          End With
 
-      Catch cEX As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStackTrace)
+      Catch cEX As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sStackTrace)
          modOTError.LogError(cEX, Err.Number, Err.Description, cEX.StackTrace & vbNewLine & vbNewLine & _
                                                           "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sStackTrace, False)
       End Try

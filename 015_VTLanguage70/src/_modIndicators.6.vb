@@ -35,7 +35,7 @@ Partial Public Module _modIndicators
             ' flags its own failures. This Try only sees exceptions that the inner filter did not
             ' accept, and the filter is evaluated again here.
             Return MoneyFlowIndex(SymbolData.ArrHigh(), SymbolData.ArrLow(), SymbolData.ArrClose(), SymbolData.ArrVolume(), nPeriods)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             ' Inside this Catch, Err.Number and Err.Description reflect ex. After logging, control
             ' reaches End Function without a Return, so the caller gets Nothing rather than an
             ' array.
@@ -104,7 +104,7 @@ Partial Public Module _modIndicators
         ' This is either the indicator output or the zeroed placeholder, never Nothing on this
         ' path.
         Return aRSI
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             ' As in the wrapper above: this is logged, and then Nothing is returned.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
@@ -132,7 +132,7 @@ Partial Public Module _modIndicators
             ' Only closing prices are used. The average type is passed on unchanged for the array
             ' overload to resolve.
             Return MovingAverage(SymbolData.ArrClose(), nPeriods, sType)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -205,7 +205,7 @@ Partial Public Module _modIndicators
                     ReDim aResult(afData.Length - 1)
                     Return aResult
             End Select
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             ' An exception raised inside a typed overload and rejected by its filter is evaluated
             ' again here.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
@@ -240,7 +240,7 @@ Partial Public Module _modIndicators
             ' Closes only. The three period counts are forwarded in the same order as the array
             ' overload's parameters.
             Return MovingAverageAdaptive(SymbolData.ArrClose(), nFastPeriods, nSlowPeriods, nEffPeriods)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -311,7 +311,7 @@ Partial Public Module _modIndicators
             End If
 
             Return aMAA
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -343,7 +343,7 @@ Partial Public Module _modIndicators
             ' Both highs and lows of the active symbol are needed because the envelope routine
             ' takes the two series together.
             Return MovingAverageEnvelopeLower(SymbolData.ArrHigh(), SymbolData.ArrLow(), nPeriods, nOffset, fPctAbove, fPctBelow)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -403,7 +403,7 @@ Partial Public Module _modIndicators
         End If
 
         Return aMALower
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
 
@@ -434,7 +434,7 @@ Partial Public Module _modIndicators
 
             ' Same inputs as the lower envelope. Only the selected band differs.
             Return MovingAverageEnvelopeUpper(SymbolData.ArrHigh(), SymbolData.ArrLow(), nPeriods, nOffset, fPctAbove, fPctBelow)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -485,7 +485,7 @@ Partial Public Module _modIndicators
         End If
 
         Return aMAUpper
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -507,7 +507,7 @@ Partial Public Module _modIndicators
         Try
 
             Return MovingAverageExponential(SymbolData.ArrClose(), nPeriods)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -550,7 +550,7 @@ Partial Public Module _modIndicators
         End If
 
         Return aEMA
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -572,7 +572,7 @@ Partial Public Module _modIndicators
         Try
 
             Return MovingAverageSimple(SymbolData.ArrClose(), nPeriods)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -614,7 +614,7 @@ Partial Public Module _modIndicators
         End If
 
         Return aSMA
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -638,7 +638,7 @@ Partial Public Module _modIndicators
         Try
 
             Return MovingAverageTriangular(SymbolData.ArrClose(), nPeriods)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -682,7 +682,7 @@ Partial Public Module _modIndicators
         End If
 
         Return aTMA
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -704,7 +704,7 @@ Partial Public Module _modIndicators
         Try
 
             Return MovingAverageWeighted(SymbolData.ArrClose(), nPeriods)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -745,7 +745,7 @@ Partial Public Module _modIndicators
             ReDim aWMA(afData.Length - 1)
         End If
         Return aWMA
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -767,7 +767,7 @@ Partial Public Module _modIndicators
         Try
 
             Return MovingAverageZeroLagExponential(SymbolData.ArrClose(), nPeriods)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -808,7 +808,7 @@ Partial Public Module _modIndicators
             End If
 
             Return aZMA
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try
     End Function
@@ -830,7 +830,7 @@ Partial Public Module _modIndicators
 
             ' Passes the active symbol's closes and volumes, in that order, to the array overload.
             Return NegativeVolumeIndex(SymbolData.ArrClose(), SymbolData.ArrVolume())
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sStack)
             ' As in the other wrappers: this is logged, and then Nothing is returned.
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStack, False)
         End Try

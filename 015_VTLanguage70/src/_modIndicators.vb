@@ -33,7 +33,7 @@ Partial Public Module _modIndicators
                 If moParamsList.ContainsKey(sKey) Then Return moParamsList.Item(sKey)
                 Return Nothing
 
-            Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
                 ' The When filter runs before the stack unwinds, which is the only point where
                 ' GetExceptionPointers still refers to the exception being handled. If the filter
@@ -68,7 +68,7 @@ Partial Public Module _modIndicators
         Try
             Return AccumulationDistribution(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, SymbolData.ArrVolume)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -105,7 +105,7 @@ Partial Public Module _modIndicators
             End If
             Return afResult
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             ' After logging, execution falls past End Try to the end of the function, so the
             ' caller receives Nothing rather than a zero-filled series.
@@ -124,7 +124,7 @@ Partial Public Module _modIndicators
         Try
             Return AccumulationSwingIndex(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods, fLimitMove)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -152,7 +152,7 @@ Partial Public Module _modIndicators
             End If
             Return afResult
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -169,7 +169,7 @@ Partial Public Module _modIndicators
         Try
             Return AverageDirectionalMovementIndex(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -202,7 +202,7 @@ Partial Public Module _modIndicators
             End If
             Return afADX
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -219,7 +219,7 @@ Partial Public Module _modIndicators
         Try
             Return AverageDirectionalMovementRating(SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -250,7 +250,7 @@ Partial Public Module _modIndicators
             End If
             Return afADXR
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -267,7 +267,7 @@ Partial Public Module _modIndicators
         Try
             Return AroonDown(SymbolData.ArrClose, nPeriods)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -298,7 +298,7 @@ Partial Public Module _modIndicators
             End If
             Return afAroonDown
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -315,7 +315,7 @@ Partial Public Module _modIndicators
         Try
             Return AroonUp(SymbolData.ArrClose, nPeriods)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -345,7 +345,7 @@ Partial Public Module _modIndicators
             End If
             Return afAroonUp
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -362,7 +362,7 @@ Partial Public Module _modIndicators
         Try
             Return AroonOscillator(SymbolData.ArrClose, nPeriods)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -391,7 +391,7 @@ Partial Public Module _modIndicators
             End If
             Return afOscillator
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -408,7 +408,7 @@ Partial Public Module _modIndicators
         Try
             Return BalanceOfPower(SymbolData.ArrOpen, SymbolData.ArrHigh, SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -436,7 +436,7 @@ Partial Public Module _modIndicators
             End If
             Return afResult
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -453,7 +453,7 @@ Partial Public Module _modIndicators
         Try
             Return BearPower(SymbolData.ArrLow, SymbolData.ArrClose, nPeriods)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -480,7 +480,7 @@ Partial Public Module _modIndicators
             End If
             Return afResult
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -499,7 +499,7 @@ Partial Public Module _modIndicators
         Try
             Return Beta(SymbolData.ArrClose, nPeriods, sRefSymbol)
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -520,7 +520,7 @@ Partial Public Module _modIndicators
         Try
             moIndicators = oIndicators
 
-        Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 
@@ -535,7 +535,7 @@ Partial Public Module _modIndicators
                 ' This returns the engine last passed to _Initialize, or Nothing if _Initialize
                 ' has not yet run.
                 Return moIndicators
-            Catch ex As System.Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+            Catch ex As System.Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
 
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
 

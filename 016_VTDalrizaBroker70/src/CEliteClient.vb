@@ -701,7 +701,7 @@ ProcExit:
             sError = TL("Account deletion is not supported in Dalriza Client.")
             Return False
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description,
                      exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, False)
         End Try
@@ -877,7 +877,7 @@ ProcExit:
 
         Try
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description,
                      exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, False)
         End Try
@@ -1459,7 +1459,7 @@ ProcExit:
                 End If
             End If
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)
         End Try
     End Sub
@@ -1487,7 +1487,7 @@ ProcExit:
 
             Call oIni.Dispose()
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)
         End Try
     End Sub
@@ -1504,7 +1504,7 @@ ProcExit:
                 Call moNSManager.ShowError(sError)
             End If
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)
         End Try
     End Sub
@@ -1520,7 +1520,7 @@ ProcExit:
                 Call moNSManager.ShowError(sError)
             End If
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)
         End Try
     End Sub
@@ -1536,7 +1536,7 @@ ProcExit:
                 Call moNSManager.ShowError(sError)
             End If
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)
         End Try
     End Sub
@@ -1552,7 +1552,7 @@ ProcExit:
                 Call moNSManager.ShowError(sError)
             End If
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)
         End Try
     End Sub
@@ -1576,7 +1576,7 @@ ProcExit:
                 End With
             Next oOpenPositionManager
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)
         End Try
     End Sub
@@ -1592,7 +1592,7 @@ ProcExit:
                 Call moNSManager.ShowError(sError)
             End If
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)
         End Try
     End Sub
@@ -1649,7 +1649,7 @@ ProcExit:
                 End If
             End If
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeError)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)
         End Try
     End Sub

@@ -571,7 +571,7 @@ Imports VTVBA70
                    matPCS(i).nLastDPCount = -1
                    matPCS(i).lLastRec = 0
                Next
-           Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeST)
+           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeST)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeST, False)
            End Try
 
@@ -616,7 +616,7 @@ Imports VTVBA70
                If Not moData Is Nothing Then goDataServer.FreeReference(moData, Nothing)
 
                moData = goDataServer.GetReferenceVT(msSymbol, "", msCountry, msExchange, sGroup, mnSymbolType, False, False, Nothing)
-           Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeST)
+           Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeST)
                LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeST, False)
            End Try
        End Sub

@@ -38,7 +38,7 @@ Partial Public Class CRTData
       '~~ Handle situation when nothing is found
       GetPCIndex = -1
 
-    Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, _
                                                      sCODE_LOCATION)
       LogError(ex, Err.Number, Err.Description, _
                ex.StackTrace & vbCrLf & vbCrLf & _
@@ -65,7 +65,7 @@ Partial Public Class CRTData
 
       Call Me.RequestIntradayDataByIndex(nPCIndex)
 
-    Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, _
                                                      sCODE_LOCATION)
       LogError(ex, Err.Number, Err.Description, _
                ex.StackTrace & vbCrLf & vbCrLf & _
@@ -237,7 +237,7 @@ Partial Public Class CRTData
 
       IOTRTData_LoadData(sPath, nSourceIndex)
 
-    Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, _
                                                      sCODE_LOCATION)
       LogError(ex, Err.Number, Err.Description, _
                ex.StackTrace & vbCrLf & vbCrLf & _
@@ -359,7 +359,7 @@ Partial Public Class CRTData
         End With 'oSymbol
       End If
 
-    Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, _
                                                      sCODE_LOCATION)
       LogError(ex, Err.Number, Err.Description, _
                ex.StackTrace & vbCrLf & vbCrLf & _
@@ -603,7 +603,7 @@ Partial Public Class CRTData
 
       End If
 
-    Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, _
                                                      sCODE_LOCATION)
       LogError(ex, Err.Number, Err.Description, _
                ex.StackTrace & vbCrLf & vbCrLf & _
@@ -655,7 +655,7 @@ Partial Public Class CRTData
 
       End If
 
-    Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, _
                                                      sCODE_LOCATION)
       LogError(ex, Err.Number, Err.Description, _
                ex.StackTrace & vbCrLf & vbCrLf & _
@@ -694,7 +694,7 @@ Partial Public Class CRTData
 
       End If
 
-    Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, _
                                                      sCODE_LOCATION)
       LogError(ex, Err.Number, Err.Description, _
                ex.StackTrace & vbCrLf & vbCrLf & _
@@ -762,7 +762,7 @@ Partial Public Class CRTData
       'Trigger a data change to the views through the IOTDataNotify interface
       If (nNumRecs > 0 And lngNumDPRecs >= 0) Or bEndOfData Then NotifyForHistoricalUpdates(lngPCIndex, bEndOfData)
 
-    Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, _
+    Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, _
                                                      sCODE_LOCATION)
       LogError(ex, Err.Number, Err.Description, _
                ex.StackTrace & vbCrLf & vbCrLf & _

@@ -243,7 +243,7 @@ Partial Public Class CRTData
 		
 			If bDownload Then RequestMissingData(True)
 			
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sFilter)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sFilter)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFilter, False)
 		End Try
 	End Sub

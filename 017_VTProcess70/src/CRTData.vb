@@ -20,7 +20,7 @@ Partial Public Class CRTData
          ' References are freed first and then the list is replaced with a new empty one, so a
          ' second call frees nothing twice.
          mcolRTData = New SortedList(Of String, CRTData)
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -111,7 +111,7 @@ Partial Public Class CRTData
                End If
             Next nPC
 
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -121,7 +121,7 @@ Partial Public Class CRTData
         Try
             ' This overload never forces a reload.
             AddPCToLoad(nPeriodicity, nCompression, nMinRec, False)
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
@@ -143,7 +143,7 @@ Partial Public Class CRTData
          'ctlDataChart replaces Me.PCRecord with Me.AddPCToLoad
          Call PCRecord(nPeriodicity, nCompression, nMinRec)
 
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -154,7 +154,7 @@ Partial Public Class CRTData
          ' If the exception filter accepts an error, it is logged and the function returns the
          ' type's default, which here is Date.MinValue.
          Return IOTRTData_GetRTFieldDate(nFieldID)
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -164,7 +164,7 @@ Partial Public Class CRTData
       Try
          ' On a logged error this returns Nothing.
          Return IOTRTData_GetRTFieldString(nFieldID)
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -174,7 +174,7 @@ Partial Public Class CRTData
       Try
          ' On a logged error this returns 0.
          Return IOTRTData_GetRTFieldDouble(nFieldID)
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -183,7 +183,7 @@ Partial Public Class CRTData
         Dim sNativeInfo As String = String.Empty
         Try
             Return IOTRTData_GetRTStatistic(nFieldID)
-        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+        Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Function
@@ -209,7 +209,7 @@ Partial Public Class CRTData
             End If
          Next nPC
 
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -226,7 +226,7 @@ Partial Public Class CRTData
          mnNumFieldInterest = mnNumFieldInterest + 1
          SetFieldInterest()
          Return lHandle
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Function
@@ -246,7 +246,7 @@ Partial Public Class CRTData
          Else
             'Illegal operation
          End If
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -264,7 +264,7 @@ Partial Public Class CRTData
          Else
             'Illegal operation
          End If
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -326,7 +326,7 @@ Partial Public Class CRTData
          If (lFieldInterest And FIELD_NET) = 0 Then mfFieldNet = 0
          If (lFieldInterest And FIELD_NET_PCT) = 0 Then mfFieldNetPct = 0
          If (lFieldInterest And FIELD_BIDINDICATOR) = 0 Then msFieldBidIndicator = ""
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -357,7 +357,7 @@ Partial Public Class CRTData
          If bRequestData Then
             Call RequestMissingData(False)
          End If
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -375,7 +375,7 @@ Partial Public Class CRTData
                 RequestIntradayDataByIndex(nPC)
             End If
         Next nPC
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -413,7 +413,7 @@ Partial Public Class CRTData
             End If
          End If
 
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -459,7 +459,7 @@ Partial Public Class CRTData
             ' set.
             .bDataRequested = True
          End With
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub
@@ -484,7 +484,7 @@ Partial Public Class CRTData
                oRTData.RequestIntradayDataPCSpecific(nPeriodicity, nCompression)
             Next
          End If
-      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeInfo)
+      Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
    End Sub

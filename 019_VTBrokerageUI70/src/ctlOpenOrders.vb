@@ -72,7 +72,7 @@ Friend Class ctlOpenOrders
             cmdEditOrder.Enabled = (tdbOpenOrders.SelectedRows.Count <> 0) And Not mbLiveBroker
             cmdCancelOrder.Enabled = (tdbOpenOrders.SelectedRows.Count <> 0)
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 
@@ -98,7 +98,7 @@ Friend Class ctlOpenOrders
                 mnuOrders.Show(tdbOpenOrders, New System.Drawing.Point(e.X, e.Y))
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 
@@ -116,7 +116,7 @@ Friend Class ctlOpenOrders
 
             moGridOpenOrders.SelectRow(-1)
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 
@@ -153,7 +153,7 @@ Friend Class ctlOpenOrders
 
             End Select
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 
@@ -214,7 +214,7 @@ Friend Class ctlOpenOrders
 
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 
@@ -242,7 +242,7 @@ Friend Class ctlOpenOrders
                 MsgBox(TL("Select an order to cancel."), MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, TL("Cancel Order"))
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 
@@ -261,7 +261,7 @@ Friend Class ctlOpenOrders
             ' msAccountName is Nothing until ChangeAccount has run.
             RaiseEvent OnPlaceOrder(msAccountName)
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 
@@ -285,7 +285,7 @@ Friend Class ctlOpenOrders
                 MsgBox(TL("Select an order to edit."), MsgBoxStyle.OkOnly Or MsgBoxStyle.Information, TL("Edit Order"))
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 
@@ -303,7 +303,7 @@ Friend Class ctlOpenOrders
 
             RaiseEvent OnCancelAllOrdersByAcct(msAccountName)
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 
@@ -356,7 +356,7 @@ Friend Class ctlOpenOrders
 
             End If
 
-        Catch ex As System.Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCurVer)
+        Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCurVer)
 
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCurVer, True)
 

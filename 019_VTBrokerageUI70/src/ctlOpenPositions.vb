@@ -137,7 +137,7 @@ Friend Class ctlOpenPositions
                "' AND [Exchange] = '" & SQLFixup(oDataRowV("Exchange")) & _
                "' AND [SymbolType] = " & CInt(oDataRowV("SymbolType"))
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
 
@@ -163,7 +163,7 @@ Friend Class ctlOpenPositions
             'Display context menu
             mnuPositions.Show(Me.tdbOpenPositions, New Point(e.X, e.Y))
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
 
@@ -183,7 +183,7 @@ Friend Class ctlOpenPositions
             mdvPositions.Sort = moCustomSort.GetSort(Me.tdbOpenPositions.Splits(0).DisplayColumns(e.ColIndex))
             moCustomSort.SetSort(Me.tdbOpenPositions.Splits(0).DisplayColumns, mdvPositions.Sort)
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
     End Sub
@@ -247,7 +247,7 @@ Friend Class ctlOpenPositions
                     e.Value = RoundPrice(dPrice, 0.01).ToString()
                 End If
             End If
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
 
@@ -287,7 +287,7 @@ Friend Class ctlOpenPositions
 
             End If
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
 
@@ -336,7 +336,7 @@ Friend Class ctlOpenPositions
                     e.Value = RoundPrice(dPrice, 0.01).ToString()
                 End If
             End If
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
 
@@ -375,7 +375,7 @@ Friend Class ctlOpenPositions
             End If
 
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
     End Sub
@@ -391,7 +391,7 @@ Friend Class ctlOpenPositions
             ' + 17 + 8 = 105.
             tdbOPTransactions.Height = tdbOPTransactions.CaptionHeight + tdbOPTransactions.Splits(0).Rows.Count * (tdbOPTransactions.RowHeight + 2) + tdbOPTransactions.Splits(0).HScrollBar.Height + 8
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
     End Sub
@@ -403,7 +403,7 @@ Friend Class ctlOpenPositions
             ' bHistorical is always False here.
             RaiseEvent OnOpenPosition(msAccountName, False)
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
 
@@ -438,7 +438,7 @@ Friend Class ctlOpenPositions
             'The program can present the user editing dialog
             RaiseEvent OnEditPosition(oPos, False)
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
 
@@ -465,7 +465,7 @@ Friend Class ctlOpenPositions
                 MsgBox(TL("Select a position to close."), MsgBoxStyle.Information, TL("Close Position"))
             End If
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
 
@@ -481,7 +481,7 @@ Friend Class ctlOpenPositions
             RaiseEvent OnCloseAllPositionsByAcct(msAccountName)
 
 
-        Catch oExcept As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, sError)
+        Catch oExcept As Exception When FilterNativeException(Marshal.GetExceptionPointers, sError)
             LogError(oExcept, Err.Number, Err.Description, oExcept.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sError, True)
         End Try
 

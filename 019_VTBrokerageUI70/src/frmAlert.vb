@@ -48,7 +48,7 @@ Public Class frmAlert
                 lblMessage.Width = PRICE_MESSAGE_WIDTH
                 Size = New System.Drawing.Size(FORM_WIDTH, PRICE_FORM_HEIGHT)
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatStack, True)
         End Try
     End Sub
@@ -58,7 +58,7 @@ Public Class frmAlert
 
         Try
             Me.Close()
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatStack, True)
         End Try
     End Sub
@@ -80,7 +80,7 @@ Public Class frmAlert
                 ' update label
                 lblElapsed.Text = mnTimeoutNumSec - Fix(dSec)
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatStack, True)
         End Try
     End Sub
@@ -94,7 +94,7 @@ Public Class frmAlert
             ' CInt(True) is -1 in VB, so each 400 ms tick alternates between flashing the caption
             ' and restoring it.
             FlashWindow(Me.Handle.ToInt32(), CInt(zflg))
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatStack, True)
         End Try
     End Sub
@@ -124,7 +124,7 @@ Public Class frmAlert
                 lblElapsed.Visible = True
                 tmrElapsed.Enabled = True
             End If
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sNatStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatStack, False)
         End Try
     End Sub

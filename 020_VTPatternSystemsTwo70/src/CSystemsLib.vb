@@ -21,7 +21,7 @@ Public Class CSystemsLib
                 ' A constant identifier reported to the platform for this library.
                 Return 211 'Pattern Systems 2.0
 
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, NErr)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, NErr)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & NErr, False)
             End Try
         End Get
@@ -35,7 +35,7 @@ Public Class CSystemsLib
 
                 Return "Chart Pattern Systems 2.0"
 
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, NErr)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, NErr)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & NErr, False)
             End Try
         End Get
@@ -49,7 +49,7 @@ Public Class CSystemsLib
 
                 Return "CPS"
 
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers, NErr)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, NErr)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & NErr, False)
             End Try
         End Get

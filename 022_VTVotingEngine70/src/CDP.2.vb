@@ -189,11 +189,11 @@ Partial Public Class CDP
 
             ' if we're being asked for the live DP then return ourselves
             ' else go refetch the file from disk, via the DP Manager
-            If nType = VT70.enuDPConfirmation.Live AndAlso mnPeriodicity = nPeriodicity AndAlso mnCompression = nCompression Then
+            If nType = VT70.enuDPConfirmation.enuDPConfirmationTimeFrame AndAlso mnPeriodicity = nPeriodicity AndAlso mnCompression = nCompression Then
                 ' Hands back this same instance, so the caller sees later changes to this DP's
                 ' data.
                 oResult = Me
-            ElseIf nType = VT70.enuDPConfirmation.Interday Then
+            ElseIf nType = VT70.enuDPConfirmation.enuDPConfirmationTimeFrame Then
 
                 Dim sSymbol As String
                 Dim sCountry As String
@@ -250,29 +250,29 @@ Partial Public Class CDP
 
                 ' set calculation type
                 Select Case nType
-                    Case VT70.enuDPCalculationType.dpcVolatility
+                    Case VT70.enuDPCalculationType.enuDPCalculationTypeVolatility
                         oNewCalc = New VTIndi70.CCalc_DPVolatility
-                    Case VT70.enuDPCalculationType.dpcTrendLines
+                    Case VT70.enuDPCalculationType.enuDPCalculationTypeTrendLines
                         oNewCalc = New VTIndi70.CCalc_DPTrendLines
-                    Case VT70.enuDPCalculationType.dpcZigZags
+                    Case VT70.enuDPCalculationType.enuDPCalculationTypePivotPoints
                         oNewCalc = New VTIndi70.CCalc_DPZigZags
-                    Case VT70.enuDPCalculationType.dpcMovingAverage
+                    Case VT70.enuDPCalculationType.enuDPCalculationTypeSimpleMovAvg
                         oNewCalc = New VTIndi70.CCalc_SimpleMovAvg
-                    Case VT70.enuDPCalculationType.dpcMedians
+                    Case VT70.enuDPCalculationType.enuDPCalculationTypeMedian
                         oNewCalc = New VTIndi70.CCalc_DPMedian
-                    Case VT70.enuDPCalculationType.dpcCOT
+                    Case VT70.enuDPCalculationType.enuDPCalculationTypeCOTNetLongData
                         oNewCalc = New VTIndi70.CCalc_DPCOTData
-                    Case VT70.enuDPCalculationType.dpcPointAndFigure
+                    Case VT70.enuDPCalculationType.enuDPCalculationTypePointAndFigure
                         oNewCalc = New VTIndi70.CCalc_PointAndFigure
-                    Case VT70.enuDPCalculationType.dpcSWLevels
+                    Case VT70.enuDPCalculationType.enuDPCalculationSWLevels
                         oNewCalc = New VTIndi70.CCalc_DPSWLevels
-                    Case VT70.enuDPCalculationType.dpcEquityCurve
+                    Case VT70.enuDPCalculationType.enuDPCalculationEquityCurve
                         oNewCalc = New VTIndi70.CCalc_EquityCurve
-                    Case VT70.enuDPCalculationType.dpcOptionPLCurve
+                    Case VT70.enuDPCalculationType.enuDPCalculationOptionPLCurve
                         oNewCalc = New VTIndi70.CCalc_OptionP_LCurves
-                    Case VT70.enuDPCalculationType.dpcWildersPivots
+                    Case VT70.enuDPCalculationType.enuDPCalculationWildersPivots
                         oNewCalc = New VTIndi70.CCalc_WildersPivots
-                    Case VT70.enuDPCalculationType.dpcDynamicTarget
+                    Case VT70.enuDPCalculationType.enuDPCalculationDynamicTarget
                         oNewCalc = New VTIndi70.CCalc_DynamicTarget
                     Case Else
                         ' error

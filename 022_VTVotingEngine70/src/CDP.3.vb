@@ -258,7 +258,7 @@ Partial Public Class CDP
 
         ' Pair and basket settings, and the ratios, are carried only for these symbol types.
         ' CopyLastNumRec does not carry them at all.
-        If mnSymbolType = enuSymbolType.BasketIndex OrElse mnSymbolType = enuSymbolType.PairTrader Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeBasketIndex OrElse mnSymbolType = enuSymbolType.enuSymbolTypePairTrader Then
           oCopy.PairDP1 = moDp1
           oCopy.PairDP2 = moDP2
           oCopy.RightEdgePairWeight1 = mfPairWt1

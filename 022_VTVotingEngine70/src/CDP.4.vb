@@ -19,7 +19,7 @@ Partial Public Class CDP
             Dim scope As String = String.Empty
             Try
                 Return moDp1
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), scope)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), scope)
                 ' After logging, the getter ends without a Return, so the caller gets Nothing.
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + scope, False)
             End Try
@@ -33,7 +33,7 @@ Partial Public Class CDP
             Dim scope As String = String.Empty
             Try
                 Return moDP2
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), scope)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), scope)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + scope, False)
             End Try
         End Get
@@ -59,7 +59,7 @@ Partial Public Class CDP
 
                 Return GetSpreadSymbolPriceDate(moDP2, nPriceType, dDate)
 
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), scope)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), scope)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + scope, False)
             End Try
         End Get
@@ -74,7 +74,7 @@ Partial Public Class CDP
             Dim scope As String = String.Empty
             Try
                 Return mfPairWt1
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), scope)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), scope)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + scope, False)
             End Try
         End Get
@@ -88,7 +88,7 @@ Partial Public Class CDP
             Dim scope As String = String.Empty
             Try
                 Return mfPairWt2
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), scope)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), scope)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + scope, False)
             End Try
         End Get
@@ -113,7 +113,7 @@ Partial Public Class CDP
                 Else
                     Return mfPairWt1
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), scope)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), scope)
                 ' After logging, control falls off the end of the getter, so a caught error
                 ' returns 0.
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + scope, False)
@@ -135,7 +135,7 @@ Partial Public Class CDP
                 Else
                     Return mfPairWt2
                 End If
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), scope)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), scope)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + scope, False)
             End Try
         End Get
@@ -154,7 +154,7 @@ Partial Public Class CDP
             Finally
                 moDataLock.ReleaseWriterLock()
             End Try
-        Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), scope)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), scope)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + scope, False)
         End Try
 
@@ -172,7 +172,7 @@ Partial Public Class CDP
                     Return mafRatios(nRec)
                 End If
 
-            Catch ex As Exception When modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), scope)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), scope)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + scope, False)
             End Try
         End Get

@@ -388,7 +388,7 @@ Partial Public Class CDP
                 ' Always the 14-period simple short-term ATR. nRec indexes into that calculation's
                 ' first data series. Because this is the default property, indexing a CDP directly
                 ' reads this value.
-                Dim oATR = GetDPCalculation(enuDPCalculationType.eATRSimple, enuTerm.eShort, New Single() {14})
+                Dim oATR = GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermShort, New Single() {14})
                 Return oATR.SingleData(0, nRec)
             Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -400,7 +400,7 @@ Partial Public Class CDP
         Get
             Dim sSource As String = String.Empty
             Try
-                Dim oATR = GetDPCalculation(enuDPCalculationType.eATRSimple, enuTerm.eShort, New Single() {14})
+                Dim oATR = GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermShort, New Single() {14})
                 Return oATR.ArraySingleData(0)
             Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -413,7 +413,7 @@ Partial Public Class CDP
             Try
                 ' Like ATR, but the period count is supplied by the caller. A different lPeriods
                 ' asks for a separately parameterised calculation.
-                Dim oATR = GetDPCalculation(enuDPCalculationType.eATRSimple, enuTerm.eShort, New Single() {lPeriods})
+                Dim oATR = GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeVolatility, enuTerm.enuTermShort, New Single() {lPeriods})
                 Return oATR.SingleData(0, nRec)
             Catch ex As System.Exception When FilterNativeException(Marshal.GetExceptionPointers(), sSource)
                 LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sSource, False)
@@ -462,7 +462,7 @@ Partial Public Class CDP
                 Select Case mnSymbolType
                     ' These symbol types use the tick size held on this object. Every other type
                     ' takes it from the current trade period, so that period must be set for them.
-                    Case enuSymbolType.eCommodity, enuSymbolType.eCurrency, enuSymbolType.eBoundCmdy
+                    Case enuSymbolType.enuSymbolTypeCommodity, enuSymbolType.enuSymbolTypeForex, enuSymbolType.enuSymbolTypeBond
                         Return mdTickSize
                     Case Else
                         Return moTradePeriodPC.TickSize
@@ -499,7 +499,7 @@ Partial Public Class CDP
 
             ' None and NoChange fall back to this instrument's own periodicity. nCompression is
             ' never defaulted and must be passed as wanted.
-            If nPeriodicity = enuPeriodicity.None Or nPeriodicity = enuPeriodicity.NoChange Then
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid Or nPeriodicity = enuPeriodicity.enuPeriodNoChange Then
                 nPeriodicity = mnPeriodicity
             End If
             With moTradePeriodPC
@@ -529,7 +529,7 @@ Partial Public Class CDP
 
             ' Same defaulting and lookup as ConvertDateToTBO. A round trip through both methods
             ' with the same arguments uses the same trade period.
-            If nPeriodicity = enuPeriodicity.None Or nPeriodicity = enuPeriodicity.NoChange Then
+            If nPeriodicity = enuPeriodicity.enuPeriodInvalid Or nPeriodicity = enuPeriodicity.enuPeriodNoChange Then
                 nPeriodicity = mnPeriodicity
             End If
             With moTradePeriodPC

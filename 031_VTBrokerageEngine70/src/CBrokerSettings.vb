@@ -41,7 +41,7 @@ Public Class CBrokerSettings : Implements IDisposable
 
             GC.SuppressFinalize(Me)
 
-        Catch Exception As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch Exception As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sCallStack)
             LogError(Exception, Err.Number, Err.Description, Exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Sub
@@ -212,7 +212,7 @@ Public Class CBrokerSettings : Implements IDisposable
             ' When a filtered exception is caught, the function returns its default of 0.
             GetNames = nBrokerCount
 
-        Catch Exception As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sCallStack)
+        Catch Exception As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers, sCallStack)
             LogError(Exception, Err.Number, Err.Description, Exception.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCallStack, False)
         End Try
     End Function

@@ -384,7 +384,7 @@ Public Class CDataManager
 			Dim sCorrelationId As String = String.Empty
 			Try
 				Name = "BrokerageEngine.CDataManager"
-			Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCorrelationId)
+			Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCorrelationId)
 				VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 				"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCorrelationId, False)
 			End Try
@@ -415,7 +415,7 @@ Public Class CDataManager
 				End If
 			Next
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCorrelationId)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCorrelationId)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 			"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCorrelationId, False)
 		End Try
@@ -438,7 +438,7 @@ Public Class CDataManager
 				End If
 			Next
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCorrelationId)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCorrelationId)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 			"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCorrelationId, False)
 		End Try
@@ -466,7 +466,7 @@ Public Class CDataManager
 				End If
 			Next
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCorrelationId)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCorrelationId)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 			"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCorrelationId, False)
 		End Try
@@ -477,7 +477,7 @@ Public Class CDataManager
 			Dim sCorrelationId As String = String.Empty
 			Try
 				Name1 = "BrokerageEngine.CDataManager"
-			Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCorrelationId)
+			Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCorrelationId)
 				VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 				"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCorrelationId, False)
 			End Try
@@ -501,7 +501,7 @@ Public Class CDataManager
 					oNotify.DataNotify.NotifyTrades(oRTData, afTicks, adTimes)
 				End If
 			Next
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCorrelationId)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sCorrelationId)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & _
 			"NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sCorrelationId, False)
 		End Try

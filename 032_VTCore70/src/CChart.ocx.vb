@@ -571,7 +571,7 @@ Partial Public Class CChart
 				moPicture.BufferDrawing = True
 
 			End If
-		Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sModule)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sModule)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sModule)
 		End Try
 

@@ -39,6 +39,7 @@ Public Class CCoreLib
         Try
             goGlobals = New CGlobals
             goGlobals.goIni = New CIni(sAppPath & OTMDB, INI_TABLE)
+            goTradePeriodMgr = New VTExchangeMgr70.CTradePeriodMgr
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
@@ -117,6 +118,96 @@ Public Class CCoreLib
     ''' </summary>
     Public Sub mnuFileExitClick() Implements IVTMDIMain.mnuFileExitClick
         CloseVT(enumShutdownMethod.enuFileExit)
+    End Sub
+
+#End Region
+
+#Region " IVTMDIMain, the exchange manager's tests "
+
+    Private Const TEST_COUNTRY As String = "US"
+    Private Const TEST_EXCHANGE As String = "NYSE"
+
+    ''' <summary>
+    ''' Logs a test's result and shows it, unless the program runs its own tests.
+    ''' </summary>
+    Private Sub ReportTest(ByVal sTest As String, ByVal sResult As String)
+        modOTError.Log("{0}: {1}", sTest, sResult)
+        If Not gbAutoTesting Then
+            MsgBox(sResult, MsgBoxStyle.Information, sTest)
+        End If
+    End Sub
+
+    Private Function TestTradePeriod(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
+        Return CType(goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).GetReference(String.Empty, TEST_COUNTRY, TEST_EXCHANGE, nPeriodicity, nCompression, enuNSTimeZone.enuTZEastern, Nothing)
+    End Function
+
+    ''' <summary>
+    ''' Test > Exchange info: the time zone, sessions and trade dates of the test exchange today.
+    ''' </summary>
+    Public Sub mnuTestExchangeInfoClick() Implements IVTMDIMain.mnuTestExchangeInfoClick
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Dim oTP As INSTradePeriodPC = TestTradePeriod(enuPeriodicity.enuPeriodDaily, 1)
+            Dim dToday As Date = Today
+            Dim sInfo As String
+
+            sInfo = TL("%1 %2, time zone %3", TEST_COUNTRY, TEST_EXCHANGE, CType(goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).TimeZoneMgr.GetTimeZoneDisplayName(oTP.TimeZone))
+            For nSession As Short = 1 To oTP.NumDailySessions
+                sInfo &= vbCrLf & TL("Session %1: %2 - %3", nSession, oTP.SessionOpen(dToday, nSession).ToString("HH:mm"), oTP.SessionClose(dToday, nSession).ToString("HH:mm"))
+            Next nSession
+            sInfo &= vbCrLf & TL("Today (%1) is %2", dToday.ToShortDateString, If(oTP.IsHoliday(dToday), TL("a holiday"), TL("no holiday")))
+            sInfo &= vbCrLf & TL("Previous trade date %1, next trade date %2", oTP.PrevTradeDate(dToday).ToShortDateString, oTP.NextTradeDate(dToday).ToShortDateString)
+            CType(goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).FreeReference(oTP, Nothing)
+
+            ReportTest(TL("Exchange info"), sInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Test > TBOs: fills a data package with NUM_TEST_BARS 15-minute bars of the test exchange
+    ''' up to now, then converts each bar's date to its TBO and back through the data package and
+    ''' its trade period, and reports every mismatch.
+    ''' </summary>
+    Public Sub mnuTestTBOsClick() Implements IVTMDIMain.mnuTestTBOsClick
+        Const NUM_TEST_BARS As Integer = 200
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Dim oTP As INSTradePeriodPC = TestTradePeriod(enuPeriodicity.enuPeriodMinutes, 15)
+            Dim oDP As New VTVotingEngine70.CDP
+            Dim dDate As Date = oTP.DateBarsAfter(oTP.MakeTradeDate(Now), -NUM_TEST_BARS)
+            Dim sMismatches As String = String.Empty
+            Dim nMismatches As Integer
+
+            oDP.Initialize(String.Empty, TEST_COUNTRY, TEST_EXCHANGE, enuSymbolType.enuSymbolTypeStock, 0.01, enuPeriodicity.enuPeriodMinutes, 15, oTP, Nothing, Nothing, Nothing)
+            For j As Integer = 0 To NUM_TEST_BARS - 1
+                oDP.AddBar(dDate, oTP.ConvertDateToTBO(dDate), 100, 101, 99, 100, 1000, 0, False)
+                dDate = oTP.NextTradeDate(dDate)
+            Next j
+
+            For j As Integer = 0 To oDP.NumRec - 1
+                Dim lTBO As Integer = oDP.ConvertDateToTBO(oDP.Date(j), enuPeriodicity.enuPeriodMinutes, 15)
+                Dim dBack As Date = oDP.ConvertTBOToDate(lTBO, enuPeriodicity.enuPeriodMinutes, 15)
+                If lTBO <> oDP.TBO(j) OrElse dBack <> oDP.Date(j) Then
+                    nMismatches += 1
+                    sMismatches &= vbCrLf & TL("%1: TBO %2 (expected %3), back to %4", oDP.Date(j), lTBO, oDP.TBO(j), dBack)
+                End If
+            Next j
+            CType(goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).FreeReference(oTP, Nothing)
+
+            ReportTest(TL("TBOs"), TL("%1 bars from %2 to %3, %4 mismatches", oDP.NumRec, oDP.Date(0), oDP.Date(oDP.NumRec - 1), nMismatches) & sMismatches)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
+        End Try
+    End Sub
+
+    Public Sub mnuTestErrorHandlingExchangeMgrSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrSolvedClick
+        Call New VTExchangeMgr70.CExchangeMgrLib().TestErrorHandling(True)
+    End Sub
+
+    Public Sub mnuTestErrorHandlingExchangeMgrUnSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrUnSolvedClick
+        Call New VTExchangeMgr70.CExchangeMgrLib().TestErrorHandling(False)
     End Sub
 
 #End Region
@@ -440,10 +531,6 @@ Public Class CCoreLib
         NotJoined("mnuTestFullTestClick")
     End Sub
 
-    Public Sub mnuTestTBOsClick() Implements IVTMDIMain.mnuTestTBOsClick
-        NotJoined("mnuTestTBOsClick")
-    End Sub
-
     Public Sub mnuTestProfilesClick() Implements IVTMDIMain.mnuTestProfilesClick
         NotJoined("mnuTestProfilesClick")
     End Sub
@@ -466,14 +553,6 @@ Public Class CCoreLib
 
     Public Sub mnuTestErrorHandlingUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingUnsolvedClick
         NotJoined("mnuTestErrorHandlingUnsolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingExchangeMgrSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrSolvedClick
-        NotJoined("mnuTestErrorHandlingExchangeMgrSolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingExchangeMgrUnSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingExchangeMgrUnSolvedClick
-        NotJoined("mnuTestErrorHandlingExchangeMgrUnSolvedClick")
     End Sub
 
     Public Sub mnuTestErrorHandlingGraphsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsSolvedClick
@@ -522,10 +601,6 @@ Public Class CCoreLib
 
     Public Sub mnuTestErrorHandlingReportingEngineUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineUnsolvedClick
         NotJoined("mnuTestErrorHandlingReportingEngineUnsolvedClick")
-    End Sub
-
-    Public Sub mnuTestExchangeInfoClick() Implements IVTMDIMain.mnuTestExchangeInfoClick
-        NotJoined("mnuTestExchangeInfoClick")
     End Sub
 
     Public Sub mnuTestFileMenusClick() Implements IVTMDIMain.mnuTestFileMenusClick

@@ -72,7 +72,7 @@ Public Class frmUpdateRelease
             End Select
 
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
             ' The When filter runs before the stack unwinds, which is why GetExceptionPointers can
             ' still be read there. If the filter returns False, the exception propagates to the
             ' caller.
@@ -86,7 +86,7 @@ Public Class frmUpdateRelease
         Try
             ' The button's DialogResult is OK, so the dialog closes after this click.
             mbUpdateNow = True
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
         End Try
     End Sub
@@ -98,7 +98,7 @@ Public Class frmUpdateRelease
             ' The index is captured at click time because the combo is not read after ShowDialog
             ' returns. This button is the form's CancelButton, so Esc runs this handler as well.
             mnListIndex = cmbRemindMeLater.SelectedIndex
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProcName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProcName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProcName, True)
         End Try
     End Sub

@@ -39,7 +39,7 @@ Public Class frmTimeframesAdd
 			txtMinCompression.Visible = goSecurity.AuthorizedRT
 
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrStack)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeErrStack)
 			' The When filter runs before the stack unwinds, so it can capture the native stack it
 			' logs.
 			Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrStack, True)
@@ -81,7 +81,7 @@ Public Class frmTimeframesAdd
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Me.Close()
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrStack)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeErrStack)
 			Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrStack, True)
 		End Try
 	End Sub
@@ -98,7 +98,7 @@ Public Class frmTimeframesAdd
                 txtMinCompression.Enabled = False
             End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeErrStack)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeErrStack)
             Call VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNativeErrStack, True)
 		End Try
 	End Sub

@@ -31,7 +31,7 @@ Partial Public Class CTradePlanManager
             ' clone handlers.
             oClone = oSourcePlan.Clone(mcolAllStops, moOTUtility)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -47,7 +47,7 @@ Partial Public Class CTradePlanManager
             ' CreateStop then gets no value. Names must match the keys in mcolAllStops exactly.
             oStop = moOTUtility.CreateStop(CStr(mcolAllStops(sName)))
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -67,7 +67,7 @@ Partial Public Class CTradePlanManager
             ' dialogs never apply the stop override.
             ValidateTradePlan(oTradePlan, oOrderSupport, bRequireBrokerStop, True, nError, sError)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -85,7 +85,7 @@ Partial Public Class CTradePlanManager
             SubmitExternalOrders(oTradePlan, oOrders)
             StartTradePlan(oTradePlan, False)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -123,7 +123,7 @@ Partial Public Class CTradePlanManager
             moOTUtility.RefreshChart(oPlan.Symbol, oPlan.Country, oPlan.Exchange, oPlan.SymbolType)
             goMouse.Done()
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -139,7 +139,7 @@ Partial Public Class CTradePlanManager
             bApplied = False
             ApplyTradePlanToPosition(oDP, oTradePlan, bApplied)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -152,7 +152,7 @@ Partial Public Class CTradePlanManager
 
             oClone = oSourcePlan.Clone(mcolAllStops, moOTUtility)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -169,7 +169,7 @@ Partial Public Class CTradePlanManager
             ' Nothing is passed in the second argument. The template and starting quantity go
             ' through unchanged.
             LaunchOptionFinder(oDP, Nothing, sTemplate, fInitialQuantity)
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -214,7 +214,7 @@ Partial Public Class CTradePlanManager
             'Remove link
             moOTUtility.RefreshChart(sSymbol, sCountry, sExchange, nSymbolType)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -232,7 +232,7 @@ Partial Public Class CTradePlanManager
 
             ValidateTradePlan(oTradePlan, oOrderSupport, bRequireBrokerStop, True, nError, sError)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -250,7 +250,7 @@ Partial Public Class CTradePlanManager
             SubmitExternalOrders(oTradePlan, oOrders)
             StartTradePlan(oTradePlan, True)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -278,7 +278,7 @@ Partial Public Class CTradePlanManager
             moOTUtility.RefreshChart(oPlan.Symbol, oPlan.Country, oPlan.Exchange, oPlan.SymbolType)
             goMouse.Done()
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -291,7 +291,7 @@ Partial Public Class CTradePlanManager
 
             oClone = oSourcePlan.Clone(mcolAllStops, moOTUtility)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -320,7 +320,7 @@ Partial Public Class CTradePlanManager
             'Remove link
             moOTUtility.RefreshChart(sSymbol, sCountry, sExchange, nSymbolType)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -337,7 +337,7 @@ Partial Public Class CTradePlanManager
 
             CreateSpreadPlan(oTradePlan, True)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -353,7 +353,7 @@ Partial Public Class CTradePlanManager
             ' the setup and live dialogs.
             ValidateTradePlan(oTradePlan, oOrderSupport, bRequireBrokerStop And Not mbOverrideStopRequirement, False, nError, sError)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -375,7 +375,7 @@ Partial Public Class CTradePlanManager
             End If
             moOTUtility.RefreshChart(oEditedPlan.Symbol, oEditedPlan.Country, oEditedPlan.Exchange, oEditedPlan.SymbolType)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -414,7 +414,7 @@ Partial Public Class CTradePlanManager
                 moOTUtility.RefreshChart(oEditedPlan.Symbol, oEditedPlan.Country, oEditedPlan.Exchange, oEditedPlan.SymbolType)
             End If
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -430,7 +430,7 @@ Partial Public Class CTradePlanManager
             ' mcolAllStops.
             oStop = moOTUtility.CreateStop(CStr(mcolAllStops(sName)))
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -472,7 +472,7 @@ Partial Public Class CTradePlanManager
             moTradePlanRemote = Nothing
             moOTUtility.RefreshChart(oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType)
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub
@@ -513,7 +513,7 @@ Partial Public Class CTradePlanManager
             moOTUtility.RefreshChart(oNew.Symbol, oNew.Country, oNew.Exchange, oNew.SymbolType)
             goMouse.Done()
 
-        Catch e As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sInnerExceptionData)
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
             LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
         End Try
     End Sub

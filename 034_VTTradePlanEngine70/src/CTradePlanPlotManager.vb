@@ -276,7 +276,7 @@ Public Class CTradePlanPlotManager
             moGraphManager = oGraphManager
             moDP = oDP
             If moDP Is Nothing Then Exit Sub
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Sub
@@ -302,7 +302,7 @@ Public Class CTradePlanPlotManager
             mcolGraphs.Clear()
             mnGraphKey = 0
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Sub
@@ -320,7 +320,7 @@ Public Class CTradePlanPlotManager
                 If Not moDP Is Nothing Then sName = sName & CType(moDP, CNSDPBase).Symbol
                 Return sName
 
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
             End Try
         End Get
@@ -340,7 +340,7 @@ Public Class CTradePlanPlotManager
                     Throw New ApplicationException("Invalid signal property: " & CType(nPropID, enuGraphProp).ToString)
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Function
@@ -355,7 +355,7 @@ Public Class CTradePlanPlotManager
                     Throw New ApplicationException("Invalid signal property: " & CType(nPropID, enuGraphProp).ToString)
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Sub
@@ -368,7 +368,7 @@ Public Class CTradePlanPlotManager
             Dim e As String = String.Empty
             Try
                 Return 0
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
             End Try
         End Get
@@ -380,7 +380,7 @@ Public Class CTradePlanPlotManager
         Dim e As String = String.Empty
         Try
             Return Nothing
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Function
@@ -388,7 +388,7 @@ Public Class CTradePlanPlotManager
     Public Overrides Sub SetTag(ByVal oTag As Object)
         Dim e As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Sub
@@ -398,7 +398,7 @@ Public Class CTradePlanPlotManager
             Dim e As String = String.Empty
             Try
                 Return 0
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
             End Try
         End Get
@@ -409,7 +409,7 @@ Public Class CTradePlanPlotManager
             Dim e As String = String.Empty
             Try
                 Return mbSelected
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
             End Try
         End Get
@@ -422,7 +422,7 @@ Public Class CTradePlanPlotManager
         Dim e As String = String.Empty
         Try
             Return Nothing
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Function
@@ -430,7 +430,7 @@ Public Class CTradePlanPlotManager
     Public Overrides Sub SetSettings(ByVal oSettings() As Byte)
         Dim e As String = String.Empty
         Try
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Sub
@@ -443,7 +443,7 @@ Public Class CTradePlanPlotManager
             Dim e As String = String.Empty
             Try
                 Return moDP Is Nothing
-            Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+            Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
                 modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
             End Try
         End Get
@@ -532,7 +532,7 @@ Public Class CTradePlanPlotManager
                 mbInDrawWithBuffers = False
             End Try
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Sub
@@ -606,7 +606,7 @@ Public Class CTradePlanPlotManager
             End If
 
             Return mbSelected
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Function
@@ -648,7 +648,7 @@ Public Class CTradePlanPlotManager
             End If
             Return mbSelected
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Function
@@ -751,7 +751,7 @@ Public Class CTradePlanPlotManager
             mbSelected = mbMovingTradingChevron
             Return mbSelected
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Function
@@ -775,7 +775,7 @@ Public Class CTradePlanPlotManager
                     Me.EditTradePlan(0)
             End Select
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, True)
         End Try
     End Sub
@@ -3063,7 +3063,7 @@ CheckNextOrd:
                 oCalc.Calculate(oDp, 0)
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), e)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), e)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & e, False)
         End Try
     End Sub

@@ -282,7 +282,7 @@ Friend Class ctlProfitCurves
             DetermineScales()
             Refresh()
 
-        Catch exError As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch exError As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackTrace)
             LogError(exError, Err.Number, Err.Description, exError.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, True)
         End Try
 
@@ -296,7 +296,7 @@ Friend Class ctlProfitCurves
 
             DrawCurves(e.Graphics)
 
-        Catch exError As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sNativeStackTrace)
+        Catch exError As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeStackTrace)
             LogError(exError, Err.Number, Err.Description, exError.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sNativeStackTrace, True)
         End Try
     End Sub

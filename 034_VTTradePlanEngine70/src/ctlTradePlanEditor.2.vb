@@ -74,7 +74,7 @@ Partial Public Class ctlTradePlanEditor
                 tdb.Columns.Item(e.ColIndex).Text = CType(e.OldValue, String)
             End If
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -83,7 +83,7 @@ Partial Public Class ctlTradePlanEditor
         Dim sNativeStack As String = String.Empty
         Try
             UpdateStopData()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -135,7 +135,7 @@ Partial Public Class ctlTradePlanEditor
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -147,7 +147,7 @@ Partial Public Class ctlTradePlanEditor
         Dim sNativeStack As String = String.Empty
         Try
             UpdateStopData()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -158,7 +158,7 @@ Partial Public Class ctlTradePlanEditor
         Dim sNativeStack As String = String.Empty
         Try
             UpdateStopData()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -258,7 +258,7 @@ Partial Public Class ctlTradePlanEditor
                     ConditionDataChanged(True)
                 End If
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -325,7 +325,7 @@ Partial Public Class ctlTradePlanEditor
 
             UpdateStopData()
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -348,7 +348,7 @@ Partial Public Class ctlTradePlanEditor
             ' in step with the condition.
             mdvStopOptions(0).Item("VBARule") = oCondition.VBARule
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -365,7 +365,7 @@ Partial Public Class ctlTradePlanEditor
 
             ofrm.ShowDialog(Me)
 
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -376,7 +376,7 @@ Partial Public Class ctlTradePlanEditor
         Dim sNativeStack As String = String.Empty
         Try
             ApplyVBA()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub
@@ -385,7 +385,7 @@ Partial Public Class ctlTradePlanEditor
         Dim sNativeStack As String = String.Empty
         Try
             AddOrder()
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, sNativeStack)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
         End Try
     End Sub

@@ -505,7 +505,7 @@ Partial Public Class ctlTradePlanEditor
         Try
             GetCurrentSelections(nStepIndex, nConditionIndex, bLocked)
             AddTradeStep(nStepIndex)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, SubName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
         End Try
     End Sub
@@ -531,7 +531,7 @@ Partial Public Class ctlTradePlanEditor
             End If
 
             RemoveTradeStep(nStepIndex)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, SubName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
         End Try
     End Sub
@@ -558,7 +558,7 @@ Partial Public Class ctlTradePlanEditor
             ' computed again.
             moTradePlan.CurrentStep = nStepIndex
             DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nStepIndex, nConditionIndex)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, SubName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
         End Try
     End Sub
@@ -609,7 +609,7 @@ Partial Public Class ctlTradePlanEditor
             DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, nStepIndex, oStep.NumConditions - 1)
 
             ConditionDataChanged(True)
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, SubName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
         End Try
     End Sub
@@ -647,7 +647,7 @@ Partial Public Class ctlTradePlanEditor
             Else
                 MsgBox(TL("Please select the condition you want to remove from the plan view before trying to remove a condition."), MsgBoxStyle.Information, TL("No Condition Selected"))
             End If
-        Catch ex As Exception When FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers, SubName)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, SubName)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & SubName, True)
         End Try
     End Sub

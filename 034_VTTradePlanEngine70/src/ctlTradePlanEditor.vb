@@ -94,7 +94,7 @@ Partial Public Class ctlTradePlanEditor
 				End If
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -109,7 +109,7 @@ Partial Public Class ctlTradePlanEditor
 			' Changing tabs rebuilds the tab contents for the current selection.
 			SetupTabs()
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -130,7 +130,7 @@ Partial Public Class ctlTradePlanEditor
 				End If
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 	End Sub
@@ -142,7 +142,7 @@ Partial Public Class ctlTradePlanEditor
 		Try
 			SetupTabs()
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -194,7 +194,7 @@ Partial Public Class ctlTradePlanEditor
 					End If
 			End Select
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -217,7 +217,7 @@ Partial Public Class ctlTradePlanEditor
 				e.CellStyle.BackColor = STEPCOLOR
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -249,7 +249,7 @@ Partial Public Class ctlTradePlanEditor
 				End If
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -281,7 +281,7 @@ Partial Public Class ctlTradePlanEditor
 				End If
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -335,7 +335,7 @@ Partial Public Class ctlTradePlanEditor
 				e.Column.DataColumn.Value = 0
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 	End Sub
@@ -365,7 +365,7 @@ Partial Public Class ctlTradePlanEditor
 				Call DisplayTradePlan(moTradePlan, moOrderSupport.DefaultRoute, iStep, iCondition)
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -382,7 +382,7 @@ Partial Public Class ctlTradePlanEditor
 			sNoticeFile = modAppUtils.AppPath & VIRTUAL_NOTICE_FILE
 			CUtility.ShellExecute(0, Nothing, sNoticeFile, Nothing, Nothing, 1)
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -400,7 +400,7 @@ Partial Public Class ctlTradePlanEditor
 				tdbVirtuals.Splits(0).Style.BackColor = LOCKED_COLOR
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 	End Sub
@@ -416,7 +416,7 @@ Partial Public Class ctlTradePlanEditor
 				tdbStopParams.Splits(0).Style.BackColor = LOCKED_COLOR
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -478,7 +478,7 @@ Partial Public Class ctlTradePlanEditor
 				mbInit = False
 			End Try
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 
@@ -515,7 +515,7 @@ Partial Public Class ctlTradePlanEditor
 				e.Cancel = True
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 	End Sub
@@ -531,7 +531,7 @@ Partial Public Class ctlTradePlanEditor
 				tdbVirtuals.UpdateData()
 			End If
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 	End Sub
@@ -590,7 +590,7 @@ Partial Public Class ctlTradePlanEditor
 			' editor is told afterwards.
 			Call ConditionDataChanged(True)
 
-		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sBugInfo)
+		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sBugInfo)
 			VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & ControlChars.CrLf & ControlChars.CrLf & "NATIVE EXCEPTION INFO/STACK:" & ControlChars.CrLf & sBugInfo, True)
 		End Try
 

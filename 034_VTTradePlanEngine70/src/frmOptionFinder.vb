@@ -83,7 +83,7 @@ Friend Class frmOptionFinder
             End If
             Me.ShowInTaskbar = True
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -116,7 +116,7 @@ Friend Class frmOptionFinder
 
             RaiseEvent OnSessionClosed()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -133,7 +133,7 @@ Friend Class frmOptionFinder
             Me.chkPlansShow.Text = TIIf(Me.chkPlansShow.Checked, TL("Show All"), TL("Show Selected"))
             Me.mdvPlans.RowFilter = TIIf(Me.chkPlansShow.Checked, "[Test] = 'True'", "")
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -162,7 +162,7 @@ Friend Class frmOptionFinder
                 moGridPlans.SelectRow(0)
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -182,7 +182,7 @@ Friend Class frmOptionFinder
                 Me.RunFinder()
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -207,7 +207,7 @@ Friend Class frmOptionFinder
 
             End Select
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -223,7 +223,7 @@ Friend Class frmOptionFinder
             ' next RunFinder see a changed Test flag.
             Me.tdbPlans.UpdateData()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -254,7 +254,7 @@ Friend Class frmOptionFinder
                 Me.moGridPlans.SelectRow(nSelRow)
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -285,7 +285,7 @@ Friend Class frmOptionFinder
                 Me.moGridPositions.SelectRow(nSelRow)
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -314,7 +314,7 @@ Friend Class frmOptionFinder
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -341,7 +341,7 @@ Friend Class frmOptionFinder
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -355,7 +355,7 @@ Friend Class frmOptionFinder
         Try
             Me.cmdTrade_Click(sender, e)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -384,7 +384,7 @@ Friend Class frmOptionFinder
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -413,7 +413,7 @@ Friend Class frmOptionFinder
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -443,7 +443,7 @@ Friend Class frmOptionFinder
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -457,7 +457,7 @@ Friend Class frmOptionFinder
         Try
             Me.Close()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -485,7 +485,7 @@ Friend Class frmOptionFinder
                 Me.moGridPositions_SelectionChanged()
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -514,7 +514,7 @@ Friend Class frmOptionFinder
             frmCurves.Initialize(oORelatedDP, oResult.DailyRecord, aoPositions, moSettings.Commissions, mfIVMultiplier, oResult.LossLevel, oResult.ProfitLevel)
             frmCurves.Show(Me)
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -605,7 +605,7 @@ Friend Class frmOptionFinder
 
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -634,7 +634,7 @@ Friend Class frmOptionFinder
             ' the next re-run or resort.
             Me.tdbPositions.Tag = oResult.Positions
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _
@@ -1819,7 +1819,7 @@ Friend Class frmOptionFinder
                     End If
             End Select
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sPath)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
             LogError(ex, _
                 Err.Number, _
                 Err.Description, _

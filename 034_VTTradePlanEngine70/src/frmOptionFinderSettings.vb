@@ -32,7 +32,7 @@ Friend Class frmOptionFinderSettings
                 MsgBox(TL(sError), MsgBoxStyle.Information, TL("Option Finder Filter Validation"))
             End If
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProc)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProc)
             ' The When filter runs before the stack unwinds, which is why GetExceptionPointers can
             ' still read the native exception here. Exceptions the filter rejects propagate to the
             ' caller.
@@ -54,7 +54,7 @@ Friend Class frmOptionFinderSettings
             Me.Close()
 
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProc)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProc)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, True)
         End Try
 
@@ -85,7 +85,7 @@ Friend Class frmOptionFinderSettings
 
             End Select
 
-        Catch exc As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sProc)
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sProc)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sProc, True)
         End Try
     End Sub

@@ -69,7 +69,7 @@ Public Class frmOrderEditor
 
             oDlg.Dispose()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie, True)
         End Try
     End Sub
@@ -87,7 +87,7 @@ Public Class frmOrderEditor
             ' open with the input kept.
             Me.DialogResult = DialogResult.OK
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie, True)
         End Try
 
@@ -103,7 +103,7 @@ Public Class frmOrderEditor
             Me.DialogResult = DialogResult.Cancel
             Me.Close()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie, True)
         End Try
 
@@ -122,7 +122,7 @@ Public Class frmOrderEditor
                 Me.DialogResult = DialogResult.OK
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie, True)
         End Try
 
@@ -141,7 +141,7 @@ Public Class frmOrderEditor
                 e.Handled = True
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie, True)
         End Try
 
@@ -181,7 +181,7 @@ Public Class frmOrderEditor
                 End If
             End If
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie, True)
         End Try
 
@@ -240,7 +240,7 @@ Public Class frmOrderEditor
                     Me.txtStopPrice.Enabled = False
             End Select
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie, True)
         End Try
 
@@ -290,7 +290,7 @@ Public Class frmOrderEditor
             ' The chain button is shown only when the options module is authorized.
             Me.cmdOptionChain.Visible = goSecurity.AuthorizedOptionsModule()
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie)
         End Try
 
@@ -364,7 +364,7 @@ Public Class frmOrderEditor
                 Me.cmdOptionChain.Enabled = Me.cmbOrderClasses.Enabled AndAlso Me.mbSupportOption
             End With
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie)
         End Try
 
@@ -455,7 +455,7 @@ Public Class frmOrderEditor
                 .OrderTIF = nOrderTIFs(Me.cmbOrderTIFs.SelectedIndex)
             End With
 
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sCookie)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sCookie)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sCookie)
         End Try
 

@@ -52,7 +52,7 @@ Public Module modTradePlanEngine
 
             modOTError.InitError(sPath, sLogFileName)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -71,7 +71,7 @@ Public Module modTradePlanEngine
 
             ErrorOccurred = modOTError.ErrorOccurred()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -87,7 +87,7 @@ Public Module modTradePlanEngine
 
             modOTError.ResetError()
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -103,7 +103,7 @@ Public Module modTradePlanEngine
 
             modOTError.AddFilterException(sExceptionTypeName)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -122,7 +122,7 @@ Public Module modTradePlanEngine
 
             modOTError.AddFilterException(sExceptionTypeName, nErrorNr)
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 
@@ -143,7 +143,7 @@ Public Module modTradePlanEngine
                 goSecurity.Initialize()
             End If
 
-        Catch ex As Exception When modOTError.FilterNativeException(Runtime.InteropServices.Marshal.GetExceptionPointers(), sExceptionInfo)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
 
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sExceptionInfo, False)
 

@@ -47,7 +47,7 @@ Public Class CTradeStats
                 End With
             Next i
             Return CTradeStats.Margin(aoPositions, fStocksLeverage)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
         End Try
     End Function
@@ -101,7 +101,7 @@ Public Class CTradeStats
                 End With
             Next i
             Return CTradeStats.Margin(aoPositions, fStocksLeverage)
-        Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
         End Try
     End Function
@@ -228,7 +228,7 @@ Public Class CTradeStats
 				Next i1
 			End If
 			Return dMarginMin
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
 		End Try
 	End Function
@@ -543,7 +543,7 @@ Public Class CTradeStats
 				d = d + (o.Quantity * o.EntryPrice)
 			Next i
 			Return d
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
 		End Try
 	End Function
@@ -576,7 +576,7 @@ Public Class CTradeStats
 				End If
 			Next i
 			Return d
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
 		End Try
 	End Function
@@ -606,7 +606,7 @@ Public Class CTradeStats
 				End If
 			Next i
 			Return d
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
 		End Try
 	End Function
@@ -634,7 +634,7 @@ Public Class CTradeStats
 			' Commissions are taken twice, for entry and exit. For example, a value of 500 with
 			' error 10, spread 20 and commissions 5 gives 500-10-20-10=460.
 			Return fValue - fError - fBidAskSpread - 2 * fOptionCommissions
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
 		End Try
 	End Function
@@ -647,7 +647,7 @@ Public Class CTradeStats
 			Return PositionValueWithIV(aoPositions, nDPRec, _
 					0.0F, dDate, fPriceUnderlier, _
 					0.0F, 0.0F, 0.0F) - CSng(PositionValueAtEntry(aoPositions))
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
 		End Try
 	End Function
@@ -662,7 +662,7 @@ Public Class CTradeStats
 				fBidAskSpread = fBidAskSpread + ((aoPositions(i).Ask - aoPositions(i).Bid) * Math.Abs(aoPositions(i).Quantity))
 			Next i
 			fRetVal = fBidAskSpread
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
 		End Try
 		Return fRetVal
@@ -681,7 +681,7 @@ Public Class CTradeStats
 				End If
 			Next i
 			fRetVal = fCommissionPerContract * nContracts
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
 		End Try
 		Return fRetVal
@@ -704,7 +704,7 @@ Public Class CTradeStats
 			' midpoint.
 			Return BinSearch(aoPositions, fTargetValue, fIVMultiplier, fCommissionPerContract, fErrorAtEntry, fBidAskSpread, nDPRec, _
 					dTickSize, dDate, fMin, fValue1, fMax, fValue2, 0, fPrice)
-		Catch ex As Exception When FilterNativeException(System.Runtime.InteropServices.Marshal.GetExceptionPointers(), sDetail)
+		Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sDetail)
 			LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sDetail, False)
 		End Try
 	End Function
