@@ -12,7 +12,7 @@ Imports VTUtility70
 ''' through modMain.goConverted.
 ''' </summary>
 <ComClass(CCoreLibClassID, CCoreLibInterfaceID)> _
-Public Class CCoreLib
+Partial Public Class CCoreLib
     Implements IVTLaunch
     Implements IVTMDIMain
 
