@@ -35,12 +35,7 @@ Public Class CVTControlsLib
     Public Sub TestErrorHandling(ByVal bErrorHasBeenSolved As Boolean)
         Dim sNativeStack As String = String.Empty
         Try
-            ' The inner Catch takes every exception the raise throws, so the method returns
-            ' normally and the outer handler logs nothing.
-            Try
-                Err.Raise(TIIf(bErrorHasBeenSolved, -1, -2), "CVTControls.TestErrorHandling", "Testing error handling")
-            Catch ex As Exception
-            End Try
+            Err.Raise(TIIf(bErrorHasBeenSolved, -1, -2), "CVTControls.TestErrorHandling", "Testing error handling")
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeStack, False)
         End Try

@@ -32,6 +32,15 @@ Public MustInherit Class CDrawSettingsBase
     Protected Const LENGTH As Integer = 4
 #End Region
 
+	''' <summary>
+	''' Starts the stored length with this class's own 4 bytes; the derived classes add theirs and
+	''' enter their older versions' lengths.
+	''' </summary>
+	Protected Sub New()
+		mcolVersionAndLength = New SortedList(Of Short, Integer)
+		mnStructLen = CShort(LENGTH)
+	End Sub
+
 	Protected Overridable Sub ToBinary(ByVal oWriter As BinaryWriter)
 		oWriter.Write(mnStructLen)
 		oWriter.Write(mnVersion)

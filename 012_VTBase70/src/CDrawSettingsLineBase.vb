@@ -25,6 +25,10 @@ Public MustInherit Class CDrawSettingsLineBase
     Protected Const LENGTH1 As Integer = 36
 #End Region
 
+    Protected Sub New()
+        mnStructLen = CShort(mnStructLen + LENGTH1)
+    End Sub
+
     Protected Overrides Sub ToBinary(ByVal oWriter As BinaryWriter)
         MyBase.ToBinary(oWriter)
         ' Dates are stored as OLE Automation doubles. On reading, FromOADate throws

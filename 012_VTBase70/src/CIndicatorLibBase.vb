@@ -139,4 +139,12 @@ Public MustInherit Class CIndicatorLibBase
     Public MustOverride Function indLog10(ByVal lStartRec As Integer, ByVal lEndRec As Integer, ByRef afData() As Single, ByRef afLogTen() As Single) As Boolean Implements INSIndicatorLib.indLog10
     Public MustOverride Function indVolatilityBreakoutRange(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByRef afHigh() As Single, ByRef afLow() As Single, ByRef afClose() As Single, ByVal lPeriods As Integer, ByVal fRange As Single, ByRef afUpper() As Single, ByRef afLower() As Single, ByRef afRange() As Single) As Boolean Implements INSIndicatorLib.indVolatilityBreakoutRange
 
+    ''' <summary>
+    ''' Called by the script language (015) with the range, two series and a period; not on
+    ''' INSIndicatorLib.
+    ''' </summary>
+    Public MustOverride Function indCorrelation(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByRef afData1() As Single, ByRef afData2() As Single, ByVal lPeriods As Integer, ByRef afCorrelation() As Single) As Boolean
+    Public MustOverride Function indCorrelationNormalized(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByRef afData1() As Single, ByRef afData2() As Single, ByVal lPeriods As Integer, ByRef afCorrelation() As Single) As Boolean
+    Public MustOverride Function indCoVariance(ByVal lStartRec As Integer, ByVal lNumRec As Integer, ByRef afData1() As Single, ByRef afData2() As Single, ByVal lPeriods As Integer, ByRef afCoVariance() As Single) As Boolean
+
 End Class

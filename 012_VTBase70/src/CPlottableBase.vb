@@ -3,7 +3,74 @@ Option Explicit On
 
 ''' <summary>
 ''' Base of everything that a chart plots from a price series.
+''' It keeps the plottable's settings: its parameters, indexed from 0 to NumParameters - 1, and
+''' the color, style and width of its lines. Setting NumParameters sizes the parameter arrays and
+''' keeps the values already set; a new parameter is a Float of value 0.
 ''' </summary>
 Public MustInherit Class CPlottableBase
+
+    Protected mafParamValue() As Single
+    Protected masParamValueString() As String
+    Protected manParamType() As enuParamType
+    Protected manLineColor() As Integer
+    Protected manLineStyle() As enuLineStyle
+    Protected manLineWidth() As Short
+
+    Public Property NumParameters() As Integer
+        Get
+            If mafParamValue Is Nothing Then Return 0
+            Return mafParamValue.Length
+        End Get
+        Set(ByVal Value As Integer)
+            ReDim Preserve mafParamValue(Value - 1)
+            ReDim Preserve masParamValueString(Value - 1)
+            ReDim Preserve manParamType(Value - 1)
+        End Set
+    End Property
+
+    Public Property ParameterValue(ByVal nIndex As Integer) As Single
+        Get
+            Return mafParamValue(nIndex)
+        End Get
+        Set(ByVal Value As Single)
+            mafParamValue(nIndex) = Value
+        End Set
+    End Property
+
+    Public ReadOnly Property ParameterType(ByVal nIndex As Integer) As enuParamType
+        Get
+            Return manParamType(nIndex)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The value of a String parameter, or the name of an Enum parameter's value.
+    ''' </summary>
+    Public Property ParameterValueString(ByVal nIndex As Integer) As String
+        Get
+            Return masParamValueString(nIndex)
+        End Get
+        Set(ByVal Value As String)
+            masParamValueString(nIndex) = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Sets an Enum parameter by the name of its value. The base keeps the name as the
+    ''' parameter's string; a plottable with Enum parameters overrides this to set the value too.
+    ''' </summary>
+    Public Overridable WriteOnly Property ParameterValueEnum(ByVal nIndex As Integer) As String
+        Set(ByVal Value As String)
+            masParamValueString(nIndex) = Value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' True when the parameters can be used; otherwise False, with the reason in
+    ''' sErrorDescription. The base accepts any values.
+    ''' </summary>
+    Public Overridable Function ValidParameters(ByRef sErrorDescription As String) As Boolean
+        Return True
+    End Function
 
 End Class

@@ -337,6 +337,10 @@ Public Enum enuGraphType
     enuGraphTypeTarget
     enuGraphTypeInsideRange
     enuGraphTypeOutsideRange
+    enuGraphTypeFulls
+    enuGraphTypeGannLine2
+    enuGraphTypeGannLine4
+    enuGraphTypeGannLine8
 End Enum
 
 ''' <summary>

@@ -424,7 +424,7 @@ Partial Public Module _modIndicators
     ' ************************************************************************************************
     <COTLanguageFunctions()>
     <CProperty("RWI_HIGH", "VTIndi70.CRandomWalk", "Indicator", "", _
-        "", "H,L,C", CProperty.enuLongsShorts.Longs)>
+        "", "H,L,C", CProperty.enuLongsShorts.Long)>
     Public Function RandomWalkHigh(ByVal nLBMin As Integer, ByVal nLBMax As Integer) As Single()
         ' Reads the current symbol's high, low and close. This attribute is marked for longs.
         Dim sTrace As String = String.Empty
@@ -446,7 +446,7 @@ Partial Public Module _modIndicators
     ''' </summary>
     <COTLanguageFunctions()>
     <CProperty("RWI_HIGH", "VTIndi70.CRandomWalk", "Indicator", "", _
-        "", "H,L,C", CProperty.enuLongsShorts.Longs)>
+        "", "H,L,C", CProperty.enuLongsShorts.Long)>
     Public Function RandomWalkHigh( _
             ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, _
                 ByVal nLBMin As Integer, ByVal nLBMax As Integer) As Single()
@@ -490,7 +490,7 @@ Partial Public Module _modIndicators
     ' ************************************************************************************************
     <COTLanguageFunctions()>
     <CProperty("RWI_LOW", "VTIndi70.CRandomWalk", "Indicator", "", _
-        "", "H,L,C", CProperty.enuLongsShorts.Shorts)>
+        "", "H,L,C", CProperty.enuLongsShorts.Short)>
     Public Function RandomWalkLow(ByVal nLBMin As Integer, ByVal nLBMax As Integer) As Single()
         ' Reads the current symbol's high, low and close. This attribute is marked for shorts.
         Dim sTrace As String = String.Empty
@@ -512,7 +512,7 @@ Partial Public Module _modIndicators
     ''' </summary>
     <COTLanguageFunctions()>
     <CProperty("RWI_LOW", "VTIndi70.CRandomWalk", "Indicator", "", _
-        "", "H,L,C", CProperty.enuLongsShorts.Shorts)>
+        "", "H,L,C", CProperty.enuLongsShorts.Short)>
     Public Function RandomWalkLow( _
             ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, _
                 ByVal nLBMin As Integer, ByVal nLBMax As Integer) As Single()
@@ -592,7 +592,7 @@ Partial Public Module _modIndicators
             ' GetClose runs before the library call, so the reference closes are fetched on every
             ' invocation.
             If moIndicators.indRelativeStrength(nFirstIndex, nLastIndex, nPeriods, _
-                    enuUnitType.Percent, afData, GetClose(sRefSymbol), afVol) Then
+                    enuUnitType.enuUnitReturn, afData, GetClose(sRefSymbol), afVol) Then
                 ' success
                 If Not CIndicatorLib.CleanData(afVol) Then
                     _SetVBAFailure(True)

@@ -14,7 +14,7 @@ Partial Public Module _modIndicators
     ''' Williams %R over the current symbol's high, low and close series.
     ''' </summary>
     <Editor.COTLanguageFunctions()> _
-    <Editor.CProperty("WILR", "VTIndi70.CWILLR", "Indicator", "", "", "H,L,C", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("WILR", "VTIndi70.CWILLR", "Indicator", "", "", "H,L,C", Editor.CProperty.enuLongsShorts.Short)> _
     Public Function WilliamsPercentR(ByVal nPeriods As Integer) As Single()
         Dim sSaveError As String
 
@@ -37,7 +37,7 @@ Partial Public Module _modIndicators
     ''' afLow and afClose are read over the same count as afHigh, so they must be at least as long
     ''' as afHigh.
     ''' </summary>
-    <Editor.CProperty("WILR", "VTIndi70.CWILLR", "Indicator", "", "", "H,L,C", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("WILR", "VTIndi70.CWILLR", "Indicator", "", "", "H,L,C", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function WilliamsPercentR(ByVal afHigh() As Single, ByVal afLow() As Single, _
                                        ByVal afClose() As Single, ByVal nPeriods As Integer) As Single()
@@ -77,7 +77,7 @@ Partial Public Module _modIndicators
     ''' Applies the moving maximum to the symbol's closing prices.
     ''' </summary>
     <Editor.COTLanguageFunctions()> _
-    <Editor.CProperty("MAX", "", "Indicator", "250", "", "H", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("MAX", "", "Indicator", "250", "", "H", Editor.CProperty.enuLongsShorts.Short)> _
     Public Function Maximum(ByVal nDaysBack As Integer) As Single()
         Dim sSaveError As String
 
@@ -93,7 +93,7 @@ Partial Public Module _modIndicators
     ''' Moving maximum of afData over nDaysBack bars. The library signals failure by returning
     ''' Nothing rather than a flag.
     ''' </summary>
-    <Editor.CProperty("MAX", "", "Indicator", "250", "", "H", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("MAX", "", "Indicator", "250", "", "H", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function Maximum(ByVal afData() As Single, ByVal nDaysBack As Integer) As Single()
         Dim sSaveError As String
@@ -126,7 +126,7 @@ Partial Public Module _modIndicators
     ''' <summary>
     ''' Applies the moving minimum to the symbol's closing prices.
     ''' </summary>
-    <Editor.CProperty("MIN", "", "Indicator", "250", "", "L", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("MIN", "", "Indicator", "250", "", "L", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function Minimum(ByVal nDaysBack As Integer) As Single()
         Dim sSaveError As String
@@ -143,7 +143,7 @@ Partial Public Module _modIndicators
     ''' Moving minimum of afData over nDaysBack bars. As with Maximum, the library signals failure
     ''' by returning Nothing.
     ''' </summary>
-    <Editor.CProperty("MIN", "", "Indicator", "250", "", "L", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("MIN", "", "Indicator", "250", "", "L", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function Minimum(ByVal afData() As Single, ByVal nDaysBack As Integer) As Single()
         Dim sSaveError As String
@@ -211,7 +211,7 @@ Partial Public Module _modIndicators
     ''' failure flag.
     ''' </summary>
     <Editor.COTLanguageFunctions()> _
-    <Editor.CProperty("SEAFUT", "VTIndi70.CSeasonalityIndicator", "Indicator", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("SEAFUT", "VTIndi70.CSeasonalityIndicator", "Indicator", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     Public Function SeasonalityFutures() As Single()
         Dim sSaveError As String,
             fOutput() As Single,
@@ -220,9 +220,10 @@ Partial Public Module _modIndicators
 
         sSaveError = String.Empty
         Try
+            If moSeasonality Is Nothing Then moSeasonality = gdelCreatePlottable("VTIndi70.CSeasonalityIndicator")
             ' AndAlso short-circuits, so GetEntryFilterData is never called for a symbol that is
             ' not a future. fFilter and bFilterOnFields are filled by the call but not used here.
-            If SymbolData.SymbolType = enuSymbolType.Futures AndAlso _
+            If SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso _
                 moSeasonality.GetEntryFilterData(SymbolData, moIndicators, fOutput, fFilter, bFilterOnFields) Then
                 ' The CleanData result is not checked here, so the failure flag is raised only by
                 ' the symbol type or the lookup.
@@ -244,7 +245,7 @@ Partial Public Module _modIndicators
     ''' COT index over nPeriods, computed for futures only.
     ''' </summary>
     <Editor.COTLanguageFunctions()> _
-    <Editor.CProperty("COT_INDEX", "VTIndi70.CCOTIndex", "Indicator", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("COT_INDEX", "VTIndi70.CCOTIndex", "Indicator", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     Public Function COTIndex(ByVal nPeriods As Integer) As Single()
         Dim sSaveError As String,
             fOutput() As Single,
@@ -253,11 +254,12 @@ Partial Public Module _modIndicators
 
         sSaveError = String.Empty
         Try
+            If moCOTIndex Is Nothing Then moCOTIndex = gdelCreatePlottable("VTIndi70.CCOTIndex")
             ' The period has to be written into the shared moCOTIndex before GetEntryFilterData
             ' reads it, and it stays set until the next call.
             moCOTIndex.ParameterValue(0) = nPeriods
 
-            If SymbolData.SymbolType = enuSymbolType.Futures AndAlso _
+            If SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso _
                 moCOTIndex.GetEntryFilterData(SymbolData, moIndicators, fOutput, fFilter, bFilterOnFields) Then
                 VTIndi70.CIndicatorLib.CleanData(fOutput)
             Else
@@ -274,7 +276,7 @@ Partial Public Module _modIndicators
     ''' <summary>
     ''' COT net longs, computed for futures only, with the same fallback as SeasonalityFutures.
     ''' </summary>
-    <Editor.CProperty("COT_NET", "VTIndi70.CCOTNetLongs", "Indicator", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("COT_NET", "VTIndi70.CCOTNetLongs", "Indicator", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function COTNetLongs() As Single()
         Dim sSaveError As String,
@@ -284,7 +286,8 @@ Partial Public Module _modIndicators
 
         sSaveError = String.Empty
         Try
-            If SymbolData.SymbolType = enuSymbolType.Futures AndAlso _
+            If moNetLongs Is Nothing Then moNetLongs = gdelCreatePlottable("VTIndi70.CCOTNetLongs")
+            If SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso _
                 moNetLongs.GetEntryFilterData(SymbolData, moIndicators, fOutput, fFilter, bFilterOnFields) Then
                 VTIndi70.CIndicatorLib.CleanData(fOutput)
             Else
@@ -302,7 +305,7 @@ Partial Public Module _modIndicators
     ''' The math wrappers below share one shape: the library call takes a first and last index,
     ''' fills fOutput, and returns False on failure.
     ''' </summary>
-    <Editor.CProperty("ABS", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("ABS", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function Absolute(ByVal afData() As Single) As Single()
         Dim sSaveError As String,
@@ -334,7 +337,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <Editor.CProperty("ACOS", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("ACOS", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function Acosine(ByVal afData() As Single) As Single()
         Dim sSaveError As String,
@@ -363,7 +366,7 @@ Partial Public Module _modIndicators
     End Function
 
     <Editor.COTLanguageFunctions()> _
-    <Editor.CProperty("ASIN", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("ASIN", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     Public Function Asine(ByVal afData() As Single) As Single()
         Dim sSaveError As String,
             fOutput() As Single
@@ -390,7 +393,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <Editor.CProperty("ATAN", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("ATAN", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function Atangent(ByVal afData() As Single) As Single()
         Dim sSaveError As String,
@@ -422,7 +425,7 @@ Partial Public Module _modIndicators
     ''' ATAN2 pairs afData1 and afData2 bar by bar.
     ''' </summary>
     <Editor.COTLanguageFunctions()> _
-    <Editor.CProperty("ATAN2", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("ATAN2", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     Public Function Atangent2(ByVal afData1() As Single, ByVal afData2() As Single) As Single()
         Dim sSaveError As String,
             fOutput() As Single
@@ -452,7 +455,7 @@ Partial Public Module _modIndicators
     End Function
 
     <Editor.COTLanguageFunctions()> _
-    <Editor.CProperty("COS", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("COS", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     Public Function CoSine(ByVal afData() As Single) As Single()
         Dim sSaveError As String,
             fOutput() As Single
@@ -480,7 +483,7 @@ Partial Public Module _modIndicators
     End Function
 
     <Editor.COTLanguageFunctions()> _
-    <Editor.CProperty("COSH", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("COSH", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     Public Function CoSineH(ByVal afData() As Single) As Single()
         Dim sSaveError As String,
             fOutput() As Single
@@ -510,7 +513,7 @@ Partial Public Module _modIndicators
     ''' <summary>
     ''' Cumulative sum over the symbol's closing prices.
     ''' </summary>
-    <Editor.CProperty("CUMSUM", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("CUMSUM", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function CumulativeSum() As Single()
         Dim sSaveError As String
@@ -524,7 +527,7 @@ Partial Public Module _modIndicators
     End Function
 
     <Editor.COTLanguageFunctions()> _
-    <Editor.CProperty("CUMSUM", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("CUMSUM", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     Public Function CumulativeSum(ByVal afData() As Single) As Single()
         Dim sSaveError As String,
             fOutput() As Single
@@ -551,7 +554,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <Editor.CProperty("EXP", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("EXP", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function Exponential(ByVal afData() As Single) As Single()
         Dim sSaveError As String,
@@ -579,7 +582,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <Editor.CProperty("FRAC", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Shorts)> _
+    <Editor.CProperty("FRAC", "", "Math", "", "", "", Editor.CProperty.enuLongsShorts.Short)> _
     <Editor.COTLanguageFunctions()> _
     Public Function Fraction(ByVal afData() As Single) As Single()
         Dim sSaveError As String,

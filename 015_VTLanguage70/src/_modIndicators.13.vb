@@ -40,7 +40,7 @@ Partial Public Module _modIndicators
     ''' the class VTGMMA70.CGMMADInd. They differ only in the Boolean passed to PluginData and in
     ''' the Longs/Shorts tag.
     ''' </summary>
-    <Editor.CProperty("GMMAD_Upper", "VTGMMA70.CGMMADInd", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Longs), Editor.COTLanguageFunctions()>
+    <Editor.CProperty("GMMAD_Upper", "VTGMMA70.CGMMADInd", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Long), Editor.COTLanguageFunctions()>
     Public Function GMMADivergence_Upper() As Single()
         Dim sErrDetails As String = String.Empty
 
@@ -52,7 +52,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <Editor.CProperty("GMMAD_Lower", "VTGMMA70.CGMMADInd", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Shorts), Editor.COTLanguageFunctions()>
+    <Editor.CProperty("GMMAD_Lower", "VTGMMA70.CGMMADInd", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Short), Editor.COTLanguageFunctions()>
     Public Function GMMADivergence_Lower() As Single()
         Dim sErrDetails As String = String.Empty
 
@@ -300,7 +300,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <Editor.COTLanguageFunctions, Editor.CProperty("DMZ_Upper", "VTMoneyZone70.CDevelopingMoneyZone", "Plugins", "", "Developing Money Zone", "", Editor.CProperty.enuLongsShorts.Longs)>
+    <Editor.COTLanguageFunctions, Editor.CProperty("DMZ_Upper", "VTMoneyZone70.CDevelopingMoneyZone", "Plugins", "", "Developing Money Zone", "", Editor.CProperty.enuLongsShorts.Long)>
     Public Function DevelopingMoneyZone_Upper(ByVal fSize As Single, ByVal nUnit As enuMoneyZoneUnit, ByVal nLookbackEOD As Integer, ByVal nLookbackRT As Integer) As Single()
         Dim sErrDetails As String = String.Empty
 
@@ -313,7 +313,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <Editor.CProperty("DMZ_Lower", "VTMoneyZone70.CDevelopingMoneyZone", "Plugins", "", "Developing Money Zone", "", Editor.CProperty.enuLongsShorts.Shorts), Editor.COTLanguageFunctions>
+    <Editor.CProperty("DMZ_Lower", "VTMoneyZone70.CDevelopingMoneyZone", "Plugins", "", "Developing Money Zone", "", Editor.CProperty.enuLongsShorts.Short), Editor.COTLanguageFunctions>
     Public Function DevelopingMoneyZone_Lower(ByVal fSize As Single, ByVal nUnit As enuMoneyZoneUnit, ByVal nLookbackEOD As Integer, ByVal nLookbackRT As Integer) As Single()
         Dim sErrDetails As String = String.Empty
 
@@ -324,7 +324,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <Editor.CProperty("MZ_Upper", "VTMoneyZone70.CMoneyZone", "Plugins", "", "Money Zone", "", Editor.CProperty.enuLongsShorts.Longs), Editor.COTLanguageFunctions>
+    <Editor.CProperty("MZ_Upper", "VTMoneyZone70.CMoneyZone", "Plugins", "", "Money Zone", "", Editor.CProperty.enuLongsShorts.Long), Editor.COTLanguageFunctions>
     Public Function MoneyZone_Upper(ByVal fSize As Single, ByVal nUnit As enuMoneyZoneUnit, ByVal nLookbackEOD As Integer, ByVal nLookbackRT As Integer) As Single()
         Dim sErrDetails As String = String.Empty
 
@@ -338,7 +338,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <Editor.CProperty("MZ_Lower", "VTMoneyZone70.CMoneyZone", "Plugins", "", "Money Zone", "", Editor.CProperty.enuLongsShorts.Shorts), Editor.COTLanguageFunctions>
+    <Editor.CProperty("MZ_Lower", "VTMoneyZone70.CMoneyZone", "Plugins", "", "Money Zone", "", Editor.CProperty.enuLongsShorts.Short), Editor.COTLanguageFunctions>
     Public Function MoneyZone_Lower(ByVal fSize As Single, ByVal nUnit As enuMoneyZoneUnit, ByVal nLookbackEOD As Integer, ByVal nLookbackRT As Integer) As Single()
         Dim sErrDetails As String = String.Empty
 

@@ -98,7 +98,7 @@ Partial Public Module _modIndicators
     ''' </summary>
     <Editor.COTLanguageFunctions( _
      ), _
-     Editor.CProperty("DMZ_Upper2", "VTMoneyZoneTwo70.CDevelopingMoneyZone", "Plugins", "", "Developing Money Zone 2", "", Editor.CProperty.enuLongsShorts.Longs _
+     Editor.CProperty("DMZ_Upper2", "VTMoneyZoneTwo70.CDevelopingMoneyZone", "Plugins", "", "Developing Money Zone 2", "", Editor.CProperty.enuLongsShorts.Long _
      )> _
     Public Function DevelopingMoneyZone_Upper2(ByVal fSize As Single, ByVal nUnit As enuMoneyZoneUnit, ByVal nLookbackEOD As Integer, ByVal nLookbackRT As Integer) As Single()
         Dim sPointer As String = String.Empty
@@ -111,7 +111,7 @@ Partial Public Module _modIndicators
     End Function
     <Editor.COTLanguageFunctions( _
      ), _
-     Editor.CProperty("DMZ_Lower2", "VTMoneyZoneTwo70.CDevelopingMoneyZone", "Plugins", "", "Developing Money Zone 2", "", Editor.CProperty.enuLongsShorts.Shorts _
+     Editor.CProperty("DMZ_Lower2", "VTMoneyZoneTwo70.CDevelopingMoneyZone", "Plugins", "", "Developing Money Zone 2", "", Editor.CProperty.enuLongsShorts.Short _
      )> _
     Public Function DevelopingMoneyZone_Lower2(ByVal fSize As Single, ByVal nUnit As enuMoneyZoneUnit, ByVal nLookbackEOD As Integer, ByVal nLookbackRT As Integer) As Single()
         Dim sPointer As String = String.Empty
@@ -127,7 +127,7 @@ Partial Public Module _modIndicators
     ''' Like the developing pair, Upper sends True and is registered as Longs. Lower sends False and
     ''' is registered as Shorts.
     ''' </summary>
-    <Editor.CProperty("MZ_Upper2", "VTMoneyZoneTwo70.CMoneyZone", "Plugins", "", "Money Zone 2", "", Editor.CProperty.enuLongsShorts.Longs _
+    <Editor.CProperty("MZ_Upper2", "VTMoneyZoneTwo70.CMoneyZone", "Plugins", "", "Money Zone 2", "", Editor.CProperty.enuLongsShorts.Long _
     ), Editor.COTLanguageFunctions()> _
     Public Function MoneyZone_Upper2(ByVal fSize As Single, ByVal nUnit As enuMoneyZoneUnit, ByVal nLookbackEOD As Integer, ByVal nLookbackRT As Integer, ByVal nBoundary As enuMoneyZoneBoundaries) As Single()
         Dim sPointer As String = String.Empty
@@ -138,7 +138,7 @@ Partial Public Module _modIndicators
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer, False)
         End Try
     End Function
-    <Editor.CProperty("MZ_Lower2", "VTMoneyZoneTwo70.CMoneyZone", "Plugins", "", "Money Zone 2", "", Editor.CProperty.enuLongsShorts.Shorts _
+    <Editor.CProperty("MZ_Lower2", "VTMoneyZoneTwo70.CMoneyZone", "Plugins", "", "Money Zone 2", "", Editor.CProperty.enuLongsShorts.Short _
     ), Editor.COTLanguageFunctions()> _
     Public Function MoneyZone_Lower2(ByVal fSize As Single, ByVal nUnit As enuMoneyZoneUnit, ByVal nLookbackEOD As Integer, ByVal nLookbackRT As Integer, ByVal nBoundary As enuMoneyZoneBoundaries) As Single()
         Dim sPointer As String = String.Empty
@@ -193,7 +193,7 @@ Partial Public Module _modIndicators
     ''' </summary>
     <Editor.COTLanguageFunctions( _
    ), _
-   Editor.CProperty("HSMA_Upper", "VTHurstCycleTrader70.CShiftedMA", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Longs _
+   Editor.CProperty("HSMA_Upper", "VTHurstCycleTrader70.CShiftedMA", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Long _
    )> _
     Public Function HurstShiftedMA_Upper(ByVal nPeriods As Integer, ByVal fShift As Single, ByVal fOffset As Single, ByVal nInterpolationBars As Integer, ByVal nType As Integer) As Single()
         Dim sPointer As String = String.Empty
@@ -205,7 +205,7 @@ Partial Public Module _modIndicators
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sPointer, False)
         End Try
     End Function
-    <Editor.CProperty("HSMA_Lower", "VTHurstCycleTrader70.CShiftedMA", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Shorts _
+    <Editor.CProperty("HSMA_Lower", "VTHurstCycleTrader70.CShiftedMA", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Short _
     ), Editor.COTLanguageFunctions()> _
     Public Function HurstShiftedMA_Lower(ByVal nPeriods As Integer, ByVal fShift As Single, ByVal fOffset As Single, ByVal nInterpolationBars As Integer, ByVal nType As Integer) As Single()
         Dim sPointer As String = String.Empty
@@ -238,7 +238,7 @@ Partial Public Module _modIndicators
     ''' </summary>
     <Editor.COTLanguageFunctions( _
     ), _
-    Editor.CProperty("HLLH_Long", "VTARMSupport70.CHigherLow", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Longs _
+    Editor.CProperty("HLLH_Long", "VTARMSupport70.CHigherLow", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Long _
     )> _
     Public Function HigherLow_Long(ByVal fSensitivity As Single, ByVal nATRPeriods As Integer, ByVal fAnchor As Single, ByVal nLookback As Integer, ByVal fMinimumHump As Single) As Single()
         Dim sPointer As String = String.Empty
@@ -251,7 +251,7 @@ Partial Public Module _modIndicators
     End Function
     <Editor.COTLanguageFunctions( _
      ), _
-     Editor.CProperty("HLLH_Short", "VTARMSupport70.CHigherLow", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Shorts _
+     Editor.CProperty("HLLH_Short", "VTARMSupport70.CHigherLow", "Plugins", "", "", "", Editor.CProperty.enuLongsShorts.Short _
      )> _
     Public Function HigherLow_Short(ByVal fSensitivity As Single, ByVal nATRPeriods As Integer, ByVal fAnchor As Single, ByVal nLookback As Integer, ByVal fMinimumHump As Single) As Single()
         Dim sPointer As String = String.Empty

@@ -7,7 +7,7 @@ Partial Public Module _modIndicators
 #Region "Plugins"
 
    <COTLanguageFunctions()> _
-   <CProperty("VWMACD", "VTVolumeSystemsTwo70.CVolWeightedMACD", "Plugins", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("VWMACD", "VTVolumeSystemsTwo70.CVolWeightedMACD", "Plugins", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function VWMACD(ByVal nShortPeriods As Integer, ByVal nLongPeriods As Integer) As Single()
       ' The When filter runs before the stack unwinds, so GetExceptionPointers can still see the
       ' native exception, and the filter fills sStackTrace for the log. If the filter returns
@@ -25,7 +25,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("G-CBL", "VTGuppyTwo70.CGuppyCBL", "Plugins", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("G-CBL", "VTGuppyTwo70.CGuppyCBL", "Plugins", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function GuppyCBL(ByVal nCount As Integer) As Single()
       Dim sStackTrace As String = String.Empty
       Try
@@ -40,7 +40,7 @@ Partial Public Module _modIndicators
 
 
    ''' <summary>This routine is called by plugins such as VWMACD and G-CBL.</summary>
-   Private Function PluginData(ByVal sIndicatorName As String, ByVal bLong As Boolean, ByVal afParam() As Single) As Single()
+   Private Function PluginData(ByVal sIndicatorName As String, ByVal bLong As Boolean, Optional ByVal afParam() As Single = Nothing) As Single()
       'if mcolIndicators contains key then get from IndicatorData() 
       If CLanguageLib.mcolIndicators.Contains(sIndicatorName) Then
          Dim sProgID As String = CStr(CLanguageLib.mcolIndicators.Item(sIndicatorName))
@@ -128,9 +128,9 @@ Partial Public Module _modIndicators
             Dim sProgID As String = CStr(CLanguageLib.mcolIndicators.Item(sIndicatorName))
             Dim iIndicator As CIndicatorBase = gdelCreatePlottable(sProgID)
             For i = 0 To iIndicator.NumParameters - 1
-               If iIndicator.ParameterType(i) = enuParamType.eTypeString Then
+               If iIndicator.ParameterType(i) = enuParamType.enuParamTypeString Then
                   iIndicator.ParameterValueString(i) = atParam(i).sValue
-               ElseIf iIndicator.ParameterType(i) = enuParamType.eTypeEnum Then
+               ElseIf iIndicator.ParameterType(i) = enuParamType.enuParamTypeEnum Then
                   iIndicator.ParameterValueEnum(i) = atParam(i).sValue
                Else
                   iIndicator.ParameterValue(i) = atParam(i).nValue
@@ -168,7 +168,7 @@ Partial Public Module _modIndicators
 #Region "Time AfterTime, BeforeTime, Bar Times"
 
    <COTLanguageFunctions()> _
-   <CProperty("AfterTime", "", "Time", "9, 30", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("AfterTime", "", "Time", "9, 30", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function AfterTime(ByVal nHour As Integer, ByVal nMinutes As Integer) As Single()
       Dim sStackTrace As String = String.Empty
       Try
@@ -195,7 +195,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("BeforeTime", "", "Time", "9, 30", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("BeforeTime", "", "Time", "9, 30", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function BeforeTime(ByVal nHour As Integer, ByVal nMinutes As Integer) As Single()
       Dim sStackTrace As String = String.Empty
       Try
@@ -217,14 +217,14 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("AfterSessionOpen", "", "Time", "0, 30", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("AfterSessionOpen", "", "Time", "0, 30", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function AfterSessionOpen(ByVal nHourAfter As Integer, _
                                     ByVal nMinutesAfter As Integer) As Single()
 
       Dim sStackTrace As String = String.Empty
       Try
          ' The open is taken from the daily trade period, whatever the chart's own periodicity is.
-         Dim iCalendar As INSTradePeriodPC = SymbolData.TradePeriod(enuPeriodicity.eDayData, 1)
+         Dim iCalendar As INSTradePeriodPC = SymbolData.TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
          Dim tsAfterOpenGroup As New TimeSpan(nHourAfter, nMinutesAfter, 0)
          Dim dtOpen As Date
          Dim adTradeOpen(0 To SymbolData.NumRec - 1) As Single
@@ -251,13 +251,13 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("BeforeSessionClose", "", "Time", "0, 30", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("BeforeSessionClose", "", "Time", "0, 30", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function BeforeSessionClose(ByVal nHourPrior As Integer, ByVal nMinutePrior As Integer) As Single()
       Dim sStackTrace As String = String.Empty
       Try
          ' The close is taken from the daily trade period, whatever the chart's own periodicity
          ' is.
-         Dim iCalendar As INSTradePeriodPC = SymbolData.TradePeriod(enuPeriodicity.eDayData, 1)
+         Dim iCalendar As INSTradePeriodPC = SymbolData.TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
          Dim tsBeforeTradeGroup As New TimeSpan(nHourPrior, nMinutePrior, 0)
          Dim dtClose As Date
          Dim adTradeClose(0 To SymbolData.NumRec - 1) As Single
@@ -283,7 +283,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("BarYear", "", "Time", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("BarYear", "", "Time", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function BarYear() As Single()
       Dim sStackTrace As String = String.Empty
 
@@ -303,7 +303,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("BarMonth", "", "Time", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("BarMonth", "", "Time", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function BarMonth() As Single()
       Dim sStackTrace As String = String.Empty
 
@@ -323,7 +323,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("BarDayOfMonth", "", "Time", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("BarDayOfMonth", "", "Time", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function BarDayOfMonth() As Single()
       Dim sStackTrace As String = String.Empty
 
@@ -343,7 +343,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("BarDayOfWeek", "", "Time", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("BarDayOfWeek", "", "Time", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function BarDayOfWeek() As Single()
       Dim sStackTrace As String = String.Empty
 
@@ -364,7 +364,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("BarDayOfYear", "", "Time", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("BarDayOfYear", "", "Time", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function BarDayOfYear() As Single()
       Dim sStackTrace As String = String.Empty
 
@@ -385,7 +385,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("BarHour", "", "Time", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("BarHour", "", "Time", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function BarHour() As Single()
       Dim sStackTrace As String = String.Empty
 
@@ -406,7 +406,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("BarMinute", "", "Time", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("BarMinute", "", "Time", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function BarMinute() As Single()
       Dim sStackTrace As String = String.Empty
 
@@ -426,7 +426,7 @@ Partial Public Module _modIndicators
    End Function
 
    <COTLanguageFunctions()> _
-   <CProperty("NumBarsSinceOpen", "", "Time", "", "", "", CProperty.enuLongsShorts.eEitherShortOrLong)> _
+   <CProperty("NumBarsSinceOpen", "", "Time", "", "", "", CProperty.enuLongsShorts.Both)> _
    Public Function NumBarsSinceOpen() As Single()
       Dim sStackTrace As String = String.Empty
 
@@ -435,7 +435,7 @@ Partial Public Module _modIndicators
             ' The chart's own periodicity and compression are used for the TBO fallback below,
             ' while the daily period is used only to find the open.
             Dim iCalendar As INSTradePeriodPC = .TradePeriod(.Periodicity, .Compression)
-            Dim iDayData As INSTradePeriodPC = .TradePeriod(enuPeriodicity.eDayData, 1)
+            Dim iDayData As INSTradePeriodPC = .TradePeriod(enuPeriodicity.enuPeriodDaily, 1)
             Dim adTimes() As Date = .ArrDate
             Dim adFilter(0 To .NumRec - 1) As Single
             Dim i As Integer

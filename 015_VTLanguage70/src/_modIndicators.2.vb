@@ -134,7 +134,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <COTLanguageFunctions(), CProperty("BOL_UPPER", "VTIndi70.CBollingerBands", "Indicator", "", "", "C", enuLongsShorts.None)> _
+    <COTLanguageFunctions(), CProperty("BOL_UPPER", "VTIndi70.CBollingerBands", "Indicator", "", "", "C", enuLongsShorts.Neither)> _
     Public Function BollingerBandUpper(ByVal nPeriods As Integer, ByVal fDeviations As Single) As Single()
         Dim sTrace As String = String.Empty
         Try
@@ -144,7 +144,7 @@ Partial Public Module _modIndicators
         End Try
     End Function
 
-    <COTLanguageFunctions(), CProperty("BOL_UPPER", "VTIndi70.CBollingerBands", "Indicator", "", "", "C", enuLongsShorts.None)> _
+    <COTLanguageFunctions(), CProperty("BOL_UPPER", "VTIndi70.CBollingerBands", "Indicator", "", "", "C", enuLongsShorts.Neither)> _
     Public Function BollingerBandUpper(ByVal afData() As Single, ByVal nPeriods As Integer, ByVal fDeviations As Single) As Single()
         Dim sTrace As String = String.Empty
         Try

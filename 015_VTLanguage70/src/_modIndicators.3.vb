@@ -16,7 +16,7 @@ Partial Public Module _modIndicators
     '----------------------------------------------------------------------------------
     ' 1	Commodity Selection Index (CSI)
     <COTLanguageFunctions()> _
-    <CProperty("CSI", "VTIndi70.CCommoditySelectionIndex", "Indicator", "", "", "H,L,C", enuLongsShorts.enuL2)> _
+    <CProperty("CSI", "VTIndi70.CCommoditySelectionIndex", "Indicator", "", "", "H,L,C", enuLongsShorts.Both)> _
     Public Function CommoditySelectionIndex(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal nPeriods As Integer, ByVal fCommission As Single) As Single()
         ' ------------------------------------------------------------------------------------
         ' This indicator must be initialized during the config function
@@ -44,7 +44,7 @@ Partial Public Module _modIndicators
             ' disposed once the call has finished with them.
             With CType(SymbolData, IOTDP).GetSymbolObject
                 ' Valid function call
-                If SymbolData.SymbolType = enuSymbolType.stFuture AndAlso moIndicators.indCommoditySelectionIndex(nErrorCode, nDataLength, afHigh, afLow, afClose, .Margin, .PriceFactor, nPeriods, fCommission, afCSI) Then
+                If SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso moIndicators.indCommoditySelectionIndex(nErrorCode, nDataLength, afHigh, afLow, afClose, .Margin, .PriceFactor, nPeriods, fCommission, afCSI) Then
                     ' Values that CleanData cannot clean are flagged as a failure, but the
                     ' computed series is still returned.
                     If Not CIndicatorLib.CleanData(afCSI) Then _SetVBAFailure(True)
@@ -69,7 +69,7 @@ Partial Public Module _modIndicators
     '       DETRENDED PRICE OSCILLATOR (DPO)
     '----------------------------------------------------------------------------------
     ' 2	Detrended Price Oscillator (DPO)
-    <CProperty("DPO", "VTIndi70.CDetrendedPriceOscillator", "Indicator", "", "", "C", enuLongsShorts.enuL2)> _
+    <CProperty("DPO", "VTIndi70.CDetrendedPriceOscillator", "Indicator", "", "", "C", enuLongsShorts.Both)> _
     <COTLanguageFunctions()> _
     Public Function DetrendedPriceOscillator(ByVal nPeriods As Integer) As Single()
         Dim sSource As String = String.Empty
@@ -85,7 +85,7 @@ Partial Public Module _modIndicators
 
     ' 2	Detrended Price Oscillator (DPO)
     <COTLanguageFunctions()> _
-    <CProperty("DPO", "VTIndi70.CDetrendedPriceOscillator", "Indicator", "", "", "C", enuLongsShorts.enuL2)> _
+    <CProperty("DPO", "VTIndi70.CDetrendedPriceOscillator", "Indicator", "", "", "C", enuLongsShorts.Both)> _
     Public Function DetrendedPriceOscillator(ByVal afData() As Single, ByVal nPeriods As Integer) As Single()
         Dim sSource As String = String.Empty
 
@@ -119,7 +119,7 @@ Partial Public Module _modIndicators
     '       DIRECTIONAL INDEX MINUS (DI-)
     '----------------------------------------------------------------------------------
     ' 3	Directional Index Minus
-    <CProperty("DI_MINUS", "VTIndi70.CDirectionalIndexMinus", "Indicator", "", "", "H,L,C", enuLongsShorts.enuL2)> _
+    <CProperty("DI_MINUS", "VTIndi70.CDirectionalIndexMinus", "Indicator", "", "", "H,L,C", enuLongsShorts.Both)> _
     <COTLanguageFunctions()> _
     Public Function DirectionalIndexMinus(ByVal nPeriods As Integer) As Single()
         Dim sSource As String = String.Empty
@@ -134,7 +134,7 @@ Partial Public Module _modIndicators
     End Function
 
     ' 3	Directional Index Minus
-    <CProperty("DI_MINUS", "VTIndi70.CDirectionalIndexMinus", "Indicator", "", "", "H,L,C", enuLongsShorts.enuL2)> _
+    <CProperty("DI_MINUS", "VTIndi70.CDirectionalIndexMinus", "Indicator", "", "", "H,L,C", enuLongsShorts.Both)> _
     <COTLanguageFunctions()> _
     Public Function DirectionalIndexMinus(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal nPeriods As Integer) As Single()
         Dim sSource As String = String.Empty
@@ -172,7 +172,7 @@ Partial Public Module _modIndicators
     '----------------------------------------------------------------------------------
     ' 4	Directional Index Plus (DI+)
     <COTLanguageFunctions()> _
-    <CProperty("DI_PLUS", "VTIndi70.CDirectionalIndexPlus", "Indicator", "", "", "H,L,C", enuLongsShorts.enuL2)> _
+    <CProperty("DI_PLUS", "VTIndi70.CDirectionalIndexPlus", "Indicator", "", "", "H,L,C", enuLongsShorts.Both)> _
     Public Function DirectionalIndexPlus(ByVal nPeriods As Integer) As Single()
         Dim sSource As String = String.Empty
 
@@ -187,7 +187,7 @@ Partial Public Module _modIndicators
 
     ' 4	Directional Index Plus (DI+)
     <COTLanguageFunctions()> _
-    <CProperty("DI_PLUS", "VTIndi70.CDirectionalIndexPlus", "Indicator", "", "", "H,L,C", enuLongsShorts.enuL2)> _
+    <CProperty("DI_PLUS", "VTIndi70.CDirectionalIndexPlus", "Indicator", "", "", "H,L,C", enuLongsShorts.Both)> _
     Public Function DirectionalIndexPlus(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal nPeriods As Integer) As Single()
         Dim sSource As String = String.Empty
 
@@ -222,7 +222,7 @@ Partial Public Module _modIndicators
     '       DONCHIAN CHANNELS (DC)
     '----------------------------------------------------------------------------------
     ' 5	Donchian Channels - Upper Band (DCU)
-    <CProperty("DC_UPPER", "VTIndi70.CDonchianChannels", "Indicator", "", "", "H,L", enuLongsShorts.enuL0)> _
+    <CProperty("DC_UPPER", "VTIndi70.CDonchianChannels", "Indicator", "", "", "H,L", enuLongsShorts.Long)> _
     <COTLanguageFunctions()> _
     Public Function DonchianChannelUpper(ByVal nPeriods As Integer, ByVal nOffset As Integer) As Single()
         ' This function returns the Upper Band of a Donchian Channel
@@ -243,7 +243,7 @@ Partial Public Module _modIndicators
     End Function
 
     ' 5	Donchian Channels - Upper Band (DCU)
-    <CProperty("DC_UPPER", "VTIndi70.CDonchianChannels", "Indicator", "", "", "H,L", enuLongsShorts.enuL0)> _
+    <CProperty("DC_UPPER", "VTIndi70.CDonchianChannels", "Indicator", "", "", "H,L", enuLongsShorts.Long)> _
     <COTLanguageFunctions()> _
     Public Function DonchianChannelUpper(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal nPeriods As Integer, ByVal nOffset As Integer) As Single()
         ' This function returns the Upper Band of a Donchian Channel
@@ -283,7 +283,7 @@ Partial Public Module _modIndicators
     End Function
 
     ' 6	Donchian Channels - Lower Band (DCL)
-    <CProperty("DC_LOWER", "VTIndi70.CDonchianChannels", "Indicator", "", "", "H,L", enuLongsShorts.enuL1)> _
+    <CProperty("DC_LOWER", "VTIndi70.CDonchianChannels", "Indicator", "", "", "H,L", enuLongsShorts.Short)> _
     <COTLanguageFunctions()> _
     Public Function DonchianChannelLower(ByVal nPeriods As Integer, ByVal nOffset As Integer) As Single()
         ' This function returns the Lower Band of a Donchian Channel
@@ -303,7 +303,7 @@ Partial Public Module _modIndicators
 
     ' 6	Donchian Channels - Lower Band (DCL)
     <COTLanguageFunctions()> _
-    <CProperty("DC_LOWER", "VTIndi70.CDonchianChannels", "Indicator", "", "", "H,L", enuLongsShorts.enuL1)> _
+    <CProperty("DC_LOWER", "VTIndi70.CDonchianChannels", "Indicator", "", "", "H,L", enuLongsShorts.Short)> _
     Public Function DonchianChannelLower(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal nPeriods As Integer, ByVal nOffset As Integer) As Single()
         ' This function returns the Lower Band of a Donchian Channel
 
@@ -342,7 +342,7 @@ Partial Public Module _modIndicators
     '       EASE OF MOVEMENT
     '----------------------------------------------------------------------------------
     ' 7	Ease Of Movement (EOM)
-    <CProperty("EOM", "VTIndi70.CEaseofMovement", "Indicator", "", "", "H,L,V", enuLongsShorts.enuL2)> _
+    <CProperty("EOM", "VTIndi70.CEaseofMovement", "Indicator", "", "", "H,L,V", enuLongsShorts.Both)> _
     <COTLanguageFunctions()> _
     Public Function EaseOfMovement(ByVal nPeriods As Integer) As Single()
         Dim sSource As String = String.Empty
@@ -357,7 +357,7 @@ Partial Public Module _modIndicators
 
     ' 7	Ease Of Movement (EOM)
     <COTLanguageFunctions()> _
-    <CProperty("EOM", "VTIndi70.CEaseofMovement", "Indicator", "", "", "H,L,V", enuLongsShorts.enuL2)> _
+    <CProperty("EOM", "VTIndi70.CEaseofMovement", "Indicator", "", "", "H,L,V", enuLongsShorts.Both)> _
     Public Function EaseOfMovement(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afVolume As Single(), ByVal nPeriods As Integer) As Single()
         Dim sSource As String = String.Empty
 
@@ -390,7 +390,7 @@ Partial Public Module _modIndicators
     '       FORCE INDEX
     '----------------------------------------------------------------------------------
     ' 8	Force Index (FORCE)
-    <CProperty("FORCE", "VTIndi70.CForceIndex", "Indicator", "", "", "C,V", enuLongsShorts.enuL2)> _
+    <CProperty("FORCE", "VTIndi70.CForceIndex", "Indicator", "", "", "C,V", enuLongsShorts.Both)> _
     <COTLanguageFunctions()> _
     Public Function ForceIndex() As Single()
         Dim sSource As String = String.Empty
@@ -404,7 +404,7 @@ Partial Public Module _modIndicators
     End Function
 
     ' 8	Force Index (FORCE)
-    <CProperty("FORCE", "VTIndi70.CForceIndex", "Indicator", "", "", "C,V", enuLongsShorts.enuL2)> _
+    <CProperty("FORCE", "VTIndi70.CForceIndex", "Indicator", "", "", "C,V", enuLongsShorts.Both)> _
     <COTLanguageFunctions()> _
     Public Function ForceIndex(ByVal afClose() As Single, ByVal afVolume() As Single) As Single()
         Dim sSource As String = String.Empty
@@ -439,7 +439,7 @@ Partial Public Module _modIndicators
     '----------------------------------------------------------------------------------
     ' 9	Forecast Oscillator (FOSC)
     <COTLanguageFunctions()> _
-    <CProperty("FOSC", "VTIndi70.CForecastOscillator", "Indicator", "", "", "C", enuLongsShorts.enuL2)> _
+    <CProperty("FOSC", "VTIndi70.CForecastOscillator", "Indicator", "", "", "C", enuLongsShorts.Both)> _
     Public Function ForecastOscillator(ByVal nPeriods1 As Integer, ByVal nPeriods2 As Integer) As Single()
         Dim sSource As String = String.Empty
 
@@ -453,7 +453,7 @@ Partial Public Module _modIndicators
     End Function
 
     ' 9	Forecast Oscillator (FOSC)
-    <CProperty("FOSC", "VTIndi70.CForecastOscillator", "Indicator", "", "", "C", enuLongsShorts.enuL2)> _
+    <CProperty("FOSC", "VTIndi70.CForecastOscillator", "Indicator", "", "", "C", enuLongsShorts.Both)> _
     <COTLanguageFunctions()> _
     Public Function ForecastOscillator(ByVal afData() As Single, ByVal nPeriods1 As Integer, ByVal nPeriods2 As Integer) As Single()
         Dim sSource As String = String.Empty
@@ -489,7 +489,7 @@ Partial Public Module _modIndicators
     End Function
 
     ' 10	Forecast Oscillator - Trigger (FOSC_TRIGGER)
-    <CProperty("FOSC_TRIGGER", "VTIndi70.CForecastOscillator", "Indicator", "", "", "C", enuLongsShorts.enuL3)> _
+    <CProperty("FOSC_TRIGGER", "VTIndi70.CForecastOscillator", "Indicator", "", "", "C", enuLongsShorts.Neither)> _
     <COTLanguageFunctions()> _
     Public Function ForecastOscillatorTrigger(ByVal nPeriods1 As Integer, ByVal nPeriods2 As Integer) As Single()
         Dim sSource As String = String.Empty
@@ -506,7 +506,7 @@ Partial Public Module _modIndicators
 
     ' 10	Forecast Oscillator - Trigger (FOSC_TRIGGER)
     <COTLanguageFunctions()> _
-    <CProperty("FOSC_TRIGGER", "VTIndi70.CForecastOscillator", "Indicator", "", "", "C", enuLongsShorts.enuL3)> _
+    <CProperty("FOSC_TRIGGER", "VTIndi70.CForecastOscillator", "Indicator", "", "", "C", enuLongsShorts.Neither)> _
     Public Function ForecastOscillatorTrigger(ByVal afData() As Single, ByVal nPeriods1 As Integer, ByVal nPeriods2 As Integer) As Single()
         Dim sSource As String = String.Empty
 
@@ -548,7 +548,7 @@ Partial Public Module _modIndicators
     '   GAP COUNTER
     '--------------------------------------------------------------------
     ' 11	Gap Counter (GAP)
-    <CProperty("GAP", "", "Indicator", "50,2,3,14", "", "O,H,L,C", enuLongsShorts.enuL2)> _
+    <CProperty("GAP", "", "Indicator", "50,2,3,14", "", "O,H,L,C", enuLongsShorts.Both)> _
     <COTLanguageFunctions()> _
     Public Function GapCounter(ByVal nPeriods As Integer, ByVal fValue As Single, ByVal enuUnits As enuPriceUnit, ByVal nATRPeriods As Integer) As Single()
         Dim sSource As String = String.Empty
@@ -566,7 +566,7 @@ Partial Public Module _modIndicators
     ''' This array overload is the one that does the work; the overload above only supplies the
     ''' symbol's series.
     ''' </summary>
-    <CProperty("GAP", "", "Indicator", "50,2,3,14", "", "O,H,L,C", enuLongsShorts.enuL2)> _
+    <CProperty("GAP", "", "Indicator", "50,2,3,14", "", "O,H,L,C", enuLongsShorts.Both)> _
     <COTLanguageFunctions()> _
     Public Function GapCounter(ByVal afOpen() As Single, ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal nPeriods As Integer, ByVal fValue As Single, ByVal enuUnits As enuPriceUnit, ByVal nATRPeriods As Integer) As Single()
         Dim sSource As String = String.Empty

@@ -122,7 +122,7 @@ Partial Public Module _modIndicators
     <CProperty("MOV", _
         "VTIndi70.CSimpleMovAvg", "Indicator", _
         """S""", "", _
-        "C", CProperty.enuLongsShorts.None)> _
+        "C", CProperty.enuLongsShorts.Neither)> _
         <COTLanguageFunctions()> _
         Public Function MovingAverage(ByVal nPeriods As Integer, _
                                       ByVal sType As String) As Single()
@@ -165,7 +165,7 @@ Partial Public Module _modIndicators
     <CProperty("MOV", _
     "VTIndi70.CSimpleMovAvg", "Indicator", _
     """S""", "", _
-    "C", CProperty.enuLongsShorts.None)> _
+    "C", CProperty.enuLongsShorts.Neither)> _
     <COTLanguageFunctions()> _
     Public Function MovingAverage(ByVal afData() As Single, _
                                   ByVal nPeriods As Integer, _

@@ -273,7 +273,7 @@ Partial Public Module _modIndicators
 
 	End Function
 
-	<Editor.CProperty("SEB_LOWER", "", "Indicator", "14, 14, 0", "", "C", Editor.CProperty.enuLongsShorts.Shorts)> _
+	<Editor.CProperty("SEB_LOWER", "", "Indicator", "14, 14, 0", "", "C", Editor.CProperty.enuLongsShorts.Short)> _
    <Editor.COTLanguageFunctions()> _
    Public Function StandardErrorBandLower(ByVal nLRPeriods As Integer,
                                           ByVal nSmoothingPeriods As Integer,
@@ -295,7 +295,7 @@ Partial Public Module _modIndicators
    ''' Lower standard error band over an arbitrary series. This overload and the middle and upper
    ''' ones share a single library call.
    ''' </summary>
-   <Editor.CProperty("SEB_LOWER", "", "Indicator", "14, 14, 0", "", "C", Editor.CProperty.enuLongsShorts.Shorts)> _
+   <Editor.CProperty("SEB_LOWER", "", "Indicator", "14, 14, 0", "", "C", Editor.CProperty.enuLongsShorts.Short)> _
    <Editor.COTLanguageFunctions()> _
    Public Function StandardErrorBandLower(ByVal afData() As Single,
                                           ByVal nLRPeriods As Integer,
@@ -376,7 +376,7 @@ Partial Public Module _modIndicators
 
 	End Function
 
-	<Editor.CProperty("SEB_UPPER", "", "Indicator", "14, 14, 0", "", "C", Editor.CProperty.enuLongsShorts.Longs)> _
+	<Editor.CProperty("SEB_UPPER", "", "Indicator", "14, 14, 0", "", "C", Editor.CProperty.enuLongsShorts.Long)> _
      <Editor.COTLanguageFunctions()> _
 	Public Function StandardErrorBandUpper(ByVal nLRPeriods As Integer, ByVal nSmoothingPeriods As Integer, ByVal nOffset As Integer) As Single()
 		Dim sStack As String = String.Empty
@@ -396,7 +396,7 @@ Partial Public Module _modIndicators
 	''' middle bands.
 	''' </summary>
 	<Editor.COTLanguageFunctions()> _
-	<Editor.CProperty("SEB_UPPER", "", "Indicator", "14, 14, 0", "", "C", Editor.CProperty.enuLongsShorts.Longs)> _
+	<Editor.CProperty("SEB_UPPER", "", "Indicator", "14, 14, 0", "", "C", Editor.CProperty.enuLongsShorts.Long)> _
 	Public Function StandardErrorBandUpper(ByVal afData() As Single, ByVal nLRPeriods As Integer, ByVal nSmoothingPeriods As Integer, ByVal nOffset As Integer) As Single()
 		Dim sStack As String = String.Empty
 

@@ -47,7 +47,7 @@ Partial Public Module _modIndicators
   End Function
 
   <Editor.COTLanguageFunctions()> _
-  <Editor.CProperty("TB_LOWER", "VTIndi70.CPriceEnvelopes", "Indicator", "", "", "H,L", Editor.CProperty.enuLongsShorts.Shorts)> _
+  <Editor.CProperty("TB_LOWER", "VTIndi70.CPriceEnvelopes", "Indicator", "", "", "H,L", Editor.CProperty.enuLongsShorts.Short)> _
   Public Function TradingBandLower(ByVal nPeriods As Integer, ByVal fPercent As Integer) As Single()
 
     ' This is a separate sStack from the one in the array overload, so each level logs only what
@@ -66,7 +66,7 @@ Partial Public Module _modIndicators
 
   End Function
 
-  <Editor.CProperty("TB_LOWER", "VTIndi70.CPriceEnvelopes", "Indicator", "", "", "H,L", Editor.CProperty.enuLongsShorts.Shorts)> _
+  <Editor.CProperty("TB_LOWER", "VTIndi70.CPriceEnvelopes", "Indicator", "", "", "H,L", Editor.CProperty.enuLongsShorts.Short)> _
   <Editor.COTLanguageFunctions()> _
   Public Function TradingBandLower(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal nPeriods As Integer, ByVal fPercent As Integer) As Single()
 
@@ -104,7 +104,7 @@ Partial Public Module _modIndicators
   End Function
 
   <Editor.COTLanguageFunctions()> _
-  <Editor.CProperty("TB_UPPER", "VTIndi70.CPriceEnvelopes", "Indicator", "", "", "H,L", Editor.CProperty.enuLongsShorts.Longs)> _
+  <Editor.CProperty("TB_UPPER", "VTIndi70.CPriceEnvelopes", "Indicator", "", "", "H,L", Editor.CProperty.enuLongsShorts.Long)> _
   Public Function TradingBandUpper(ByVal nPeriods As Integer, ByVal fPercent As Integer) As Single()
 
     Dim sStack As String = String.Empty
@@ -118,7 +118,7 @@ Partial Public Module _modIndicators
 
   End Function
 
-  <Editor.CProperty("TB_UPPER", "VTIndi70.CPriceEnvelopes", "Indicator", "", "", "H,L", Editor.CProperty.enuLongsShorts.Longs)> _
+  <Editor.CProperty("TB_UPPER", "VTIndi70.CPriceEnvelopes", "Indicator", "", "", "H,L", Editor.CProperty.enuLongsShorts.Long)> _
   <Editor.COTLanguageFunctions()> _
   Public Function TradingBandUpper(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal nPeriods As Integer, ByVal fPercent As Integer) As Single()
 

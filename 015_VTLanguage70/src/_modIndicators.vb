@@ -11,9 +11,9 @@ Partial Public Module _modIndicators
     ''' _Initialize runs each indicator throws a NullReferenceException.
     ''' </summary>
     Private moIndicators As CIndicatorLibBase
-    Private moSeasonality As New VTIndi70.CSeasonalityIndicator
-    Private moNetLongs As New VTIndi70.CCOTNetLongs
-    Private moCOTIndex As New VTIndi70.CCOTIndex
+    Private moSeasonality As CIndicatorBase
+    Private moNetLongs As CIndicatorBase
+    Private moCOTIndex As CIndicatorBase
     ''' <summary>
     ''' SortedList rejects a Nothing key, so sKey must not be Nothing in either ParamsInfo accessor.
     ''' </summary>
@@ -213,7 +213,7 @@ Partial Public Module _modIndicators
     ' SOO - ADX_R
     ' =================================================
     <COTLanguageFunctions()>
-    <CProperty("ADX_R", "VTIndi70.CADX", "Indicator", "", "", "H,L,C", CProperty.enuLongsShorts.Shouldbeboth)>
+    <CProperty("ADX_R", "VTIndi70.CADX", "Indicator", "", "", "H,L,C", CProperty.enuLongsShorts.Both)>
     Public Function AverageDirectionalMovementRating(ByVal nPeriods As Integer) As Single()
         Dim sNativeInfo As String = String.Empty
         Try
@@ -230,7 +230,7 @@ Partial Public Module _modIndicators
     ''' This makes the same indADX call as AverageDirectionalMovementIndex and keeps ADXR. Asking
     ''' for both ADX and ADXR runs the full calculation twice.
     ''' </summary>
-    <CProperty("ADX_R", "VTIndi70.CADX", "Indicator", "", "", "H,L,C", CProperty.enuLongsShorts.Shouldbeboth)>
+    <CProperty("ADX_R", "VTIndi70.CADX", "Indicator", "", "", "H,L,C", CProperty.enuLongsShorts.Both)>
     <COTLanguageFunctions()>
     Public Function AverageDirectionalMovementRating(ByVal afHigh() As Single, ByVal afLow() As Single, ByVal afClose() As Single, ByVal nPeriods As Integer) As Single()
         Dim sNativeInfo As String = String.Empty
@@ -261,7 +261,7 @@ Partial Public Module _modIndicators
     ' SOO - AROON_DOWN
     ' =================================================
     <COTLanguageFunctions()>
-    <CProperty("AR_DOWN", "VTIndi70.CAroon", "Indicator", "", "", "C", CProperty.enuLongsShorts.ShouldBeShort)>
+    <CProperty("AR_DOWN", "VTIndi70.CAroon", "Indicator", "", "", "C", CProperty.enuLongsShorts.Short)>
     Public Function AroonDown(ByVal nPeriods As Integer) As Single()
         Dim sNativeInfo As String = String.Empty
         Try
@@ -279,7 +279,7 @@ Partial Public Module _modIndicators
     ''' close series. AroonDown, AroonUp and AroonOscillator each keep one of the three outputs. The
     ''' outputs are passed in the order up, down, oscillator.
     ''' </summary>
-    <CProperty("AR_DOWN", "VTIndi70.CAroon", "Indicator", "", "", "C", CProperty.enuLongsShorts.ShouldBeShort)>
+    <CProperty("AR_DOWN", "VTIndi70.CAroon", "Indicator", "", "", "C", CProperty.enuLongsShorts.Short)>
     <COTLanguageFunctions()>
     Public Function AroonDown(ByVal afData() As Single, ByVal nPeriods As Integer) As Single()
         Dim sNativeInfo As String = String.Empty
@@ -308,7 +308,7 @@ Partial Public Module _modIndicators
     ' =================================================
     ' SOO - AROON_UP
     ' =================================================
-    <CProperty("AR_UP", "VTIndi70.CAroon", "Indicator", "", "", "C", CProperty.enuLongsShorts.ShouldBeLong)>
+    <CProperty("AR_UP", "VTIndi70.CAroon", "Indicator", "", "", "C", CProperty.enuLongsShorts.Long)>
     <COTLanguageFunctions()>
     Public Function AroonUp(ByVal nPeriods As Integer) As Single()
         Dim sNativeInfo As String = String.Empty
@@ -326,7 +326,7 @@ Partial Public Module _modIndicators
     ''' This is the same engine call as AroonDown, keeping afAroonUp. The attribute marks it
     ''' ShouldBeLong, where AroonDown is marked ShouldBeShort.
     ''' </summary>
-    <CProperty("AR_UP", "VTIndi70.CAroon", "Indicator", "", "", "C", CProperty.enuLongsShorts.ShouldBeLong)>
+    <CProperty("AR_UP", "VTIndi70.CAroon", "Indicator", "", "", "C", CProperty.enuLongsShorts.Long)>
     <COTLanguageFunctions()>
     Public Function AroonUp(ByVal afData() As Single, ByVal nPeriods As Integer) As Single()
         Dim sNativeInfo As String = String.Empty

@@ -34,7 +34,7 @@ Public NotInheritable Class CWILLR
                     asHorzScaleLabels(1) = "-80"
                     asHorzScaleLabels(0) = "-20"
                     Call oPlot.PlotFullScaleCustom(2, afHorzScaleVals, asHorzScaleLabels, afIndicator, afIndicator, False,
-                        oPlot.Palette(enuPCDPalette.pcdPlotIndicator))
+                        oPlot.Palette(enuPCDPalette.enuPalSysplot1))
                 End If
             End With
 

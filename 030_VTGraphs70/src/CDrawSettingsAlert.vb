@@ -15,7 +15,7 @@ Friend Class CDrawSettingsAlert
         ' Adds the 20 bytes written after the base: 1+1+2+4+2+2+4+2+2, so it must change with the
         ' layout below.
         mnStructLen = CShort(mnStructLen + 20)
-        mnGraphType = VTBase70.enuGraphType.gtAlertLine
+        mnGraphType = VTBase70.enuGraphType.enuGraphTypeAlert
         lTag = -1
         mnVersion = CURRENT_VERSION
     End Sub
@@ -58,7 +58,7 @@ Friend Class CDrawSettingsAlert
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return mnGraphType = VTBase70.enuGraphType.gtAlertLine
+        Return mnGraphType = VTBase70.enuGraphType.enuGraphTypeAlert
     End Function
 
 End Class

@@ -14,7 +14,7 @@ Class CDrawSettingsArrow
     Public Sub New()
         ' Adds the 14 bytes written after the base: 1+1+2+4+4+2.
         mnStructLen = mnStructLen + 14
-        mnGraphType = enuGraphType.gtArrowLine
+        mnGraphType = enuGraphType.enuGraphTypeArrow
         mnVersion = CURRENT_VERSION
         lTag = -1
     End Sub
@@ -44,7 +44,7 @@ Class CDrawSettingsArrow
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return mnGraphType = enuGraphType.gtArrowLine
+        Return mnGraphType = enuGraphType.enuGraphTypeArrow
     End Function
 
     ''' <summary>

@@ -12,7 +12,7 @@ Class CDrawSettingsCycleLines
     Public Sub New()
         ' Adds the 14 bytes written after the base: 1+1+2+4+4+2; keep in step with ToBinary.
         mnStructLen = CShort(mnStructLen + 14)
-        mnGraphType = VTBase70.enuGraphType.gtCycleLine
+        mnGraphType = VTBase70.enuGraphType.enuGraphTypeCycleLines
         mnVersion = CURRENT_VERSION
         lTag = -1
     End Sub
@@ -42,7 +42,7 @@ Class CDrawSettingsCycleLines
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return mnGraphType = VTBase70.enuGraphType.gtCycleLine
+        Return mnGraphType = VTBase70.enuGraphType.enuGraphTypeCycleLines
     End Function
 
     ''' <summary>

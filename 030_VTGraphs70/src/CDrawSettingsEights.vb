@@ -27,7 +27,7 @@ Friend Class CDrawSettingsEights
         ' Adds 44 bytes: 12 for divisor, flags, pad and width, 14 shared with the line tools, 12
         ' for alert fields and subtype, 2 pad, 4 scale type.
         mnStructLen = CShort(mnStructLen + 44)
-        mnGraphType = enuGraphType.gtEightsLine
+        mnGraphType = enuGraphType.enuGraphTypeEights
         lTag = -1
         nDivideBy = 8
         fWidth = 0.0!
@@ -41,7 +41,7 @@ Friend Class CDrawSettingsEights
         bAlertEnabled = True
         bAutoCalcAlert = True
         ' nSubType holds an enuGraphType value in a Short; plain eights is the default.
-        nSubType = enuGraphType.gtEightsLine
+        nSubType = enuGraphType.enuGraphTypeEights
     End Sub
 
     Protected Overrides Sub FromBinary(ByVal oReader As System.IO.BinaryReader)
@@ -69,7 +69,7 @@ Friend Class CDrawSettingsEights
         oReader.ReadInt16()
         nScaleType = CInt(oReader.ReadInt32)
         If nSubType = 0 Then                                       ' Default to full eights
-            nSubType = enuGraphType.gtEightsLine
+            nSubType = enuGraphType.enuGraphTypeEights
         End If
     End Sub
 
@@ -113,14 +113,14 @@ Friend Class CDrawSettingsEights
         End If
         If mnVersion = VERSION_2 Then           'The default nSubType for Fulls Is Eights i.e. Fulls were all plotted As eights
             ' Any version 2 subtype is overwritten, whatever was read.
-            nSubType = enuGraphType.gtEightsLine
+            nSubType = enuGraphType.enuGraphTypeEights
         End If
         mnVersion = CURRENT_VERSION
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
         ' Accepts both the eights and the fulls graph types.
-        Return (mnGraphType = enuGraphType.gtEightsLine) Or (mnGraphType = enuGraphType.gtFullsLine)
+        Return (mnGraphType = enuGraphType.enuGraphTypeEights) Or (mnGraphType = enuGraphType.enuGraphTypeFulls)
     End Function
 
 End Class 'CDrawSettingsEights

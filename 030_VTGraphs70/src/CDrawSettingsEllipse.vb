@@ -10,6 +10,14 @@ Public Class CDrawSettingsEllipse
     Friend nCompression As Short
     Private mbArc As Boolean
 
+    Public Sub New()
+        ' Adds the 14 bytes written after the base: 1+1+2+4+4+2.
+        mnStructLen = CShort(mnStructLen + 14)
+        mnGraphType = enuGraphType.enuGraphTypeEllipse
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+    End Sub
+
     ''' <summary>
     ''' Setting True switches the graph type to arc; setting False leaves the graph type as it was.
     ''' </summary>
@@ -17,7 +25,7 @@ Public Class CDrawSettingsEllipse
         Set(ByVal Value As Boolean)
             mbArc = Value
             If mbArc Then
-                mnGraphType = enuGraphType.gtArcLine
+                mnGraphType = enuGraphType.enuGraphTypeArc
             End If
         End Set
         Get
@@ -61,9 +69,9 @@ Public Class CDrawSettingsEllipse
     ''' </summary>
     Protected Overrides Function CheckGraphType() As Boolean
         If mbArc Then
-            Return (mnGraphType = enuGraphType.gtArcLine)
+            Return (mnGraphType = enuGraphType.enuGraphTypeArc)
         Else
-            Return (mnGraphType = enuGraphType.gtEllipseLine)
+            Return (mnGraphType = enuGraphType.enuGraphTypeEllipse)
         End If
     End Function
 

@@ -18,27 +18,35 @@ Public Class CDrawSettingsEquityCurve
     Private manLineWidth() As Short
     Private manLineStyle() As enuLineStyle
 
+    Public Sub New()
+        ' Adds the 14 bytes written after the base before the method records: count 4, zone 4,
+        ' periodicity 4, compression 2.
+        mnStructLen = CShort(mnStructLen + 14)
+        mnGraphType = enuGraphType.enuGraphTypeEquityCurve
+        mnVersion = CURRENT_VERSION
+    End Sub
+
     ''' <summary>
     ''' Methods 0 to 6 get distinct colors; any other index, negative included, gets black.
     ''' </summary>
     Private Function DefaultColor(ByVal nMethod As Integer) As Integer
         Select Case nMethod
             Case 0
-                DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Blue.ToArgb)
+                DefaultColor = CUtility.ReverseColor(System.Drawing.Color.Blue.ToArgb)
             Case 1
-                DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Fuchsia.ToArgb)
+                DefaultColor = CUtility.ReverseColor(System.Drawing.Color.Fuchsia.ToArgb)
             Case 2
-                DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Maroon.ToArgb)
+                DefaultColor = CUtility.ReverseColor(System.Drawing.Color.Maroon.ToArgb)
             Case 3
-                DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.DarkGreen.ToArgb)
+                DefaultColor = CUtility.ReverseColor(System.Drawing.Color.DarkGreen.ToArgb)
             Case 4
-                DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Crimson.ToArgb)
+                DefaultColor = CUtility.ReverseColor(System.Drawing.Color.Crimson.ToArgb)
             Case 5
-                DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Orange.ToArgb)
+                DefaultColor = CUtility.ReverseColor(System.Drawing.Color.Orange.ToArgb)
             Case 6
-                DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.FromArgb(&HFF80C030).ToArgb)
+                DefaultColor = CUtility.ReverseColor(System.Drawing.Color.FromArgb(&HFF80C030).ToArgb)
             Case Else
-                DefaultColor = CGDIPlus.ReverseColor(System.Drawing.Color.Black.ToArgb)
+                DefaultColor = CUtility.ReverseColor(System.Drawing.Color.Black.ToArgb)
         End Select
     End Function
 
@@ -156,7 +164,7 @@ Public Class CDrawSettingsEquityCurve
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.gtEquityCurve)
+        Return (mnGraphType = enuGraphType.enuGraphTypeEquityCurve)
     End Function
 
 End Class

@@ -8,6 +8,14 @@ Public Class CDrawsettingsFibonacciArc
     Friend nChartZone As VTBase70.enuPCDChartZone
     Friend nCompression As Short
 
+    Public Sub New()
+        ' Adds the 14 bytes written after the base: 1+1+2+4+4+2.
+        mnStructLen = CShort(mnStructLen + 14)
+        mnGraphType = VTBase70.enuGraphType.enuGraphTypeFibonacciArc
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+    End Sub
+
     Protected Overrides Sub FromBinary(ByVal oReader As System.IO.BinaryReader)
         MyBase.FromBinary(oReader)
 
@@ -33,7 +41,7 @@ Public Class CDrawsettingsFibonacciArc
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = VTBase70.enuGraphType.gtFibonacciArc)
+        Return (mnGraphType = VTBase70.enuGraphType.enuGraphTypeFibonacciArc)
     End Function
 
     ''' <summary>

@@ -32,7 +32,7 @@ Friend Class CDrawSettingsFulcrum
         ' Adds 48 bytes: 24 for midpoint, flags and tag, then three 8-byte line records of width
         ' 2, color 4, style 2.
         mnStructLen = CShort(mnStructLen + 48)
-        mnGraphType = enuGraphType.gtFulcrumLine
+        mnGraphType = enuGraphType.enuGraphTypeFulcrum
         lTag = -1
         mnVersion = CURRENT_VERSION
 
@@ -42,14 +42,14 @@ Friend Class CDrawSettingsFulcrum
         nFulcrumCushionWidth = 2
         nFulcrumWidth = 2
 
-        nTradingCushionStyle = enuLineStyle.lsDotted
-        nTradingCushionColor = CGDIPlus.ReverseColor(System.Drawing.Color.Goldenrod.ToArgb)
+        nTradingCushionStyle = enuLineStyle.enuLineStyleDot
+        nTradingCushionColor = CUtility.ReverseColor(System.Drawing.Color.Goldenrod.ToArgb)
 
-        nFulcrumCushionStyle = enuLineStyle.lsDotted
-        nFulcrumCushionColor = CGDIPlus.ReverseColor(System.Drawing.Color.Goldenrod.ToArgb)
+        nFulcrumCushionStyle = enuLineStyle.enuLineStyleDot
+        nFulcrumCushionColor = CUtility.ReverseColor(System.Drawing.Color.Goldenrod.ToArgb)
 
-        nFulcrumStyle = enuLineStyle.lsSolid
-        nFulcrumColor = CGDIPlus.ReverseColor(System.Drawing.Color.Goldenrod.ToArgb)
+        nFulcrumStyle = enuLineStyle.enuLineStyleSolid
+        nFulcrumColor = CUtility.ReverseColor(System.Drawing.Color.Goldenrod.ToArgb)
     End Sub
 
     Protected Overrides Sub FromBinary(ByVal oReader As System.IO.BinaryReader)
@@ -80,6 +80,31 @@ Friend Class CDrawSettingsFulcrum
         nFulcrumStyle = CType(oReader.ReadInt16, enuLineStyle)
     End Sub
 
+    Protected Overrides Sub ToBinary(ByVal oWriter As System.IO.BinaryWriter)
+        MyBase.ToBinary(oWriter)
+
+        oWriter.Write(dDateMid.ToOADate)
+        oWriter.Write(fPriceMid)
+        oWriter.Write(nRealLine)
+        oWriter.Write(nChartZone)
+        oWriter.Write(lTag)
+        oWriter.Write(CShort(nPeriod))
+        oWriter.Write(CShort(bEnabled))
+        oWriter.Write(nCompression)
+
+        oWriter.Write(nTradingCushionWidth)
+        oWriter.Write(nTradingCushionColor)
+        oWriter.Write(CShort(nTradingCushionStyle))
+
+        oWriter.Write(nFulcrumCushionWidth)
+        oWriter.Write(nFulcrumCushionColor)
+        oWriter.Write(CShort(nFulcrumCushionStyle))
+
+        oWriter.Write(nFulcrumWidth)
+        oWriter.Write(nFulcrumColor)
+        oWriter.Write(CShort(nFulcrumStyle))
+    End Sub
+
     Protected Overrides Sub ConvertSettings()
         ' Settings loaded as version 1 get compression reset to 0.
         If mnVersion = VERSION_1 Then
@@ -89,6 +114,6 @@ Friend Class CDrawSettingsFulcrum
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.gtFulcrumLine)
+        Return (mnGraphType = enuGraphType.enuGraphTypeFulcrum)
     End Function
 End Class

@@ -9,6 +9,14 @@ Public Class CDrawSettingsGannFan
     Friend nChartZone As VTBase70.enuPCDChartZone
     Friend nCompression As Short
 
+    Public Sub New()
+        ' Adds the 14 bytes written after the base: 1+1+2+4+4+2.
+        mnStructLen = CShort(mnStructLen + 14)
+        mnGraphType = VTBase70.enuGraphType.enuGraphTypeGannFan
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+    End Sub
+
     Protected Overrides Sub FromBinary(ByVal oReader As System.IO.BinaryReader)
         MyBase.FromBinary(oReader)
 
@@ -34,7 +42,7 @@ Public Class CDrawSettingsGannFan
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = VTBase70.enuGraphType.gtGannFan)
+        Return (mnGraphType = VTBase70.enuGraphType.enuGraphTypeGannFan)
     End Function
 
     ''' <summary>

@@ -28,15 +28,15 @@ Friend Class CDrawSettingsOutsideRange
     Public Sub New()
         mnStructLen = CShort(mnStructLen + LENGTH2)
 
-        mnGraphType = enuGraphType.gtOutRange
+        mnGraphType = enuGraphType.enuGraphTypeOutsideRange
         lTag = -1
         mnVersion = CURRENT_VERSION
         nWidth = 1
-        nStyle = enuLineStyle.lsSolid
+        nStyle = enuLineStyle.enuLineStyleSolid
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.gtOutRange)
+        Return (mnGraphType = enuGraphType.enuGraphTypeOutsideRange)
     End Function
 
     Protected Overrides Sub ConvertSettings()

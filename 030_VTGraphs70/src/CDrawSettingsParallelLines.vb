@@ -13,7 +13,7 @@ Friend Class CDrawSettingsParallelLines
     Public Sub New()
         ' Adds 18 bytes: the 14-byte line-tool block plus 4 for fDistance.
         mnStructLen = CShort(mnStructLen + 18)
-        mnGraphType = VTBase70.enuGraphType.gtParallelLine
+        mnGraphType = VTBase70.enuGraphType.enuGraphTypeParallelLines
         mnVersion = CURRENT_VERSION
         lTag = -1
     End Sub
@@ -45,7 +45,7 @@ Friend Class CDrawSettingsParallelLines
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return mnGraphType = VTBase70.enuGraphType.gtParallelLine
+        Return mnGraphType = VTBase70.enuGraphType.enuGraphTypeParallelLines
     End Function
 
     ''' <summary>

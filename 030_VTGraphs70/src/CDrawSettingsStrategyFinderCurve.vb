@@ -23,53 +23,74 @@ Public Class CDrawSettingsStrategyFinderCurve
   Private mnNumStrategies As Int32
 
   ''' <summary>
+  ''' One entry for each of the default colours.
+  ''' </summary>
+  Private Const NUM_STRATEGIES As Int32 = 20
+
+  Public Sub New()
+    Dim nI As Int32
+    ' Adds 10 bytes (zone 4, periodicity 4, compression 2) and 10 for each strategy.
+    mnNumStrategies = NUM_STRATEGIES
+    mnStructLen = CShort(mnStructLen + 10 + 10 * mnNumStrategies)
+    mnGraphType = VTBase70.enuGraphType.enuGraphTypeStrategyFinderCurve
+    mnVersion = CURRENT_VERSION
+    ReDim manColor(mnNumStrategies - 1)
+    ReDim manLineWidth(mnNumStrategies - 1)
+    ReDim manLineStyle(mnNumStrategies - 1)
+    For nI = 0 To mnNumStrategies - 1
+      manColor(nI) = DefaultColor(nI)
+      manLineWidth(nI) = 1
+    Next
+  End Sub
+
+  ''' <summary>
   ''' Strategies 0 to 19 get distinct colours; any other index, including negative ones, falls
   ''' back to black.
   ''' </summary>
   Private Function DefaultColor(nStrategy As Int32) As Int32
     Select Case nStrategy
       Case 0
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Blue.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Blue.ToArgb)
       Case 1
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Fuchsia.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Fuchsia.ToArgb)
       Case 2
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Maroon.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Maroon.ToArgb)
       Case 3
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.DarkGreen.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.DarkGreen.ToArgb)
       Case 4
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Crimson.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Crimson.ToArgb)
       Case 5
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Orange.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Orange.ToArgb)
       Case 6
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.BlueViolet.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.BlueViolet.ToArgb)
       Case 7
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Red.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Red.ToArgb)
       Case 8
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Brown.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Brown.ToArgb)
       Case 9
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Goldenrod.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Goldenrod.ToArgb)
       Case 10
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Tomato.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Tomato.ToArgb)
       Case 11
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.DarkSeaGreen.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.DarkSeaGreen.ToArgb)
       Case 12
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Aqua.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Aqua.ToArgb)
       Case 13
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.DarkSlateGray.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.DarkSlateGray.ToArgb)
       Case 14
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.CornflowerBlue.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.CornflowerBlue.ToArgb)
       Case 15
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Firebrick.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Firebrick.ToArgb)
       Case 16
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Salmon.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Salmon.ToArgb)
       Case 17
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Olive.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Olive.ToArgb)
       Case 18
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Orchid.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Orchid.ToArgb)
       Case 19
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.PeachPuff.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.PeachPuff.ToArgb)
       Case Else
-        Return VTUtility70.CGDIPlus.ReverseColor(Drawing.Color.Black.ToArgb)
+        Return VTUtility70.CUtility.ReverseColor(Drawing.Color.Black.ToArgb)
     End Select
   End Function
 
@@ -173,7 +194,7 @@ Public Class CDrawSettingsStrategyFinderCurve
   ' valid for this class
   ' </summary>
   Protected Overrides Function CheckGraphType() As Boolean
-    Return mnGraphType = VTBase70.enuGraphType.StrategyFinder
+    Return mnGraphType = VTBase70.enuGraphType.enuGraphTypeStrategyFinderCurve
   End Function
 
 End Class

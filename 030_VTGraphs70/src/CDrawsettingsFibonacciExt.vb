@@ -24,6 +24,14 @@ Public Class CDrawSettingsFibonacciExt
     Friend fY2 As Single
     Friend fY3 As Single
 
+    Public Sub New()
+        ' Adds the 62 bytes written after the base.
+        mnStructLen = CShort(mnStructLen + 62)
+        mnGraphType = enuGraphType.enuGraphTypeFibonacciExt
+        mnVersion = CURRENT_VERSION
+        lTag = -1
+    End Sub
+
     Protected Overrides Sub FromBinary(ByVal oReader As System.IO.BinaryReader)
         MyBase.FromBinary(oReader)
 
@@ -71,7 +79,7 @@ Public Class CDrawSettingsFibonacciExt
     End Sub
 
     Protected Overrides Function CheckGraphType() As Boolean
-        Return (mnGraphType = enuGraphType.gtFibonacciExt)
+        Return (mnGraphType = enuGraphType.enuGraphTypeFibonacciExt)
     End Function
 
     Protected Overrides Sub ConvertSettings()

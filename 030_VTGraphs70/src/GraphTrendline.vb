@@ -28,7 +28,7 @@ Class CDrawSettingsTrendline
 	Private Const LENGTH2 As Integer = 17
 	Sub New()
 		mnStructLen += LENGTH2
-		mnGraphType = enuGraphType.LineSloped
+		mnGraphType = enuGraphType.enuGraphTypeLine
 		bAlert = False
 		lTag = -1
 		mnVersion = CURRENT_VERSION
@@ -64,6 +64,22 @@ Class CDrawSettingsTrendline
 		End If
 	End Sub
 	''' <summary>
+	''' Writes the fields in the order FromBinary reads them; the template goes last.
+	''' </summary>
+	Protected Overrides Sub ToBinary(ByVal oWriter As BinaryWriter)
+		MyBase.ToBinary(oWriter)
+		oWriter.Write(nRealLine)
+		oWriter.Write(nChartZone)
+		' Reserved
+		oWriter.Write(CShort(0))
+		oWriter.Write(lTag)
+		oWriter.Write(CShort(bAlert))
+		oWriter.Write(CShort(nPeriod))
+		oWriter.Write(CShort(bEnabled))
+		oWriter.Write(nCompression)
+		oWriter.Write(sTemplate)
+	End Sub
+	''' <summary>
 	''' Runs after loading to fill fields that older versions did not carry, then stamps the
 	''' object with the current version.
 	''' </summary>
@@ -79,7 +95,7 @@ Class CDrawSettingsTrendline
 	Protected Overrides Function CheckGraphType() As Boolean
 		' Or evaluates every comparison. This accepts the sloped line and three Gann line
 		' types.
-		Return (mnGraphType = enuGraphType.LineSloped Or mnGraphType = enuGraphType.GannLine2 Or mnGraphType = enuGraphType.GannLine4 Or mnGraphType = enuGraphType.GannLine8)
+		Return (mnGraphType = enuGraphType.enuGraphTypeLine Or mnGraphType = enuGraphType.enuGraphTypeGannLine2 Or mnGraphType = enuGraphType.enuGraphTypeGannLine4 Or mnGraphType = enuGraphType.enuGraphTypeGannLine8)
 	End Function
 	''' <summary>
 	''' Works from the current mnStructLen, so every call shifts it again. Example: 100 with a
@@ -108,7 +124,7 @@ Class CDrawSettingsSignal
 		' 34 bytes: an Int32 signal, a Double date, two Singles, two Int16, two Int32 and one
 		' Int16 (4+8+4+4+2+2+4+4+2).
 		mnStructLen += 34
-		mnGraphType = enuGraphType.Signals
+		mnGraphType = enuGraphType.enuGraphTypeSignal
 		lTag = -1
 		mnVersion = CURRENT_VERSION
 		fWidth = 1.0!
@@ -127,6 +143,18 @@ Class CDrawSettingsSignal
 		nChartZone = CType(oReader.ReadInt32, enuPCDChartZone)
 		nCompression = oReader.ReadInt16
 	End Sub
+	Protected Overrides Sub ToBinary(ByVal oWriter As BinaryWriter)
+		MyBase.ToBinary(oWriter)
+		oWriter.Write(CInt(nSignal))
+		oWriter.Write(dX1.ToOADate)
+		oWriter.Write(fY1)
+		oWriter.Write(fWidth)
+		oWriter.Write(CShort(nPeriod))
+		oWriter.Write(CShort(bNoClip))
+		oWriter.Write(lTag)
+		oWriter.Write(CInt(nChartZone))
+		oWriter.Write(nCompression)
+	End Sub
 	Protected Overrides Sub ConvertSettings()
 		' Version 1 records carry no meaningful compression, so it is reset to 0.
 		If mnVersion = VERSION_1 Then
@@ -135,7 +163,7 @@ Class CDrawSettingsSignal
 		mnVersion = CURRENT_VERSION
 	End Sub
 	Protected Overrides Function CheckGraphType() As Boolean
-		Return mnGraphType = enuGraphType.Signals
+		Return mnGraphType = enuGraphType.enuGraphTypeSignal
 	End Function
 End Class
 
@@ -164,6 +192,12 @@ Public Class CDrawSettingsPitchfork
 	Friend nStyle As enuLineStyle
 	Friend nWidth As Short
 	Private Const LENGTH2 As Integer = 62
+	Sub New()
+		mnStructLen += LENGTH2
+		mnGraphType = enuGraphType.enuGraphTypePitchfork
+		mnVersion = CURRENT_VERSION
+		lTag = -1
+	End Sub
 	''' <summary>
 	''' Field order and widths must mirror ToBinary exactly. Reserved Int16 slots are written as
 	''' 0 and discarded when read.
@@ -216,7 +250,7 @@ Public Class CDrawSettingsPitchfork
 		mnVersion = CURRENT_VERSION
 	End Sub
 	Protected Overrides Function CheckGraphType() As Boolean
-		Return mnGraphType = enuGraphType.Pitchfork
+		Return mnGraphType = enuGraphType.enuGraphTypePitchfork
 	End Function
 End Class
 
@@ -232,6 +266,13 @@ Public Class CDrawSettingsRectangle
 	Friend nChartZone As enuPCDChartZone
 	Friend nCompression As Short
 	Private mbInRange As Boolean
+	Sub New()
+		' 14 matches the bytes read and written: 1+1+2+4+4+2.
+		mnStructLen += 14
+		mnGraphType = enuGraphType.enuGraphTypeRectangle
+		mnVersion = CURRENT_VERSION
+		lTag = -1
+	End Sub
 	''' <summary>
 	''' mbInRange is not part of the binary record, so it must be set before CheckGraphType runs
 	''' for an in-range rectangle.
@@ -252,7 +293,7 @@ Public Class CDrawSettingsRectangle
 			' was.
 			mbInRange = value
 			If mbInRange Then
-				mnGraphType = enuGraphType.RectangleInRange
+				mnGraphType = enuGraphType.enuGraphTypeInsideRange
 			End If
 		End Set
 	End Property
@@ -281,9 +322,9 @@ Public Class CDrawSettingsRectangle
 	End Sub
 	Protected Overrides Function CheckGraphType() As Boolean
 		If mbInRange Then
-			Return mnGraphType = enuGraphType.RectangleInRange
+			Return mnGraphType = enuGraphType.enuGraphTypeInsideRange
 		End If
-		Return mnGraphType = enuGraphType.Rectangle
+		Return mnGraphType = enuGraphType.enuGraphTypeRectangle
 	End Function
 	Protected Overrides Sub ConvertSettings()
 		mnVersion = CURRENT_VERSION
@@ -301,6 +342,13 @@ Public Class CDrawSettingsTarget
    Friend lTag As Integer
    Friend nChartZone As enuPCDChartZone
    Friend nCompression As Short
+   Sub New()
+     ' 14 matches the bytes read and written: 1+1+2+4+4+2.
+     mnStructLen += 14
+     mnGraphType = enuGraphType.enuGraphTypeTarget
+     mnVersion = CURRENT_VERSION
+     lTag = -1
+   End Sub
 
    ''' <summary>
    ''' Uses the same 14-byte layout as the rectangle; reader and writer must stay in step.
@@ -328,7 +376,7 @@ Public Class CDrawSettingsTarget
    End Sub
 
    Protected Overrides Function CheckGraphType() As Boolean
-     Return mnGraphType = enuGraphType.Target
+     Return mnGraphType = enuGraphType.enuGraphTypeTarget
    End Function
    Protected Overrides Sub ConvertSettings()
      mnVersion = CURRENT_VERSION
@@ -351,7 +399,7 @@ Friend Class CDrawSettingsRegressionChannel
 	Friend bExtendRight As Boolean
 	Sub New()
 		mnStructLen += 22S
-		mnGraphType = enuGraphType.RegressionChannel
+		mnGraphType = enuGraphType.enuGraphTypeRegressionChannel
 		mnVersion = CURRENT_VERSION
 		lTag = -1
 	End Sub
@@ -382,7 +430,7 @@ Friend Class CDrawSettingsRegressionChannel
 		oWriter.Write(bExtendRight)
 	End Sub
 	Protected Overrides Function CheckGraphType() As Boolean
-		Return mnGraphType = enuGraphType.RegressionChannel
+		Return mnGraphType = enuGraphType.enuGraphTypeRegressionChannel
 	End Function
 	Protected Overrides Sub ConvertSettings()
 		mnVersion = CURRENT_VERSION
@@ -408,7 +456,7 @@ Friend Class CDrawSettingsRewardRisk
 	Friend nScaleType As Integer
 	Sub New()
 		mnStructLen += 32S
-		mnGraphType = enuGraphType.RewardRisk
+		mnGraphType = enuGraphType.enuGraphTypeRewardRisk
 		lTag = -1
 		bExtendLines = False
 		bPriceLabels = True
@@ -434,11 +482,25 @@ Friend Class CDrawSettingsRewardRisk
 		fRatio = oReader.ReadSingle
 		nScaleType = oReader.ReadInt32
 	End Sub
+	Protected Overrides Sub ToBinary(ByVal oWriter As BinaryWriter)
+		MyBase.ToBinary(oWriter)
+		oWriter.Write(CShort(bExtendLines))
+		oWriter.Write(CShort(bPriceLabels))
+		oWriter.Write(fWidth)
+		oWriter.Write(CShort(nPeriod))
+		oWriter.Write(CShort(nRealLine))
+		oWriter.Write(lTag)
+		oWriter.Write(CInt(nChartZone))
+		oWriter.Write(nCompression)
+		oWriter.Write(nDecimals)
+		oWriter.Write(fRatio)
+		oWriter.Write(nScaleType)
+	End Sub
 	Protected Overrides Sub ConvertSettings()
 		mnVersion = CURRENT_VERSION
 	End Sub
 	Protected Overrides Function CheckGraphType() As Boolean
-		Return mnGraphType = enuGraphType.RewardRisk
+		Return mnGraphType = enuGraphType.enuGraphTypeRewardRisk
 	End Function
 End Class
 
@@ -456,7 +518,7 @@ Friend Class CDrawSettingsTironeLevels
 	Sub New()
 		' 14 matches the bytes read and written: 1+1+2+4+4+2.
 		mnStructLen += 14
-		mnGraphType = enuGraphType.TironeLevels
+		mnGraphType = enuGraphType.enuGraphTypeTironeLevels
 		mnVersion = CURRENT_VERSION
 		lTag = -1
 	End Sub
@@ -481,7 +543,7 @@ Friend Class CDrawSettingsTironeLevels
      oWriter.Write(nCompression)
 	End Sub
 	Protected Overrides Function CheckGraphType() As Boolean
-		Return mnGraphType = enuGraphType.TironeLevels
+		Return mnGraphType = enuGraphType.enuGraphTypeTironeLevels
 	End Function
 	Protected Overrides Sub ConvertSettings()
 		mnVersion = CURRENT_VERSION
@@ -502,7 +564,7 @@ Friend Class CDrawSettingsVLine
 	Sub New()
 		' 14 matches the bytes read and written: 1+1+2+4+4+2.
 		mnStructLen += 14
-		mnGraphType = enuGraphType.VLine
+		mnGraphType = enuGraphType.enuGraphTypeVLine
 		mnVersion = CURRENT_VERSION
 		lTag = -1
 	End Sub
@@ -527,7 +589,7 @@ Friend Class CDrawSettingsVLine
      oWriter.Write(nCompression)
 	End Sub
 	Protected Overrides Function CheckGraphType() As Boolean
-		Return mnGraphType = enuGraphType.VLine
+		Return mnGraphType = enuGraphType.enuGraphTypeVLine
 	End Function
 	Protected Overrides Sub ConvertSettings()
 		mnVersion = CURRENT_VERSION

@@ -547,30 +547,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestEditListClick")
     End Sub
 
-    Public Sub mnuTestErrorHandlingSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingSolvedClick
-        NotJoined("mnuTestErrorHandlingSolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingUnsolvedClick
-        NotJoined("mnuTestErrorHandlingUnsolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingGraphsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsSolvedClick
-        NotJoined("mnuTestErrorHandlingGraphsSolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingGraphsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingGraphsUnsolvedClick
-        NotJoined("mnuTestErrorHandlingGraphsUnsolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingIndicatorSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorSolvedClick
-        NotJoined("mnuTestErrorHandlingIndicatorSolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingIndicatorUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingIndicatorUnsolvedClick
-        NotJoined("mnuTestErrorHandlingIndicatorUnsolvedClick")
-    End Sub
-
     Public Sub mnuTestErrorHandlingMeasureSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureSolvedClick
         NotJoined("mnuTestErrorHandlingMeasureSolvedClick")
     End Sub
@@ -587,14 +563,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestErrorHandlingLoadSaveUnsolvedClick")
     End Sub
 
-    Public Sub mnuTestErrorHandlingControlsSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsSolvedClick
-        NotJoined("mnuTestErrorHandlingControlsSolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingControlsUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingControlsUnsolvedClick
-        NotJoined("mnuTestErrorHandlingControlsUnsolvedClick")
-    End Sub
-
     Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
         NotJoined("mnuTestErrorHandlingReportingEngineSolvedClick")
     End Sub
@@ -605,14 +573,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuTestFileMenusClick() Implements IVTMDIMain.mnuTestFileMenusClick
         NotJoined("mnuTestFileMenusClick")
-    End Sub
-
-    Public Sub mnuTestGraphicalObjectsClick() Implements IVTMDIMain.mnuTestGraphicalObjectsClick
-        NotJoined("mnuTestGraphicalObjectsClick")
-    End Sub
-
-    Public Sub mnuTestIndicatorsClick() Implements IVTMDIMain.mnuTestIndicatorsClick
-        NotJoined("mnuTestIndicatorsClick")
     End Sub
 
     Public Sub mnuTestLinksClick() Implements IVTMDIMain.mnuTestLinksClick

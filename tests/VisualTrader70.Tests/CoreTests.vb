@@ -8,19 +8,33 @@ Imports Xunit
 
 Public Class CoreTests
 
-    <Fact>
-    Public Sub TestTBOsRoundTripsEveryBarThroughTheCore()
+    ''' <summary>
+    ''' Starts the core in a new program folder, runs aMember and returns the log.
+    ''' </summary>
+    Friend Shared Function RunThroughCore(ByVal aMember As Action(Of CCoreLib)) As String
         Dim sAppPath As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
         Dim oCore As New CCoreLib
 
         Directory.CreateDirectory(sAppPath)
         oCore.PreInit(sAppPath, String.Empty)
         modUtilityMain.gbAutoTesting = True
-        oCore.mnuTestTBOsClick()
+        aMember(oCore)
+        Return File.ReadAllText(Path.Combine(sAppPath, "VisualTrader.log"))
+    End Function
 
-        Dim sLog As String = File.ReadAllText(Path.Combine(sAppPath, "VisualTrader.log"))
+    <Fact>
+    Public Sub TestTBOsRoundTripsEveryBarThroughTheCore()
+        Dim sLog As String = RunThroughCore(Sub(oCore) oCore.mnuTestTBOsClick())
+
         Assert.Contains("TBOs: 200 bars from", sLog)
         Assert.Contains(", 0 mismatches", sLog)
+    End Sub
+
+    <Fact>
+    Public Sub TestIndicatorsRunsTheLibraryAndThePlugins()
+        Dim sLog As String = RunThroughCore(Sub(oCore) oCore.mnuTestIndicatorsClick())
+
+        Assert.Contains("Indicators: 133 indicators over 300 bars, 0 failed or gave no data", sLog)
     End Sub
 
 End Class
