@@ -179,6 +179,9 @@ Partial Public Class CCoreLib
         Dim bSeperateArrays As Boolean
         Dim oPlugin As CIndicatorBase = CType(CreateObject(sProgID), CIndicatorBase)
 
+        ' A plug-in takes its parameters from its host: here one period.
+        oPlugin.NumParameters = 1
+        oPlugin.ParameterValue(0) = TEST_PERIOD
         If Not oPlugin.GetEntryFilterData(oDP, oLib, afLong, afShort, bSeperateArrays) OrElse afLong Is Nothing Then Return False
         For Each fValue As Single In afLong
             If fValue <> 0 AndAlso Not Single.IsNaN(fValue) Then Return True
