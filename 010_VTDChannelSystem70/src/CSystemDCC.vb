@@ -143,11 +143,11 @@ Public Class CSystemDCC
 
                         ' Because this branch is checked first, a bar never gets both a
                         ' cancel-long and a cancel-short signal.
-                        oSignals.addSignal(enuSignals.CANCEL_LONG, lRec)
+                        oSignals.addSignal(enuSignals.enuSignalsCancelLong, lRec)
 
                     ElseIf afCHigh(lRec - 1) >= fUpper(lRec - 1) And afCHigh(lRec) < fUpper(lRec) And _
                         afClose(lRec) < fEntryLong Then
-                        oSignals.addSignal(enuSignals.CANCEL_SHORT, lRec)
+                        oSignals.addSignal(enuSignals.enuSignalsCancelShort, lRec)
 
                     End If
 

@@ -142,6 +142,8 @@ Public Enum enuPriceUnit
     enuPriceUnitATR = 1
     enuPriceUnitPercent = 2
     enuPriceUnitPoints = 3
+    enuPriceUnitCurrencyPercent = 4
+    enuPriceUnitDollars = 5
 End Enum
 <System.Runtime.InteropServices.Guid("9A07815E-5C01-4EC6-902A-62B69B9C039B")> _
 Public Enum enuPriority
@@ -358,6 +360,8 @@ End Enum
 
 
     enuSignalsPendingExit = &H800
+    enuSignalsCancelLong = &H8
+    enuSignalsCancelShort = &H10
 End Enum
 
 <System.Runtime.InteropServices.Guid("F7297D5A-8476-4511-82AA-9CB992851E8B")> _

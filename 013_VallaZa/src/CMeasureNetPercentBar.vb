@@ -111,7 +111,7 @@ Public Class CMeasureNetPercentBar
                 ' Only the last record of intraday data takes the time-ratio branch. Every other
                 ' bar reads the earlier close directly. Or evaluates both sides, so both
                 ' conditions are always read.
-                If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> VTBase70.enuPeriodicity.Intraday Then
+                If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> VTBase70.enuPeriodicity.enuPeriodMinutes Then
                     fClosehalf = oDP.Close(lRec - mnNumBars)
                 Else
                     lHalfWay = lRec - mnNumBars
@@ -215,11 +215,11 @@ Public Class CMeasureNetPercentBar
     Private Function GetFullScale(ByVal nPeriodicity As VTBase70.enuPeriodicity, ByVal nCompression As Short) As Single
         'Returns the full scale for the specific periodicity and ccompression
         Select Case nPeriodicity
-            Case enuPeriodicity.Daily
+            Case enuPeriodicity.enuPeriodDaily
                 GetFullScale = 10
-            Case enuPeriodicity.Weekly
+            Case enuPeriodicity.enuPeriodWeekly
                 GetFullScale = 10
-            Case enuPeriodicity.Intraday
+            Case enuPeriodicity.enuPeriodMinutes
                 Select Case nCompression
                     Case 1
                         GetFullScale = 0.5

@@ -102,7 +102,7 @@ Public Class CMeasureNetPercentSession
             Else
                 ' The daily series at compression 1 is the base for every bar, whatever
                 ' periodicity oDP has.
-                oDayDP = oDP.GetDP(VTBase70.enuDPConfirmation.NoGuaranteed, VTBase70.enuPeriodicity.Daily, 1)
+                oDayDP = oDP.GetDP(VTBase70.enuDPConfirmation.enuDPConfirmationTimeFrame, VTBase70.enuPeriodicity.enuPeriodDaily, 1)
                 If oDayDP Is Nothing OrElse oDayDP.NumRec < 2 Then Transform = False : Exit Function
 
                 lDayRec = oDayDP.FindRecordByDate(oDP.Date(lRec))
@@ -161,7 +161,7 @@ Public Class CMeasureNetPercentSession
 
             ReDim afValues(oDP.NumRec - 1)
 
-            oDayDP = oDP.GetDP(VTBase70.enuDPConfirmation.NoGuaranteed, VTBase70.enuPeriodicity.Daily, 1)
+            oDayDP = oDP.GetDP(VTBase70.enuDPConfirmation.enuDPConfirmationTimeFrame, VTBase70.enuPeriodicity.enuPeriodDaily, 1)
             ' On this False return, afValues is already a zero-filled array of NumRec entries.
             If oDayDP Is Nothing OrElse oDayDP.NumRec < 2 Then TransformAll = False : Exit Function
 

@@ -106,11 +106,11 @@ Imports VTBase70
 	''' </summary>
 	Private Function GetFullScale(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Single
 		Select Case nPeriodicity
-			Case enuPeriodicity.eYearly
+			Case enuPeriodicity.enuPeriodYearly
 				GetFullScale = 10
-			Case enuPeriodicity.eMonthly
+			Case enuPeriodicity.enuPeriodMonthly
 				GetFullScale = 10
-			Case enuPeriodicity.eIntraday
+			Case enuPeriodicity.enuPeriodMinutes
 				Select Case nCompression
 					Case 1 ' Seconds = 1
 						GetFullScale = 0.5

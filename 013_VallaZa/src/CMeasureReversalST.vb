@@ -126,9 +126,9 @@ Public Class CMeasureReversalST
     ''' </summary>
     Private Function GetFullScale(ByVal nPeriodicity As VTBase70.enuPeriodicity, ByVal nCompression As Short) As Single
         Select Case nPeriodicity
-            Case VTBase70.enuPeriodicity.PeriodicityDay, VTBase70.enuPeriodicity.PeriodicityWeek
+            Case VTBase70.enuPeriodicity.enuPeriodDaily, VTBase70.enuPeriodicity.enuPeriodWeekly
                 GetFullScale = 10
-            Case VTBase70.enuPeriodicity.PeriodicityIntraday
+            Case VTBase70.enuPeriodicity.enuPeriodMinutes
                 Select Case nCompression
                     Case 1
                         GetFullScale = 1

@@ -128,13 +128,13 @@ Imports VTBase70
         'get the full scale for a given periodicity
         Select Case nPeriodicity
 
-            Case enuPeriodicity.eintTickN
+            Case enuPeriodicity.enuPeriodTicks
                 GetFullScale = 0.2
 
-            Case enuPeriodicity.enuDaily
+            Case enuPeriodicity.enuPeriodDaily
                 GetFullScale = 0.2
 
-            Case enuPeriodicity.enuIntraday
+            Case enuPeriodicity.enuPeriodMinutes
                 ' Only compressions 1, 5, 15, 30 and 60 have their own value. Any other, such as
                 ' 10-minute bars, falls to Case Else and gets 0.04.
                 Select Case nCompression

@@ -125,13 +125,13 @@ Imports VTBase70
         'get the full scale for a given periodicity
         Select Case nPeriodicity
 
-            Case enuPeriodicity.eintTickN
+            Case enuPeriodicity.enuPeriodTicks
                 GetFullScale = 0.2
 
-            Case enuPeriodicity.enuDaily
+            Case enuPeriodicity.enuPeriodDaily
                 GetFullScale = 0.2
 
-            Case enuPeriodicity.enuIntraday
+            Case enuPeriodicity.enuPeriodMinutes
                 ' Every compression except 1 yields 0.03, so only 1-minute bars (0.02) differ.
                 ' Unlisted compressions such as 10 also get 0.03.
                 Select Case nCompression

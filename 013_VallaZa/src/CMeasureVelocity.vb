@@ -103,7 +103,7 @@ Public Class CMeasureVelocity
             ' Only the last record of a Daily series takes the CalculateTimeRatio path, which is
             ' passed the reference bar's date, the last tick time and the two closes around the
             ' reference bar; every other record uses the plain close MOM_BARS back.
-            If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> enuPeriodicity.Daily Then
+            If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> enuPeriodicity.enuPeriodDaily Then
                 fOldClose = oDP.Close(lRec - MOM_BARS)
             Else
                 If lRec - MOM_BARS < 1 Then
@@ -217,13 +217,13 @@ Public Class CMeasureVelocity
         Const CMP_DEFAULT_FULL_SCALE As Single = 10
 
         Select Case nPeriodicity
-            Case enuPeriodicity.Monthly
+            Case enuPeriodicity.enuPeriodMonthly
                 GetFullScale = MONTHLY_FULL_SCALE
 
-            Case enuPeriodicity.Weekly
+            Case enuPeriodicity.enuPeriodWeekly
                 GetFullScale = WEEKLY_FULL_SCALE
 
-            Case enuPeriodicity.Daily
+            Case enuPeriodicity.enuPeriodDaily
                 Select Case nCompression
                     Case 1
                         GetFullScale = CMP_1_FULL_SCALE

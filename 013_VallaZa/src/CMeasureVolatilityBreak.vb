@@ -110,23 +110,23 @@ Public Class CMeasureVolatilityBreak
 
             ReDim alParam(0)
             alParam(0) = VTYNUMPERIODS
-            oMedianSpan = oOTDP.GetDPCalculation(enuDPCalculationType.VTODP_SPAN, enuTerm.VTOT_MEDIAN, alParam)
+            oMedianSpan = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeMedian, enuTerm.enuTermNone, alParam)
 
             ReDim alParam(0)
             alParam(0) = MEDIANNUMPERIODS
-            oMedianOpen = oOTDP.GetDPCalculation(enuDPCalculationType.VTODP_OPEN, enuTerm.VTOT_MEDIAN, alParam)
+            oMedianOpen = oOTDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeMedian, enuTerm.enuTermNone, alParam)
 
             ' On the last record of a Daily series, both medians are passed to CalculateTimeRatio
             ' with the previous bar's median, the current bar's median, the bar's date and the
             ' last tick time. The lRec - 1 it reads is valid because lRec >= VTYNUMPERIODS.
-            If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> enuPeriodicity.Daily Then
+            If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> enuPeriodicity.enuPeriodDaily Then
                 fVSpan = oMedianSpan.SingleData(0, lRec)
-                fOpen = oMedianOpen.SingleData(0, lRec)
+                fOpen = oMedianOpen.SingleData(1, lRec)
             Else
                 oTradePriod = oDP.TradePeriod(oDP.Periodicity, oDP.Compression)
 
                 fVSpan = VTUtility70.CUtility.CalculateTimeRatio(oTradePriod, oDP.Date(lRec), dLastTick, oMedianSpan.SingleData(0, lRec - 1), oMedianSpan.SingleData(0, lRec))
-                fOpen = VTUtility70.CUtility.CalculateTimeRatio(oTradePriod, oDP.Date(lRec), dLastTick, oMedianOpen.SingleData(0, lRec - 1), oMedianOpen.SingleData(0, lRec))
+                fOpen = VTUtility70.CUtility.CalculateTimeRatio(oTradePriod, oDP.Date(lRec), dLastTick, oMedianOpen.SingleData(1, lRec - 1), oMedianOpen.SingleData(1, lRec))
             End If
 
             ' A zero span would be a divisor, so the score is forced to 0.
@@ -184,13 +184,13 @@ Public Class CMeasureVolatilityBreak
 
             ReDim alParam(0)
             alParam(0) = VTYNUMPERIODS
-            oMedianSpan = CType(oDP, VTBase70.COTDPBase).GetDPCalculation(enuDPCalculationType.VTODP_SPAN, enuTerm.VTOT_MEDIAN, alParam)
+            oMedianSpan = CType(oDP, VTBase70.COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeMedian, enuTerm.enuTermNone, alParam)
             afMedianSpan = oMedianSpan.ArraySingleData(0)
 
             ReDim alParam(0)
             alParam(0) = MEDIANNUMPERIODS
-            oMedianOpen = CType(oDP, VTBase70.COTDPBase).GetDPCalculation(enuDPCalculationType.VTODP_OPEN, enuTerm.VTOT_MEDIAN, alParam)
-            afMedianOpen = oMedianOpen.ArraySingleData(0)
+            oMedianOpen = CType(oDP, VTBase70.COTDPBase).GetDPCalculation(enuDPCalculationType.enuDPCalculationTypeMedian, enuTerm.enuTermNone, alParam)
+            afMedianOpen = oMedianOpen.ArraySingleData(1)
 
             For i = 0 To oDP.NumRec - 1
                 ' The zero-span guard and the three branches must stay identical to those in
@@ -251,13 +251,13 @@ Public Class CMeasureVolatilityBreak
         Const CMP_DEFAULT_FULL_SCALE As Single = 3
 
         Select Case nPeriodicity
-            Case enuPeriodicity.Monthly
+            Case enuPeriodicity.enuPeriodMonthly
                 GetFullScale = MONTHLY_FULL_SCALE
 
-            Case enuPeriodicity.Weekly
+            Case enuPeriodicity.enuPeriodWeekly
                 GetFullScale = WEEKLY_FULL_SCALE
 
-            Case enuPeriodicity.Daily
+            Case enuPeriodicity.enuPeriodDaily
                 Select Case nCompression
                     Case 1
                         GetFullScale = CMP_1_FULL_SCALE

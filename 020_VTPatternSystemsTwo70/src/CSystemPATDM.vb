@@ -275,7 +275,7 @@ Public Class CSystemPATDM
 				' bSignalOK allows one signal per confirmed pivot. When both patterns hold, the
 				' long wins.
 				If bSignalB And bSignalOK Then
-					Call oSignals.AddSignal(enuSignals.LongSignal, nIndex)
+					Call oSignals.AddSignal(enuSignals.enuSignalsLong, nIndex)
 					If bPlot Then
 						' Style slot 1 draws long patterns, slot 2 short patterns, and slot 0 the
 						' peak-cross level line.
@@ -290,7 +290,7 @@ Public Class CSystemPATDM
 					End If
 					bSignalOK = False
 				ElseIf bSignalS And bSignalOK Then
-					Call oSignals.AddSignal(enuSignals.ShortSignal, nIndex)
+					Call oSignals.AddSignal(enuSignals.enuSignalsShort, nIndex)
 					If bPlot Then
 						Call oPlot.PlotPriceLine(anHighBar(0), afHighPivot(0), nIndex, afClose(nIndex), anColor(2), anStyle(2), anWidth(2))
 						Call oPlot.PlotPriceLine(anHighBar(1), afHighPivot(1), anLowBar(0), afLowPivot(0), anColor(2), anStyle(2), anWidth(2))

@@ -204,22 +204,22 @@ Public Class CSystemPATHNS
                         ' Clearing this keeps later bars from signalling on the same pivots unless
                         ' bCalculatePivots sets it back to True.
                         bPivotNewLong = False
-                        oSignals.AddSignal(enuSignals.Buy, i)
+                        oSignals.AddSignal(enuSignals.enuSignalsLong, i)
                         If bPlot Then
                             ' The marker sits 20 price units below the close, a fixed offset that
                             ' is not scaled by ATR.
-                            oSignals.AddSignalToPlot(enuSignals.Buy, i, afClose(i) - 20, enuPCDChartZone.GraphChart)
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsLong, i, afClose(i) - 20, enuPCDChartZone.enuChartZonePricePlot)
                             ' The lines run from the current close back through each pivot to the
                             ' anchor pivot. Buys use anColor(1), sells anColor(2) and trendlines
                             ' anColor(0), all drawn solid at anWidth(1).
-                            oPlot.PlotPriceLine(nLowPiv(0), nLow(0), i, afClose(i), anColor(1), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nHighPiv(0), nHigh(0), nLowPiv(0), nLow(0), anColor(1), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nLowPiv(1), nLow(1), nHighPiv(0), nHigh(0), anColor(1), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nHighPiv(1), nHigh(1), nLowPiv(1), nLow(1), anColor(1), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nLowPiv(2), nLow(2), nHighPiv(1), nHigh(1), anColor(1), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nHighPiv(jj), nHigh(jj), nLowPiv(2), nLow(2), anColor(1), enuLineStyle.Solid, anWidth(1))
+                            oPlot.PlotPriceLine(nLowPiv(0), nLow(0), i, afClose(i), anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nHighPiv(0), nHigh(0), nLowPiv(0), nLow(0), anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nLowPiv(1), nLow(1), nHighPiv(0), nHigh(0), anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nHighPiv(1), nHigh(1), nLowPiv(1), nLow(1), anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nLowPiv(2), nLow(2), nHighPiv(1), nHigh(1), anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nHighPiv(jj), nHigh(jj), nLowPiv(2), nLow(2), anColor(1), enuLineStyle.enuLineStyleSolid, anWidth(1))
                             If nTrendline = 1 Then
-                                oPlot.PlotPriceLine(nHighPiv(1), nHigh(1), i, nThisTrend, anColor(0), enuLineStyle.Solid, anWidth(1))
+                                oPlot.PlotPriceLine(nHighPiv(1), nHigh(1), i, nThisTrend, anColor(0), enuLineStyle.enuLineStyleSolid, anWidth(1))
                             End If
                         End If
                     End If
@@ -248,18 +248,18 @@ Public Class CSystemPATHNS
                     If bTmpShort = True Then
                         ' Add signals and plot chart items
                         bPivotNewLong = False
-                        oSignals.AddSignal(enuSignals.Sell, i)
+                        oSignals.AddSignal(enuSignals.enuSignalsShort, i)
                         If bPlot Then
                             ' The sell marker sits 20 price units above the close.
-                            oSignals.AddSignalToPlot(enuSignals.Sell, i, afClose(i) + 20, enuPCDChartZone.GraphChart)
-                            oPlot.PlotPriceLine(nHighPiv(0), nHigh(0), i, afClose(i), anColor(2), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nLowPiv(0), nLow(0), nHighPiv(0), nHigh(0), anColor(2), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nHighPiv(1), nHigh(1), nLowPiv(0), nLow(0), anColor(2), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nLowPiv(1), nLow(1), nHighPiv(1), nHigh(1), anColor(2), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nHighPiv(2), nHigh(2), nLowPiv(1), nLow(1), anColor(2), enuLineStyle.Solid, anWidth(1))
-                            oPlot.PlotPriceLine(nLowPiv(jjShort), nLow(jjShort), nHighPiv(2), nHigh(2), anColor(2), enuLineStyle.Solid, anWidth(1))
+                            oSignals.AddSignalToPlot(enuSignals.enuSignalsShort, i, afClose(i) + 20, enuPCDChartZone.enuChartZonePricePlot)
+                            oPlot.PlotPriceLine(nHighPiv(0), nHigh(0), i, afClose(i), anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nLowPiv(0), nLow(0), nHighPiv(0), nHigh(0), anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nHighPiv(1), nHigh(1), nLowPiv(0), nLow(0), anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nLowPiv(1), nLow(1), nHighPiv(1), nHigh(1), anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nHighPiv(2), nHigh(2), nLowPiv(1), nLow(1), anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1))
+                            oPlot.PlotPriceLine(nLowPiv(jjShort), nLow(jjShort), nHighPiv(2), nHigh(2), anColor(2), enuLineStyle.enuLineStyleSolid, anWidth(1))
                             If nTrendline = 1 Then
-                                oPlot.PlotPriceLine(nLowPiv(1), nLow(1), i, nThisTrend, anColor(0), enuLineStyle.Solid, anWidth(1))
+                                oPlot.PlotPriceLine(nLowPiv(1), nLow(1), i, nThisTrend, anColor(0), enuLineStyle.enuLineStyleSolid, anWidth(1))
                             End If
                         End If
                     End If

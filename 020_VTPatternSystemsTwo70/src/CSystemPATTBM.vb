@@ -125,7 +125,7 @@ Public Class CSystemPATTBM
             CalculateTriple(nHighs, nlows, nClose, nATR, nRangeClose, oSignals, oPlot, bPlot, _
                 fAnchor, 2, fWSense / 33, fSymmetry, nWidth, nStart, nEndRec, nPeakCross, anColor, anStyle, anWidth)
             CalculateTriple(nHighs, nlows, nClose, nATR, nRangeClose, oSignals, oPlot, bPlot, _
-                fAnchor, 2.5, 1.5, fWSense / 33, nWidth, nStart, nEndRec, nPeakCross, anColor, anStyle, anWidth)
+                fAnchor, 2.5, fWSense / 33, fSymmetry, nWidth, nStart, nEndRec, nPeakCross, anColor, anStyle, anWidth)
         End If
 
         If bBoth Then
@@ -201,7 +201,7 @@ Public Class CSystemPATTBM
                 End If
                 'if all is satisfied, shortY then
                 If bShortY And bPivotNewLong Then
-                    oSignals.AddSignal(enuSignals.Buy, j)
+                    oSignals.AddSignal(enuSignals.enuSignalsLong, j)
                     ' Add signals and plot chart items
                     If bPlot Then
                         ' Buy lines use slot 1 of color, style and width, and sell lines use slot
@@ -217,7 +217,7 @@ Public Class CSystemPATTBM
 
                     bPivotNewLong = False
                 ElseIf bLongY And bPivotNewLong Then
-                    oSignals.AddSignal(enuSignals.Sell, j)
+                    oSignals.AddSignal(enuSignals.enuSignalsShort, j)
                     If bPlot Then
                         oPlot.PlotPriceLine(nLowPoint(0), nHigh(0), j, afClose(j), anColor(2), anStyle(2), anWidth(2))
                         oPlot.PlotPriceLine(nLowPoint(1), nHigh(1), nHighPoint(0), nLow(0), anColor(2), anStyle(2), anWidth(2))

@@ -90,7 +90,7 @@ Public Class CStops_PositionExpirationExit : Inherits CStopBase
 
             ' This stop acts only on intraday data. On any other periodicity it returns before
             ' marking itself active.
-            If oDP.Periodicity <> enuPeriodicity.Intraday Then
+            If oDP.Periodicity <> enuPeriodicity.enuPeriodMinutes Then
                 Exit Sub
             End If
 
@@ -108,7 +108,7 @@ Public Class CStops_PositionExpirationExit : Inherits CStopBase
             ' get nearest expiration
             For lPos = 0 To aoPositions.Length - 1
                 ' Only option legs count toward the nearest expiry; other legs are skipped.
-                If aoPositions(lPos).SymbolType = enuSymbolType.Options Then
+                If aoPositions(lPos).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                     bOptionsPresent = True
                     If aoPositions(lPos).Contract.ExpirationDate < dtNearestExpiration Then
                         dtNearestExpiration = aoPositions(lPos).Contract.ExpirationDate

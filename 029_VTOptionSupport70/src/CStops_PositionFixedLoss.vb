@@ -50,11 +50,11 @@ Public Class CStops_PositionFixedLoss : Inherits CStopBase
                 ' CurrencyPercent has no case of its own and falls through to the text without a
                 ' unit.
                 Select Case mnUnit
-                    Case enuPriceUnit.CurrencyAbs
+                    Case enuPriceUnit.enuPriceUnitPoints
                         Summary = "Position Fixed Loss Stop with a stop of " + mafParamValue(0).ToString + " points."
-                    Case enuPriceUnit.Percent
+                    Case enuPriceUnit.enuPriceUnitPercent
                         Summary = "Position Fixed Loss Stop with a stop of " + mafParamValue(0).ToString + " percent."
-                    Case enuPriceUnit.ATR
+                    Case enuPriceUnit.enuPriceUnitATR
 
                         Summary = "Position Fixed Loss Stop with a stop of " + mafParamValue(0).ToString + " ATR."
                     Case Else
@@ -166,7 +166,7 @@ Public Class CStops_PositionFixedLoss : Inherits CStopBase
                 PlotPolyLine(lEntryRec, lExitRec, afStops, 0, afPlotPoints, afLinePoints, lBeginPlot, alXCoord, nNumPoints)
 
                 'Scan next RecStart  and RecEnd pair
-                bMoreTrades = oSignals.GetNextTrade(lOrderNum, lEntryRec, lExitRec, lOrderNum, lFilledCts, fEntryLevel, bTradeIsLong)
+                bMoreTrades = oSignals.GetNextTrade(lOrderNum, lEntryRec, lExitRec, lOrderNum, lFilledCts, fEntryLevel, bTradeIsLong, aoPositions)
             End While
 
             ' Plot the lines
@@ -213,7 +213,7 @@ Public Class CStops_PositionFixedLoss : Inherits CStopBase
             Exit Sub
         End If
         ' Handles special cases
-        If mnUnit = enuPriceUnit.ATR AndAlso CInt(mafParamValue(P2)) <= 0 Then Exit Sub
+        If mnUnit = enuPriceUnit.enuPriceUnitATR AndAlso CInt(mafParamValue(P2)) <= 0 Then Exit Sub
 
         Dim afHigh() As Single          'Array of  high prices from NSDP
         Dim afLow() As Single           'Array of  low prices from NSDP
@@ -256,7 +256,7 @@ Public Class CStops_PositionFixedLoss : Inherits CStopBase
         ' The search starts one day past the last bar. Without option legs, the expiry test in the
         ' bar loop therefore never stops a bar dated up to the last bar.
         For lPos = 0 To aoPositions.Length - 1
-            If aoPositions(lPos).SymbolType = enuSymbolType.Options _
+            If aoPositions(lPos).SymbolType = enuSymbolType.enuSymbolTypeOption _
             AndAlso aoPositions(lPos).Contract.ExpirationDate < dtNext Then
                 dtNext = aoPositions(lPos).Contract.ExpirationDate
             End If
@@ -275,7 +275,7 @@ Public Class CStops_PositionFixedLoss : Inherits CStopBase
         ' determine if any options present
         For lPos = 0 To aoPositions.Length - 1
             ' Once the flag is set it stays True, so it ends True if any leg is an option.
-            If Not bOptionsPresent AndAlso aoPositions(lPos).SymbolType <> enuSymbolType.Options Then
+            If Not bOptionsPresent AndAlso aoPositions(lPos).SymbolType <> enuSymbolType.enuSymbolTypeOption Then
                 bOptionsPresent = False
             Else
                 bOptionsPresent = True
@@ -390,20 +390,20 @@ Public Class CStops_PositionFixedLoss : Inherits CStopBase
         Select Case mnUnit
 
 
-            Case enuPriceUnit.Percent
+            Case enuPriceUnit.enuPriceUnitPercent
                 ' Percent of margin. Example: a margin of 2000 and a parameter of 10 give 2000 ×
                 ' 10 × 0.01 = 200.
                 fResult = CTradeStats.Margin(aoPositions, 1.0F) * mafParamValue(0) * 0.01
-            Case enuPriceUnit.CurrencyAbs
+            Case enuPriceUnit.enuPriceUnitPoints
                 fResult = mafParamValue(0)
 
-            Case enuPriceUnit.ATR
+            Case enuPriceUnit.enuPriceUnitATR
                 Dim fATR As Single
                 ' ATR over P2 bars, taken at the bar before entry. Example: an ATR of 1.5 with a
                 ' parameter of 3 gives 4.5.
                 fATR = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(P2)))
                 fResult = fATR * mafParamValue(0)
-            Case enuPriceUnit.CurrencyPercent
+            Case enuPriceUnit.enuPriceUnitCurrencyPercent
                 fResult = 0
 
         End Select
@@ -418,7 +418,7 @@ Public Class CStops_PositionFixedLoss : Inherits CStopBase
         Dim fNumSharesORContracts As Double
         Select Case mnUnit
 
-            Case enuPriceUnit.Percent
+            Case enuPriceUnit.enuPriceUnitPercent
                 fNumSharesORContracts = CTradeStats.Margin(aoPositions, 1.0F)
                 ' With zero margin the current parameter is returned rather than dividing by zero.
                 ' Example: an offset of 200 on a margin of 2000 gives 10.
@@ -427,9 +427,9 @@ Public Class CStops_PositionFixedLoss : Inherits CStopBase
                 Else
                     Return fOffset * 100 / fNumSharesORContracts
                 End If
-            Case enuPriceUnit.CurrencyAbs
+            Case enuPriceUnit.enuPriceUnitPoints
                 Return fOffset
-            Case enuPriceUnit.ATR
+            Case enuPriceUnit.enuPriceUnitATR
                 Dim fATR As Single
                 fATR = oDP.ATREx(lEntryRec - 1, CInt(mafParamValue(P2)))
                 ' The offset is divided only by a positive ATR below 1.0E+38; otherwise the
@@ -439,7 +439,7 @@ Public Class CStops_PositionFixedLoss : Inherits CStopBase
                 Else
                     Return mafParamValue(0)
                 End If
-            Case enuPriceUnit.CurrencyPercent
+            Case enuPriceUnit.enuPriceUnitCurrencyPercent
                 Return 0
         End Select
     End Function

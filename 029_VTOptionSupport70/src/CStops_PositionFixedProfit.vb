@@ -19,11 +19,11 @@ Public Class CStops_PositionFixedProfit
             Dim sAns As String
             Try
                 Select Case mnUnit
-                    Case enuPriceUnit.Points
+                    Case enuPriceUnit.enuPriceUnitPoints
                         sAns = "Position Fixed Profit Stop with a stop of " & mafParamValue(0).ToString() & " points."
-                    Case enuPriceUnit.Percent
+                    Case enuPriceUnit.enuPriceUnitPercent
                         sAns = "Position Fixed Profit Stop with a stop of " & mafParamValue(0).ToString() & " percent."
-                    Case enuPriceUnit.ATR
+                    Case enuPriceUnit.enuPriceUnitATR
                         sAns = "Position Fixed Profit Stop with a stop of " & mafParamValue(0).ToString() & " ATR."
                     Case Else
                         sAns = "Position Fixed Profit Stop with a stop of " & mafParamValue(0).ToString() & "."
@@ -108,7 +108,7 @@ Public Class CStops_PositionFixedProfit
         'check that the price is not -1.0E+38
         If oDP.Close(lEntryRec - 1) < 0 Then Exit Sub
         'there's no ATR at all, exit the sub (this will be checked by each condition
-        If mnUnit = enuPriceUnit.ATR Then
+        If mnUnit = enuPriceUnit.enuPriceUnitATR Then
             'if unit is ATR, make sure the ATR length is valid
             If CInt(mafParamValue(1)) <= 0 Then Exit Sub
         End If
@@ -138,7 +138,7 @@ Public Class CStops_PositionFixedProfit
         ' never ends the scan early; otherwise it becomes the earliest leg expiration.
         dtContractExpiration = oDP.Date(oDP.NumRec - 1).AddDays(1)
         For nLoop = 0 To aoPositions.Length - 1
-            If aoPositions(nLoop).SymbolType = enuSymbolType.Option Then
+            If aoPositions(nLoop).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 If aoPositions(nLoop).Contract.ExpirationDate < dtContractExpiration Then
                     dtContractExpiration = aoPositions(nLoop).Contract.ExpirationDate
                 End If
@@ -153,7 +153,7 @@ Public Class CStops_PositionFixedProfit
         End If
         For nLoop = 0 To aoPositions.Length - 1
             ' One option leg is enough to treat the whole position as synthetic.
-            bPositionisSynthetic = (bPositionisSynthetic OrElse aoPositions(nLoop).SymbolType = enuSymbolType.Option)
+            bPositionisSynthetic = (bPositionisSynthetic OrElse aoPositions(nLoop).SymbolType = enuSymbolType.enuSymbolTypeOption)
         Next
         ' The first level is solved on the bar before entry, with that bar's close as the price
         ' input; if this fails, no level is set and no exit is found.
@@ -179,14 +179,14 @@ Public Class CStops_PositionFixedProfit
                 If afHigh(nLoop) >= tExitInfo.fCurrentProfitLevel Then
                     tExitInfo.nExitBar = nLoop
                     tExitInfo.bDirection = bExitLong
-                    tExitInfo.nSigExit = enuStops.PositionFixedPointProfit
+                    tExitInfo.nSigExit = enuStops.enuStopPositionFixedProfit
                     Exit Sub
                 End If
             Else
                 If afLow(nLoop) <= tExitInfo.fCurrentProfitLevel Then
                     tExitInfo.nExitBar = nLoop
                     tExitInfo.bDirection = bExitLong
-                    tExitInfo.nSigExit = enuStops.PositionFixedPointProfit
+                    tExitInfo.nSigExit = enuStops.enuStopPositionFixedProfit
                     Exit Sub
                 End If
             End If
@@ -262,7 +262,7 @@ Public Class CStops_PositionFixedProfit
                 CalculateExitEx(bLong, oDP, oIndicators, lNextEntry, lNextEntryValue, False, anLongAdvisor, anShortAdvisor, aoPositions, tExitInfo, afStopLevels)
                 PlotPolyLine(lNextEntry, lNextExit, afStopLevels, 0, afXValue, afYValue, aPlotEnd, anLineColor, nPlotCount)
                 ' The search for the next trade resumes at the end bar of the previous one.
-                bExists = oSignals.GetNextTrade(lNextEndBar, lNextEntry, lNextExit, lNextEndBar, nBarsBack, lNextEntryValue, bLong)
+                bExists = oSignals.GetNextTrade(lNextEndBar, lNextEntry, lNextExit, lNextEndBar, nBarsBack, lNextEntryValue, bLong, aoPositions)
             Loop
             PlotPriceMultiPolyLine(oPlot, 0, oDP.NumRec - 1, afXValue, afYValue, aPlotEnd, anLineColor, nPlotCount, manLineColor, manLineStyle, manLineWidth)
             Exit Sub
@@ -280,18 +280,18 @@ Public Class CStops_PositionFixedProfit
         'value at bar should be in whatever unit is active -
         'calculate this unit for each position (,i.e.
         Select Case mnUnit
-            Case enuPriceUnit.Percent
+            Case enuPriceUnit.enuPriceUnitPercent
                 'go through the positions and set the stop to a percent of the
                 'margin
                 fValue = CSng(Margin(aoPositions, 1) * mafParamValue(0) * 0.01)
-            Case enuPriceUnit.Points
+            Case enuPriceUnit.enuPriceUnitPoints
                 fValue = mafParamValue(0)
-            Case enuPriceUnit.ATR
+            Case enuPriceUnit.enuPriceUnitATR
                 Dim fAtrValue As Single
                 fAtrValue = oDP.ATREx(lEntryRec - 1, (CInt(mafParamValue(1))))
                 fValue = fAtrValue * mafParamValue(0)
             ' Dollars adds no offset, so the target sits at the entry value.
-            Case enuPriceUnit.Dollars
+            Case enuPriceUnit.enuPriceUnitDollars
                 fValue = 0
         End Select
         Return fValue
@@ -304,7 +304,7 @@ Public Class CStops_PositionFixedProfit
         'value at bar should be in whatever unit is active -
         'calculate this unit for each position (,i.e.
         Select Case mnUnit
-            Case enuPriceUnit.Percent
+            Case enuPriceUnit.enuPriceUnitPercent
                 'go through the positions and set the stop to a percent of the
                 'margin
                 Dim dMargin As Double
@@ -316,9 +316,9 @@ Public Class CStops_PositionFixedProfit
                 Else
                     fValue = mafParamValue(0)
                 End If
-            Case enuPriceUnit.Points
+            Case enuPriceUnit.enuPriceUnitPoints
                 fValue = fOffset
-            Case enuPriceUnit.ATR
+            Case enuPriceUnit.enuPriceUnitATR
                 Dim fAtrValue As Single
                 fAtrValue = oDP.ATREx(lEntryRec - 1, (CInt(mafParamValue(1))))
                 ' An ATR that is zero, negative or a missing-value marker keeps the current
@@ -328,7 +328,7 @@ Public Class CStops_PositionFixedProfit
                 Else
                     fValue = mafParamValue(0)
                 End If
-            Case enuPriceUnit.Dollars
+            Case enuPriceUnit.enuPriceUnitDollars
                 fValue = 0
         End Select
         Return fValue

@@ -40,6 +40,7 @@ Partial Public Class CCoreLib
             goGlobals = New CGlobals
             goGlobals.goIni = New CIni(sAppPath & OTMDB, INI_TABLE)
             goTradePeriodMgr = New VTExchangeMgr70.CTradePeriodMgr
+            modSDK.LoadPlugins(sAppPath)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
@@ -56,6 +57,8 @@ Partial Public Class CCoreLib
             moMainUI = oLib.CreateMainForm()
             goGlobals.goMainWindow = moMainUI.GetIWindowInfo()
             moMainUI.InitializeManuals()
+            Dim asProgIDs() As String = TestMeasurementProgIDs()
+            moMainUI.InitializeTestMenus(asProgIDs)
             FormLoad()
             moMainUI.Show()
             mbInitialized = True
@@ -547,14 +550,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestEditListClick")
     End Sub
 
-    Public Sub mnuTestErrorHandlingMeasureSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureSolvedClick
-        NotJoined("mnuTestErrorHandlingMeasureSolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingMeasureUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingMeasureUnsolvedClick
-        NotJoined("mnuTestErrorHandlingMeasureUnsolvedClick")
-    End Sub
-
     Public Sub mnuTestErrorHandlingLoadSaveSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveSolvedClick
         NotJoined("mnuTestErrorHandlingLoadSaveSolvedClick")
     End Sub
@@ -581,18 +576,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuTestTransformsClick() Implements IVTMDIMain.mnuTestTransformsClick
         NotJoined("mnuTestTransformsClick")
-    End Sub
-
-    Public Sub mnuTestMeasurementsAllShortRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllShortRunClick
-        NotJoined("mnuTestMeasurementsAllShortRunClick")
-    End Sub
-
-    Public Sub mnuTestMeasurementsAllFullRunClick() Implements IVTMDIMain.mnuTestMeasurementsAllFullRunClick
-        NotJoined("mnuTestMeasurementsAllFullRunClick")
-    End Sub
-
-    Public Sub mnuTestMeasurementSpecificClick(ByVal sMeasurement As String) Implements IVTMDIMain.mnuTestMeasurementSpecificClick
-        NotJoined("mnuTestMeasurementSpecificClick")
     End Sub
 
     Public Sub mnuTestUserInterfaceRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceRandomClick

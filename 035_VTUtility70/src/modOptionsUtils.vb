@@ -72,6 +72,72 @@ Public Module modOptionsUtils
         Return CalculateOptionValue(bCall, fStockPrice, fStrike, fInterestRate, fVolatility, CInt(dExpiration.Date.Subtract(dDate.Date).TotalDays), fOptionPrice)
     End Function
 
+    Private Const SEARCH_FIRST_STEP As Single = 0.001F
+    Private Const SEARCH_STEPS As Integer = 40
+    Private Const SEARCH_PRECISION As Single = 0.000001F
+
+    ''' <summary>
+    ''' The price of the underlying at which the position aoPositions is worth fValue on the date of
+    ''' record nRec of oDP, searched for outward from the start price: fStartPrice, or the record's
+    ''' close when bUseStartPrice is False. bPositive tells whether the position gains as that price
+    ''' rises. False when no price gives that value, and fPrice is then left as it was.
+    ''' </summary>
+    Public Function PositionValueToPrice(ByVal fValue As Single, ByVal aoPositions() As VTBase70.CPositionInfo, ByVal oDP As VTBase70.CNSDPBase, ByVal nRec As Integer, ByVal fStartPrice As Single, ByVal bUseStartPrice As Boolean, ByRef fPrice As Single, Optional ByRef bPositive As Boolean = False) As Boolean
+        Dim dDate As Date = oDP.Date(nRec)
+        Dim fFrom As Single = If(bUseStartPrice, fStartPrice, oDP.Close(nRec))
+        Dim fStep As Single = fFrom * SEARCH_FIRST_STEP
+        Dim fUp, fDown, fA, fB, fMid As Single
+        Dim dFrom, dUp, dDown, dA, dB, dMid As Double
+        Dim bFound As Boolean
+
+        dFrom = CTradeStats.PositionValue(aoPositions, oDP, dDate, fFrom) - fValue
+        fUp = fFrom : dUp = dFrom
+        fDown = fFrom : dDown = dFrom
+        ' Widens the search on both sides of the start price, doubling the step, until the value
+        ' is reached or passed between the last two prices of one side (from the start price on
+        ' when the start price itself gives it).
+        For nStep As Integer = 1 To SEARCH_STEPS
+            fA = fUp : dA = dUp
+            fUp = fFrom + fStep
+            dUp = CTradeStats.PositionValue(aoPositions, oDP, dDate, fUp) - fValue
+            If Math.Sign(dUp) <> Math.Sign(dA) Then
+                fB = fUp : dB = dUp
+                bFound = True
+                Exit For
+            End If
+            If fFrom - fStep > 0 Then
+                fA = fDown : dA = dDown
+                fDown = fFrom - fStep
+                dDown = CTradeStats.PositionValue(aoPositions, oDP, dDate, fDown) - fValue
+                If Math.Sign(dDown) <> Math.Sign(dA) Then
+                    fB = fDown : dB = dDown
+                    bFound = True
+                    Exit For
+                End If
+            End If
+            fStep = fStep * 2
+        Next nStep
+
+        If Not bFound Then Return False
+
+        ' Halves the interval that holds the value.
+        bPositive = (fB > fA) = (dB > dA)
+        Do While Math.Abs(fB - fA) > Math.Abs(fFrom) * SEARCH_PRECISION
+            fMid = (fA + fB) / 2
+            If fMid = fA OrElse fMid = fB Then Exit Do
+            dMid = CTradeStats.PositionValue(aoPositions, oDP, dDate, fMid) - fValue
+            If dMid = 0 Then
+                fA = fMid : fB = fMid
+            ElseIf Math.Sign(dMid) = Math.Sign(dA) Then
+                fA = fMid : dA = dMid
+            Else
+                fB = fMid : dB = dMid
+            End If
+        Loop
+        fPrice = (fA + fB) / 2
+        Return True
+    End Function
+
     ''' <summary>
     ''' The standard normal distribution function (Abramowitz and Stegun 26.2.17).
     ''' </summary>

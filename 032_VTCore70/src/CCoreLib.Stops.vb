@@ -1,0 +1,368 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Runtime.InteropServices
+Imports VTBase70
+Imports VTUtility70
+
+''' <summary>
+''' The core's host services for the plug-ins (IOTUtility): it makes the exit stops from their
+''' ProgID and hands out the indicator library and the program's mode.
+''' </summary>
+Partial Public Class CCoreLib
+    Implements IOTUtility
+
+    ''' <summary>
+    ''' Makes the stop of ProgID sProgID ("Assembly.Class", e.g.
+    ''' "VTOptionSupport70.CStops_PositionFixedLoss"); Nothing, with a line in the log, when no stop
+    ''' can be made from it.
+    ''' </summary>
+    Private Function IOTUtility_CreateStop(ByVal sProgID As String) As CStopBase Implements IOTUtility.CreateStop
+        Dim sNativeInfo As String = String.Empty
+        Dim oStop As CStopBase = Nothing
+        Try
+            oStop = TryCast(CreateObject(sProgID), CStopBase)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            ' CreateObject raises error 429 for a ProgID that names no class; the line below logs it.
+        End Try
+        If oStop Is Nothing Then modOTError.Log("CreateStop: no stop can be made from {0}", sProgID)
+        Return oStop
+    End Function
+
+    Private Function IOTUtility_IndicatorLib() As CIndicatorLibBase Implements IOTUtility.IndicatorLib
+        Return New VTIndi70.CIndicatorLib
+    End Function
+
+    Private ReadOnly Property IOTUtility_Mode() As enuMode Implements IOTUtility.Mode
+        Get
+            Return goGlobals.Mode
+        End Get
+    End Property
+
+    Private Function IOTUtility_SimMode() As Boolean Implements IOTUtility.SimMode
+        Return goGlobals.Mode = enuMode.SIMULATION_MODE
+    End Function
+
+    Private ReadOnly Property IOTUtility_Name() As String Implements IBrokerEventsNotify.Name, IOrderEventsNotify.Name, IPositionEventsNotify.Name, IOrderNotificationEventsNotify.Name, IAlertNotify.Name, IFulcrumNotify.Name
+        Get
+            NotJoined("IOTUtility.Name")
+            Return Nothing
+        End Get
+    End Property
+
+    Private Sub IOTUtility_RelayBrokerConnection(ByVal bConnection As Boolean) Implements IOTUtility.RelayBrokerConnection
+        NotJoined("IOTUtility.RelayBrokerConnection")
+    End Sub
+
+    Private Function IOTUtility_ResetOpenPositions() As Boolean Implements IOTUtility.ResetOpenPositions
+        NotJoined("IOTUtility.ResetOpenPositions")
+        Return Nothing
+    End Function
+
+    Private Sub IOTUtility_SetFLPositionValue(ByVal oPosition As IPosition) Implements IOTUtility.SetFLPositionValue
+        NotJoined("IOTUtility.SetFLPositionValue")
+    End Sub
+
+    Private Sub IOTUtility_MainWindowDetails(ByRef oWindow As IWindowInfo) Implements IOTUtility.MainWindowDetails
+        NotJoined("IOTUtility.MainWindowDetails")
+    End Sub
+
+    Private Function IOTUtility_GetSymbolInfo(ByVal sSymbol As String, ByVal sCountry As String, ByRef oSymbol As INSSymbol) As Boolean Implements IOTUtility.GetSymbolInfo
+        NotJoined("IOTUtility.GetSymbolInfo")
+        Return Nothing
+    End Function
+
+    Private Sub IOTUtility_GetCurrentPC(ByRef nPeriodicity As enuPeriodicity, ByRef nCompression As Short) Implements IOTUtility.GetCurrentPC
+        NotJoined("IOTUtility.GetCurrentPC")
+    End Sub
+
+    Private Function IOTUtility_GetSDKCollection(ByVal nType As IOTUtility.enuSDKCollectionType) As SortedList Implements IOTUtility.GetSDKCollection
+        NotJoined("IOTUtility.GetSDKCollection")
+        Return Nothing
+    End Function
+
+    Private Sub IOTUtility_RefreshChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IOTUtility.RefreshChart
+        NotJoined("IOTUtility.RefreshChart")
+    End Sub
+
+    Private Sub IOTUtility_RefreshCharts() Implements IOTUtility.RefreshCharts
+        NotJoined("IOTUtility.RefreshCharts")
+    End Sub
+
+    Private Function IOTUtility_GetDataReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal oDataNotify As IOTDataNotify) As IOTRTData Implements IOTUtility.GetDataReference
+        NotJoined("IOTUtility.GetDataReference")
+        Return Nothing
+    End Function
+
+    Private Sub IOTUtility_FreeDataReference(ByVal oData As IOTRTData, ByVal oDataNotify As IOTDataNotify) Implements IOTUtility.FreeDataReference
+        NotJoined("IOTUtility.FreeDataReference")
+    End Sub
+
+    Private Sub IOTUtility_SubscribeAnalyzeNotification(ByVal oNotify As INSAnalyzeNotify, ByRef sHandle As String) Implements IOTUtility.SubscribeAnalyzeNotification
+        NotJoined("IOTUtility.SubscribeAnalyzeNotification")
+    End Sub
+
+    Private Sub IOTUtility_UnSubscribeAnalyzeNotification(ByVal sHandle As String) Implements IOTUtility.UnSubscribeAnalyzeNotification
+        NotJoined("IOTUtility.UnSubscribeAnalyzeNotification")
+    End Sub
+
+    Private Function IOTUtility_AddGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTUtility.AddGraph
+        NotJoined("IOTUtility.AddGraph")
+        Return Nothing
+    End Function
+
+    Private Function IOTUtility_ChangeGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTUtility.ChangeGraph
+        NotJoined("IOTUtility.ChangeGraph")
+        Return Nothing
+    End Function
+
+    Private Function IOTUtility_DeleteGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTUtility.DeleteGraph
+        NotJoined("IOTUtility.DeleteGraph")
+        Return Nothing
+    End Function
+
+    Private Function IOTUtility_GetGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nGraphType As enuGraphType, ByVal nTag As Integer) As IOTGraph Implements IOTUtility.GetGraph
+        NotJoined("IOTUtility.GetGraph")
+        Return Nothing
+    End Function
+
+    Private Function IOTUtility_SelectGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTUtility.SelectGraph
+        NotJoined("IOTUtility.SelectGraph")
+        Return Nothing
+    End Function
+
+    Private Function IOTUtility_GetMarketDate(ByVal oTP As INSTradePeriodPC) As Date Implements IOTUtility.GetMarketDate
+        NotJoined("IOTUtility.GetMarketDate")
+        Return Nothing
+    End Function
+
+    Private Sub IOTUtility_EnableTrendlineAlert(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nAlertID As Integer, ByVal bEnable As Boolean, ByVal nAlertLine As Short) Implements IOTUtility.EnableTrendlineAlert
+        NotJoined("IOTUtility.EnableTrendlineAlert")
+    End Sub
+
+    Private Sub IOTUtility_RemoveTrendlineAlert(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nAlertID As Integer, ByVal bRemoveChart As Boolean) Implements IOTUtility.RemoveTrendlineAlert
+        NotJoined("IOTUtility.RemoveTrendlineAlert")
+    End Sub
+
+    Private Sub IOTUtility_RemoveFulcrum(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nFulcrumID As Integer) Implements IOTUtility.RemoveFulcrum
+        NotJoined("IOTUtility.RemoveFulcrum")
+    End Sub
+
+    Private Function IOTUtility_LoadedPCs(ByRef anPeriodicities() As enuPeriodicity, ByRef anCompressions() As Short) As Long Implements IOTUtility.LoadedPCs
+        NotJoined("IOTUtility.LoadedPCs")
+        Return Nothing
+    End Function
+
+    Private Sub IOTUtility_SetBroker(ByVal sBroker As String) Implements IOTUtility.SetBroker
+        NotJoined("IOTUtility.SetBroker")
+    End Sub
+
+    Private Sub IOTUtility_RefreshRowFL(ByVal sSymbol As String) Implements IOTUtility.RefreshRowFL
+        NotJoined("IOTUtility.RefreshRowFL")
+    End Sub
+
+    Private Function IOTUtility_EnsureSymbolInFL(ByVal oSymbol As INSSymbol) As Boolean Implements IOTUtility.EnsureSymbolInFL
+        NotJoined("IOTUtility.EnsureSymbolInFL")
+        Return Nothing
+    End Function
+
+    Private Sub IOTUtility_ReplaceChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTUtility.ReplaceChart
+        NotJoined("IOTUtility.ReplaceChart")
+    End Sub
+
+    Private Sub IOTUtility_PeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTUtility.PeriodicityCompression
+        NotJoined("IOTUtility.PeriodicityCompression")
+    End Sub
+
+    Private Sub IOTUtility_MainChartDetails(ByRef oWindow As IWindowInfo) Implements IOTUtility.MainChartDetails
+        NotJoined("IOTUtility.MainChartDetails")
+    End Sub
+
+    Private Sub IOTUtility_NotificationsAlert(ByVal bEnable As Boolean) Implements IOTUtility.NotificationsAlert
+        NotJoined("IOTUtility.NotificationsAlert")
+    End Sub
+
+    Private Sub IOTUtility_PerformDalrizaSubCheck() Implements IOTUtility.PerformDalrizaSubCheck
+        NotJoined("IOTUtility.PerformDalrizaSubCheck")
+    End Sub
+
+    Private Sub IOTUtility_RefreshBrokerList() Implements IOTUtility.RefreshBrokerList
+        NotJoined("IOTUtility.RefreshBrokerList")
+    End Sub
+
+    Private Sub IOTUtility_RelayEliteConnection(ByVal bConnection As Boolean) Implements IOTUtility.RelayEliteConnection
+        NotJoined("IOTUtility.RelayEliteConnection")
+    End Sub
+
+    Private Function IOTUtility_DoBrokerageAgreementCheck() As Boolean Implements IOTUtility.DoBrokerageAgreementCheck
+        NotJoined("IOTUtility.DoBrokerageAgreementCheck")
+        Return Nothing
+    End Function
+
+    Private Function IOTUtility_GetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String) As Boolean Implements IOTUtility.GetSendTradesToElite
+        NotJoined("IOTUtility.GetSendTradesToElite")
+        Return Nothing
+    End Function
+
+    Private Sub IOTUtility_SetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByVal bSend As Boolean) Implements IOTUtility.SetSendTradesToElite
+        NotJoined("IOTUtility.SetSendTradesToElite")
+    End Sub
+
+    Private Function IOTUtility_CurrentOrderDetails(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef dSignalDate As Date, ByRef dEntryDate As Date, ByRef nAdvisor As Integer, ByRef sClosestStop As String, ByRef fClosestStopLevel As Single) As Boolean Implements IOTUtility.CurrentOrderDetails
+        NotJoined("IOTUtility.CurrentOrderDetails")
+        Return Nothing
+    End Function
+
+    Private Sub IOTUtility_SwitchSessionsView(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IOTUtility.SwitchSessionsView
+        NotJoined("IOTUtility.SwitchSessionsView")
+    End Sub
+
+    Private ReadOnly Property IOTUtility_ActiveChartHandle() As Integer Implements IOTUtility.ActiveChartHandle
+        Get
+            NotJoined("IOTUtility.ActiveChartHandle")
+            Return Nothing
+        End Get
+    End Property
+
+    Private ReadOnly Property IOTUtility_ProUser() As Boolean Implements IOTUtility.ProUser
+        Get
+            NotJoined("IOTUtility.ProUser")
+            Return Nothing
+        End Get
+    End Property
+
+    Private ReadOnly Property IOTUtility_CustNum() As Integer Implements IOTUtility.CustNum
+        Get
+            NotJoined("IOTUtility.CustNum")
+            Return Nothing
+        End Get
+    End Property
+
+    Private ReadOnly Property IOTUtility_ProfileName() As String Implements IOTUtility.ProfileName
+        Get
+            NotJoined("IOTUtility.ProfileName")
+            Return Nothing
+        End Get
+    End Property
+
+    Private Sub IOTUtility_OnLogon(ByVal sBroker As String, ByVal bSucceeded As Boolean) Implements IBrokerEventsNotify.OnLogon
+        NotJoined("IOTUtility.OnLogon")
+    End Sub
+
+    Private Sub IOTUtility_OnConnect(ByVal sBroker As String) Implements IBrokerEventsNotify.OnConnect
+        NotJoined("IOTUtility.OnConnect")
+    End Sub
+
+    Private Sub IOTUtility_OnDisconnect(ByVal sBroker As String) Implements IBrokerEventsNotify.OnDisconnect
+        NotJoined("IOTUtility.OnDisconnect")
+    End Sub
+
+    Private Sub IOTUtility_QuotesOnLogon(ByVal sBroker As String, ByVal bSucceeded As Boolean) Implements IBrokerEventsNotify.QuotesOnLogon
+        NotJoined("IOTUtility.QuotesOnLogon")
+    End Sub
+
+    Private Sub IOTUtility_QuotesOnConnect(ByVal sBroker As String) Implements IBrokerEventsNotify.QuotesOnConnect
+        NotJoined("IOTUtility.QuotesOnConnect")
+    End Sub
+
+    Private Sub IOTUtility_QuotesOnDisconnect(ByVal sBroker As String) Implements IBrokerEventsNotify.QuotesOnDisconnect
+        NotJoined("IOTUtility.QuotesOnDisconnect")
+    End Sub
+
+    Private Sub IOTUtility_OrderSubmitted(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderSubmitted
+        NotJoined("IOTUtility.OrderSubmitted")
+    End Sub
+
+    Private Sub IOTUtility_OrderAcknowledged(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderAcknowledged
+        NotJoined("IOTUtility.OrderAcknowledged")
+    End Sub
+
+    Private Sub IOTUtility_OrderExecuted(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderExecuted
+        NotJoined("IOTUtility.OrderExecuted")
+    End Sub
+
+    Private Sub IOTUtility_OrderExecuting(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderExecuting
+        NotJoined("IOTUtility.OrderExecuting")
+    End Sub
+
+    Private Sub IOTUtility_OrderReplacePlaced(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderReplacePlaced
+        NotJoined("IOTUtility.OrderReplacePlaced")
+    End Sub
+
+    Private Sub IOTUtility_OrderReplaceRejected(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderReplaceRejected
+        NotJoined("IOTUtility.OrderReplaceRejected")
+    End Sub
+
+    Private Sub IOTUtility_OrderRemoved(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderRemoved
+        NotJoined("IOTUtility.OrderRemoved")
+    End Sub
+
+    Private Sub IOTUtility_OrderSubmissionError(ByVal oOrder As IOrder, ByVal sError As String) Implements IOrderEventsNotify.OrderSubmissionError
+        NotJoined("IOTUtility.OrderSubmissionError")
+    End Sub
+
+    Private Sub IOTUtility_OrderHistoryAdded(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderHistoryAdded
+        NotJoined("IOTUtility.OrderHistoryAdded")
+    End Sub
+
+    Private Sub IOTUtility_OrderHistoryRemoved(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderHistoryRemoved
+        NotJoined("IOTUtility.OrderHistoryRemoved")
+    End Sub
+
+    Private Sub IOTUtility_PositionAdded(ByVal oPosition As IPosition) Implements IPositionEventsNotify.PositionAdded
+        NotJoined("IOTUtility.PositionAdded")
+    End Sub
+
+    Private Sub IOTUtility_PositionRemoved(ByVal oPosition As IPosition) Implements IPositionEventsNotify.PositionRemoved
+        NotJoined("IOTUtility.PositionRemoved")
+    End Sub
+
+    Private Sub IOTUtility_PositionUpdated(ByVal oPosition As IPosition) Implements IPositionEventsNotify.PositionUpdated
+        NotJoined("IOTUtility.PositionUpdated")
+    End Sub
+
+    Private Sub IOTUtility_PositionHistoryAdded(ByVal oPosition As IPosition) Implements IPositionEventsNotify.PositionHistoryAdded
+        NotJoined("IOTUtility.PositionHistoryAdded")
+    End Sub
+
+    Private Sub IOTUtility_PositionHistoryRemoved(ByVal oPosition As IPosition) Implements IPositionEventsNotify.PositionHistoryRemoved
+        NotJoined("IOTUtility.PositionHistoryRemoved")
+    End Sub
+
+    Private Sub IOTUtility_PositionHistoryUpdated(ByVal oPosition As IPosition) Implements IPositionEventsNotify.PositionHistoryUpdated
+        NotJoined("IOTUtility.PositionHistoryUpdated")
+    End Sub
+
+    Private Sub IOTUtility_OrderNotificationSubmitted(ByVal oOrder As IOrder) Implements IOrderNotificationEventsNotify.OrderNotificationSubmitted
+        NotJoined("IOTUtility.OrderNotificationSubmitted")
+    End Sub
+
+    Private Sub IOTUtility_OrderNotificationAcknowledged(ByVal oOrder As IOrder) Implements IOrderNotificationEventsNotify.OrderNotificationAcknowledged
+        NotJoined("IOTUtility.OrderNotificationAcknowledged")
+    End Sub
+
+    Private Sub IOTUtility_OrderNotificationRemoved(ByVal oOrder As IOrder) Implements IOrderNotificationEventsNotify.OrderNotificationRemoved
+        NotJoined("IOTUtility.OrderNotificationRemoved")
+    End Sub
+
+    Private Sub IOTUtility_OrderNotificationHistoryAdded(ByVal oOrder As IOrder) Implements IOrderNotificationEventsNotify.OrderNotificationHistoryAdded
+        NotJoined("IOTUtility.OrderNotificationHistoryAdded")
+    End Sub
+
+    Private Sub IOTUtility_OrderNotificationHistoryDeleted(ByVal oOrder As IOrder) Implements IOrderNotificationEventsNotify.OrderNotificationHistoryDeleted
+        NotJoined("IOTUtility.OrderNotificationHistoryDeleted")
+    End Sub
+
+    Private Sub IOTUtility_AlertFired(ByVal oAlert As IAlert) Implements IAlertNotify.AlertFired
+        NotJoined("IOTUtility.AlertFired")
+    End Sub
+
+    Private Sub IOTUtility_FulcrumFired(ByVal oFulcrum As IFulcrum) Implements IFulcrumNotify.FulcrumFired
+        NotJoined("IOTUtility.FulcrumFired")
+    End Sub
+
+    Private Sub IOTUtility_Dispose() Implements System.IDisposable.Dispose
+        NotJoined("IOTUtility.Dispose")
+    End Sub
+
+End Class
