@@ -260,7 +260,7 @@ Partial Public Class CDP
     ''' </summary>
     Private Function MergeBar(ByVal dDate As Date, ByVal fOpen As Single, ByVal fHigh As Single, ByVal fLow As Single, ByVal fClose As Single, ByVal fVolume As Single, ByVal fOpenInt As Single) As Boolean
         Dim dBar As Date = If(mnPeriodicity = enuPeriodicity.enuPeriodMinutes, BarStart(dDate), dDate)
-        Dim bSameBar As Boolean = mlNumRec > 0 AndAlso BarStart(dDate) = BarStart(madDate(mlNumRec - 1)) AndAlso CPeriodIsTimeBased()
+        Dim bSameBar As Boolean = mlNumRec > 0 AndAlso BarStart(dDate) = BarStart(madDate(mlNumRec - 1)) AndAlso VTUtility70.CPeriod.IsTimeBased(mnPeriodicity)
 
         If bSameBar Then
             Dim j As Integer = mlNumRec - 1
@@ -284,10 +284,6 @@ Partial Public Class CDP
         malTBO(mlNumRec) = If(mlNumRec > 0, malTBO(mlNumRec - 1) + 1, 0)
         mlNumRec += 1
         Return True
-    End Function
-
-    Private Function CPeriodIsTimeBased() As Boolean
-        Return VTUtility70.CPeriod.IsTimeBased(mnPeriodicity)
     End Function
 
     ''' <summary>

@@ -24,13 +24,10 @@ Partial Public Class CCoreLib
     Public Sub mnuTestIndicatorsClick() Implements IVTMDIMain.mnuTestIndicatorsClick
         Dim sNativeInfo As String = String.Empty
         Try
-            Dim oDP As New VTVotingEngine70.CDP
+            Dim oDP As VTVotingEngine70.CDP = TestDataSet(enuPeriodicity.enuPeriodDaily, 1, Nothing, TEST_INDICATOR_BARS)
             Dim oLib As New VTIndi70.CIndicatorLib
             Dim colFailed As New Generic.List(Of String)
             Dim nRun As Integer
-
-            oDP.Initialize(String.Empty, "US", "NYSE", enuSymbolType.enuSymbolTypeStock, 0.01, enuPeriodicity.enuPeriodDaily, 1, Nothing, Nothing, Nothing, Nothing)
-            Call New CTesting().CreateDataSet(1, oDP, TEST_INDICATOR_BARS, enuPeriodicity.enuPeriodDaily, 1, False)
 
             For Each oRoutine As MethodInfo In GetType(INSIndicatorLib).GetMethods()
                 nRun += 1

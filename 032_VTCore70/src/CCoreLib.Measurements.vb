@@ -69,12 +69,9 @@ Partial Public Class CCoreLib
         Dim sNativeInfo As String = String.Empty
         Try
             Dim oTP As INSTradePeriodPC = TestTradePeriod(enuPeriodicity.enuPeriodDaily, 1)
-            Dim oDP As New VTVotingEngine70.CDP
+            Dim oDP As VTVotingEngine70.CDP = TestDataSet(enuPeriodicity.enuPeriodDaily, 1, oTP, If(bFullRun, TEST_INDICATOR_BARS, TEST_MEASUREMENT_BARS_SHORT))
             Dim oLib As New VTIndi70.CIndicatorLib
             Dim colFailed As New Generic.List(Of String)
-
-            oDP.Initialize(String.Empty, TEST_COUNTRY, TEST_EXCHANGE, enuSymbolType.enuSymbolTypeStock, 0.01, enuPeriodicity.enuPeriodDaily, 1, oTP, Nothing, Nothing, Nothing)
-            Call New CTesting().CreateDataSet(1, oDP, If(bFullRun, TEST_INDICATOR_BARS, TEST_MEASUREMENT_BARS_SHORT), enuPeriodicity.enuPeriodDaily, 1, False)
 
             For Each sProgID As String In asProgIDs
                 If Not RunMeasurement(sProgID, oDP, oLib, bFullRun) Then colFailed.Add(sProgID)

@@ -127,9 +127,6 @@ Partial Public Class CCoreLib
 
 #Region " IVTMDIMain, the exchange manager's tests "
 
-    Private Const TEST_COUNTRY As String = "US"
-    Private Const TEST_EXCHANGE As String = "NYSE"
-
     ''' <summary>
     ''' Logs a test's result and shows it, unless the program runs its own tests.
     ''' </summary>
@@ -141,7 +138,19 @@ Partial Public Class CCoreLib
     End Sub
 
     Private Function TestTradePeriod(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
-        Return CType(goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).GetReference(String.Empty, TEST_COUNTRY, TEST_EXCHANGE, nPeriodicity, nCompression, enuNSTimeZone.enuTZEastern, Nothing)
+        Return CType(goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).GetReference(String.Empty, CTesting.TEST_COUNTRY, CTesting.TEST_EXCHANGE, nPeriodicity, nCompression, enuNSTimeZone.enuTZEastern, Nothing)
+    End Function
+
+    ''' <summary>
+    ''' A data package of the test exchange holding the test data set: nNumRec bars up to now.
+    ''' oTP, its trade period, may be Nothing.
+    ''' </summary>
+    Private Function TestDataSet(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oTP As INSTradePeriodPC, ByVal nNumRec As Integer) As VTVotingEngine70.CDP
+        Dim oDP As New VTVotingEngine70.CDP
+
+        oDP.Initialize(String.Empty, CTesting.TEST_COUNTRY, CTesting.TEST_EXCHANGE, enuSymbolType.enuSymbolTypeStock, 0.01, nPeriodicity, nCompression, oTP, Nothing, Nothing, Nothing)
+        Call New CTesting().CreateDataSet(1, oDP, nNumRec, nPeriodicity, nCompression, False)
+        Return oDP
     End Function
 
     ''' <summary>
@@ -154,7 +163,7 @@ Partial Public Class CCoreLib
             Dim dToday As Date = Today
             Dim sInfo As String
 
-            sInfo = TL("%1 %2, time zone %3", TEST_COUNTRY, TEST_EXCHANGE, CType(goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).TimeZoneMgr.GetTimeZoneDisplayName(oTP.TimeZone))
+            sInfo = TL("%1 %2, time zone %3", CTesting.TEST_COUNTRY, CTesting.TEST_EXCHANGE, CType(goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).TimeZoneMgr.GetTimeZoneDisplayName(oTP.TimeZone))
             For nSession As Short = 1 To oTP.NumDailySessions
                 sInfo &= vbCrLf & TL("Session %1: %2 - %3", nSession, oTP.SessionOpen(dToday, nSession).ToString("HH:mm"), oTP.SessionClose(dToday, nSession).ToString("HH:mm"))
             Next nSession
@@ -169,25 +178,18 @@ Partial Public Class CCoreLib
     End Sub
 
     ''' <summary>
-    ''' Test > TBOs: fills a data package with NUM_TEST_BARS 15-minute bars of the test exchange
-    ''' up to now, then converts each bar's date to its TBO and back through the data package and
-    ''' its trade period, and reports every mismatch.
+    ''' Test > TBOs: makes the test data set in NUM_TEST_BARS 15-minute bars, converts each bar's
+    ''' date to its TBO and back through the data package and its trade period, and reports every
+    ''' mismatch.
     ''' </summary>
     Public Sub mnuTestTBOsClick() Implements IVTMDIMain.mnuTestTBOsClick
         Const NUM_TEST_BARS As Integer = 200
         Dim sNativeInfo As String = String.Empty
         Try
             Dim oTP As INSTradePeriodPC = TestTradePeriod(enuPeriodicity.enuPeriodMinutes, 15)
-            Dim oDP As New VTVotingEngine70.CDP
-            Dim dDate As Date = oTP.DateBarsAfter(oTP.MakeTradeDate(Now), -NUM_TEST_BARS)
+            Dim oDP As VTVotingEngine70.CDP = TestDataSet(enuPeriodicity.enuPeriodMinutes, 15, oTP, NUM_TEST_BARS)
             Dim sMismatches As String = String.Empty
             Dim nMismatches As Integer
-
-            oDP.Initialize(String.Empty, TEST_COUNTRY, TEST_EXCHANGE, enuSymbolType.enuSymbolTypeStock, 0.01, enuPeriodicity.enuPeriodMinutes, 15, oTP, Nothing, Nothing, Nothing)
-            For j As Integer = 0 To NUM_TEST_BARS - 1
-                oDP.AddBar(dDate, oTP.ConvertDateToTBO(dDate), 100, 101, 99, 100, 1000, 0, False)
-                dDate = oTP.NextTradeDate(dDate)
-            Next j
 
             For j As Integer = 0 To oDP.NumRec - 1
                 Dim lTBO As Integer = oDP.ConvertDateToTBO(oDP.Date(j), enuPeriodicity.enuPeriodMinutes, 15)

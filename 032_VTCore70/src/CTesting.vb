@@ -12,8 +12,8 @@ Imports VTUtility70
 Public Class CTesting
     Implements IOTTesting
 
-    Private Const TEST_COUNTRY As String = "US"
-    Private Const TEST_EXCHANGE As String = "NYSE"
+    Friend Const TEST_COUNTRY As String = "US"
+    Friend Const TEST_EXCHANGE As String = "NYSE"
     Private Const FIRST_PRICE As Single = 100
     ''' <summary>
     ''' Bars of one leg of the zig-zag data set.
