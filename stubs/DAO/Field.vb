@@ -38,7 +38,6 @@ Public Class Field
 End Class
 
 Public Class Fields
-    Implements IEnumerable
 
     Private ReadOnly mcolFields As New List(Of Field)
 
@@ -64,9 +63,5 @@ Public Class Fields
             Return mcolFields(Convert.ToInt32(vIndex))
         End Get
     End Property
-
-    Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-        Return mcolFields.GetEnumerator()
-    End Function
 
 End Class
