@@ -361,4 +361,18 @@ Public Class CLoadSaveCSV
         If nExchangeDot < 0 Then Return New String() {sName.Substring(0, nPeriodDot), sCountry, String.Empty}
         Return New String() {sName.Substring(0, nExchangeDot), sCountry, sName.Substring(nExchangeDot + 1, nPeriodDot - nExchangeDot - 1)}
     End Function
+
+    ''' <summary>
+    ''' Raises an error in the store and logs it: -1 when marked solved, else -2.
+    ''' </summary>
+    Public Sub TestErrorHandling(ByVal bErrorHasBeenSolved As Boolean)
+        Dim sStackTrace As String = String.Empty
+
+        Try
+            Err.Raise(CInt(IIf(bErrorHasBeenSolved, -1, -2)), "CLoadSaveCSV.TestErrorHandling", "Testing error handling")
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
+        End Try
+    End Sub
+
 End Class

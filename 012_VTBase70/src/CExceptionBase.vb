@@ -33,6 +33,13 @@ Public MustInherit Class CExceptionBase
 	Private mnErrorCode As Integer
 #End Region
 
+	Protected Sub New()
+	End Sub
+
+	Protected Sub New(ByVal sMessage As String, ByVal oInnerException As Exception)
+		MyBase.New(sMessage, oInnerException)
+	End Sub
+
 #Region " Helper Methods "
 	'Common method used by all derived objects to get the inner most exception information
 	Public Shared Function GetInnerException(ByVal e As Exception) As Exception

@@ -48,4 +48,24 @@ Public Interface IOTRTData
     ReadOnly Property DP(ByVal nPeriodidicty As enuPeriodicity, ByVal nCompression As Short) As IOTDP
     ReadOnly Property TradePeriodPC(ByVal nPeriodidicty As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
     ReadOnly Property ReferenceCount() As Integer
+
+    ' Timeframes, field interest and requests for data of the real-time feed.
+    Sub TerminateGroup()
+    Sub ReduceBars()
+    Sub AddPCToLoad(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nMinRec As Integer)
+    Sub AddPCToLoad(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nMinRec As Integer, ByVal bForceReload As Boolean)
+    Sub RemoveTimeframe(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    Function GetPCIndex(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
+    Function AddFieldInterest(ByVal lFieldInterest As enuField) As Integer
+    Sub RemoveFieldInterest(ByVal lHandle As Integer)
+    Sub UpdateFieldInterest(ByVal lHandle As Integer, ByVal lFieldInterest As enuField)
+    Sub SetFieldInterest()
+    Sub StartRT(ByVal bRequestData As Boolean)
+    Sub RequestMissingData(ByVal bForce As Boolean)
+    Sub RequestAllMissingData(ByVal bWaitComplete As Boolean, ByVal nTimeout As Integer)
+    Sub RequestMissingDataEx(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal dStartDate As Date)
+    Sub RequestIntradayDataPCSpecific(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    Sub RequestIntradayDataByPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    Sub UpdateSymbolPriceData(ByVal oSymbol As INSSymbol)
+    Sub Reset()
 End Interface

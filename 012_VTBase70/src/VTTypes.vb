@@ -647,6 +647,7 @@ Public Enum enuMode 'Mode when the Research Mode is in
     EOD_PROFILE_MODE
     INTRADAY_PROFILE_MODE
     REPLAY_MODE
+    DEMO_MODE
 End Enum
 
 ''' <summary>

@@ -447,6 +447,7 @@ Public Enum enuSymPairRatioMethod
     BetaRatio = 1
     ATRRatio = 2
     SDRRatio = 3
+    RefSymbolRatio = 4
 End Enum
 
 <System.Runtime.InteropServices.Guid("9E7CD3C4-24F6-45AC-9A61-145F074D69B2")> _
@@ -541,6 +542,7 @@ Public Enum enuSymbolType
     enuSymbolTypeFutureBoxSpread = 20
     enuSymbolTypeBasketIndex = 21
     enuSymbolTypePairTrader = 22
+    enuSymbolTypeTreasuryBPS = 23
 End Enum
 
 <System.Runtime.InteropServices.Guid("081AA8C0-E37A-4197-9715-8F87D3146BC8")> _

@@ -438,6 +438,20 @@ public partial class mdiMain : frmDirectX, IVTMDIMainUI
         }
     }
 
+    public void mnuFileImportData_Click(object eventSender, EventArgs eventArgs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            modMain.goConverted.mnuFileImportDataClick();
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
     public void mnuEditDataSettings_Click(object eventSender, EventArgs eventArgs)
     {
         string exceptionDetails = string.Empty;

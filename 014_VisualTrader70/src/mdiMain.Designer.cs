@@ -700,7 +700,19 @@ namespace VisualTrader70
         public virtual ToolStripMenuItem mnuFileImportData {
             get => _mnuFileImportData;
             [MethodImpl(MethodImplOptions.Synchronized)]
-            set => _mnuFileImportData = value;
+            set {
+                EventHandler handler = new EventHandler(mnuFileImportData_Click);
+                if (_mnuFileImportData != null)
+                {
+                    _mnuFileImportData.Click -= handler;
+                }
+
+                _mnuFileImportData = value;
+                if (_mnuFileImportData != null)
+                {
+                    _mnuFileImportData.Click += handler;
+                }
+            }
         }
 
         public virtual ToolStripMenuItem mnuFileExit {

@@ -2,7 +2,6 @@ Imports VTBase70
 Imports VTUtility70
 Imports VTVotingEngine70
 
-<ComClass("D8666B2C-37CE-4B83-AE23-34947B269EDA", "201406E3-580B-4AD1-93FA-4D5FD0E5CD6C")> _
 Partial Public Class CRTData
   Implements IOTRTData
   Implements IOTDataNotify
@@ -105,7 +104,7 @@ Partial Public Class CRTData
 
       dDataNow = DataNow()
       'Get now's trade date
-      dEndDate = IIf(.Periodicity = enuPeriodicity.MinutePeriodicity, dDataNow.AddMinutes(15) _
+      dEndDate = IIf(.Periodicity = enuPeriodicity.enuPeriodMinutes, dDataNow.AddMinutes(15) _
                         , .oTradePeriodPC.MakeTradeDate(dDataNow))
 
       If .oDP.NumRec <= 0 Then
@@ -146,7 +145,7 @@ Partial Public Class CRTData
       If bDataLoadPending Then
         '~~ In the issuance of the request for data, go back one trade period for growing PCs. Do
         '   not go back for the minute periodicities.
-        If .Periodicity <> enuPeriodicity.MinutePeriodicity Then
+        If .Periodicity <> enuPeriodicity.enuPeriodMinutes Then
           ' For non-minute sets the start moves back one more trade date, so the latest, possibly
           ' incomplete period is requested again. Minute sets keep the computed start.
           dAdjustedStartDate = .oTradePeriodPC.PrevTradeDate(dAdjustedStartDate)
@@ -179,15 +178,15 @@ Partial Public Class CRTData
         'When the views have been populated, prioritize view requests.
         'Otherwise, request the data in the background
         nPriority = CType(IIf(Me.HasUIReferences, _
-                          enuSymbolTestPriority.Highest, _
-                          enuSymbolTestPriority.Background), _
+                          enuSymbolTestPriority.enuPriorityChart, _
+                          enuSymbolTestPriority.enuPriorityBulk), _
                           enuSymbolTestPriority)
 
         'The DataStreamer thread (the client) will call
         '  IOTProcess.AddSymbolDataItem (to be routed to the server)
         '  in order to define the symbol as active.
         goOTProcessCallback.CmdRequestAddDataItem _
-                            (enuCommandId.RunProcessing, _
+                            (enuCommandId.enuRequestData, _
                             Me, _
                             .Periodicity, _
                             .Compression, _
@@ -195,7 +194,7 @@ Partial Public Class CRTData
                             .dEndDate, _
                             lngRecsReq, _
                             nPriority, _
-                            enuProcessRequire.Nothing, _
+                            enuProcessRequire.None, _
                             False, False)
 
         .bDataRequested = True
@@ -279,10 +278,10 @@ Partial Public Class CRTData
         End If
         i = 3
 
-        If goGlobals.Mode <> enuMode.Demo Then _
+        If goGlobals.Mode <> enuMode.DEMO_MODE Then _
           goProcess.ProcessMajor = TL("%1: Loading data for %2...", _
                                       msSymbol, CPeriod.GetDescription(.Periodicity, .Compression, _
-                                                                       CPeriod.enuCPeriodDescription.Standard))
+                                                                       CPeriod.enuCPeriodDescription.enuRegular))
         i = 4
 
 
@@ -314,14 +313,14 @@ Partial Public Class CRTData
       Dim oDP As IOTDP
 
       ' This runs only when no profile mode is set.
-      If Not goWorld.ProfileMode = enuProfileMode.Undefined Then Exit Sub
+      If Not goWorld.ProfileMode = enuProfileMode.enuInvalid Then Exit Sub
 
-      oDP = Me.DPObject(enuPeriodicity.DailyPeriodicity, 1)
+      oDP = Me.DPObject(enuPeriodicity.enuPeriodDaily, 1)
       If oDP Is Nothing Then Exit Sub
 
       ' Only the daily set with compression 1 is used. Its bar must match the trade date of OT_Now
       ' exactly, or nothing is updated.
-      dNow = Me.TP(enuPeriodicity.DailyPeriodicity, 1).MakeTradeDate(goGlobals.OT_Now)
+      dNow = Me.TP(enuPeriodicity.enuPeriodDaily, 1).MakeTradeDate(goGlobals.OT_Now)
 
       '~~ This does not need to check all the time related factors
       '   since it is only used for the 'as of' date. If we need
@@ -348,10 +347,10 @@ Partial Public Class CRTData
           If i > 0 Then
             ' The previous-close fields come from the bar before i. They are set only where the
             ' symbol defines them, and never for the first bar in the DP.
-            If .FieldExists("RT_PREVCLOSE", enuFieldType.enuJS_Both) Then
+            If .FieldExists("RT_PREVCLOSE", enuFieldType.enuFieldTypeDouble) Then
               .SetDouble("RT_PREVCLOSE", oDP.Close(i - 1))
             End If
-            If .FieldExists("PREVCLOSE", enuFieldType.enuJS_Both) Then
+            If .FieldExists("PREVCLOSE", enuFieldType.enuFieldTypeDouble) Then
               .SetDouble("PREVCLOSE", oDP.Close(i - 1))
             End If
           End If
@@ -431,7 +430,7 @@ Partial Public Class CRTData
                                        , Me.msExchangeAll, Me.msExchange), _
                                      nPeriodicity, _
                                      nCompression, _
-                                     enuNSTimeZone.User, _
+                                     enuNSTimeZone.enuTZInvalid, _
                                      Nothing)
     End With
 
@@ -468,10 +467,10 @@ Partial Public Class CRTData
 
       '~~ Assign the tick size to the DP object since it is used only
       '   by the ValueToString method of the DP object
-      If (mnSymbolType = enuSymbolType.Commodity) _
-      Or (mnSymbolType = enuSymbolType.Futures) _
-      Or (mnSymbolType = enuSymbolType.Spread) _
-      Or (mnSymbolType = enuSymbolType.Option) Then
+      If (mnSymbolType = enuSymbolType.enuSymbolTypeCommodity) _
+      Or (mnSymbolType = enuSymbolType.enuSymbolTypeFuture) _
+      Or (mnSymbolType = enuSymbolType.enuSymbolTypeStockSpread) _
+      Or (mnSymbolType = enuSymbolType.enuSymbolTypeOption) Then
         ' Only these symbol types get a tick size. For all others it stays 0.
         dblTickSize = oSymbol.TickSize
       End If
@@ -483,8 +482,8 @@ Partial Public Class CRTData
       ' get an empty name.
       If (Me.msExchangeAll Is Nothing) OrElse (Me.msExchangeAll.Length = 0) Then Me.msExchangeAll = Me.msExchange
 
-      If (mnSymbolType = enuSymbolType.Commodity) _
-      Or (mnSymbolType = enuSymbolType.Futures) Then
+      If (mnSymbolType = enuSymbolType.enuSymbolTypeCommodity) _
+      Or (mnSymbolType = enuSymbolType.enuSymbolTypeFuture) Then
         ' COT and seasonality data are looked up only for commodities and futures.
         oCOTCommodity = goCOTData(oSymbol.Commodity, True)
         oSeasonality = goSeasonality(oSymbol.Commodity, True)
@@ -502,7 +501,7 @@ Partial Public Class CRTData
                     goTradePeriodMgr.GetReference(Me.msSymbol, Me.msCountry, _
                     TIIf(Me.mbAllSessions AndAlso (nPeriodicity < 2), Me.msExchangeAll, Me.msExchange), _
                     nPeriodicity, nCompression, _
-                    enuNSTimeZone.User, _
+                    enuNSTimeZone.enuTZInvalid, _
                     Nothing), _
                     oDPMgr, _
                     oCOTCommodity, oSeasonality)
@@ -511,9 +510,9 @@ Partial Public Class CRTData
         SetProfitData(oDP, oSymbol)
 
         '~~ Set up option data to allow for calculations
-        If Me.mnSymbolType <> enuSymbolType.Commodity Then
+        If Me.mnSymbolType <> enuSymbolType.enuSymbolTypeCommodity Then
           ' Option data is loaded for every symbol type except Commodity.
-          .OptionData = goGlobals.goOptionsDataManager.LoadOptionable(Me.msSymbol, Me.msCountry, Me.msExchange, Me.mnSymbolType)
+          .OptionData = goGlobals.goOptionsDataManager?.LoadOptionable(Me.msSymbol, Me.msCountry, Me.msExchange, Me.mnSymbolType)
         End If
       End With 'oDP
 
@@ -561,8 +560,7 @@ Partial Public Class CRTData
 #End Region
 
 #Region "IOTDataNotify Implementation"
-  Public Sub OnSymbolError(ByVal nErrCode As enuErrorCode) _
-      Implements IOTDataNotify.OnSymbolError
+  Public Sub OnSymbolError(ByVal nErrCode As enuErrorCode)
     Const sPROCEDURE_NAME As String = "CRTData:OnSymbolError"
     Dim sCODE_LOCATION As String = String.Empty
 
@@ -571,8 +569,8 @@ Partial Public Class CRTData
 
     Try
 
-      If (nErrCode = enuErrorCode.NoDataAvailable) _
-      Or (nErrCode = enuErrorCode.SymbolNotFound) _
+      If (nErrCode = enuErrorCode.enuErrorBadData) _
+      Or (nErrCode = enuErrorCode.enuErrorInvalidSymbol) _
         Then
         ' Only NoDataAvailable and SymbolNotFound disable the symbol. Other error codes change
         ' nothing.
@@ -590,7 +588,7 @@ Partial Public Class CRTData
 
               For Each oDataNotify In Me.mcolNotify
                 If Not oDataNotify Is Nothing Then
-                  oDataNotify.NotifyChange(Me, enuDataChangedType.SymbolDisabled, .Periodicity, .Compression)
+                  oDataNotify.NotifyChange(Me, enuDataChangedType.enuRTData_StatusChangedPC, .Periodicity, .Compression)
                 End If
               Next
 
@@ -613,8 +611,7 @@ Partial Public Class CRTData
   End Sub
 
   <CLSCompliant(False)> _
-  Public Sub OnMultiFieldChange(ByVal lNumFieldChanges As Integer, ByRef pArrFieldChanges() As t_RTFieldChange) _
-    Implements IOTDataNotify.OnMultiFieldChange
+  Public Sub OnMultiFieldChange(ByVal lNumFieldChanges As Integer, ByRef pArrFieldChanges() As t_RTFieldChange)
     'Implements the tick streamer
 
     Const sPROCEDURE_NAME As String = "CRTData:OnMultiFieldChange"
@@ -664,8 +661,7 @@ Partial Public Class CRTData
     End Try
   End Sub
 
-  Public Sub OnFieldChange(ByVal nNumFields As Integer, ByRef narrFields() As enuField, ByRef varrValues() As Object, ByVal bCorrection As Boolean) _
-    Implements IOTDataNotify.OnFieldChange
+  Public Sub OnFieldChange(ByVal nNumFields As Integer, ByRef narrFields() As enuField, ByRef varrValues() As Object, ByVal bCorrection As Boolean)
     'Implements the tick streamer
 
     Const sPROCEDURE_NAME As String = "CRTData:OnFieldChange"
@@ -707,8 +703,7 @@ Partial Public Class CRTData
                           ByVal nNumRecs As Integer, ByRef adDateTime() As Date, _
                           ByRef afOpen() As Single, ByRef afHigh() As Single, ByRef afLow() As Single, _
                           ByRef afClose() As Single, ByRef afVolume() As Single, ByRef afOpenInt() As Single, _
-                          ByVal bEndOfData As Boolean, ByVal bCorrection As Boolean) _
-    Implements IOTDataNotify.OnDataChange
+                          ByVal bEndOfData As Boolean, ByVal bCorrection As Boolean)
     Const sPROCEDURE_NAME As String = "CRTData:OnDataChange"
     Dim sCODE_LOCATION As String = String.Empty
 
@@ -756,7 +751,7 @@ Partial Public Class CRTData
       '~~ Calculate net change
       '   Done here since some symbols do not have
       '   intraday data yet (it always arrives later)
-      If PCRecordIndex(enuPeriodicity.DailyPeriodicity, 1) >= 0 Then _
+      If PCRecordIndex(enuPeriodicity.enuPeriodDaily, 1) >= 0 Then _
             CUtility.CalculateNetChange(Me.GetNetChangeDP(), -1, Me.mfFieldNet, Me.mfFieldNetPct)
 
       'Trigger a data change to the views through the IOTDataNotify interface
@@ -795,11 +790,11 @@ Partial Public Class CRTData
     If Math.Abs(fOrigValue - fNewValue) > (fOrigValue * 0.1) Then
       sReport = Now.ToString & " - Bad tick received for "
       Select Case nField
-        Case enuField.Open : sReport += "Open - "
-        Case enuField.High : sReport += "High - "
-        Case enuField.Low : sReport += "Low - "
-        Case enuField.LastPrice : sReport += "Last Price - "
-        Case enuField.Close : sReport += "Close Price - "
+        Case enuField.enuFieldOpen : sReport += "Open - "
+        Case enuField.enuFieldHigh : sReport += "High - "
+        Case enuField.enuFieldLow : sReport += "Low - "
+        Case enuField.enuFieldLast : sReport += "Last Price - "
+        Case enuField.enuFieldClose : sReport += "Close Price - "
         Case Else : sReport &= "Unknown {" & nField.ToString & "} - "
       End Select
       sReport &= "Original Timestamp - " & mdFieldTradeTime.ToString

@@ -6,7 +6,6 @@ Imports VTUtility70
 Imports VTVotingEngine70
 Imports VTIndi70
 
-<ComClass("D8666B2C-37CE-4B83-AE23-34947B269EDA", "201406E3-580B-4AD1-93FA-4D5FD0E5CD6C")> _
 Partial Public Class CRTData
     Implements VTBase70.IOTRTData
     Implements VTBase70.IOTDataNotify
@@ -86,7 +85,7 @@ Partial Public Class CRTData
             Dim dRTStartDate2 As Date = dRTStartDate
             ' The intraday end allows 15 minutes past now. Other periodicities end at the trade
             ' date of now. The load stays pending while the start is on or before this end.
-            Dim dRTEndDate As Date = TIIf(maryPCS(i).Periodicity = enuPeriodicity.epIntraday, _
+            Dim dRTEndDate As Date = TIIf(maryPCS(i).Periodicity = enuPeriodicity.enuPeriodMinutes, _
                 dLastDate.AddMinutes(15), _
                 maryPCS(i).oTradePeriodPC.MakeTradeDate(dLastDate))
 
@@ -110,7 +109,7 @@ Partial Public Class CRTData
             End If
         End If
 
-        maryPCS(i).oDP.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(msSymbol, _
+        maryPCS(i).oDP.OptionData = goGlobals.goOptionsDataManager?.LoadOptionable(msSymbol, _
             msCountry, msExchange, mnSymbolType)
 
         AttachTrendLineToDP(maryPCS(i).oDP)
@@ -122,7 +121,7 @@ Partial Public Class CRTData
         For Each NotifyComplete As IOTDataNotify In mcolNotify
             If Not NotifyComplete Is Nothing Then
                 NotifyComplete.NotifyChange(Me, _
-                    enuDataChangedType.dtChangInitialDataAvailable, _
+                    enuDataChangedType.enuRTData_DPChanged, _
                     maryPCS(i).Periodicity, _
                     maryPCS(i).Compression)
             End If
@@ -220,7 +219,7 @@ Partial Public Class CRTData
         Dim oPair1Ref As CRTData
         Dim oPair2Ref As CRTData
 
-        If oDpD.SymbolType <> enuSymbolType.stSpread AndAlso oDpD.SymbolType <> enuSymbolType.stFuturesSpread Then
+        If oDpD.SymbolType <> enuSymbolType.enuSymbolTypeStockSpread AndAlso oDpD.SymbolType <> enuSymbolType.enuSymbolTypeFutureSpread Then
             Exit Sub
         End If
 
@@ -270,10 +269,10 @@ Partial Public Class CRTData
         Dim oDpD As CDP
 
         ' The daily slot with compression 1 supplies the source bars.
-        nIndexDaily = PCRecord(enuPeriodicity.epDaily, 1, 0)
+        nIndexDaily = PCRecord(enuPeriodicity.enuPeriodDaily, 1, 0)
         oDpD = maryPCS(nIndexDaily).oDP
 
-        If oDpD.SymbolType = enuSymbolType.stFuturesSpread OrElse oDpD.SymbolType = enuSymbolType.stSpread Then
+        If oDpD.SymbolType = enuSymbolType.enuSymbolTypeFutureSpread OrElse oDpD.SymbolType = enuSymbolType.enuSymbolTypeStockSpread Then
             '-- We need to set the Weekly DP's data from the weekly data of the
             '-- spread symbol's pairs.
             SetWeeklySpreadDp(oDpD, oDPW)
@@ -292,7 +291,7 @@ Partial Public Class CRTData
 
         ' nIndexDaily here holds the index of the weekly slot with compression 1, which receives
         ' the daily bars.
-        nIndexDaily = PCRecord(enuPeriodicity.epWeekly, 1, 0)
+        nIndexDaily = PCRecord(enuPeriodicity.enuPeriodWeekly, 1, 0)
         oDpW = maryPCS(nIndexDaily).oDP
 
         Call SetWeeklyDPFromLoadOTData(oDPD, oDpW)
@@ -373,7 +372,7 @@ Partial Public Class CRTData
                 End If
 
                 '-- Then Price and Volume data is preserved on the dp
-                If bUpdateDaily And (maryPCS(i).Periodicity = enuPeriodicity.epDaily Or maryPCS(i).Periodicity = enuPeriodicity.epWeekly) Then
+                If bUpdateDaily And (maryPCS(i).Periodicity = enuPeriodicity.enuPeriodDaily Or maryPCS(i).Periodicity = enuPeriodicity.enuPeriodWeekly) Then
                     If UpdateDailyBar(i, nDailyFields) Then
                         If nNumBarsAfter < 0 Then nNumBarsAfter = 0
                     End If
@@ -448,7 +447,7 @@ Partial Public Class CRTData
         GetNetChangeDP = maryPCS(0).oDP
         For i = 0 To mnPCCount - 1
             If Not maryPCS(i).oDP Is Nothing Then
-                If maryPCS(i).Periodicity = enuPeriodicity.epDaily Then
+                If maryPCS(i).Periodicity = enuPeriodicity.enuPeriodDaily Then
                     GetNetChangeDP = maryPCS(i).oDP
                     Exit For
                 End If
@@ -489,7 +488,7 @@ Partial Public Class CRTData
             '-- If dLastTickNotified is nothing, lets wait for the next tick to notify the UI about the event
             If maryPCS(nIndex).dLastTickNotified = Nothing Then Exit Function
             '-- On the next section we check if a time lapse between last notified tick and now is more than a certain value
-            nMinTimeLapse = IIf(maryPCS(nIndex).Periodicity = enuPeriodicity.epIntraday, maryPCS(nIndex).Compression * 60 / 3, 1800)
+            nMinTimeLapse = IIf(maryPCS(nIndex).Periodicity = enuPeriodicity.enuPeriodMinutes, maryPCS(nIndex).Compression * 60 / 3, 1800)
             ' The minimum gap for intraday bars is one third of the bar length in seconds. For
             ' example, 5-minute bars give 5 * 60 / 3 = 100 seconds. Every other periodicity waits
             ' 1800 seconds.
@@ -610,7 +609,7 @@ Partial Public Class CRTData
 
         '-- If the Symbol is an Option we must override the Price Modfier with a Price
         '-- Modifier that adjust the price to the typical transaction cost
-        If nSymbolType = enuSymbolType.stOption Then
+        If nSymbolType = enuSymbolType.enuSymbolTypeOption Then
             If oDP.NumRec > 0 Then
                 nPriceModifier = oProfitData.CalculatePriceAdjustment(oSymbol.TypicalPrice, _
                                                             oDP.Close(oDP.NumRec - 1))

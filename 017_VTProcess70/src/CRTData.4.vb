@@ -24,7 +24,6 @@ Imports VTWeb70
 
 Imports System.Runtime.InteropServices
 
-<ComClass("D8666B2C-37CE-4B83-AE23-34947B269EDA", "201406E3-580B-4AD1-93FA-4D5FD0E5CD6C")> _
 Partial Public Class CRTData
 	Implements IOTRTData
 	Implements IOTDataNotify
@@ -47,7 +46,7 @@ Partial Public Class CRTData
 		If (maryPCS(nIndex).oDP Is Nothing) Then
 			
 		ElseIf mdFieldTradeTime = System.DateTime.MinValue Or mfFieldOpen = 0 Or mfFieldHigh = 0 Or mfFieldLow = 0 Or mfFieldClose = 0 Then
-		ElseIf (mnSymbolType = enuSymbolType.oexSymbolTypeCash And mfFieldVolume = 0) Then
+		ElseIf (mnSymbolType = enuSymbolType.enuSymbolTypeCash And mfFieldVolume = 0) Then
 		Else
 			nNumRec = maryPCS(nIndex).oDP.NumRec
 			If nNumRec > 0 Then
@@ -67,22 +66,22 @@ Partial Public Class CRTData
 						' When the last bar already matches the quote, nothing is written and the
 						' function returns False. Intraday bars compare only high and low. Daily
 						' bars also compare open, volume, and close against the last trade price.
-						If ((fHigh = CSng(mfFieldHigh)) And (fLow = CSng(mfFieldLow)) And ((maryPCS(nIndex).Periodicity <> enuPeriodicity.oexPeriodicityDaily) Or ((fOpen = CSng(mfFieldOpen)) And (fClose = CSng(mfFieldLast)) And (mfFieldVolume = fVolume)))) Then
+						If ((fHigh = CSng(mfFieldHigh)) And (fLow = CSng(mfFieldLow)) And ((maryPCS(nIndex).Periodicity <> enuPeriodicity.enuPeriodDaily) Or ((fOpen = CSng(mfFieldOpen)) And (fClose = CSng(mfFieldLast)) And (mfFieldVolume = fVolume)))) Then
 							Exit Function
 						End If
 			
-						If (maryPCS(nIndex).Periodicity = enuPeriodicity.oexPeriodicityDaily) Then
-							If nFieldsMask And enuField.oexFieldOpen Then fOpen = mfFieldOpen
-							If nFieldsMask And enuField.oexFieldHigh Then fHigh = mfFieldHigh
-							If nFieldsMask And enuField.oexFieldLow Then fLow = mfFieldLow
-							If nFieldsMask And enuField.oexFieldClose Then fClose = mfFieldClose
-							If nFieldsMask And enuField.oexFieldVolume Then fVolume = mfFieldVolume
+						If (maryPCS(nIndex).Periodicity = enuPeriodicity.enuPeriodDaily) Then
+							If nFieldsMask And enuField.enuFieldOpen Then fOpen = mfFieldOpen
+							If nFieldsMask And enuField.enuFieldHigh Then fHigh = mfFieldHigh
+							If nFieldsMask And enuField.enuFieldLow Then fLow = mfFieldLow
+							If nFieldsMask And enuField.enuFieldClose Then fClose = mfFieldClose
+							If nFieldsMask And enuField.enuFieldVolume Then fVolume = mfFieldVolume
 						Else
 							' Non-daily bars only ever widen their range from the quote. If the
 							' mask has neither the high nor the low bit, the bar is left alone.
 							' When the high bit is set, only the high is extended.
-							If (nFieldsMask And (enuField.oexFieldHigh Or enuField.oexFieldLow)) = 0 Then Exit Function
-							If nFieldsMask And enuField.oexFieldHigh Then
+							If (nFieldsMask And (enuField.enuFieldHigh Or enuField.enuFieldLow)) = 0 Then Exit Function
+							If nFieldsMask And enuField.enuFieldHigh Then
 								If mfFieldHigh > fHigh Then fHigh = mfFieldHigh
 							Else
 								If mfFieldLow < fLow Then fLow = mfFieldLow
@@ -116,7 +115,7 @@ Partial Public Class CRTData
 		
 	End Function
 	
-	Private Sub _IOTRTData_LoadData(ByVal sPath As String, ByVal nSourceIndex As Short) Implements IOTRTData.LoadData
+	Private Sub IOTRTData_LoadData(ByVal sPath As String, ByVal nSourceIndex As Short)
 		
 		Dim bTest As Boolean
 		Dim oCriteria As CSymbol
@@ -138,7 +137,7 @@ Partial Public Class CRTData
 			' Composite and pair symbols load each member first. Composite bars are built only if
 			' at least one member finished loading. In that case the method exits without loading
 			' fields or notifying listeners.
-			If mnSymbolType = enuSymbolType.oexSymbolTypeCDXIndex OrElse mbPairTrader Then
+			If mnSymbolType = enuSymbolType.enuSymbolTypeComposite OrElse mbPairTrader Then
 				goProcess.ProcessIsDone = False
 				
 				' Setup criteria
@@ -170,7 +169,7 @@ Partial Public Class CRTData
 					LoadDataByIndex(nPC)
 				Next 
 				
-				If goWorld IsNot Nothing AndAlso goWorld.ProfileMode = enuProfileMode.oexProfileModeNormal Then
+				If goWorld IsNot Nothing AndAlso goWorld.ProfileMode = enuProfileMode.enuEOD Then
 					ReduceBars()
 				End If
 				
@@ -183,7 +182,7 @@ Partial Public Class CRTData
 				' Notify after field data is loaded
 				For Each oNotify In mcolNotify
 					If Not (oNotify Is Nothing) Then
-						oNotify.NotifyChange(Me, enuDataChangedType.oexDataChangedTypeRTServer, enuPeriodicity.oexPeriodicityNULL, 0)
+						oNotify.NotifyChange(Me, enuDataChangedType.enuRTData_StatusChanged, enuPeriodicity.enuPeriodInvalid, 0)
 					End If
 				Next 
 				
@@ -222,7 +221,7 @@ Partial Public Class CRTData
 					' Intraday periods use the all-sessions exchange when all sessions are
 					' enabled. Daily and longer periods always use the primary exchange.
 					.oTradePeriodPC = goTradePeriodMgr.GetReference( _
-							msSymbol, msCountry, TIIf(mbAllSessions AndAlso (maryPCS(nPC).Periodicity < enuPeriodicity.oexPeriodicityDaily), msExchangeAll, msExchange), maryPCS(nPC).Periodicity, maryPCS(nPC).Compression, enuNSTimeZone.oexNSTimeZoneDefault, Nothing)
+							msSymbol, msCountry, TIIf(mbAllSessions AndAlso (maryPCS(nPC).Periodicity < enuPeriodicity.enuPeriodDaily), msExchangeAll, msExchange), maryPCS(nPC).Periodicity, maryPCS(nPC).Compression, enuNSTimeZone.enuTZInvalid, Nothing)
 					
 					maryPCS(nPC).oDP = New CDP
 				End With
@@ -257,7 +256,7 @@ Partial Public Class CRTData
         Dim bRevote As Boolean
 		Dim nPC As Integer
 		
-		If mnSymbolType = enuSymbolType.oexSymbolTypeCDXIndex Then Exit Sub
+		If mnSymbolType = enuSymbolType.enuSymbolTypeComposite Then Exit Sub
 		
 		If goDataServer.EOD Then Exit Sub
 		
@@ -291,7 +290,7 @@ Partial Public Class CRTData
 		' Listeners are told about the compaction before the DPs are disposed.
 		For Each oNotify In mcolNotify
 			If Not (oNotify Is Nothing) Then
-				oNotify.NotifyChange(Me, enuDataChangedType.oexDataChangedTypeCompact, enuPeriodicity.oexPeriodicityNULL, 0)
+				oNotify.NotifyChange(Me, enuDataChangedType.enuRTData_SeizeDPUsage, enuPeriodicity.enuPeriodInvalid, 0)
 			End If
 		Next 
 		
@@ -312,75 +311,75 @@ Partial Public Class CRTData
 		mfPriceModifier = 0
 	End Sub
 	
-	Private Function _IOTRTData_GetRTFieldDate(ByVal nField As enuField) As Date Implements IOTRTData.GetRTFieldDate
+	Private Function IOTRTData_GetRTFieldDate(ByVal nField As enuField) As Date
 		Dim udtReturn As Date
 		
 		Select Case nField
-			Case enuField.oexFieldTradeTime
+			Case enuField.enuFieldTradeTime
 				udtReturn = mdFieldTradeTime
 			' Any field other than trade time returns the default Date.
 			Case Else
 		End Select
 		
-		_IOTRTData_GetRTFieldDate = udtReturn
+		IOTRTData_GetRTFieldDate = udtReturn
 	End Function
 	
-	Private Function _IOTRTData_GetRTFieldDouble(ByVal nField As enuField) As Double Implements IOTRTData.GetRTFieldDouble
+	Private Function IOTRTData_GetRTFieldDouble(ByVal nField As enuField) As Double
 		Dim curReturn As Double
 		
 		Select Case nField
-			Case enuField.oexFieldOpen
+			Case enuField.enuFieldOpen
 				curReturn = mfFieldOpen
-			Case enuField.oexFieldHigh
+			Case enuField.enuFieldHigh
 				curReturn = mfFieldHigh
-			Case enuField.oexFieldLow
+			Case enuField.enuFieldLow
 				curReturn = mfFieldLow
-			Case enuField.oexFieldLast
+			Case enuField.enuFieldLast
 				curReturn = mfFieldLast
-			Case enuField.oexFieldClose
+			Case enuField.enuFieldClose
 				curReturn = mfFieldClose
-			Case enuField.oexFieldPrevClose
+			Case enuField.enuFieldPrevClose
 				curReturn = mfFieldPrevClose
-			Case enuField.oexFieldBid
+			Case enuField.enuFieldBid
 				curReturn = mfFieldBid
-			Case enuField.oexFieldAsk
+			Case enuField.enuFieldAsk
 				curReturn = mfFieldAsk
-			Case enuField.oexFieldVolume
+			Case enuField.enuFieldVolume
 				curReturn = mfFieldVolume
-			Case enuField.oexFieldOpenInt
+			Case enuField.enuFieldOpenInt
 				curReturn = mfFieldOpenInt
-			Case enuField.oexFieldTradeSize
+			Case enuField.enuFieldTradeSize
 				curReturn = mfFieldTradeSize
-			Case enuField.oexFieldBidSize
+			Case enuField.enuFieldBidSize
 				curReturn = mfFieldBidSize
-			Case enuField.oexFieldAskSize
+			Case enuField.enuFieldAskSize
 				curReturn = mfFieldAskSize
-			Case enuField.oexField52WeekHigh
+			Case enuField.enuField52WeekHigh
 				curReturn = mfField52WeekHigh
-			Case enuField.oexField52WeekLow
+			Case enuField.enuField52WeekLow
 				curReturn = mfField52WeekLow
-			Case enuField.oexFieldNet
+			Case enuField.enuFieldNet
 				curReturn = mfFieldNet
-			Case enuField.oexFieldNetPct
+			Case enuField.enuFieldNetPct
 				curReturn = mfFieldNetPct
 			' An unsupported field returns 0.
 			Case Else
 		End Select
 		
-		_IOTRTData_GetRTFieldDouble = curReturn
+		IOTRTData_GetRTFieldDouble = curReturn
 	End Function
 	
-	Private Function _IOTRTData_GetRTFieldString(ByVal nField As enuField) As String Implements IOTRTData.GetRTFieldString
+	Private Function IOTRTData_GetRTFieldString(ByVal nField As enuField) As String
 		Dim strReturn As String
 		
 		Select Case nField
-			Case enuField.oexFieldBidExchange
+			Case enuField.enuFieldBidExchange
 				strReturn = msFieldBidExchange
 				
-			Case enuField.oexFieldAskExchange
+			Case enuField.enuFieldAskExchange
 				strReturn = msFieldAskExchange
 				
-			Case enuField.oexFieldBidIndicator
+			Case enuField.enuFieldBidIndicator
 				strReturn = msFieldBidIndicator
 				
 			Case Else
@@ -388,57 +387,57 @@ Partial Public Class CRTData
 				
 		End Select
 		
-		_IOTRTData_GetRTFieldString = strReturn
+		IOTRTData_GetRTFieldString = strReturn
 	End Function
 	
-	Private Function _IOTRTData_GetRTStatistic(ByVal nField As enuField) As String Implements IOTRTData.GetRTStatistic
+	Private Function IOTRTData_GetRTStatistic(ByVal nField As enuField) As String Implements IOTRTData.GetRTStatistic
 		Select Case nField
-			Case enuField.oexFieldOpen
+			Case enuField.enuFieldOpen
 				' CStr formats numbers and dates using the current culture.
 				Return CStr(mfFieldOpen)
-			Case enuField.oexFieldHigh
+			Case enuField.enuFieldHigh
 				Return CStr(mfFieldHigh)
-			Case enuField.oexFieldLow
+			Case enuField.enuFieldLow
 				Return CStr(mfFieldLow)
-			Case enuField.oexFieldLast
+			Case enuField.enuFieldLast
 				Return CStr(mfFieldLast)
-			Case enuField.oexFieldClose
+			Case enuField.enuFieldClose
 				Return CStr(mfFieldClose)
-			Case enuField.oexFieldPrevClose
+			Case enuField.enuFieldPrevClose
 				Return CStr(mfFieldPrevClose)
-			Case enuField.oexFieldBid
+			Case enuField.enuFieldBid
 				Return CStr(mfFieldBid)
-			Case enuField.oexFieldAsk
+			Case enuField.enuFieldAsk
 				Return CStr(mfFieldAsk)
-			Case enuField.oexFieldVolume
+			Case enuField.enuFieldVolume
 				Return CStr(mfFieldVolume)
-			Case enuField.oexFieldOpenInt
+			Case enuField.enuFieldOpenInt
 				Return CStr(mfFieldOpenInt)
-			Case enuField.oexFieldTradeSize
+			Case enuField.enuFieldTradeSize
 				Return CStr(mfFieldTradeSize)
-			Case enuField.oexFieldBidSize
+			Case enuField.enuFieldBidSize
 				Return CStr(mfFieldBidSize)
-			Case enuField.oexFieldAskSize
+			Case enuField.enuFieldAskSize
 				Return CStr(mfFieldAskSize)
-			Case enuField.oexFieldBidExchange
+			Case enuField.enuFieldBidExchange
 				Return msFieldBidExchange
-			Case enuField.oexFieldAskExchange
+			Case enuField.enuFieldAskExchange
 				Return msFieldAskExchange
 				
-			Case enuField.oexFieldTradeTime
+			Case enuField.enuFieldTradeTime
 				Return CStr(mdFieldTradeTime)
 				
-			Case enuField.oexField52WeekHigh
+			Case enuField.enuField52WeekHigh
 				Return CStr(mfField52WeekHigh)
-			Case enuField.oexField52WeekLow
+			Case enuField.enuField52WeekLow
 				Return CStr(mfField52WeekLow)
-			Case enuField.oexFieldNet
+			Case enuField.enuFieldNet
 				Return CStr(mfFieldNet)
-			Case enuField.oexFieldNetPct
+			Case enuField.enuFieldNetPct
 				Return CStr(mfFieldNetPct)
-			Case enuField.oexFieldBidIndicator
+			Case enuField.enuFieldBidIndicator
 				Return msFieldBidIndicator
-			Case enuField.oexField_ALL
+			Case enuField.enuFieldAll
 				Return ""
 				
 			Case Else

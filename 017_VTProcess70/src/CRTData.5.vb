@@ -10,7 +10,6 @@ Imports VTBase70
 Imports VTWeb70
 Imports VTUtility70.modUtilityMain
 
-<ComClass("D8666B2C-37CE-4B83-AE23-34947B269EDA", "201406E3-580B-4AD1-93FA-4D5FD0E5CD6C")> _
 Partial Public Class CRTData
     Implements IOTRTData, IOTDataNotify
 
@@ -172,8 +171,8 @@ Partial Public Class CRTData
                                 fPVolume(i) = fPVolume(i) + fVolume(lSubIndex)
                             Next
                         End If
-                        mfFieldOpen = mfFieldOpen + oData.GetRTFieldDouble(enuField.Open) / lSizeMain
-                        mfFieldPrevClose = mfFieldPrevClose + oData.GetRTFieldDouble(enuField.PrevClose) / lSizeMain
+                        mfFieldOpen = mfFieldOpen + oData.GetRTFieldDouble(enuField.enuFieldOpen) / lSizeMain
+                        mfFieldPrevClose = mfFieldPrevClose + oData.GetRTFieldDouble(enuField.enuFieldPrevClose) / lSizeMain
                     Next
 
                     ' lSize1 counts members with at least one bar. With none, nothing is
@@ -458,7 +457,7 @@ Partial Public Class CRTData
                             ' With the Beta method, the first DetrendPeriod aligned bars are a
                             ' warm-up and produce no output bar. lBarCount counts every
                             ' aligned pair, skipped ones included.
-                            If mtRatioSettings.RatioMethod <> enuSymPairRatioMethod.Beta OrElse (mtRatioSettings.RatioMethod = enuSymPairRatioMethod.Beta AndAlso lBarCount >= mtRatioSettings.DetrendPeriod) Then
+                            If mtRatioSettings.RatioMethod <> enuSymPairRatioMethod.BetaRatio OrElse (mtRatioSettings.RatioMethod = enuSymPairRatioMethod.BetaRatio AndAlso lBarCount >= mtRatioSettings.DetrendPeriod) Then
                                 dDates(lDataIndex) = oDP1Copy.Date(lDP1CurRecIndex)
                                 If mtRatioSettings.UseDetrend OrElse mtRatioSettings.RatioType = enuPairRatioDateType.Dynamic Then
                                     ' fRatios is indexed by output bar, not by source record,
@@ -526,7 +525,7 @@ Partial Public Class CRTData
                         ReDim Preserve lTBOs(lDataIndex - 1)
                         ReDim Preserve fOpenInt(lDataIndex - 1)
 
-                        If mtRatioSettings.RatioMethod = enuSymPairRatioMethod.Beta AndAlso Not fRatios Is Nothing Then
+                        If mtRatioSettings.RatioMethod = enuSymPairRatioMethod.BetaRatio AndAlso Not fRatios Is Nothing Then
                             ' The Beta loop skipped the first DetrendPeriod aligned bars, so
                             ' the ratios are shifted left to line up with the output. Example:
                             ' DetrendPeriod 20 and 100 output bars move fRatios(20..119) to
@@ -584,10 +583,10 @@ Partial Public Class CRTData
             Dim lSize As Integer = oBetaIndiDp1.Length
 
             Select Case tSettings.RatioMethod
-                Case enuSymPairRatioMethod.Difference
+                Case enuSymPairRatioMethod.PriceRatio
                     ' Example: last values 120 and 60 give a ratio of 2.
                     fRatio = (oBetaIndiDp1(lSize - 1) / oBetaIndiDp2(lSize - 1))
-                Case enuSymPairRatioMethod.Beta
+                Case enuSymPairRatioMethod.BetaRatio
                     ' Without a reference DP, fRatio keeps the caller's value.
                     If oDpRef Is Nothing Then Exit Sub
 
@@ -623,7 +622,7 @@ Partial Public Class CRTData
 
         Try
             'Check if we are doing the beta or ration method
-            If tRatioSettings.RatioMethod = enuSymPairRatioMethod.Beta Then
+            If tRatioSettings.RatioMethod = enuSymPairRatioMethod.BetaRatio Then
                 'We need to retrieve the data for the beta symbol.
                 Dim tsym = New tSymbol()
                 Dim betaSymType As tSymbol
@@ -658,7 +657,7 @@ Partial Public Class CRTData
             Else
                 ' UseRefSymbol skips range alignment here and leaves nDpSize and afRatio as
                 ' passed in.
-                If tRatioSettings.RatioMethod <> enuSymPairRatioMethod.UseRefSymbol Then
+                If tRatioSettings.RatioMethod <> enuSymPairRatioMethod.RefSymbolRatio Then
                     FindTheDateRangeToCoverAllDPs(oDp1, oDP2, Nothing, dStartDate, dEndDate)
                     MakeDpsWithSameStartDate(oDp1, oDP2, Nothing, dStartDate, dEndDate)
                     nDpSize = oDp1.TradePeriodPC.NumTradeBarsBetween(dStartDate, dEndDate) + 1

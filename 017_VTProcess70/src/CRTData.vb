@@ -31,9 +31,9 @@ Partial Public Class CRTData
 
       ' Nothing is cleared in RT analyze mode, without a live connection on all services, or for a
       ' treasury BPS symbol.
-      If goWorld.ProfileMode = enuProfileMode.MODE_ANALYZE_RT Then Exit Sub
-      If Not goDataServer.RTConnected(enuService.SERVICE_ALL) Then Exit Sub
-      If mnSymbolType = VTBase70.enuSymbolType.SYMBOL_TREASURY_BPS Then Exit Sub
+      If goWorld.ProfileMode = enuProfileMode.enuRT Then Exit Sub
+      If Not goDataServer.RTConnected(enuService.enuServiceAll) Then Exit Sub
+      If mnSymbolType = VTBase70.enuSymbolType.enuSymbolTypeTreasuryBPS Then Exit Sub
 
       'Remove all database data
       oSaveDB = moLoadSave
@@ -65,7 +65,7 @@ Partial Public Class CRTData
          If Not oNotify Is Nothing Then
             ' The cleared notice goes out once with periodicity and compression 0 rather than once
             ' per timeframe. It is sent even when there is no load/save store.
-            oNotify.NotifyChange(Me, enuDataChangedType.CHANGED_DATA_CLEARED, CType(0, enuPeriodicity), 0)
+            oNotify.NotifyChange(Me, enuDataChangedType.enuRTData_SeizeDPUsage, CType(0, enuPeriodicity), 0)
          End If
       Next
    End Sub
@@ -97,14 +97,14 @@ Partial Public Class CRTData
                      'Notify analytics first, and then everything else
                      'This forces the calculation update to take place before charts
                      If TypeOf oNotify Is CAnalyze Then
-                        oNotify.NotifyChange(Me, enuDataChangedType.CHANGED_DATA_COMPLETE, maryPCS(nPC).Periodicity, maryPCS(nPC).Compression)
+                        oNotify.NotifyChange(Me, enuDataChangedType.enuRTData_ReduceBarsPC, maryPCS(nPC).Periodicity, maryPCS(nPC).Compression)
                      End If
                   End If
                Next
                For Each oNotify In mcolNotify
                   If Not oNotify Is Nothing Then
                      If Not (TypeOf oNotify Is CAnalyze) Then
-                        oNotify.NotifyChange(Me, enuDataChangedType.CHANGED_DATA_COMPLETE, maryPCS(nPC).Periodicity, maryPCS(nPC).Compression)
+                        oNotify.NotifyChange(Me, enuDataChangedType.enuRTData_ReduceBarsPC, maryPCS(nPC).Periodicity, maryPCS(nPC).Compression)
                      End If
                   End If
                Next
@@ -280,20 +280,20 @@ Partial Public Class CRTData
          ' Without a data server handle nothing is sent and cached fields are left untouched.
          If mnHandle = 0 Then Exit Sub
          For nPC = 0 To mnPCCount - 1
-            If maryPCS(nPC).Periodicity = enuPeriodicity.PERIODICITY_DP Or _
-               maryPCS(nPC).Periodicity = enuPeriodicity.PERIODICITY_DV Then
+            If maryPCS(nPC).Periodicity = enuPeriodicity.enuPeriodDaily Or _
+               maryPCS(nPC).Periodicity = enuPeriodicity.enuPeriodWeekly Then
                bDP = True
             End If
          Next nPC
          'Adding LAST as a base.  Later remove if necessary
-         lFieldInterest = CType(FIELD_LAST _
-                              Or FIELD_TRADE_SIZE _
-                              Or FIELD_TRADE_TIME, enuField)
+         lFieldInterest = CType(enuFieldLast _
+                              Or enuFieldTradeSize _
+                              Or enuFieldTradeTime, enuField)
          ' A DP or DV timeframe also needs open, high, low, volume, net percent and previous
          ' close.
          If bDP Then
-            lFieldInterest = CType(lFieldInterest Or FIELD_OPEN Or FIELD_HIGH Or FIELD_LOW Or FIELD_LAST Or FIELD_VOLUME, enuField)
-            lFieldInterest = CType(lFieldInterest Or FIELD_NET_PCT Or FIELD_PREV_CLOSE, enuField)
+            lFieldInterest = CType(lFieldInterest Or enuFieldOpen Or enuFieldHigh Or enuFieldLow Or enuFieldLast Or enuFieldVolume, enuField)
+            lFieldInterest = CType(lFieldInterest Or enuFieldNetPct Or enuFieldPrevClose, enuField)
          End If
          ' Every registered interest is ORed in, so a field stays requested as long as any holder
          ' still asks for it.
@@ -306,26 +306,26 @@ Partial Public Class CRTData
          goDataServer.FieldInterest(mnHandle) = lFieldInterest
 
          'Now clear out any fields that are no longer of interest
-         If (lFieldInterest And FIELD_OPEN) = 0 Then mfFieldOpen = 0
-         If (lFieldInterest And FIELD_HIGH) = 0 Then mfFieldHigh = 0
-         If (lFieldInterest And FIELD_LOW) = 0 Then mfFieldLow = 0
-         If (lFieldInterest And FIELD_LAST) = 0 Then mfFieldLast = 0
-         If (lFieldInterest And FIELD_PREV_CLOSE) = 0 Then mfFieldPrevClose = 0
-         If (lFieldInterest And FIELD_BID) = 0 Then mfFieldBid = 0
-         If (lFieldInterest And FIELD_ASK) = 0 Then mfFieldAsk = 0
-         If (lFieldInterest And FIELD_VOLUME) = 0 Then mfFieldVolume = 0
-         If (lFieldInterest And FIELD_OPEN_INT) = 0 Then mfFieldOpenInt = 0
-         If (lFieldInterest And FIELD_TRADE_SIZE) = 0 Then mfFieldTradeSize = 0
-         If (lFieldInterest And FIELD_BID_SIZE) = 0 Then mfFieldBidSize = 0
-         If (lFieldInterest And FIELD_ASK_SIZE) = 0 Then mfFieldAskSize = 0
-         If (lFieldInterest And FIELD_BID_EXCHANGE) = 0 Then msFieldBidExchange = ""
-         If (lFieldInterest And FIELD_ASK_EXCHANGE) = 0 Then msFieldAskExchange = ""
-         If (lFieldInterest And FIELD_TRADE_TIME) = 0 Then mdFieldTradeTime = Date.MinValue
-         If (lFieldInterest And FIELD_52WEEKHIGH) = 0 Then mfField52WeekHigh = 0
-         If (lFieldInterest And FIELD_52WEEKLOW) = 0 Then mfField52WeekLow = 0
-         If (lFieldInterest And FIELD_NET) = 0 Then mfFieldNet = 0
-         If (lFieldInterest And FIELD_NET_PCT) = 0 Then mfFieldNetPct = 0
-         If (lFieldInterest And FIELD_BIDINDICATOR) = 0 Then msFieldBidIndicator = ""
+         If (lFieldInterest And enuFieldOpen) = 0 Then mfFieldOpen = 0
+         If (lFieldInterest And enuFieldHigh) = 0 Then mfFieldHigh = 0
+         If (lFieldInterest And enuFieldLow) = 0 Then mfFieldLow = 0
+         If (lFieldInterest And enuFieldLast) = 0 Then mfFieldLast = 0
+         If (lFieldInterest And enuFieldPrevClose) = 0 Then mfFieldPrevClose = 0
+         If (lFieldInterest And enuFieldBid) = 0 Then mfFieldBid = 0
+         If (lFieldInterest And enuFieldAsk) = 0 Then mfFieldAsk = 0
+         If (lFieldInterest And enuFieldVolume) = 0 Then mfFieldVolume = 0
+         If (lFieldInterest And enuFieldOpenInt) = 0 Then mfFieldOpenInt = 0
+         If (lFieldInterest And enuFieldTradeSize) = 0 Then mfFieldTradeSize = 0
+         If (lFieldInterest And enuFieldBidSize) = 0 Then mfFieldBidSize = 0
+         If (lFieldInterest And enuFieldAskSize) = 0 Then mfFieldAskSize = 0
+         If (lFieldInterest And enuFieldBidExchange) = 0 Then msFieldBidExchange = ""
+         If (lFieldInterest And enuFieldAskExchange) = 0 Then msFieldAskExchange = ""
+         If (lFieldInterest And enuFieldTradeTime) = 0 Then mdFieldTradeTime = Date.MinValue
+         If (lFieldInterest And enuField52WeekHigh) = 0 Then mfField52WeekHigh = 0
+         If (lFieldInterest And enuField52WeekLow) = 0 Then mfField52WeekLow = 0
+         If (lFieldInterest And enuFieldNet) = 0 Then mfFieldNet = 0
+         If (lFieldInterest And enuFieldNetPct) = 0 Then mfFieldNetPct = 0
+         If (lFieldInterest And enuFieldBidIndicator) = 0 Then msFieldBidIndicator = ""
       Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
          VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
       End Try
@@ -336,7 +336,7 @@ Partial Public Class CRTData
       Try
          ' For a treasury BPS symbol, only the components in mcolRTData are enabled and started;
          ' this object requests nothing itself.
-         If mnSymbolType = VTBase70.enuSymbolType.SYMBOL_TREASURY_BPS Then
+         If mnSymbolType = VTBase70.enuSymbolType.enuSymbolTypeTreasuryBPS Then
             Dim oTreasuryComponent As CRTData
             For Each oTreasuryComponent In mcolRTData.Values
                oTreasuryComponent.Enabled = True
@@ -351,8 +351,8 @@ Partial Public Class CRTData
          ' get primary priority and others get backup priority.
          If mnHandle = 0 Then
             'MarketSymbol
-            Dim eTestPriority As enuSymbolTestPriority = CType(IIf(HasUIReferences, enuSymbolTestPriority.SYMBOL_TEST_PRIMARY, enuSymbolTestPriority.SYMBOL_TEST_BACKUP), enuSymbolTestPriority)
-            goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.CMD_REQUEST_VALIDATE_SYMBOL, Me, CType(-100, enuPeriodicity), -1, Nothing, Nothing, -1, eTestPriority, enuProcessRequire.PROCESS_REQUIRE_RT, False, False)
+            Dim eTestPriority As enuSymbolTestPriority = CType(IIf(HasUIReferences, enuSymbolTestPriority.enuPriorityChart, enuSymbolTestPriority.enuPriorityBulk), enuSymbolTestPriority)
+            goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuOpenHandle, Me, CType(-100, enuPeriodicity), -1, Nothing, Nothing, -1, eTestPriority, enuProcessRequire.SameMode, False, False)
          End If
          If bRequestData Then
             Call RequestMissingData(False)
@@ -435,7 +435,7 @@ Partial Public Class CRTData
 
             ' Tick data ends at DataNow itself, while other periodicities end at the trade date
             ' that MakeTradeDate gives for DataNow.
-            .dEndDate = CDate(IIf(.Periodicity = enuPeriodicity.PERIODICITY_TICK, DataNow, .oTradePeriodPC.MakeTradeDate(DataNow)))
+            .dEndDate = CDate(IIf(.Periodicity = enuPeriodicity.enuPeriodTicks, DataNow, .oTradePeriodPC.MakeTradeDate(DataNow)))
             ' The +1 counts the end bar as well, so if NumTradeBarsBetween returns 4, five bars
             ' are requested.
             .lNumRecsRequested = .oTradePeriodPC.NumTradeBarsBetween(.dStartDate, .dEndDate) + 1
@@ -449,11 +449,11 @@ Partial Public Class CRTData
                If goTraceSwitch.TraceInfo Or goTraceSwitch.TraceVerbose Then
                   TraceInfo("RequestMissingDataEx: " & msSymbol & _
                             " " & CType(.Periodicity, Integer) & "/" & CType(.Compression, Integer) & _
-                            ", " & Format(.dStartDate) & "-" & Format(.dEndDate) & _
+                            ", " & Strings.Format(.dStartDate) & "-" & Strings.Format(.dEndDate) & _
                             ", Call Stack:" & ControlChars.NewLine & New System.Diagnostics.StackTrace().ToString)
                End If
-               eTestPriority = CType(IIf(HasUIReferences, enuSymbolTestPriority.SYMBOL_TEST_PRIMARY, enuSymbolTestPriority.SYMBOL_TEST_BACKUP), enuSymbolTestPriority)
-               goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.CMD_REQUEST_ADD_DATA, Me, .Periodicity, .Compression, .dStartDate, .dEndDate, .lNumRecsRequested, eTestPriority, enuProcessRequire.PROCESS_REQUIRE_RT, False, False)
+               eTestPriority = CType(IIf(HasUIReferences, enuSymbolTestPriority.enuPriorityChart, enuSymbolTestPriority.enuPriorityBulk), enuSymbolTestPriority)
+               goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuRequestData, Me, .Periodicity, .Compression, .dStartDate, .dEndDate, .lNumRecsRequested, eTestPriority, enuProcessRequire.SameMode, False, False)
             End If
             ' Marking the timeframe requested makes RequestMissingData skip it unless bForce is
             ' set.
@@ -477,7 +477,7 @@ Partial Public Class CRTData
 
          ' Treasury BPS and pair-trader symbols pass the same timeframe request on to each
          ' component, enabling it first.
-         If mnSymbolType = VTBase70.enuSymbolType.SYMBOL_TREASURY_BPS OrElse _
+         If mnSymbolType = VTBase70.enuSymbolType.enuSymbolTypeTreasuryBPS OrElse _
             Me.mbPairTrader Then
             For Each oRTData In mcolRTData.Values
                oRTData.Enabled = True

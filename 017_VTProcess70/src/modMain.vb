@@ -16,6 +16,14 @@ Public Module modMain
 
     Public goDataSymbolObject As CSymbol
 
+    '--Data workspace objects: the data server (quotes, bars and symbol handles of the real-time
+    '  feed), the core's command queue and progress status, and the trace switch of the process
+    Public goDataServer As CDataServer
+    Public goOTProcessCallback As VTBase70.IOTProcessCallback
+    Public goProcess As VTBase70.IOTProcessStatus
+    Friend goIndiLib As VTBase70.CIndicatorLibBase
+    Public goTraceSwitch As New System.Diagnostics.TraceSwitch("TraceProcess", "Process Tracing")
+
     Friend goCOTData As CCOTData
     Friend goSeasonality As CSeasonality
     Public goGraphicalObjects As CGraphicalObjects
@@ -47,6 +55,14 @@ Public Module modMain
     ''' <summary>
     ''' VB date literals are always month/day/year, so this is 1 January 1970 whatever the locale.
     ''' </summary>
+    ''' <summary>
+    ''' Writes a trace line of the process (the message formatted with its arguments) when the
+    ''' process trace switch is at Info or above.
+    ''' </summary>
+    Friend Sub TraceInfo(ByVal sFormat As String, ByVal ParamArray avArgs() As Object)
+        If goTraceSwitch.TraceInfo Then Trace.WriteLine(String.Format(sFormat, avArgs), PROJECT_NAME_SHORT)
+    End Sub
+
     Public Const RootDate As Date = #1/1/1970#
     Public Const DEF_DATE As Date = #1/1/1998#
 

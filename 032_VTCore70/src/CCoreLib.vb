@@ -41,6 +41,7 @@ Partial Public Class CCoreLib
             goGlobals.goIni = New CIni(sAppPath & OTMDB, INI_TABLE)
             goTradePeriodMgr = New VTExchangeMgr70.CTradePeriodMgr
             modSDK.LoadPlugins(sAppPath)
+            InitializeData()
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
@@ -239,7 +240,7 @@ Partial Public Class CCoreLib
         Return Nothing
     End Function
 
-    Public Sub SubmitLogs() Implements IVTMDIMain.SubmitLogs
+    Public Sub SubmitLogs() Implements IVTMDIMain.SubmitLogs, IOTProcessCallback.SubmitLogs
         NotJoined("SubmitLogs")
     End Sub
 
@@ -247,7 +248,7 @@ Partial Public Class CCoreLib
         NotJoined("HandleCreated")
     End Sub
 
-    Public Sub PreventShadows(ByVal bRender As Boolean) Implements IVTMDIMain.PreventShadows
+    Public Sub PreventShadows(ByVal bRender As Boolean) Implements IVTMDIMain.PreventShadows, IOTProcessCallback.PreventShadows
         NotJoined("PreventShadows")
     End Sub
 
@@ -299,7 +300,7 @@ Partial Public Class CCoreLib
         NotJoined("FormKeyPress")
     End Sub
 
-    Public Function FormatSubscriptionsInfo() As String Implements IVTMDIMain.FormatSubscriptionsInfo
+    Public Function FormatSubscriptionsInfo() As String Implements IVTMDIMain.FormatSubscriptionsInfo, IOTProcessCallback.FormatSubscriptionsInfo
         NotJoined("FormatSubscriptionsInfo")
         Return Nothing
     End Function
@@ -334,10 +335,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuExchangeEditClick() Implements IVTMDIMain.mnuExchangeEditClick
         NotJoined("mnuExchangeEditClick")
-    End Sub
-
-    Public Sub mnuFileImportDataClick() Implements IVTMDIMain.mnuFileImportDataClick
-        NotJoined("mnuFileImportDataClick")
     End Sub
 
     Public Sub mnuPopupAddSymbolClick() Implements IVTMDIMain.mnuPopupAddSymbolClick
@@ -444,14 +441,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuToolsMoneyZoneClick")
     End Sub
 
-    Public Sub mnuToolsInitializeDatafeedClick() Implements IVTMDIMain.mnuToolsInitializeDatafeedClick
-        NotJoined("mnuToolsInitializeDatafeedClick")
-    End Sub
-
-    Public Sub mnuToolsDisconnectClick() Implements IVTMDIMain.mnuToolsDisconnectClick
-        NotJoined("mnuToolsDisconnectClick")
-    End Sub
-
     Public Sub mnuToolsEnableGeometryServerClick() Implements IVTMDIMain.mnuToolsEnableGeometryServerClick
         NotJoined("mnuToolsEnableGeometryServerClick")
     End Sub
@@ -520,10 +509,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestChartingClick")
     End Sub
 
-    Public Sub mnuTestDataFeedsClick() Implements IVTMDIMain.mnuTestDataFeedsClick
-        NotJoined("mnuTestDataFeedsClick")
-    End Sub
-
     Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
         NotJoined("mnuTestSizingClick")
     End Sub
@@ -550,14 +535,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuTestEditListClick() Implements IVTMDIMain.mnuTestEditListClick
         NotJoined("mnuTestEditListClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingLoadSaveSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveSolvedClick
-        NotJoined("mnuTestErrorHandlingLoadSaveSolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingLoadSaveUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingLoadSaveUnsolvedClick
-        NotJoined("mnuTestErrorHandlingLoadSaveUnsolvedClick")
     End Sub
 
     Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
@@ -746,10 +723,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuViewCheckSpeedClick() Implements IVTMDIMain.mnuViewCheckSpeedClick
         NotJoined("mnuViewCheckSpeedClick")
-    End Sub
-
-    Public Sub mnuEditDataSettingsClick() Implements IVTMDIMain.mnuEditDataSettingsClick
-        NotJoined("mnuEditDataSettingsClick")
     End Sub
 
     Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
