@@ -15,4 +15,17 @@ Public Interface IAnalyze
     Sub GetPatternInfo(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef oPatternInfo() As TypePatternInfo)
     Function CurrentSignal(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Integer
 
+    Sub NotifyClients()
+    Sub NotifyClientsPC(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    Sub ResetOffset()
+    Sub ClearAllSignals()
+    Sub ClearTimeFrameSignals(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    ReadOnly Property Signals(ByVal sStrategy As String) As System.Collections.SortedList
+    ReadOnly Property SignalsPC(ByVal sStrategy As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSVotingSignals
+    Function SetSetupData(ByVal sStrategy As String, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sSetupData As String) As Boolean
+    Property MarketDate() As Date
+    ReadOnly Property BacktestEndDate() As Date
+    ReadOnly Property ForwardTestStart(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date
+    ReadOnly Property ForwardTestEnd(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As Date
+
 End Interface

@@ -50,4 +50,11 @@ Imports System.Runtime.InteropServices
 	Property OptionData() As IOptionable
 	ReadOnly Property SupportsOptions() As Boolean
 	ReadOnly Property TradePeriod(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As INSTradePeriodPC
+	ReadOnly Property NumRec() As Integer
+	ReadOnly Property Periodicity() As enuPeriodicity
+	ReadOnly Property Compression() As Short
+	ReadOnly Property Symbol() As String
+	ReadOnly Property SymbolType() As enuSymbolType
+	ReadOnly Property Country() As String
+	ReadOnly Property Exchange() As String
 End Interface

@@ -109,6 +109,7 @@ Option Explicit On
     ReadOnly Property HasTracks() As Boolean
     ReadOnly Property HasFilters() As Boolean
     Property NumChildSignals() As Integer
+    ReadOnly Property ChildSignals(ByVal nIndex As Integer) As INSVotingSignals
     ''' <summary>
     ''' Returns an Integer. The ByRef array can be resized or replaced by the implementation.
     ''' </summary>

@@ -8,13 +8,14 @@ Option Explicit On
 
     #Region "Enumeration of Analysis Changed Message Types"
     ''' <summary>
-    ''' The values default to 0, 1 and 2 in declaration order. Inserting a member renumbers every
+    ''' The values default to 0, 1, 2 and 3 in declaration order. Inserting a member renumbers every
     ''' member after it.
     ''' </summary>
     <System.Runtime.InteropServices.Guid("732541E1-6D9C-47BA-96F2-694816ED8E65")> Enum enuAnalysisChangedType
         enuAnalysis_SeizePtrUsage
         enuAnalysis_PtrChanged
         enuAnalysis_StatusChanged
+        SignalsPC
     End Enum
     #End Region
 

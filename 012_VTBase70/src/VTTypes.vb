@@ -407,6 +407,10 @@ Public Enum enuPatternPower
     enuPatternPower3 = 3
     enuPatternPower4 = 4
     enuPatternPower5 = 5
+    ''' <summary>
+    ''' One past the last power level: the upper bound of a range of levels.
+    ''' </summary>
+    enuPatternPower6 = 6
 End Enum
 
 ''' <summary>

@@ -362,6 +362,23 @@ End Enum
     enuSignalsPendingExit = &H800
     enuSignalsCancelLong = &H8
     enuSignalsCancelShort = &H10
+
+    ''' <summary>
+    ''' A buy or sell shown against the trend or latch it follows, not a fresh signal.
+    ''' </summary>
+    enuSignalsCounterTrendLong = &H20
+    enuSignalsCounterTrendShort = &H40
+    ''' <summary>
+    ''' Reinforcing, Latch and Trend are masks of their Long and Short bits: (n And
+    ''' enuSignalsLatch) = enuSignalsLatchLong tests for a long latch.
+    ''' </summary>
+    enuSignalsReinforcing = enuSignalsReinforcingLong Or enuSignalsReinforcingShort
+    enuSignalsLatchLong = &H10000
+    enuSignalsLatchShort = &H20000
+    enuSignalsLatch = enuSignalsLatchLong Or enuSignalsLatchShort
+    enuSignalsTrendLong = &H40000
+    enuSignalsTrendShort = &H80000
+    enuSignalsTrend = enuSignalsTrendLong Or enuSignalsTrendShort
 End Enum
 
 <System.Runtime.InteropServices.Guid("F7297D5A-8476-4511-82AA-9CB992851E8B")> _

@@ -13,8 +13,7 @@ Imports VTPatternEngine70.modPatternEngine
 Imports System.Runtime.InteropServices
 Imports System.Diagnostics.CodeAnalysis
 
-<ComClass("2EDB0078-9767-4C0F-B73D-36F369C652F3", "5730B8E4-EF05-4133-A480-43E10C3F988A"), _
- SuppressMessage("Microsoft.Usage", "CA2214")> _
+<SuppressMessage("Microsoft.Usage", "CA2214")> _
 Partial Public Class CAnalyze
   Implements IOTDataNotify, IAnalyze, IDisposable
 
@@ -214,7 +213,7 @@ Partial Public Class CAnalyze
       oPeriod = goVote.Period(nIndex)
       ' dDate is set only in lab begin mode with a strength between NoPower and power6. Otherwise
       ' it keeps the default Date value.
-      If goGlobals.LabModeBegin And goGlobals.LabShowPatterns And nStrength < enuPatternPower.power6 And nStrength > enuPatternPower.NoPower Then
+      If goGlobals.LabModeBegin And goGlobals.LabShowPatterns And nStrength < enuPatternPower.enuPatternPower6 And nStrength > enuPatternPower.enuPatternPowerOff Then
         dDate = goTradePeriodMgr.MakeTradeDate(oDP.Country, oDP.Exchange, goGlobals.OT_Now, oDP.Periodicity, oDP.Compression)
       End If
       UpdateSymbolPatternStatsFL(oDP, "FocusList", sStatsTable, dDate, nStrength)
@@ -257,7 +256,7 @@ Partial Public Class CAnalyze
         & sStatsTable & ".[Compression] = " & oDP.Compression
 
 
-    If goGlobals.LabModeBegin And goGlobals.LabModePatternStats And nStr < enuPatternPower.power6 And nStr > enuPatternPower.NoPower Then
+    If goGlobals.LabModeBegin And goGlobals.LabModePatternStats And nStr < enuPatternPower.enuPatternPower6 And nStr > enuPatternPower.enuPatternPowerOff Then
       ' Jet date literals use # delimiters in US format.
       sSQL = sSQL & " AND " & sStatsTable & ".[Date] = #" & DateFormatToUS(dDate) & "#"
     End If
@@ -272,7 +271,7 @@ Partial Public Class CAnalyze
     Dim nPrevStrength As enuPatternPower
     Dim bUpdated As Boolean
     Dim bStatsSymbolChecked As Boolean
-    For nStrength = enuPatternPower.power1 To enuPatternPower.power5
+    For nStrength = enuPatternPower.enuPatternPower1 To enuPatternPower.enuPatternPower5
       ' The stats rows are checked once, before the first strength is updated.
       If Not bStatsSymbolChecked Then
         CheckPatternStatsSymbol(oDP)
@@ -285,7 +284,7 @@ Partial Public Class CAnalyze
       End If
       UpdatePatternStrengh = True
     Next nStrength
-    If Not bUpdated And nPrevStrength <> enuPatternPower.NoPower Then
+    If Not bUpdated And nPrevStrength <> enuPatternPower.enuPatternPowerOff Then
 
       If Not bStatsSymbolChecked Then
         CheckPatternStatsSymbol(oDP)
@@ -304,7 +303,7 @@ Partial Public Class CAnalyze
     Dim sSQL As String
     Dim rs As dao.Recordset
     Dim nStr As enuPatternPower
-    For nStr = 0 To enuPatternPower.power5
+    For nStr = 0 To enuPatternPower.enuPatternPower5
       sSQL = "SELECT * From [" & SQLFixup("PatternStats" & nStr) & "] Where [Symbol] = '" & SQLFixup(oDP.Symbol) & "' AND " _
       & "      [Country] = '" & SQLFixup(oDP.Country) & "' AND " _
       & "      [Exchange] = '" & SQLFixup(oDP.Exchange) & "' AND " _
@@ -320,8 +319,8 @@ Partial Public Class CAnalyze
         rs.Fields("SymbolType").Value = oDP.SymbolType
         rs.Fields("Periodicity").Value = oDP.Periodicity
         rs.Fields("Compression").Value = oDP.Compression
-        rs.Fields("STR").Value = enuPatternPower.NoPower
-        rs.Fields("PD").Value = enuPatternDirection.Flat
+        rs.Fields("STR").Value = enuPatternPower.enuPatternPowerOff
+        rs.Fields("PD").Value = enuPatternDirection.enuNone
         rs.Update()
       End If
       rs.Close()
@@ -507,7 +506,7 @@ Partial Public Class CAnalyze
     goProfileIni.SaveData("To Do List", "LastTestSystems Date", Now)
     Dim d As Date
     ' The stored date is the daily trade date for now, as given by the default daily trade period.
-    d = goTradePeriodMgr.DefaultTP(enuPeriodicity.Daily, 1).MakeTradeDate(goGlobals.OT_Now)
+    d = goTradePeriodMgr.DefaultTP(enuPeriodicity.enuPeriodDaily, 1).MakeTradeDate(goGlobals.OT_Now)
     goProfileIni.SaveData("To Do List", "LastTestSystems Date", d)
 
   End Sub

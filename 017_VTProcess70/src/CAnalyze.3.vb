@@ -9,7 +9,7 @@ Imports VTPatternEngine70
 Imports FenreTec.modNSDataMain
 Imports VTVBA70
 
-<ComClass("2EDB0078-9767-4C0F-B73D-36F369C652F3", "5730B8E4-EF05-4133-A480-43E10C3F988A")> Partial Public Class CAnalyze
+Partial Public Class CAnalyze
        Implements IOTDataNotify, IAnalyze, IDisposable
 
        Partial Private Class CSetupData
@@ -43,7 +43,7 @@ Imports VTVBA70
                Dim oDPMain As CDP
                Dim oDPTemp As CDP
 
-               oDPMain = CType(moData.DPObject(nPeriodicity, nCompression), CDP)
+               oDPMain = CType(moData.DP(nPeriodicity, nCompression), CDP)
 
                ' Analysis works on a copy of the data package, which is disposed once the
                ' geometry is updated.
@@ -159,7 +159,7 @@ Imports VTVBA70
 
                            oSigs.GetOrders(nPeriodicity, nCompression, oOrderArray)
 
-                           CType(oSigs, CVotingSignalsBase).GetSignalSources(nPeriodicity, nCompression, sSources)
+                           oSigs.VotedSignalsSource(nPeriodicity, nCompression, sSources)
 
                            If oOrderArray IsNot Nothing AndAlso oOrderArray.Length > 0 Then
                                ' Bars since the last order's entry record. Example: 500 records
@@ -220,7 +220,7 @@ Imports VTVBA70
 
                                    If bIntraBarConfirm Then
                                        'if intrabar and the current signal is "none" then clear it
-                                       If nSignal = kSignalType.enuNone Then
+                                       If nSignal = enuSignals.enuSignalsNone Then
 
                                            'if we did not cut any corners BUT we get a none as the last signal then we MUST change our intrabar! (normally happens at cross from trend latch to contrary trend)
                                            If nIndex >= 2 Then
@@ -228,31 +228,31 @@ Imports VTVBA70
                                                nSignal = ConvertSignalToSignalEnum(lSignalArray(nIndex - 1), False)
 
                                                'if there are reinforcement bits set in this non-intrabar then. . .
-                                               If (lSignalArray(nIndex - 2) And kSignalBitMask.kBitsReinforced1) = kSignalBitMask.kBitsReinforced2 Or _
-                                                   (lSignalArray(nIndex - 2) And kSignalBitMask.kBitsLatch) = kSignalBitMask.kBitsLatchUp Or _
-                                                   (lSignalArray(nIndex - 2) And kSignalBitMask.kBitsTrend) = kSignalBitMask.kBitsTrendUp Then
-                                                   nSignal = kSignalType.enuCounterTrendBuy
+                                               If (lSignalArray(nIndex - 2) And enuSignals.enuSignalsReinforcing) = enuSignals.enuSignalsReinforcingLong Or _
+                                                   (lSignalArray(nIndex - 2) And enuSignals.enuSignalsLatch) = enuSignals.enuSignalsLatchLong Or _
+                                                   (lSignalArray(nIndex - 2) And enuSignals.enuSignalsTrend) = enuSignals.enuSignalsTrendLong Then
+                                                   nSignal = enuSignals.enuSignalsCounterTrendLong
 
                                                    'if there are reinforcement bits set in this non-intrabar then. . .
-                                               ElseIf (lSignalArray(nIndex - 2) And kSignalBitMask.kBitsReinforced1) = kSignalBitMask.kBitsReinforced3 Or _
-                                                       (lSignalArray(nIndex - 2) And kSignalBitMask.kBitsLatch) = kSignalBitMask.kBitsLatchDown Or _
-                                                       (lSignalArray(nIndex - 2) And kSignalBitMask.kBitsTrend) = kSignalBitMask.kBitsTrendDown Then
-                                                   nSignal = kSignalType.enuCounterTrendSell
+                                               ElseIf (lSignalArray(nIndex - 2) And enuSignals.enuSignalsReinforcing) = enuSignals.enuSignalsReinforcingShort Or _
+                                                       (lSignalArray(nIndex - 2) And enuSignals.enuSignalsLatch) = enuSignals.enuSignalsLatchShort Or _
+                                                       (lSignalArray(nIndex - 2) And enuSignals.enuSignalsTrend) = enuSignals.enuSignalsTrendShort Then
+                                                   nSignal = enuSignals.enuSignalsCounterTrendShort
                                                End If
                                            End If
                                        End If 'if signal is none
-                                   ElseIf nSignal = kSignalType.enuExit And lRecNum > lDateArray(nIndex) Then
-                                       nSignal = kSignalType.enuNone
+                                   ElseIf nSignal = enuSignals.enuSignalsExit And lRecNum > lDateArray(nIndex) Then
+                                       nSignal = enuSignals.enuSignalsNone
                                    Else
                                        ' Signals on a bar before lRecNum (only possible with an
                                        ' offset) that carry trend or reinforcement bits are shown
                                        ' as counter-trend rather than plain buy or sell.
                                        Dim bPastSignal As Boolean = lRecNum > lDateArray(nIndex)
-                                       If bPastSignal And Not ((lSignalArray(nIndex) And kSignalBitMask.kBitsTrend) = 0 AndAlso (lSignalArray(nIndex) And kSignalBitMask.kBitsReinforced1) = 0) Then
-                                           If nSignal = kSignalType.enuBuy Then
-                                               nSignal = kSignalType.enuCounterTrendBuy
-                                           ElseIf nSignal = kSignalType.enuSell Then
-                                               nSignal = kSignalType.enuCounterTrendSell
+                                       If bPastSignal And Not ((lSignalArray(nIndex) And enuSignals.enuSignalsTrend) = 0 AndAlso (lSignalArray(nIndex) And enuSignals.enuSignalsReinforcing) = 0) Then
+                                           If nSignal = enuSignals.enuSignalsLong Then
+                                               nSignal = enuSignals.enuSignalsCounterTrendLong
+                                           ElseIf nSignal = enuSignals.enuSignalsShort Then
+                                               nSignal = enuSignals.enuSignalsCounterTrendShort
                                            End If
                                        End If
 
@@ -260,10 +260,10 @@ Imports VTVBA70
                                        ' signals are shown and the signal is on the lRecNum bar
                                        ' itself.
                                        If Not mbShowReinforcedSignals Or lRecNum > lDateArray(nIndex) Then
-                                           If (nSignal And kSignalBitMask.kBitsLatch) = kSignalBitMask.kBitsLatchUp Then
-                                               nSignal = kSignalType.enuCounterTrendBuy
-                                           ElseIf (nSignal And kSignalBitMask.kBitsLatch) = kSignalBitMask.kBitsLatchDown Then
-                                               nSignal = kSignalType.enuCounterTrendSell
+                                           If (nSignal And enuSignals.enuSignalsLatch) = enuSignals.enuSignalsLatchLong Then
+                                               nSignal = enuSignals.enuSignalsCounterTrendLong
+                                           ElseIf (nSignal And enuSignals.enuSignalsLatch) = enuSignals.enuSignalsLatchShort Then
+                                               nSignal = enuSignals.enuSignalsCounterTrendShort
                                            End If
                                        End If
                                    End If
@@ -438,7 +438,7 @@ Imports VTVBA70
                        goProcess.ProcessMajor = TL("%1: Analyzing Strategies...", oDP.Symbol)
                        ' Futures margin is computed on the smallest PC only and stored on the
                        ' symbol before the strategies run.
-                       If mnSymbolType = enuSymbolType.ENUM_SYMBOL_FUTURES And oDP.Periodicity = nMinPeriodicity And oDP.Compression = nMinCompression Then
+                       If mnSymbolType = enuSymbolType.enuSymbolTypeFuture And oDP.Periodicity = nMinPeriodicity And oDP.Compression = nMinCompression Then
                            If oDP.ProfitData.IsMarginValid = False Then
                                oDP.ProfitData.Calculate(oDP.NumRec - 1, CDbl(oDP.Close(oDP.NumRec - 1)), oDP.NumRec - 1, CDbl(oDP.Close(oDP.NumRec - 1)))
                            End If
@@ -463,7 +463,7 @@ Imports VTVBA70
                    goProcess.AnalyzeTime(CInt(goAnalyzeServer.TotalTimeSignals * 1000 / goAnalyzeServer.NumRunsSignals))
                    ' With no strategies, this stores Nothing, and UpdateGeometrySignal then shows
                    ' no signal for this PC.
-                   matPCS(nPC).oSignals = CType(oSignals, CVotingSignalsBase)
+                   matPCS(nPC).oSignals = oSignals
                End If
 
                If goGlobals.SetupColumnPresent Then
@@ -477,7 +477,7 @@ Imports VTVBA70
 
                    If goPatternMgr.PatternsEnabled Then
                        'do analyze
-                       goPatternMgr.AnalyzePatterns(sProfileName, oDP, FenreTec.modNSDataMain.goIndiLib, oPatternInfoTemp)
+                       goPatternMgr.AnalyzePatterns(sProfileName, oDP, goIndiLib, oPatternInfoTemp)
 
                        'get full set of new patterns data (including older readouts)
                        goPatternMgr.GetAllPatterns(oDP, matPCS(nPC).aoPatternsInfo)
@@ -539,15 +539,15 @@ Imports VTVBA70
            dBarDate = oDP.Date(oDP.NumRec - 1)
 
            Select Case oDP.Periodicity
-               Case Is = enuPeriodicity.Daily
+               Case Is = enuPeriodicity.enuPeriodDaily
                    ' A daily bar counts as recent within 100 bars of now. Weekly and monthly
                    ' allow 5 bars. Any other periodicity is always recent.
                    RecentBar = dBarDate > oDP.TradePeriodPC.DateBarsAfter(Now, -100)
 
-               Case Is = enuPeriodicity.Weekly
+               Case Is = enuPeriodicity.enuPeriodWeekly
                    RecentBar = dBarDate > oDP.TradePeriodPC.DateBarsAfter(Now, -5)
 
-               Case Is = enuPeriodicity.Monthly
+               Case Is = enuPeriodicity.enuPeriodMonthly
                    RecentBar = dBarDate > oDP.TradePeriodPC.DateBarsAfter(Now, -5)
 
                Case Else

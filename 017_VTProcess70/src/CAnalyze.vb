@@ -38,7 +38,7 @@ Partial Public Class CAnalyze
 
 #End Region
 
-    Public ReadOnly Property IAnalyze_Symbol() As String Implements IAnalyze.Symbol, IOTDataNotify.Symbol
+    Public ReadOnly Property IAnalyze_Symbol() As String Implements IAnalyze.Symbol
         Get
             Dim sNativeInfo As String = String.Empty
             Try
@@ -120,7 +120,7 @@ Partial Public Class CAnalyze
                              ByRef lSignalCurrent As Integer, ByRef nCurrentAdv As Short, _
                              ByRef lSignalPreviousBar As Integer, ByRef nPreviousAdv As Short, _
                             ByRef nSignalCurrentOP As Integer, ByRef nSignalPreviousOP As Integer, _
-                            ByRef sStrategy As String)
+                            ByRef sStrategy As String) Implements IAnalyze.GetSignalInfo
         Dim sNativeInfo As String = String.Empty
 
         Dim lSignals() As Integer
@@ -171,7 +171,7 @@ Partial Public Class CAnalyze
 
             ' VotedSignals fills lSignals and returns how many entries are valid; only that count
             ' is used to index the array.
-            nNumSignals = oSignals.VotedSignals(nPeriodicity, nCompression, lSignals)
+            nNumSignals = oSignals.VotedSignals(nPeriodicity, nCompression, lSignals, Nothing, Nothing, Nothing)
 
             ' The last voted signal is the current bar's, e.g. with 5 signals it is lSignals(4)
             ' and the previous bar's is lSignals(3); with none, the voted statistics supply the
@@ -189,7 +189,7 @@ Partial Public Class CAnalyze
             nCurrentAdv = stats.adv
 
             'load previous bar
-            oData = moData.DPObject(nPeriodicity, nCompression)
+            oData = moData.DP(nPeriodicity, nCompression)
             ' A previous bar needs at least two records; Date(NumRec - 2) is the bar before the
             ' last, e.g. NumRec = 100 reads index 98.
             If oData.NumRec > 1 Then

@@ -12,7 +12,7 @@ Public Module modMain
     Public goAnalyzeServer As CAnalyzeServer
 
     Public Const NATIVEDATASOURCE As String = "Dalriza"
-    Public goOmniScans As FenreTec.COmniScans
+    Public goOmniScans As VTBase70.IOmniScans
 
     Public goDataSymbolObject As CSymbol
 
@@ -57,5 +57,23 @@ Public Module modMain
     ''' </summary>
     Friend Const COTDATABASE As String = "\Database\cot32.otd"
     Friend Const SEASONALITYDATABASE As String = "\Database\season32.otd"
+
+    ''' <summary>
+    ''' The loaded strategies and the timeframes they vote on; empty until strategies are added.
+    ''' </summary>
+    Public goVote As New CStrategyManager
+    ''' <summary>
+    ''' Set by the program's start: the status window, the profile's settings file, the 3-D map's
+    ''' transform and the form on the user-interface thread that notifications are handed to.
+    ''' They are Nothing until then.
+    ''' </summary>
+    Public goProcess As VTBase70.IOTProcessStatus
+    Public goProfileIni As VTUtility70.CIni
+    Public goTransform As CTransform
+    Public gfrmThreadSynch As System.Windows.Forms.Form
+    ''' <summary>
+    ''' The indicator library the analysis hands to the pattern engine.
+    ''' </summary>
+    Public goIndiLib As VTBase70.CIndicatorLibBase = New VTIndi70.CIndicatorLib
 
 End Module
