@@ -1,6 +1,7 @@
 Option Strict On
 Option Explicit On
 
+Imports System.Collections.Generic
 Imports VTBase70
 
 ''' <summary>
@@ -51,4 +52,46 @@ Public Class CAnalyzeServer
             Return "CAnalyzeServer"
         End Get
     End Property
+
+    Private ReadOnly mcolAnalyses As New Dictionary(Of String, CAnalyze)(StringComparer.OrdinalIgnoreCase)
+    Private ReadOnly mcolReferences As New Dictionary(Of CAnalyze, Integer)
+
+    ''' <summary>
+    ''' The analysis of a symbol, made at the first reference; oNotify is told of its votes and
+    ''' changes until the reference is freed.
+    ''' </summary>
+    Public Function GetReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal oNotify As IOTAnalyzeNotify) As CAnalyze
+        Dim sKey As String = String.Join("|", sSymbol, sCountry, sExchange, CInt(nSymbolType).ToString)
+        Dim oAnalyze As CAnalyze = Nothing
+        SyncLock mcolAnalyses
+            If Not mcolAnalyses.TryGetValue(sKey, oAnalyze) Then
+                oAnalyze = New CAnalyze
+                oAnalyze.Symbol = sSymbol
+                oAnalyze.Country = sCountry
+                oAnalyze.Exchange = sExchange
+                oAnalyze.SymbolType = nSymbolType
+                mcolAnalyses.Add(sKey, oAnalyze)
+                mcolReferences.Add(oAnalyze, 0)
+            End If
+            mcolReferences(oAnalyze) += 1
+        End SyncLock
+        If Not oNotify Is Nothing Then oAnalyze.AddReference(oNotify)
+        Return oAnalyze
+    End Function
+
+    ''' <summary>
+    ''' Frees a reference; the last one disposes of the analysis.
+    ''' </summary>
+    Public Sub FreeReference(ByVal oAnalyze As CAnalyze, ByVal oNotify As IOTAnalyzeNotify)
+        If Not oNotify Is Nothing Then oAnalyze.FreeReference(oNotify)
+        SyncLock mcolAnalyses
+            If Not mcolReferences.ContainsKey(oAnalyze) Then Exit Sub
+            mcolReferences(oAnalyze) -= 1
+            If mcolReferences(oAnalyze) > 0 Then Exit Sub
+            mcolReferences.Remove(oAnalyze)
+            mcolAnalyses.Remove(String.Join("|", oAnalyze.Symbol, oAnalyze.Country, oAnalyze.Exchange, CInt(oAnalyze.SymbolType).ToString))
+        End SyncLock
+        oAnalyze.Dispose()
+    End Sub
+
 End Class

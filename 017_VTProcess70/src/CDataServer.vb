@@ -26,7 +26,6 @@ Public Class CDataServer
         goCOTData = New CCOTData
         goSeasonality = New CSeasonality
         goSecurity = New CSecurity
-        goIndiLib = New VTIndi70.CIndicatorLib
     End Sub
 
     Private Shared Function Key(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As String

@@ -21,7 +21,6 @@ Public Module modMain
     Public goDataServer As CDataServer
     Public goOTProcessCallback As VTBase70.IOTProcessCallback
     Public goProcess As VTBase70.IOTProcessStatus
-    Friend goIndiLib As VTBase70.CIndicatorLibBase
     Public goTraceSwitch As New System.Diagnostics.TraceSwitch("TraceProcess", "Process Tracing")
 
     Friend goCOTData As CCOTData
@@ -53,9 +52,6 @@ Public Module modMain
     Public Const INI_ITEM_DATE_LAST_TESTSYSTEMS As String = "LastTestSystems Date"
 
     ''' <summary>
-    ''' VB date literals are always month/day/year, so this is 1 January 1970 whatever the locale.
-    ''' </summary>
-    ''' <summary>
     ''' Writes a trace line of the process (the message formatted with its arguments) when the
     ''' process trace switch is at Info or above.
     ''' </summary>
@@ -63,6 +59,9 @@ Public Module modMain
         If goTraceSwitch.TraceInfo Then Trace.WriteLine(String.Format(sFormat, avArgs), PROJECT_NAME_SHORT)
     End Sub
 
+    ''' <summary>
+    ''' VB date literals are always month/day/year, so this is 1 January 1970 whatever the locale.
+    ''' </summary>
     Public Const RootDate As Date = #1/1/1970#
     Public Const DEF_DATE As Date = #1/1/1998#
 
@@ -79,11 +78,10 @@ Public Module modMain
     ''' </summary>
     Public goVote As New CStrategyManager
     ''' <summary>
-    ''' Set by the program's start: the status window, the profile's settings file, the 3-D map's
-    ''' transform and the form on the user-interface thread that notifications are handed to.
-    ''' They are Nothing until then.
+    ''' Set by the program's start: the profile's settings file, the 3-D map's transform and the
+    ''' form on the user-interface thread that notifications are handed to. They are Nothing until
+    ''' then.
     ''' </summary>
-    Public goProcess As VTBase70.IOTProcessStatus
     Public goProfileIni As VTUtility70.CIni
     Public goTransform As CTransform
     Public gfrmThreadSynch As System.Windows.Forms.Form
