@@ -49,7 +49,7 @@ Partial Public Class CCoreLib
 
     ''' <summary>
     ''' Sets up the data: the store of the data source, the world of the standard (real-time)
-    ''' profile, and the process library's data server, which reports to this core.
+    ''' profile, and the process library's data and analysis servers, which report to this core.
     ''' </summary>
     Private Sub InitializeData()
         SetDataStore(goGlobals.goIni.LoadData(INI_SECTION_DATA, INI_ITEM_DATA_SOURCE, DEFAULT_DATA_SOURCE), goGlobals.goIni.LoadData(INI_SECTION_DATA, INI_ITEM_CSV_FOLDER, Path.Combine(msAppPath, "Data", "CSV")))
@@ -57,6 +57,7 @@ Partial Public Class CCoreLib
         VTProcess70.goOTProcessCallback = Me
         VTProcess70.goProcess = Me
         VTProcess70.goDataServer = New VTProcess70.CDataServer
+        VTProcess70.goAnalyzeServer = New VTProcess70.CAnalyzeServer
     End Sub
 
     ''' <summary>
@@ -204,7 +205,7 @@ Partial Public Class CCoreLib
     ''' whose compression is the first gap between two bars when the dates have times. Returns
     ''' the number of bars read.
     ''' </summary>
-    Friend Function ImportDataFile(ByVal sFile As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Integer
+    Public Function ImportDataFile(ByVal sFile As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String) As Integer
         Dim adDate As New Generic.List(Of Date)
         Dim aafPrice(5) As Generic.List(Of Single)
         Dim nPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodDaily

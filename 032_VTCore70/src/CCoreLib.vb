@@ -57,6 +57,7 @@ Partial Public Class CCoreLib
             oLib.Init(Me)
             moMainUI = oLib.CreateMainForm()
             goGlobals.goMainWindow = moMainUI.GetIWindowInfo()
+            VTProcess70.gfrmThreadSynch = CType(moMainUI, Form)
             moMainUI.InitializeManuals()
             Dim asProgIDs() As String = TestMeasurementProgIDs()
             moMainUI.InitializeTestMenus(asProgIDs)

@@ -38,6 +38,29 @@ Public Class DataStoreTests
     End Sub
 
     ''' <summary>
+    ''' File > Import Data: a CSV file of 5-minute bars (its header and a note line are skipped)
+    ''' goes into the store as the symbol's 5-minute bars.
+    ''' </summary>
+    <Fact>
+    Public Sub ImportDataTakesTheFileIntoTheStoreAtItsCompression()
+        Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".csv")
+        Dim nLoaded As Integer
+        Dim adDate() As Date = Nothing, afOpen() As Single = Nothing, afHigh() As Single = Nothing, afLow() As Single = Nothing
+        Dim afClose() As Single = Nothing, afVolume() As Single = Nothing, afOpenInt() As Single = Nothing, dLastUpdated As Date
+
+        File.WriteAllLines(sFile, New String() {"Date,Open,High,Low,Close,Volume", "2024-03-04 09:30:00,10,11,9.5,10.5,1000", "exported by hand", "2024-03-04 09:35:00,10.5,11.5,10,11,1200", "2024-03-04 09:40:00,11,12,10.8,11.75,900"})
+        CoreTests.RunThroughCore(
+            Sub(oCore)
+                Assert.Equal(3, oCore.ImportDataFile(sFile, "IMPT", "US", "NYSE"))
+                nLoaded = VTUtility70.goGlobals.goLoadSave.LoadData("IMPT", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "", enuProfileMode.enuRT, 0, Nothing, enuPeriodicity.enuPeriodMinutes, 5, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, dLastUpdated)
+            End Sub)
+
+        Assert.Equal(3, nLoaded)
+        Assert.Equal(11.75!, afClose(2))
+        Assert.Equal(#3/4/2024 9:40:00 AM#, adDate(2))
+    End Sub
+
+    ''' <summary>
     ''' Saves nCount daily MSFT bars from dFirst on, each closing at fClose.
     ''' </summary>
     Private Shared Function SaveBars(ByVal oStore As CLoadSaveCSV, ByVal bAppend As Boolean, ByVal dFirst As Date, ByVal nCount As Integer, ByVal fClose As Single) As Integer
