@@ -498,8 +498,8 @@ Partial Public Class CRTData
     End Sub
 
     ''' <summary>
-    ''' Writes a periodicity/compression's bars to the data store: its last nMinRecs bars replace
-    ''' what was saved.
+    ''' Writes a periodicity/compression's last nMinRecs bars to the data store; the bars saved
+    ''' before the first of them stay.
     ''' </summary>
     Private Sub SaveDP(ByVal oDP As CDP, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nMinRecs As Integer)
         If moLoadSave Is Nothing OrElse moLoadSave.ReadOnly OrElse oDP Is Nothing Then Exit Sub
@@ -520,7 +520,7 @@ Partial Public Class CRTData
             afVolume(j) = oDP.Volume(nFirst + j)
             afOpenInt(j) = oDP.OpenInt(nFirst + j)
         Next j
-        moLoadSave.SaveData(msSymbol, msCountry, msExchange, mnSymbolType, msName, msDataPath, goWorld.ProfileMode, nPeriodicity, nCompression, False, nCount, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, 0)
+        moLoadSave.SaveData(msSymbol, msCountry, msExchange, mnSymbolType, msName, msDataPath, goWorld.ProfileMode, nPeriodicity, nCompression, True, nCount, adDate, afOpen, afHigh, afLow, afClose, afVolume, afOpenInt, 0)
         Dim nPC As Integer = PCRecordIndex(nPeriodicity, nCompression)
         If nPC >= 0 Then maryPCS(nPC).dLastSaved = Now
     End Sub
