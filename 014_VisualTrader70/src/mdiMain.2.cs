@@ -566,6 +566,20 @@ public partial class mdiMain : frmDirectX, IVTMDIMainUI
         }
     }
 
+    public void mnuViewList2_Click(object eventSender, EventArgs eventArgs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            modMain.goConverted.mnuViewList2Click();
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
     public void mnuViewPlaybackFeature_Click(object eventSender, EventArgs eventArgs)
     {
         string exceptionDetails = string.Empty;

@@ -814,7 +814,19 @@ namespace VisualTrader70
         public virtual ToolStripMenuItem mnuViewList2 {
             get => _mnuViewList2;
             [MethodImpl(MethodImplOptions.Synchronized)]
-            set => _mnuViewList2 = value;
+            set {
+                EventHandler handler = new EventHandler(mnuViewList2_Click);
+                if (_mnuViewList2 != null)
+                {
+                    _mnuViewList2.Click -= handler;
+                }
+
+                _mnuViewList2 = value;
+                if (_mnuViewList2 != null)
+                {
+                    _mnuViewList2.Click += handler;
+                }
+            }
         }
 
         public virtual ToolStripMenuItem mnuViewBrokerage {

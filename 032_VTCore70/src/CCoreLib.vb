@@ -23,6 +23,10 @@ Partial Public Class CCoreLib
     Private msCommandArgs As String
     Private moMainUI As IVTMDIMainUI
     Private mbInitialized As Boolean
+    ''' <summary>
+    ''' Where the main window stands before the saved layout moves it (View > Reset puts it back).
+    ''' </summary>
+    Private moDefaultBounds As System.Drawing.Rectangle
     Private ReadOnly mcolNotJoined As New Generic.HashSet(Of String)
 
 #Region " IVTLaunch "
@@ -58,6 +62,7 @@ Partial Public Class CCoreLib
             moMainUI = oLib.CreateMainForm()
             goGlobals.goMainWindow = moMainUI.GetIWindowInfo()
             VTProcess70.gfrmThreadSynch = CType(moMainUI, Form)
+            moMainUI.UpdateMenuStatus(goGlobals.GeometryServer, False, False, False)
             moMainUI.InitializeManuals()
             Dim asProgIDs() As String = TestMeasurementProgIDs()
             moMainUI.InitializeTestMenus(asProgIDs)
@@ -112,6 +117,7 @@ Partial Public Class CCoreLib
         Dim sNativeInfo As String = String.Empty
         Try
             Dim oForm As Form = CType(moMainUI, Form)
+            moDefaultBounds = oForm.Bounds
             goGlobals.goIni.RestoreFormPosition(oForm, oForm.Location, oForm.Size)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
@@ -219,6 +225,56 @@ Partial Public Class CCoreLib
 
 #End Region
 
+#Region " IVTMDIMain, the 3-D world's events "
+
+    ' The main window's form events feed the Direct3D world renderer, which is not rebuilt here
+    ' (frmDirectX is a plain stand-in): they do nothing.
+
+    Public Sub HandleCreated(ByVal nWindowID As Short, ByVal hWnd As Integer) Implements IVTMDIMain.HandleCreated
+    End Sub
+
+    Public Sub PreventShadows(ByVal bRender As Boolean) Implements IVTMDIMain.PreventShadows, IOTProcessCallback.PreventShadows
+    End Sub
+
+    Public Sub PresentDirectX() Implements IVTMDIMain.PresentDirectX
+    End Sub
+
+    Public Sub DisplayChanged() Implements IVTMDIMain.DisplayChanged
+    End Sub
+
+    Public Sub FormMove(ByVal nWindowID As Short) Implements IVTMDIMain.FormMove
+    End Sub
+
+    Public Sub FormResize(ByVal nWindowID As Short) Implements IVTMDIMain.FormResize
+    End Sub
+
+    Public Sub FormDblClick(ByVal nWindowID As Short) Implements IVTMDIMain.FormDblClick
+    End Sub
+
+    Public Sub FormMouseDown(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseDown
+    End Sub
+
+    Public Sub FormMouseMove(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseMove
+    End Sub
+
+    Public Sub FormMouseUp(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseUp
+    End Sub
+
+    Public Sub FormMouseWheel(ByVal nWindowID As Short, ByVal nButton As Short, ByVal nShift As Short, ByVal nDelta As Integer, ByVal fX As Single, ByVal fY As Single) Implements IVTMDIMain.FormMouseWheel
+    End Sub
+
+    Public Sub FormMouseLeave(ByVal nWindowID As Short) Implements IVTMDIMain.FormMouseLeave
+    End Sub
+
+    ''' <summary>
+    ''' A key typed on the main window goes to the symbol box.
+    ''' </summary>
+    Public Sub FormKeyPress(ByVal nWindowID As Short, ByRef nKeyAscii As Short) Implements IVTMDIMain.FormKeyPress
+        moMainUI.txtSymbolKeyPress(nKeyAscii)
+    End Sub
+
+#End Region
+
 #Region " IVTMDIMain, not joined yet "
 
     ''' <summary>
@@ -245,60 +301,8 @@ Partial Public Class CCoreLib
         NotJoined("SubmitLogs")
     End Sub
 
-    Public Sub HandleCreated(ByVal nWindowID As Short, ByVal hWnd As Integer) Implements IVTMDIMain.HandleCreated
-        NotJoined("HandleCreated")
-    End Sub
-
-    Public Sub PreventShadows(ByVal bRender As Boolean) Implements IVTMDIMain.PreventShadows, IOTProcessCallback.PreventShadows
-        NotJoined("PreventShadows")
-    End Sub
-
-    Public Sub PresentDirectX() Implements IVTMDIMain.PresentDirectX
-        NotJoined("PresentDirectX")
-    End Sub
-
-    Public Sub DisplayChanged() Implements IVTMDIMain.DisplayChanged
-        NotJoined("DisplayChanged")
-    End Sub
-
-    Public Sub FormMove(ByVal nWindowID As Short) Implements IVTMDIMain.FormMove
-        NotJoined("FormMove")
-    End Sub
-
-    Public Sub FormResize(ByVal nWindowID As Short) Implements IVTMDIMain.FormResize
-        NotJoined("FormResize")
-    End Sub
-
-    Public Sub FormDblClick(ByVal nWindowID As Short) Implements IVTMDIMain.FormDblClick
-        NotJoined("FormDblClick")
-    End Sub
-
-    Public Sub FormMouseDown(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseDown
-        NotJoined("FormMouseDown")
-    End Sub
-
-    Public Sub FormMouseMove(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseMove
-        NotJoined("FormMouseMove")
-    End Sub
-
-    Public Sub FormMouseUp(ByVal nWindowID As Short, ByRef nButton As Short, ByRef nShift As Short, ByRef fX As Single, ByRef fY As Single) Implements IVTMDIMain.FormMouseUp
-        NotJoined("FormMouseUp")
-    End Sub
-
-    Public Sub FormMouseWheel(ByVal nWindowID As Short, ByVal nButton As Short, ByVal nShift As Short, ByVal nDelta As Integer, ByVal fX As Single, ByVal fY As Single) Implements IVTMDIMain.FormMouseWheel
-        NotJoined("FormMouseWheel")
-    End Sub
-
-    Public Sub FormMouseLeave(ByVal nWindowID As Short) Implements IVTMDIMain.FormMouseLeave
-        NotJoined("FormMouseLeave")
-    End Sub
-
     Public Sub FormKeyDown(ByVal nWindowID As Short, ByRef nKeyAscii As Short, ByRef nShift As Short) Implements IVTMDIMain.FormKeyDown
         NotJoined("FormKeyDown")
-    End Sub
-
-    Public Sub FormKeyPress(ByVal nWindowID As Short, ByRef nKeyAscii As Short) Implements IVTMDIMain.FormKeyPress
-        NotJoined("FormKeyPress")
     End Sub
 
     Public Function FormatSubscriptionsInfo() As String Implements IVTMDIMain.FormatSubscriptionsInfo, IOTProcessCallback.FormatSubscriptionsInfo
@@ -440,14 +444,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuToolsMoneyZoneClick() Implements IVTMDIMain.mnuToolsMoneyZoneClick
         NotJoined("mnuToolsMoneyZoneClick")
-    End Sub
-
-    Public Sub mnuToolsEnableGeometryServerClick() Implements IVTMDIMain.mnuToolsEnableGeometryServerClick
-        NotJoined("mnuToolsEnableGeometryServerClick")
-    End Sub
-
-    Public Sub mnuToolsDisableGeometryServerClick() Implements IVTMDIMain.mnuToolsDisableGeometryServerClick
-        NotJoined("mnuToolsDisableGeometryServerClick")
     End Sub
 
     Public Sub mnuHelpManualClick(ByVal sPath As String) Implements IVTMDIMain.mnuHelpManualClick
@@ -746,14 +742,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuViewChartsClick")
     End Sub
 
-    Public Sub mnuViewListClick() Implements IVTMDIMain.mnuViewListClick
-        NotJoined("mnuViewListClick")
-    End Sub
-
-    Public Sub mnuViewList2Click() Implements IVTMDIMain.mnuViewList2Click
-        NotJoined("mnuViewList2Click")
-    End Sub
-
     Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
         NotJoined("mnuEditMapOptionsClick")
     End Sub
@@ -776,10 +764,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
         NotJoined("mnuViewPatternsFeatureClick")
-    End Sub
-
-    Public Sub mnuViewResetClick() Implements IVTMDIMain.mnuViewResetClick
-        NotJoined("mnuViewResetClick")
     End Sub
 
     Public Sub txtSymbolKeyPress(ByVal sSymbol As String) Implements IVTMDIMain.txtSymbolKeyPress
