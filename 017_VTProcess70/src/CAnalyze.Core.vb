@@ -98,6 +98,21 @@ Partial Public Class CAnalyze
     End Sub
 
     ''' <summary>
+    ''' Analyses one timeframe of the symbol's data (see GetDataObject) as the analysis server's
+    ''' switches allow: the strategies of goVote vote on it and its signals are kept for
+    ''' GetSignalInfo and CurrentSignal. No geometry is updated: the geometry server that would
+    ''' keep the symbol's CGeometry is not in the program.
+    ''' </summary>
+    Public Sub Analyze(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings, ByVal sProfileName As String)
+        Dim sNativeInfo As String = String.Empty
+        Try
+            DoVote(goVote, Nothing, nPeriodicity, nCompression, enuPatternPower.enuPatternPowerOff, True, True, False, Nothing, False, tSettings, mnMinPeriodicity, mnMinCompression, sProfileName)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' The index in matPCS of the record of this periodicity and compression. A missing record is
     ''' added when bCreate is True, else the result is -1.
     ''' </summary>
