@@ -38,6 +38,10 @@ Partial Public Class CAnalyze
         Dim dDateBTEnd As Date
         Dim dForwardTestStart As Date
         Dim dForwardTestEnd As Date
+        ''' <summary>
+        ''' The statistics last written to the focus lists, by strategy.
+        ''' </summary>
+        Dim colFLStats As SortedList(Of String, TSTATS)
     End Structure
 
     Partial Private Class CSetupData
@@ -55,6 +59,7 @@ Partial Public Class CAnalyze
     Private mnSymbolType As enuSymbolType
 
     Private moData As IOTRTData
+    Private moGeometry As CGeometry
     Private moSymbol As INSSymbol
     Private mcolNotify As Collection
     Private moIndicatorColObjects As Collection
@@ -99,18 +104,39 @@ Partial Public Class CAnalyze
 
     ''' <summary>
     ''' Analyses one timeframe of the symbol's data (see GetDataObject) as the analysis server's
-    ''' switches allow: the strategies of goVote vote on it and its signals are kept for
-    ''' GetSignalInfo and CurrentSignal. No geometry is updated: the geometry server that would
-    ''' keep the symbol's CGeometry is not in the program.
+    ''' switches allow: the strategies of goVote vote on it, its signals are kept for
+    ''' GetSignalInfo and CurrentSignal and written to the open profile's focus lists; with the
+    ''' geometry server on (goGlobals.GeometryServer) the symbol's geometry follows them.
     ''' </summary>
     Public Sub Analyze(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef tSettings As TypeAnalyzeSettings, ByVal sProfileName As String)
         Dim sNativeInfo As String = String.Empty
         Try
-            DoVote(goVote, Nothing, nPeriodicity, nCompression, enuPatternPower.enuPatternPowerOff, True, True, False, Nothing, False, tSettings, mnMinPeriodicity, mnMinCompression, sProfileName)
+            DoVote(goVote, If(goGlobals.GeometryServer, Geometry, Nothing), nPeriodicity, nCompression, enuPatternPower.enuPatternPowerOff, True, True, False, Nothing, False, tSettings, mnMinPeriodicity, mnMinCompression, sProfileName)
+
+            Dim nPC As Integer = FindPCIndex(nPeriodicity, nCompression)
+            If nPC < 0 OrElse matPCS(nPC).oSignals Is Nothing OrElse goGlobals.gdbProfile Is Nothing Then Exit Sub
+            Dim oPeriod As New CPeriod
+            Dim tStrategyStats As TSTATS = matPCS(nPC).stats
+            oPeriod.Initialize(nPeriodicity, nCompression)
+            If matPCS(nPC).colFLStats Is Nothing Then matPCS(nPC).colFLStats = New SortedList(Of String, TSTATS)
+            UpdateFL(matPCS(nPC).oSignals, oPeriod, CType(moData.DP(nPeriodicity, nCompression), COTDPBase), moData.TradePeriodPC(nPeriodicity, nCompression), tSettings, New CPatternInfo, tStrategyStats, matPCS(nPC).colFLStats, False)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The symbol's geometry (its look on the 3-D map), made at the first use.
+    ''' </summary>
+    Public ReadOnly Property Geometry() As CGeometry
+        Get
+            If moGeometry Is Nothing Then
+                moGeometry = New CGeometry
+                moGeometry.Initialize(msSymbol & "|" & msCountry & "|" & msExchange, String.Empty, msSymbol, String.Empty, msCountry, msExchange, mnSymbolType)
+            End If
+            Return moGeometry
+        End Get
+    End Property
 
     ''' <summary>
     ''' The index in matPCS of the record of this periodicity and compression. A missing record is

@@ -94,4 +94,15 @@ Public Class CAnalyzeServer
         oAnalyze.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' Puts every symbol's geometry back to its defaults (View > Reset).
+    ''' </summary>
+    Public Sub ResetGeometry()
+        SyncLock mcolAnalyses
+            For Each oAnalyze As CAnalyze In mcolAnalyses.Values
+                oAnalyze.Geometry.ResetAllGeometry()
+            Next
+        End SyncLock
+    End Sub
+
 End Class

@@ -58,6 +58,7 @@ Partial Public Class CCoreLib
         VTProcess70.goProcess = Me
         VTProcess70.goDataServer = New VTProcess70.CDataServer
         VTProcess70.goAnalyzeServer = New VTProcess70.CAnalyzeServer
+        VTProcess70.goTransform = New VTProcess70.CTransform
     End Sub
 
     ''' <summary>

@@ -47,10 +47,11 @@ Public Class CoreTests
                                             End Sub)
         Dim oTicks As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(sLog, "Data feeds: (\d+) ticks received, last (\S+)")
 
-        ' Both periodicities loaded the test data set from the store and their forming bars took
-        ' the last tick; a second Disconnect while not connected logs no error.
+        ' Both periodicities loaded the test data set from the store (a tick may open one more bar)
+        ' and their forming bars took the last tick; a second Disconnect while not connected logs no
+        ' error.
         Assert.True(CInt(oTicks.Groups(1).Value) >= 3, sLog)
-        Assert.Equal(2, Text.RegularExpressions.Regex.Matches(sLog, "200 bars loaded, forming bar [^\r\n]* closes at " & Text.RegularExpressions.Regex.Escape(oTicks.Groups(2).Value)).Count)
+        Assert.Equal(2, Text.RegularExpressions.Regex.Matches(sLog, "20[01] bars loaded, forming bar [^\r\n]* closes at " & Text.RegularExpressions.Regex.Escape(oTicks.Groups(2).Value)).Count)
         Assert.DoesNotContain("Error", sLog)
     End Sub
 
