@@ -8,12 +8,14 @@ Public Class AnalysisTests
     ''' <summary>
     ''' A strategy of the double top and bottom system on the test data set, analysed through the
     ''' symbol's analysis: its current signal is the position the system's own signals hold on the
-    ''' last bar (long on data set 1).
+    ''' last bar (long on data set 1); the symbol's geometry takes it only with the geometry server
+    ''' on.
     ''' </summary>
     <Fact>
     Public Sub AnalysisGivesTheStrategysPositionOnTheLastBar()
         Dim nSignal As Integer
         Dim nExpected As Integer
+        Dim nGeometryOff, nGeometryOn As Integer
 
         Dim sLog As String = CoreTests.RunThroughCore(
             Sub(oCore)
@@ -43,8 +45,15 @@ Public Class AnalysisTests
                 Dim oAnalyze As VTProcess70.CAnalyze = VTProcess70.goAnalyzeServer.GetReference("VOTE", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, Nothing)
                 oAnalyze.GetDataObject(String.Empty)
                 Dim tSettings As New TypeAnalyzeSettings
+                goGlobals.GeometryServer = False
                 oAnalyze.Analyze(enuPeriodicity.enuPeriodDaily, 1, tSettings, String.Empty)
                 nSignal = CType(oAnalyze, IAnalyze).CurrentSignal(enuPeriodicity.enuPeriodDaily, 1)
+                ' The geometry follows the signal only while the geometry server is on.
+                nGeometryOff = oAnalyze.Geometry.Signal
+                goGlobals.GeometryServer = True
+                oAnalyze.Revote()
+                oAnalyze.Analyze(enuPeriodicity.enuPeriodDaily, 1, tSettings, String.Empty)
+                nGeometryOn = oAnalyze.Geometry.Signal
 
                 Dim oLoaded As CDP = CType(oRTData.DP(enuPeriodicity.enuPeriodDaily, 1), CDP)
                 Dim oSignals As New CSignals
@@ -55,6 +64,8 @@ Public Class AnalysisTests
         Assert.DoesNotContain("Error", sLog)
         Assert.Equal(enuSignals.enuSignalsLong, CType(nExpected, enuSignals))
         Assert.Equal(nExpected, nSignal)
+        Assert.Equal(0, nGeometryOff)
+        Assert.NotEqual(0, nGeometryOn)
     End Sub
 
     ''' <summary>
