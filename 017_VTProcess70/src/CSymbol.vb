@@ -1,6 +1,7 @@
 Option Strict Off
 Option Explicit On
 
+Imports System.Runtime.InteropServices
 Imports VTBase70
 Imports VTUtility70
 
@@ -8,7 +9,9 @@ Imports VTUtility70
 ''' A symbol's information: its key (symbol, country, exchange, type) and named fields (Start,
 ''' End, BTStart, TickSize, Commodity, ...). The exchange's trade period gives the tick size and
 ''' price modifier where no field sets them; the symbol manager keeps one field set a symbol, so
-''' every CSymbol of a symbol sees the same fields.
+''' every CSymbol of a symbol sees the same fields. The fields that are timeframe columns of the
+''' open profile's focus list are written to the symbol's row there too: at EndUpdate, or at once
+''' when set outside an update.
 ''' </summary>
 Public Class CSymbol
     Implements INSSymbol
@@ -19,6 +22,7 @@ Public Class CSymbol
     Private mnSymbolType As enuSymbolType
     Private mcolFields As Generic.Dictionary(Of String, Object)
     Private mnUpdating As Integer
+    Private ReadOnly mcolChanged As New Generic.List(Of String)
 
     Public Sub Initialize(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements INSSymbol.Initialize
         msSymbol = sSymbol
@@ -44,6 +48,7 @@ Public Class CSymbol
 
     Public Sub EndUpdate() Implements INSSymbol.EndUpdate
         If mnUpdating > 0 Then mnUpdating -= 1
+        If mnUpdating = 0 Then WriteFocusList()
     End Sub
 
 #Region " Key "
@@ -215,7 +220,59 @@ Public Class CSymbol
     ''' </summary>
     Public Sub SetField(ByVal sField As String, ByVal oValue As Object)
         If oValue Is Nothing Then mcolFields.Remove(sField) Else mcolFields(sField) = oValue
+        If Not mcolChanged.Contains(sField) Then mcolChanged.Add(sField)
+        If mnUpdating = 0 Then WriteFocusList()
     End Sub
+
+    ''' <summary>
+    ''' Writes the fields set since the last write that are focus-list columns of the open profile
+    ''' (goProfile.IsFocusListField) to the symbol's row of its FocusList table; a field removed
+    ''' is written Null. A symbol with no row there is written nowhere.
+    ''' </summary>
+    Private Sub WriteFocusList()
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Dim asFields As New Generic.List(Of String)
+            Dim sParameters As String = "PARAMETERS parSymbol Text ( 255 ), parCountry Text ( 255 ), parExchange Text ( 255 ), parType Long"
+            Dim sSet As String = String.Empty
+            Dim qdf As dao.QueryDef
+
+            If Not goProfile Is Nothing AndAlso Not goGlobals.gdbProfile Is Nothing Then
+                For Each sField As String In mcolChanged
+                    If goProfile.IsFocusListField(sField) Then asFields.Add(sField)
+                Next sField
+            End If
+            mcolChanged.Clear()
+            If asFields.Count = 0 Then Exit Sub
+
+            For j As Integer = 0 To asFields.Count - 1
+                sParameters &= ", p" & j & " " & JetType(FieldOr(asFields(j), Nothing))
+                sSet &= If(j = 0, "", ", ") & "[" & asFields(j) & "] = p" & j
+            Next j
+            qdf = goGlobals.gdbProfile.CreateQueryDef("", sParameters & "; UPDATE [FocusList] SET " & sSet _
+                & " WHERE [Symbol] = parSymbol AND [Country] = parCountry AND [ExchangeName] = parExchange AND [Type] = parType")
+            qdf.Parameters("parSymbol").Value = msSymbol
+            qdf.Parameters("parCountry").Value = msCountry
+            qdf.Parameters("parExchange").Value = msExchange
+            qdf.Parameters("parType").Value = CInt(mnSymbolType)
+            For j As Integer = 0 To asFields.Count - 1
+                qdf.Parameters("p" & j).Value = FieldOr(asFields(j), Nothing)
+            Next j
+            qdf.Execute(dao.RecordsetOptionEnum.dbFailOnError)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The Jet type of a query parameter taking oValue.
+    ''' </summary>
+    Private Shared Function JetType(ByVal oValue As Object) As String
+        If TypeOf oValue Is String Then Return "Text ( 255 )"
+        If TypeOf oValue Is Double OrElse TypeOf oValue Is Single Then Return "Double"
+        If TypeOf oValue Is Date Then Return "DateTime"
+        Return "Long"
+    End Function
 
     Public Function GetString(ByVal sField As String) As String Implements INSSymbol.GetString
         Return CStr(FieldOr(sField, String.Empty))

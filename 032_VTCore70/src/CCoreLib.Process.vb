@@ -51,6 +51,25 @@ Partial Public Class CCoreLib
         Return Not String.IsNullOrEmpty(tSymbol.sExchange)
     End Function
 
+    ''' <summary>
+    ''' Runs a symbol's analysis of a timeframe at once, with the analysis settings of the
+    ''' profile open; with none open there is nothing to analyse for.
+    ''' </summary>
+    Private Sub QueueAnalysis(ByVal oAnalyze As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTProcessCallback.QueueAnalysis
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Dim tSettings As TypeAnalyzeSettings
+            ' CAnalyze's Analyze is not a member of IAnalyze: it is called through the object.
+            Dim oAnalysis As Object = oAnalyze
+
+            If goProfile Is Nothing Then Exit Sub
+            goWorld.GetAnalyzeSettings(goTradePeriodMgr.DefaultTP(nPeriodicity, nCompression), goWorld.MinPeriodicity, goWorld.MinCompression, tSettings)
+            oAnalysis.Analyze(nPeriodicity, nCompression, tSettings, goProfile.Name)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
 #End Region
 
 #Region " IOTProcessStatus "
@@ -203,10 +222,6 @@ Partial Public Class CCoreLib
 
     Private Sub IOTProcessCallback_ProcessCommands(ByVal bProcessCommands As Boolean, ByVal bProcessSymbols As Boolean) Implements IOTProcessCallback.ProcessCommands
         NotJoined("IOTProcessCallback.ProcessCommands")
-    End Sub
-
-    Private Sub IOTProcessCallback_QueueAnalysis(ByVal oAnalyze As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTProcessCallback.QueueAnalysis
-        NotJoined("IOTProcessCallback.QueueAnalysis")
     End Sub
 
     Private Sub IOTProcessCallback_CmdRequest(ByVal nCmd As enuCommandId, ByVal vtData As Object, ByVal nRequire As enuProcessRequire) Implements IOTProcessCallback.CmdRequest

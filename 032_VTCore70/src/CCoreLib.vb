@@ -42,6 +42,7 @@ Partial Public Class CCoreLib
             goTradePeriodMgr = New VTExchangeMgr70.CTradePeriodMgr
             modSDK.LoadPlugins(sAppPath)
             InitializeData()
+            InitializeProfiles()
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
@@ -61,6 +62,8 @@ Partial Public Class CCoreLib
             moMainUI.InitializeManuals()
             Dim asProgIDs() As String = TestMeasurementProgIDs()
             moMainUI.InitializeTestMenus(asProgIDs)
+            moMainUI.InitializeProfileList()
+            ShowProfile()
             FormLoad()
             moMainUI.Show()
             mbInitialized = True
@@ -390,22 +393,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuViewFulcrumManagerClick")
     End Sub
 
-    Public Sub mnuFileDeleteClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileDeleteClick
-        NotJoined("mnuFileDeleteClick")
-    End Sub
-
-    Public Sub mnuFileNewClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileNewClick
-        NotJoined("mnuFileNewClick")
-    End Sub
-
-    Public Sub mnuFileOpenClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileOpenClick
-        NotJoined("mnuFileOpenClick")
-    End Sub
-
-    Public Sub mnuFileOpenProfileClick(ByVal sProfileName As String) Implements IVTMDIMain.mnuFileOpenProfileClick
-        NotJoined("mnuFileOpenProfileClick")
-    End Sub
-
     Public Sub mnuFileImportListClick(ByVal sCaption As String) Implements IVTMDIMain.mnuFileImportListClick
         NotJoined("mnuFileImportListClick")
     End Sub
@@ -416,10 +403,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuFileImportBrowseClick(ByVal sFile As String) Implements IVTMDIMain.mnuFileImportBrowseClick
         NotJoined("mnuFileImportBrowseClick")
-    End Sub
-
-    Public Sub mnuFileSaveAsClick(ByVal sProfile As String) Implements IVTMDIMain.mnuFileSaveAsClick
-        NotJoined("mnuFileSaveAsClick")
     End Sub
 
     Public Sub mnuEditSymbolListClick() Implements IVTMDIMain.mnuEditSymbolListClick
@@ -522,10 +505,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestFullTestClick")
     End Sub
 
-    Public Sub mnuTestProfilesClick() Implements IVTMDIMain.mnuTestProfilesClick
-        NotJoined("mnuTestProfilesClick")
-    End Sub
-
     Public Sub mnuTestLocaleSetToInternationalClick() Implements IVTMDIMain.mnuTestLocaleSetToInternationalClick
         NotJoined("mnuTestLocaleSetToInternationalClick")
     End Sub
@@ -544,10 +523,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuTestErrorHandlingReportingEngineUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineUnsolvedClick
         NotJoined("mnuTestErrorHandlingReportingEngineUnsolvedClick")
-    End Sub
-
-    Public Sub mnuTestFileMenusClick() Implements IVTMDIMain.mnuTestFileMenusClick
-        NotJoined("mnuTestFileMenusClick")
     End Sub
 
     Public Sub mnuTestLinksClick() Implements IVTMDIMain.mnuTestLinksClick

@@ -14,6 +14,7 @@ Public Class CTesting
 
     Friend Const TEST_COUNTRY As String = "US"
     Friend Const TEST_EXCHANGE As String = "NYSE"
+    Friend Const STANDARD_GROUP As String = "All Symbols"
     Private Const FIRST_PRICE As Single = 100
     ''' <summary>
     ''' Bars of one leg of the zig-zag data set.
@@ -84,6 +85,32 @@ Public Class CTesting
         End Set
     End Property
 
+    ''' <summary>
+    ''' Makes the profile sProfileName, a real-time one, of the symbols of the data store (of its
+    ''' list sImportList), all in the group STANDARD_GROUP, each loading nNumBarsToLoad daily bars.
+    ''' The store holds stocks only, so bFutures changes nothing.
+    ''' </summary>
+    Public Sub CreateStandardProfile(ByVal sProfileName As String, ByVal bFutures As Boolean, ByVal sImportList As String, ByVal nNumBarsToLoad As Integer) Implements IOTTesting.CreateStandardProfile
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Dim lNumSymbols As Integer
+            Dim nNumFields As Short
+            Dim asCaption() As String = Nothing
+            Dim anType() As enuFieldType = Nothing
+            Dim avInfo(,) As Object = Nothing
+
+            goGlobals.goLoadSave.GetSymbols(sImportList, lNumSymbols, nNumFields, asCaption, anType, avInfo)
+            Dim oProfile As CProfile = CProfile.Create(CProfile.PathOf(sProfileName), enuProfileMode.enuRT, enuPeriodicity.enuPeriodDaily, 1, nNumBarsToLoad)
+            For l As Integer = 0 To lNumSymbols - 1
+                ' The store's fields: symbol, country, exchange.
+                oProfile.AddSymbol(CStr(avInfo(l, 0)), CStr(avInfo(l, 1)), CStr(avInfo(l, 2)), enuSymbolType.enuSymbolTypeStock, CStr(avInfo(l, 0)), STANDARD_GROUP)
+            Next l
+            oProfile.Close()
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
 #Region " Not joined yet "
 
     Private Sub NotJoined(ByVal sMember As String)
@@ -101,10 +128,6 @@ Public Class CTesting
 
     Public Sub GetFocusListData(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef aoDP() As IOTDP, ByRef nNumSymbols As Integer) Implements IOTTesting.GetFocusListData
         NotJoined("GetFocusListData")
-    End Sub
-
-    Public Sub CreateStandardProfile(ByVal sProfileName As String, ByVal bFutures As Boolean, ByVal sImportList As String, ByVal nNumBarsToLoad As Integer) Implements IOTTesting.CreateStandardProfile
-        NotJoined("CreateStandardProfile")
     End Sub
 
     Public Function CreatePlot(ByVal sPlotName As String, ByVal oDP As IOTDP, ByVal oGraphMgr As IOTGraphManager) As IOTSystemPlotEx Implements IOTTesting.CreatePlot
