@@ -118,6 +118,7 @@ Partial Public Class CAnalyze
             Dim oPeriod As New CPeriod
             Dim tStrategyStats As TSTATS = matPCS(nPC).stats
             oPeriod.Initialize(nPeriodicity, nCompression)
+            moSymbol.Initialize(msSymbol, msCountry, msExchange, mnSymbolType)
             If matPCS(nPC).colFLStats Is Nothing Then matPCS(nPC).colFLStats = New SortedList(Of String, TSTATS)
             UpdateFL(matPCS(nPC).oSignals, oPeriod, CType(moData.DP(nPeriodicity, nCompression), COTDPBase), moData.TradePeriodPC(nPeriodicity, nCompression), tSettings, New CPatternInfo, tStrategyStats, matPCS(nPC).colFLStats, False)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)

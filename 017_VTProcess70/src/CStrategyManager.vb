@@ -71,6 +71,16 @@ Public Class CStrategyManager
     End Sub
 
     ''' <summary>
+    ''' Unloads every strategy and timeframe (a profile being opened loads its own).
+    ''' </summary>
+    Public Sub Clear()
+        masStrategies.Clear()
+        maoPeriods.Clear()
+        mcolTimeFrames.Clear()
+        mcolSystems.Clear()
+    End Sub
+
+    ''' <summary>
     ''' As AddStrategy, with the trading systems that vote in the strategy, their parameters set.
     ''' </summary>
     Public Sub AddStrategy(ByVal sStrategy As String, ByVal aoSystems() As CSystemBase, ByVal ParamArray aoPeriods() As CPeriod)

@@ -19,6 +19,11 @@ Public Class CProfile
     Private Const INI_TABLE As String = "INI"
     Private Const INI_SECTION_PROFILE As String = "Profile"
     Private Const INI_SECTION_TIMEFRAMES As String = "Timeframes"
+    Private Const INI_SECTION_STRATEGIES As String = "Strategies"
+    ''' <summary>
+    ''' The strategy a new profile votes with: double tops and bottoms at pivot sense 1.5.
+    ''' </summary>
+    Private Const STANDARD_STRATEGY As String = "Double Tops|VTPatternSystemsTwo70.CSystemPATDM 1 66 100 0 0 3 0"
     Private Const ALL_STRATEGIES As String = "All Strategies"
     Private Const FL_KEY_COLUMNS As String = "[Symbol] TEXT(255), [Country] TEXT(255), [ExchangeName] TEXT(255), [Type] LONG, [Name] TEXT(255), [Group] TEXT(255)"
     Private Const PATTERN_STATS_COLUMNS As String = "[Symbol] TEXT(255), [Country] TEXT(255), [Exchange] TEXT(255), [SymbolType] LONG, [Periodicity] LONG, " _
@@ -65,13 +70,16 @@ Public Class CProfile
             oIni.SaveData(INI_SECTION_PROFILE, "Mode", CInt(nProfileMode))
             oIni.SaveData(INI_SECTION_TIMEFRAMES, "Count", 1)
             oIni.SaveData(INI_SECTION_TIMEFRAMES, "1", String.Join(",", CInt(nPeriodicity), nCompression, nNumBars))
+            oIni.SaveData(INI_SECTION_STRATEGIES, "Count", 1)
+            oIni.SaveData(INI_SECTION_STRATEGIES, "1", STANDARD_STRATEGY)
         End Using
         Return Open(sPath)
     End Function
 
     ''' <summary>
-    ''' Opens the profile database sPath: reads its settings and timeframes, and makes the tables
-    ''' it lacks (those of strategies added since it was made take the symbols of FocusList).
+    ''' Opens the profile database sPath: reads its settings, timeframes and strategies, and makes
+    ''' the tables it lacks (those of strategies added since it was made take the symbols of
+    ''' FocusList).
     ''' </summary>
     Friend Shared Function Open(ByVal sPath As String) As CProfile
         Dim oProfile As New CProfile
@@ -80,6 +88,7 @@ Public Class CProfile
         oProfile.moDB = New DAO.DBEngine().OpenDatabase(sPath)
         oProfile.moIni = New CIni(sPath, INI_TABLE)
         oProfile.ReadSettings()
+        oProfile.LoadStrategies()
         oProfile.CreateTables()
         Return oProfile
     End Function
@@ -101,6 +110,35 @@ Public Class CProfile
             For Each sColumn As String In masFLColumns
                 mcolFLFields.Add(CPeriod.FieldPrefix(manPeriodicity(j - 1), manCompression(j - 1)) & sColumn)
             Next sColumn
+        Next j
+    End Sub
+
+    ''' <summary>
+    ''' Loads the profile's strategies into the strategy manager, each on the profile's
+    ''' timeframes: items "1".. of the Strategies section, each "name|ProgID p1 p2 ...;ProgID ...",
+    ''' the trading systems that vote in it with their parameters.
+    ''' </summary>
+    Private Sub LoadStrategies()
+        Dim aoPeriods As New Generic.List(Of CPeriod)
+        For j As Integer = 0 To manPeriodicity.Count - 1
+            Dim oPeriod As New CPeriod
+            oPeriod.Initialize(manPeriodicity(j), manCompression(j))
+            aoPeriods.Add(oPeriod)
+        Next j
+        VTProcess70.goVote.Clear()
+        For j As Integer = 1 To moIni.LoadData(INI_SECTION_STRATEGIES, "Count", 0)
+            Dim asStrategy() As String = moIni.LoadData(INI_SECTION_STRATEGIES, CStr(j), String.Empty).Split("|"c)
+            Dim aoSystems As New Generic.List(Of CSystemBase)
+            For Each sSystem As String In asStrategy(1).Split(";"c)
+                Dim asWords() As String = sSystem.Trim.Split(" "c)
+                Dim oSystem As CSystemBase = CType(CreateObject(asWords(0)), CSystemBase)
+                oSystem.NumParameters = asWords.Length - 1
+                For k As Integer = 1 To asWords.Length - 1
+                    oSystem.ParameterValue(k - 1) = Single.Parse(asWords(k), Globalization.CultureInfo.InvariantCulture)
+                Next k
+                aoSystems.Add(oSystem)
+            Next sSystem
+            VTProcess70.goVote.AddStrategy(asStrategy(0), aoSystems.ToArray, aoPeriods.ToArray)
         Next j
     End Sub
 
