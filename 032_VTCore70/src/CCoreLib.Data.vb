@@ -59,6 +59,8 @@ Partial Public Class CCoreLib
         VTProcess70.goDataServer = New VTProcess70.CDataServer
         VTProcess70.goAnalyzeServer = New VTProcess70.CAnalyzeServer
         VTProcess70.goTransform = New VTProcess70.CTransform
+        ' The form on this, the user-interface thread, that the analysis hands its notices to.
+        VTProcess70.gfrmThreadSynch = New Form
     End Sub
 
     ''' <summary>

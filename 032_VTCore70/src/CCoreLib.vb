@@ -62,7 +62,6 @@ Partial Public Class CCoreLib
             oLib.Init(Me)
             moMainUI = oLib.CreateMainForm()
             goGlobals.goMainWindow = moMainUI.GetIWindowInfo()
-            VTProcess70.gfrmThreadSynch = CType(moMainUI, Form)
             moMainUI.UpdateMenuStatus(goGlobals.GeometryServer, False, False, False)
             moMainUI.InitializeManuals()
             Dim asProgIDs() As String = TestMeasurementProgIDs()

@@ -75,6 +75,7 @@ Public Class frmFocusList
                 rs.Close()
             End If
             grdList.DataSource = oTable
+            grdList.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
