@@ -41,6 +41,15 @@ Public Class ProfileTests
     End Sub
 
     <Fact>
+    Public Sub TestProfilesCreatesOpensAndDeletesATestProfile()
+        Dim sLog As String = CoreTests.RunThroughCore(Sub(oCore) oCore.mnuTestProfilesClick())
+
+        Assert.Contains("Created Test Profiles: file present, listed True", sLog)
+        Assert.Contains("Opened Test Profiles open, 1 symbols, groups All Symbols, timeframes DAILY", sLog)
+        Assert.Contains("Deleted Test Profiles: file absent, listed False; Standard open", sLog)
+    End Sub
+
+    <Fact>
     Public Sub TestFileMenusMakesOpensSavesAsAndDeletesATestProfile()
         Dim sLog As String = CoreTests.RunThroughCore(Sub(oCore) oCore.mnuTestFileMenusClick())
 
@@ -52,35 +61,30 @@ Public Class ProfileTests
         Assert.Contains("Delete: Test File Menus: file absent, listed False; Test File Menus Copy: file absent, listed False; Standard open", sLog)
     End Sub
 
+    ''' <summary>
+    ''' A profile made from the store analyses its symbol (data set 1, 300 daily bars) with the
+    ''' standard strategy; the analysis writes the signal to the focus list, which shows it.
+    ''' </summary>
     <Fact>
-    Public Sub ASymbolsSignalFieldsReachItsFocusListRowAtEndUpdate()
-        Dim oSignal As Object = Nothing
-        Dim oSignalEnd As Object = Nothing
-        Dim oStrategy As Object = Nothing
+    Public Sub TheFocusListShowsTheSignalTheAnalysisWrote()
+        Dim oTable As DataTable = Nothing
 
-        CoreTests.RunThroughCore(Sub(oCore)
-                                     ImportSymbol(oCore, "BBB")
-                                     oCore.mnuFileNewClick("Signals")
-                                     Dim oSymbol As New VTProcess70.CSymbol
-                                     oSymbol.Initialize("BBB", "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
-                                     oSymbol.BeginUpdate()
-                                     oSymbol.SetLong("d_Signal", 7)
-                                     oSymbol.SetString("d_Strategy", "Test")
-                                     oSignal = ReadFocusList("d_Signal")
-                                     oSymbol.EndUpdate()
-                                     oSignalEnd = ReadFocusList("d_Signal")
-                                     oStrategy = ReadFocusList("d_Strategy")
-                                 End Sub)
+        Dim sLog As String = CoreTests.RunThroughCore(
+            Sub(oCore)
+                Dim oDP As New VTVotingEngine70.CDP
+                oDP.Initialize("VOTE", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, 0.01, enuPeriodicity.enuPeriodDaily, 1, Nothing, Nothing, Nothing, Nothing)
+                Call New CTesting().CreateDataSet(1, oDP, 300, enuPeriodicity.enuPeriodDaily, 1, False)
+                modUtilityMain.goGlobals.goLoadSave.SaveData("VOTE", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "VOTE", String.Empty, enuProfileMode.enuRT, enuPeriodicity.enuPeriodDaily, 1, False, oDP.NumRec, oDP.ArrDate, oDP.ArrOpen, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, oDP.ArrVolume, oDP.ArrOpenInt, 0)
+                oCore.mnuFileNewClick("Signals")
+                Using oList As New frmFocusList("FocusList", String.Empty)
+                    oTable = CType(CType(oList.Controls(0), Windows.Forms.DataGridView).DataSource, DataTable)
+                End Using
+            End Sub)
 
-        Assert.IsType(Of DBNull)(oSignal)
-        Assert.Equal(7, CInt(oSignalEnd))
-        Assert.Equal("Test", oStrategy)
+        Assert.DoesNotContain("Error", sLog)
+        Dim oRow As DataRow = Assert.Single(oTable.Rows.Cast(Of DataRow))
+        Assert.Equal("VOTE", oRow(0))
+        Assert.StartsWith("Long (", CStr(oRow(2)))
     End Sub
-
-    Private Shared Function ReadFocusList(ByVal sField As String) As Object
-        Dim rs As DAO.Recordset = modUtilityMain.goGlobals.gdbProfile.OpenRecordset("FocusList")
-        ReadFocusList = rs.Fields(sField).Value
-        rs.Close()
-    End Function
 
 End Class
