@@ -353,20 +353,6 @@ Partial Public Class CCoreLib
         NotJoined("IOTProcessCallback.ShowDeleteProfile")
     End Sub
 
-    Private Property IOTProcessCallback_FLVisible() As Boolean Implements IOTProcessCallback.FLVisible
-        Get
-            NotJoined("IOTProcessCallback.FLVisible")
-            Return Nothing
-        End Get
-        Set(ByVal Value As Boolean)
-            NotJoined("IOTProcessCallback.FLVisible")
-        End Set
-    End Property
-
-    Private Sub IOTProcessCallback_FLRefresh() Implements IOTProcessCallback.FLRefresh
-        NotJoined("IOTProcessCallback.FLRefresh")
-    End Sub
-
     Private Sub IOTProcessCallback_FLSetFocus() Implements IOTProcessCallback.FLSetFocus
         NotJoined("IOTProcessCallback.FLSetFocus")
     End Sub

@@ -61,6 +61,27 @@ Partial Public Class CCoreLib
     End Sub
 
     ''' <summary>
+    ''' Whether the focus list (View > List) is open; setting it opens or closes it.
+    ''' </summary>
+    Private Property FLVisible() As Boolean Implements IOTProcessCallback.FLVisible
+        Get
+            Return Not mafrmFocusList(0) Is Nothing
+        End Get
+        Set(ByVal Value As Boolean)
+            If Value <> FLVisible Then mnuViewListClick()
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Reads the open focus lists again (the world changed).
+    ''' </summary>
+    Private Sub FLRefresh() Implements IOTProcessCallback.FLRefresh
+        For Each oList As frmFocusList In mafrmFocusList
+            If Not oList Is Nothing Then oList.RefreshList()
+        Next oList
+    End Sub
+
+    ''' <summary>
     ''' Tools > Enable Geometry Server: the analysis keeps each symbol's geometry up to date.
     ''' </summary>
     Public Sub mnuToolsEnableGeometryServerClick() Implements IVTMDIMain.mnuToolsEnableGeometryServerClick
