@@ -68,6 +68,10 @@ Public Module modNSDataMain
 
     Friend gctlOmniScans As ctlOmniScans
     Friend goSecurity As CSecurity
+
+    '--Storage: the symbols databases and the history files of the Data folder
+    Public goDBCD As CDBCD
+    Public goDBUpdates As CDBUpdates
     Friend gsDalrizaINI As String
 
     'Omni Data INI file
