@@ -32,8 +32,8 @@ Public Class COptionable
 	Private mnNumRecords As Integer
 
 	' real chain
-	Private moCallChain As SortedList(Of String, IOptionContract)   'collection of IOptionContract objects representing calls chain
-	Private moPutChain As SortedList(Of String, IOptionContract)	'collection of IOptionContract objects representing puts chain
+	Private moCallChain As New SortedList(Of String, IOptionContract)   'collection of IOptionContract objects representing calls chain
+	Private moPutChain As New SortedList(Of String, IOptionContract)	'collection of IOptionContract objects representing puts chain
 
 	Private mdUpdated As Date 'last time the object was updated
 
@@ -63,14 +63,21 @@ Public Class COptionable
 	Private mbResort As Boolean
 
 	' historical chain
-	Private moHistCallChain As SortedList(Of String, IOptionContract) 'collection of IOptionContract objects representing calls chain
-	Private moHistPutChain As SortedList(Of String, IOptionContract)  'collection of IOptionContract objects representing puts chain
+	Private moHistCallChain As New SortedList(Of String, IOptionContract) 'collection of IOptionContract objects representing calls chain
+	Private moHistPutChain As New SortedList(Of String, IOptionContract)  'collection of IOptionContract objects representing puts chain
 
 	' Sorted versions of historical Call and Put chains for sorting by (expiration date, strike)
 	Private moHistSortedCall() As IOptionContract
 	Private moHistSortedPut() As IOptionContract
 
 #End Region
+
+	''' <summary>
+	''' The optionable of the underlying sSymbol, with empty chains and no history.
+	''' </summary>
+	Public Sub New(ByVal sSymbol As String)
+		msSymbol = sSymbol
+	End Sub
 
 	' ==================================================================================
 #Region " IOptionable "
@@ -99,7 +106,7 @@ Public Class COptionable
 					' The sorted array is returned only while its length still matches the
 					' chain. After AddContract or a reload it falls back to the chain's own
 					' order, which is by symbol key.
-					If moSortedCall.Length = moCallChain.Count Then
+					If moSortedCall IsNot Nothing AndAlso moSortedCall.Length = moCallChain.Count Then
 						Return moSortedCall
 
 					Else
@@ -107,7 +114,7 @@ Public Class COptionable
 					End If
 
 				Else
-					If moSortedPut.Length = moPutChain.Count Then
+					If moSortedPut IsNot Nothing AndAlso moSortedPut.Length = moPutChain.Count Then
 						Return moSortedPut
 
 					Else
@@ -312,9 +319,9 @@ Public Class COptionable
 		' Percent and Level both shift the stock price by the amount rounded to a whole number
 		' and then move one step. Example: a call, ITM, amount 5, stock 100 gives price 95 and
 		' step 1. CInt rounds halves to even, so 2.5 becomes 2.
-		If nMoneyOffsetUnit = IOptionable.enuMoneyOffset.Dollar Then
+		If nMoneyOffsetUnit = IOptionable.enuMoneyOffset.enuStrike Then
 			nITMOTMInMoney = CInt(TIIf(bITM, fAmount, -fAmount))
-		ElseIf nMoneyOffsetUnit = IOptionable.enuMoneyOffset.Percent OrElse nMoneyOffsetUnit = IOptionable.enuMoneyOffset.Level Then
+		ElseIf nMoneyOffsetUnit = IOptionable.enuMoneyOffset.enuPoints OrElse nMoneyOffsetUnit = IOptionable.enuMoneyOffset.enuATR Then
 			fStockPrice = fStockPrice + TIIf(bCall, -1, 1) * CInt(TIIf(bITM, fAmount, -fAmount))
 			nITMOTMInMoney = TIIf(bITM, 1, -1)
 		End If
@@ -349,7 +356,7 @@ Public Class COptionable
 		If Not Me.HasChain Then Return Nothing
 
 		' Strike walking needs date/strike or ITM order. Any other sort field yields Nothing.
-		If mnSortField <> IOptionable.enuSortingField.OF_DateStrike AndAlso mnSortField <> IOptionable.enuSortingField.OF_ITM Then
+		If mnSortField <> IOptionable.enuSortingField.Default AndAlso mnSortField <> IOptionable.enuSortingField.InTheMoney Then
 			Return Nothing
 		End If
 
@@ -378,7 +385,7 @@ Public Class COptionable
 		' toward out-of-the-money for puts in the same way as for calls. The copy keeps the
 		' cached group in moSortedPutByDate in its original order, because Array.Reverse works
 		' in place.
-		If Me.mnSortField = IOptionable.enuSortingField.OF_DateStrike AndAlso bCall = False Then
+		If Me.mnSortField = IOptionable.enuSortingField.Default AndAlso bCall = False Then
 			oChainSortedPuts = New IOptionContract(oChainSortedByDateCalls.Values(nExpDateIndex + nMonthIncrement).Length - 1) {}
 			Array.Copy(oChainSortedByDateCalls.Values(nExpDateIndex + nMonthIncrement), oChainSortedPuts, oChainSortedPuts.Length)
 			Array.Reverse(oChainSortedPuts)
@@ -461,13 +468,13 @@ Public Class COptionable
 		Try
 			' Real mode searches only the live chains, and Hist or Game mode only the
 			' historical ones. Any other mode returns Nothing.
-			If goGlobals.Mode = enuMode.Real Then
+			If goGlobals.Mode = enuMode.REAL_MODE Then
 				If Me.moCallChain.ContainsKey(sOptionContractSymbol) Then
 					Return Me.moCallChain.Item(sOptionContractSymbol)
 				ElseIf Me.moPutChain.ContainsKey(sOptionContractSymbol) Then
 					Return Me.moPutChain.Item(sOptionContractSymbol)
 				End If
-			ElseIf goGlobals.Mode = enuMode.Hist OrElse goGlobals.Mode = enuMode.Game Then
+			ElseIf goGlobals.Mode = enuMode.LAB_MODE OrElse goGlobals.Mode = enuMode.GAME_MODE Then
 				Return GetHistOptionContract(sOptionContractSymbol)
 			End If
 
@@ -625,9 +632,9 @@ Public Class COptionable
 	' returns a valid sorting comparer for the active sort field
 	Private Function GetComparer(ByVal fStock As Single) As IComparer
 		Select Case Me.mnSortField
-			Case IOptionable.enuSortingField.OF_DateStrike
+			Case IOptionable.enuSortingField.Default
 				Return New COptionContractDateStrikeComparer()
-			Case IOptionable.enuSortingField.OF_ITM
+			Case IOptionable.enuSortingField.InTheMoney
 				Return New COptionContractITMComparer(fStock)
 			Case Else
 				Return Nothing

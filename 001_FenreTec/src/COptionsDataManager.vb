@@ -13,11 +13,18 @@ Imports System.Runtime.InteropServices
 Public Class COptionsDataManager
     Implements IOptionsDataManager
 
-    Private maoOptionData As Dictionary(Of String, COptionable)
+    Private maoOptionData As New Dictionary(Of String, COptionable)
     Private mbBusy As Boolean
-    Private moDbVersionPrevVolume As Version
-    Private moDbVersionUnderlying As Version
-    Private moDbVersionRequired As Version
+    Private moDbVersionPrevVolume As Version = CClientDatabase.LayoutVersion
+    Private moDbVersionUnderlying As Version = CClientDatabase.LayoutVersion
+    Private moDbVersionRequired As Version = CClientDatabase.LayoutVersion
+
+    ''' <summary>
+    ''' The options module's licence check (modNSDataMain.goSecurity) is made with the manager.
+    ''' </summary>
+    Public Sub New()
+        If goSecurity Is Nothing Then goSecurity = New CSecurity
+    End Sub
 
     Public Sub Initialize(ByVal sDatabasePath As String) Implements IOptionsDataManager.Initialize
         Const sPROC = "COptionsDataManager.Initialize"

@@ -59,4 +59,15 @@ Public Interface IOptionContract
     ReadOnly Property HistDelta(ByVal oDp As CNSDPBase, ByVal nRec As Integer) As Single
     ReadOnly Property HistGamma(ByVal oDp As CNSDPBase, ByVal nRec As Integer) As Single
     ReadOnly Property HistTheta(ByVal oDp As CNSDPBase, ByVal nRec As Integer) As Single
+
+    ' Set the unit and the quote in a single operation; the contract must be set first.
+    Sub SetData(ByVal nUnit As Integer, ByVal fBid As Single, ByVal fAsk As Single, _
+                ByVal fOpen As Single, ByVal fHigh As Single, ByVal fLow As Single, ByVal fLast As Single, ByVal fPrevClose As Single, ByVal fVolume As Single, _
+                ByVal fPrevVolume As Single, ByVal fOpenInterest As Single, ByVal fIV As Single, _
+                ByVal fDelta As Single, ByVal fGamma As Single, ByVal fTheta As Single, _
+                ByVal fVega As Single, ByVal dLastUpdated As Date)
+
+    ' Read and write the contract as a Contract element of the chain file.
+    Function Load(ByVal xmlNode As System.Xml.XmlNode, ByVal sUnderlyingSymbol As String) As Boolean
+    Sub Save(ByVal xmlWriter As System.Xml.XmlTextWriter)
 End Interface

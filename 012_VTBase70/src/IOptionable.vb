@@ -134,4 +134,26 @@ Public Interface IOptionable
     ' records.  The bCall flag selects the calls or puts for that date.
     Function GetSortedHistChainGroupedByDate(ByVal bCall As Boolean) As SortedList(Of Date, IOptionContract())
 
+    ' The underlying's symbol, and the time the data was last updated.
+    ReadOnly Property Symbol() As String
+    Property Updated() As Date
+
+    ' Filling the real chain: empty it, then add each contract that is a valid option of the underlying.
+    Sub ClearChain()
+    Sub AddContract(ByVal oContract As IOptionContract)
+    Function IsValidOption(ByVal oOption As IOption) As Boolean
+    ' Add a contract to the historical chain.
+    Sub AddHistContract(ByVal oContract As IOptionContract)
+    ' Look a contract of the real chain up by its symbol.
+    Function TryGetContract(ByVal sSymbol As String, ByRef oContract As IOptionContract) As Boolean
+
+    ' Filling the IV history: records in ascending date order between Begin and End.
+    Sub BeginAddHistory()
+    Sub AddHistoryRecord(ByVal tRecord As TypeOptionableHistoryRecord)
+    Sub EndAddHistory()
+
+    ' Read and write the chain file.
+    Sub Load(ByVal sFile As String)
+    Sub Save(ByVal sFile As String)
+
 End Interface

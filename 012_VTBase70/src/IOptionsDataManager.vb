@@ -37,4 +37,8 @@ Public Interface IOptionsDataManager
     Sub Sort(ByVal sSymbol As String, _
              ByVal fStock As Single, _
              ByVal oComparer As IComparer, ByVal bForceSort As Boolean)
+
+    ' Start with the symbols database at sDatabasePath, and end.
+    Sub Initialize(ByVal sDatabasePath As String)
+    Sub Terminate()
 End Interface

@@ -512,7 +512,7 @@ Partial Public Class CRTData
         '~~ Set up option data to allow for calculations
         If Me.mnSymbolType <> enuSymbolType.enuSymbolTypeCommodity Then
           ' Option data is loaded for every symbol type except Commodity.
-          .OptionData = goGlobals.goOptionsDataManager?.LoadOptionable(Me.msSymbol, Me.msCountry, Me.msExchange, Me.mnSymbolType)
+          .OptionData = goGlobals.goOptionsDataManager.LoadOptionable(Me.msSymbol, Me.msCountry, Me.msExchange, Me.mnSymbolType)
         End If
       End With 'oDP
 

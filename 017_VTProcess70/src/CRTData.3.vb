@@ -109,7 +109,7 @@ Partial Public Class CRTData
             End If
         End If
 
-        maryPCS(i).oDP.OptionData = goGlobals.goOptionsDataManager?.LoadOptionable(msSymbol, _
+        maryPCS(i).oDP.OptionData = goGlobals.goOptionsDataManager.LoadOptionable(msSymbol, _
             msCountry, msExchange, mnSymbolType)
 
         AttachTrendLineToDP(maryPCS(i).oDP)

@@ -711,7 +711,7 @@ Partial Public Class CDP
 
         ' Skipped when there are no records, because Close(NumRec - 1) would need an index of -1.
         If NumRec > 0 Then
-          goGlobals.goOptionsDataManager?.Sort(Symbol, Close(NumRec - 1), Nothing, True)
+          goGlobals.goOptionsDataManager.Sort(Symbol, Close(NumRec - 1), Nothing, True)
         End If
 
       Finally

@@ -104,6 +104,7 @@ Partial Public Class CCoreLib
             goGlobals.ExitStarted = True
             modOTError.Log("CloseVT: {0}", nMethod)
 
+            TerminateOptions()
             goGlobals.goIni.Dispose()
             goGlobals.gbExit = True
             Application.Exit()

@@ -150,4 +150,95 @@ Public Module modOptionsUtils
         Return dTail
     End Function
 
+    ''' <summary>
+    ''' The monthly expiration of the month of dDate: the Saturday after the month's third Friday.
+    ''' </summary>
+    Public Function MakeMonthThirdSaturday(ByVal dDate As Date) As Date
+        Dim dFirst As New Date(dDate.Year, dDate.Month, 1)
+
+        Return dFirst.AddDays((DayOfWeek.Friday - dFirst.DayOfWeek + 7) Mod 7 + 15)
+    End Function
+
+    ''' <summary>
+    ''' The option symbol of a contract, in the form ParseOptionSymbol reads.
+    ''' </summary>
+    Public Function MakeOptionSymbol(ByVal sUnderlyer As String, ByVal dExpiration As Date, ByVal bCall As Boolean, ByVal fStrike As Single) As String
+        Return sUnderlyer & dExpiration.ToString("yyMMdd", CultureInfo.InvariantCulture) & If(bCall, "C", "P") & CLng(fStrike * 1000.0#).ToString("00000000", CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>
+    ''' The distance between listed strikes at a price: 2.5 below 25, 5 below 200, 10 above.
+    ''' </summary>
+    Public Function StrikeInterval(ByVal fPrice As Single) As Single
+        If fPrice < 25 Then Return 2.5F
+        If fPrice < 200 Then Return 5.0F
+        Return 10.0F
+    End Function
+
+    ''' <summary>
+    ''' The implied volatility of an option series from a day's volatility parameters: the day's
+    ''' volatility (fIVC), or its average (fIVAvg) when there is none; 0 for an expired series.
+    ''' The vendor's price and open-interest adjustments (fIVA, fIVB, fIVD, fIVE) are not applied.
+    ''' </summary>
+    Public Function ImpliedVolatility(ByVal bCall As Boolean, ByVal fStrike As Single, ByVal nNumDaysToExp As Integer, ByVal fStockPrice As Single, _
+                                      ByVal fIVA As Single, ByVal fIVB As Single, ByVal fIVC As Single, ByVal fIVD As Single, ByVal fIVE As Single, ByVal fIVAvg As Single) As Single
+        If nNumDaysToExp <= 0 Then Return 0
+        If fIVC > 0 Then Return fIVC
+        Return fIVAvg
+    End Function
+
+    ''' <summary>
+    ''' Black-Scholes delta, gamma and theta (the change of value in a day) of an option on dDate; they
+    ''' are left as they were when the option has no time, volatility or price.
+    ''' </summary>
+    Public Sub OptionCalculateDeltaGammaTheta(ByVal bCall As Boolean, ByVal fStockPrice As Single, ByVal fStrike As Single, ByVal fInterestRate As Single, ByVal fVolatility As Single, _
+                                              ByVal dDate As Date, ByVal dExpiration As Date, ByRef fDelta As Single, ByRef fGamma As Single, ByRef fTheta As Single)
+        Dim dTime, dD1, dD2, dDensity, dCarry As Double
+
+        dTime = dExpiration.Date.Subtract(dDate.Date).TotalDays / DAYS_PER_YEAR
+        If dTime <= 0 OrElse fVolatility <= 0 OrElse fStockPrice <= 0 OrElse fStrike <= 0 Then Exit Sub
+
+        dD1 = (Math.Log(fStockPrice / fStrike) + (fInterestRate + fVolatility * fVolatility / 2.0#) * dTime) / (fVolatility * Math.Sqrt(dTime))
+        dD2 = dD1 - fVolatility * Math.Sqrt(dTime)
+        dDensity = Math.Exp(-dD1 * dD1 / 2.0#) / Math.Sqrt(2.0# * Math.PI)
+        dCarry = fInterestRate * fStrike * Math.Exp(-fInterestRate * dTime)
+
+        fGamma = CSng(dDensity / (fStockPrice * fVolatility * Math.Sqrt(dTime)))
+        If bCall Then
+            fDelta = CSng(NormalDistribution(dD1))
+            fTheta = CSng((-fStockPrice * dDensity * fVolatility / (2.0# * Math.Sqrt(dTime)) - dCarry * NormalDistribution(dD2)) / DAYS_PER_YEAR)
+        Else
+            fDelta = CSng(NormalDistribution(dD1) - 1.0#)
+            fTheta = CSng((-fStockPrice * dDensity * fVolatility / (2.0# * Math.Sqrt(dTime)) + dCarry * NormalDistribution(-dD2)) / DAYS_PER_YEAR)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Makes oContract the contract listed on dDate: the first monthly expiration more than
+    ''' nOffsetToCurrentExpDate days away, then nMonthIncrement months on, and the strike next to
+    ''' fStockPrice on the side bITM asks for, moved nITMOTMInMoney strikes into the money. False
+    ''' when there is no such strike.
+    ''' </summary>
+    Public Function BuildHistoricalContract(ByVal bCall As Boolean, ByVal bITM As Boolean, ByVal nOffsetToCurrentExpDate As Integer, ByVal nITMOTMInMoney As Integer, _
+                                            ByVal nMonthIncrement As Integer, ByVal fStockPrice As Single, ByVal dDate As Date, ByVal sUnderlyer As String, _
+                                            ByVal oContract As VTBase70.IOptionContract) As Boolean
+        Dim fInterval As Single = StrikeInterval(fStockPrice)
+        Dim fStrike As Single
+        Dim dExpiration As Date = MakeMonthThirdSaturday(dDate)
+
+        If fStockPrice <= 0 Then Return False
+        fStrike = CSng(If(bCall = bITM, Math.Floor(fStockPrice / fInterval), Math.Ceiling(fStockPrice / fInterval)) * fInterval)
+        fStrike += If(bCall, -1, 1) * nITMOTMInMoney * fInterval
+        If fStrike <= 0 Then Return False
+
+        Do While dExpiration.Subtract(dDate.Date).TotalDays <= nOffsetToCurrentExpDate
+            dExpiration = MakeMonthThirdSaturday(dExpiration.AddMonths(1))
+        Loop
+        dExpiration = MakeMonthThirdSaturday(dExpiration.AddMonths(nMonthIncrement))
+
+        oContract.Contract = New VTBase70.COption With {.Call = bCall, .StrikePrice = fStrike, .ExpirationDate = dExpiration, .UnderlyingSymbol = sUnderlyer, _
+                                                        .Symbol = MakeOptionSymbol(sUnderlyer, dExpiration, bCall, fStrike), .Unit = 100}
+        Return True
+    End Function
+
 End Module

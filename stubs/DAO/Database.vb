@@ -10,6 +10,7 @@ Public Class Database
     Private moConnection As SqliteConnection
     Private ReadOnly msName As String
     Private ReadOnly mbReadOnly As Boolean
+    Private mnRecordsAffected As Integer
 
     Friend Sub New(ByVal sName As String, ByVal sPath As String, ByVal bReadOnly As Boolean, ByVal bCreate As Boolean)
         Dim oBuilder As New SqliteConnectionStringBuilder
@@ -52,9 +53,18 @@ Public Class Database
         Dim oQuery As New CJetSql(sQuery)
 
         Using oCommand As SqliteCommand = NewCommand(oQuery.Sql)
-            oCommand.ExecuteNonQuery()
+            mnRecordsAffected = oCommand.ExecuteNonQuery()
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The number of rows the last Execute changed.
+    ''' </summary>
+    Public ReadOnly Property RecordsAffected() As Integer
+        Get
+            Return mnRecordsAffected
+        End Get
+    End Property
 
     ''' <summary>
     ''' Reads the rows of a SELECT (or of a table, given its name) into a recordset. vType is a
