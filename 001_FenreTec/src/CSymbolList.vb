@@ -928,7 +928,7 @@ Imports VTVBA70.modGlobals
         Try
             ' Uses SQLText as stored, without the active-status filter SQLTextActive adds. Returns
             ' True only when at least one symbol is found.
-            goDBCD.GetNumSymbolSQL(enuSymbolType.enuStandard, SQLText, True, nNumSymbols)
+            goDBCD.GetNumSymbolSQL(enuSymbolType.enuSymbolTypeStock, SQLText, True, nNumSymbols)
             GetNumOfSymbols = (nNumSymbols > 0)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -945,7 +945,7 @@ Imports VTVBA70.modGlobals
 
         Dim sNativeInfo As String = String.Empty
         Try
-            goDBCD.GetSymbolListSQL("US", enuSymbolType.enuStandard, SQLText, True, atSymbols, nNumSymbols)
+            goDBCD.GetSymbolListSQL("US", enuSymbolType.enuSymbolTypeStock, SQLText, True, atSymbols, nNumSymbols)
             GetSymbols = (nNumSymbols > 0)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -961,7 +961,7 @@ Imports VTVBA70.modGlobals
         Dim atSymbols() As TypeSymbol
         Try
             Dim i As Integer
-            goDBCD.GetSymbolListSQL("US", enuSymbolType.enuStandard, SQLText, True, atSymbols, nNumSymbols)
+            goDBCD.GetSymbolListSQL("US", enuSymbolType.enuSymbolTypeStock, SQLText, True, atSymbols, nNumSymbols)
             ' The output array is sized from the returned array, not from nNumSymbols.
             ReDim atTSymbols(atSymbols.Length - 1)
 
@@ -1231,7 +1231,7 @@ Imports VTVBA70.modGlobals
             Me.mnPassedCount = 0
 
             'Get a special connection to this list's symbol database for use during evaluate
-            Dim db As CClientDatabase = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuStandard)
+            Dim db As CClientDatabase = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeStock)
 
             'Set the DBFilter for this List's DBFields to empty string - 0 value works
             goSymbolListManager.ResetListDBField(Me, True)
@@ -1411,7 +1411,7 @@ Imports VTVBA70.modGlobals
                             If sMatchingSymbols.Length > 4096 Then
                                 sMatchingSymbols = sMatchingSymbols.Remove(sMatchingSymbols.Length - 1, 1)
                                 sSQL = "UPDATE [Symbols] SET [" & ListShortName & "] =1 " & "WHERE [Symbol] IN (" & sMatchingSymbols & ")"
-                                db.Execute(sSQL)
+                                db.ExecuteNonQuery(sSQL)
                                 sMatchingSymbols = ""
                             End If
                         Next oMain
@@ -1420,7 +1420,7 @@ Imports VTVBA70.modGlobals
                         If sMatchingSymbols.Length > 0 Then
                             sMatchingSymbols = sMatchingSymbols.Remove(sMatchingSymbols.Length - 1, 1)
                             sSQL = "UPDATE [Symbols] SET [" & ListShortName & "] =1 " & "WHERE [Symbol] IN (" & sMatchingSymbols & ")"
-                            db.Execute(sSQL)
+                            db.ExecuteNonQuery(sSQL)
                         End If
 
                         TraceTiming(nSaveTime, String.Format("{0}: SAVE ONLY took ", msListName))
@@ -1463,7 +1463,7 @@ Imports VTVBA70.modGlobals
                     ' taken as the pass count.
                     sSQL = "UPDATE [Symbols] SET [" & ListShortName & "]=1 " & "WHERE (" & sTechFileName & ")" & sShortname
 
-                    mnPassedCount = db.Execute(sSQL)
+                    mnPassedCount = db.ExecuteNonQuery(sSQL)
                 End If
 
             End If
@@ -1740,15 +1740,15 @@ NextList:
                     ' End of day means any periodicity other than enuCompress or enuMinutes;
                     ' intraday means one of those two.
                     Case enuTimeframeFilter.enuAllEndOfDay
-                        If (oRule.Timeframe.Periodicity <> enuPeriodicity.enuCompress AndAlso _
-                            oRule.Timeframe.Periodicity <> enuPeriodicity.enuMinutes) Then
+                        If (oRule.Timeframe.Periodicity <> enuPeriodicity.enuPeriodTicks AndAlso _
+                            oRule.Timeframe.Periodicity <> enuPeriodicity.enuPeriodMinutes) Then
                             ContainsTimeframe = True
                             Exit Function
                         End If
 
                     Case enuTimeframeFilter.enuAllIntraday
-                        If (oRule.Timeframe.Periodicity = enuPeriodicity.enuCompress OrElse _
-                            oRule.Timeframe.Periodicity = enuPeriodicity.enuMinutes) Then
+                        If (oRule.Timeframe.Periodicity = enuPeriodicity.enuPeriodTicks OrElse _
+                            oRule.Timeframe.Periodicity = enuPeriodicity.enuPeriodMinutes) Then
                             ContainsTimeframe = True
                             Exit Function
                         End If
@@ -1902,8 +1902,8 @@ NextList:
         End If
 
         tResolved.FromOTSymbol(tResult)
-        If tResolved.nType = enuSymbolType.enuIndex Or tResolved.nType = enuSymbolType.enuQIKClient Then
-            tResolved.sSymbol = VendorSymbol(tResolved.sSymbol, tResolved.sSymbol, tResolved.sSymbol, tResolved.nType)
+        If tResolved.nType = enuSymbolType.enuSymbolTypeIndex Or tResolved.nType = enuSymbolType.enuSymbolTypeBasketIndex Then
+            tResolved.sSymbol = goGlobals.goLoadSave.VendorSymbol(tResolved.sSymbol, tResolved.sSymbol, tResolved.sSymbol, tResolved.nType)
         End If
         Return True
     End Function
@@ -1922,7 +1922,7 @@ NextList:
         Select Case tToResolve.sSymbol.ToUpper.Trim
 
             Case "$INDEX"
-                tspecial.nType = enuSymbolType.enuIndex
+                tspecial.nType = enuSymbolType.enuSymbolTypeIndex
 
                 ' The $INDEX result depends only on the reference symbol's exchange. Exchanges not
                 ' listed fail resolution.
@@ -1941,15 +1941,15 @@ NextList:
                 ' An empty sector, group or subgroup gives an empty symbol. Evaluate then treats
                 ' the rule as unbound and evaluates the main symbol.
                 tspecial.sSymbol = tRefSymbol.sSector
-                tspecial.nType = enuSymbolType.enuSIR
+                tspecial.nType = enuSymbolType.enuSymbolTypeGroup
 
             Case "$GROUP"
                 tspecial.sSymbol = tRefSymbol.sGroup
-                tspecial.nType = enuSymbolType.enuSIR
+                tspecial.nType = enuSymbolType.enuSymbolTypeGroup
 
             Case "$SUBGROUP"
                 tspecial.sSymbol = tRefSymbol.sSubGroup
-                tspecial.nType = enuSymbolType.enuSIR
+                tspecial.nType = enuSymbolType.enuSymbolTypeGroup
 
             Case Else       'Tell whether it is a special symbol
                 bResolvedOK = False

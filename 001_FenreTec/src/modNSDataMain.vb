@@ -77,4 +77,9 @@ Public Module modNSDataMain
     'Omni Data INI file
     Friend gsOmniDataINI As String
 
+    '--Symbol lists: the SQL of their fundamental rules, and the scans of their technical rules, which
+    '  need the VBA script host: it is not part of this program, so goTechnicalScans stays Nothing
+    Public goFundamentalScans As CFundamentalScans
+    Public goTechnicalScans As ITechnicalScans
+
 End Module

@@ -61,6 +61,7 @@ Partial Public Class CCoreLib
         VTProcess70.goTransform = New VTProcess70.CTransform
         ' The form on this, the user-interface thread, that the analysis hands its notices to.
         VTProcess70.gfrmThreadSynch = New Form
+        InitializeLists()
     End Sub
 
     ''' <summary>

@@ -508,10 +508,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestLocaleResetToEnglishClick")
     End Sub
 
-    Public Sub mnuTestEditListClick() Implements IVTMDIMain.mnuTestEditListClick
-        NotJoined("mnuTestEditListClick")
-    End Sub
-
     Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
         NotJoined("mnuTestErrorHandlingReportingEngineSolvedClick")
     End Sub

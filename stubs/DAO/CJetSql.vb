@@ -3,6 +3,7 @@
 '   - a PARAMETERS clause is taken off and its names become the bound parameters @p0, @p1, ...;
 '   - "double-quoted" strings become 'single-quoted', #date# literals become DATE_FORMAT text,
 '     and the words True and False become 1 and 0;
+'   - the wildcards * and ? of a Like pattern become SQLite's % and _;
 '   - Jet column types in CREATE TABLE and ALTER TABLE ... ADD become SQLite ones (TEXT(n), MEMO
 '     -> TEXT COLLATE NOCASE, as Jet compares text without regard to case; LONG -> INT; YESNO ->
 '     BOOLEAN DEFAULT 0; IMAGE, LONGBINARY, OLEOBJECT -> BLOB; COUNTER -> INTEGER PRIMARY KEY
@@ -252,6 +253,9 @@ Friend Class CJetSql
                     If oToken.sText.StartsWith("""") Then
                         sInner = oToken.sText.Substring(1, Math.Max(oToken.sText.Length - 2, 0)).Replace("""""", """")
                         oToken.sText = "'" & sInner.Replace("'", "''") & "'"
+                    End If
+                    If IsWord(PreviousToken(nIndex), "LIKE") Then
+                        oToken.sText = oToken.sText.Replace("*"c, "%"c).Replace("?"c, "_"c)
                     End If
                 Case enuTokenKind.tokDate
                     ' Jet reads a date literal in US order (#12/31/2020#) or as yyyy-mm-dd.
