@@ -2,7 +2,7 @@ Option Strict On
 
 Imports VTBase70
 
-Friend Class CProxySettings
+Public Class CProxySettings
     Private mbProxyEnabled As Boolean = False
     Private msProxyHost As String = ""
     Private mnProxyPort As Integer = 0

@@ -7,6 +7,10 @@ Option Explicit On
 Public Class CException
     Inherits CExceptionBase
 
+    Public Sub New(ByVal sMessage As String)
+        MyBase.New(sMessage, Nothing)
+    End Sub
+
     Public Sub New(ByVal sMessage As String, ByVal oInnerException As Exception)
         MyBase.New(sMessage, oInnerException)
     End Sub

@@ -53,6 +53,7 @@ Partial Public Class CCoreLib
     ''' </summary>
     Private Sub InitializeData()
         SetDataStore(goGlobals.goIni.LoadData(INI_SECTION_DATA, INI_ITEM_DATA_SOURCE, DEFAULT_DATA_SOURCE), goGlobals.goIni.LoadData(INI_SECTION_DATA, INI_ITEM_CSV_FOLDER, Path.Combine(msAppPath, "Data", "CSV")))
+        InitializeGroups()
         goWorld = New CWorld(PROFILE_STANDARD, enuProfileMode.enuRT)
         VTProcess70.goOTProcessCallback = Me
         VTProcess70.goProcess = Me

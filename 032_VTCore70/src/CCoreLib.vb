@@ -696,22 +696,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuViewCheckSpeedClick")
     End Sub
 
-    Public Sub mnuEditBackupGroupsLocationClick() Implements IVTMDIMain.mnuEditBackupGroupsLocationClick
-        NotJoined("mnuEditBackupGroupsLocationClick")
-    End Sub
-
-    Public Sub mnuEditRestoreGroupsLocationClick() Implements IVTMDIMain.mnuEditRestoreGroupsLocationClick
-        NotJoined("mnuEditRestoreGroupsLocationClick")
-    End Sub
-
-    Public Sub mnuEditResetGroupsLocationClick() Implements IVTMDIMain.mnuEditResetGroupsLocationClick
-        NotJoined("mnuEditResetGroupsLocationClick")
-    End Sub
-
-    Public Sub mnuEditServerSettingsClick() Implements IVTMDIMain.mnuEditServerSettingsClick
-        NotJoined("mnuEditServerSettingsClick")
-    End Sub
-
     Public Sub mnuViewChartsClick() Implements IVTMDIMain.mnuViewChartsClick
         NotJoined("mnuViewChartsClick")
     End Sub
