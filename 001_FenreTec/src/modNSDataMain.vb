@@ -63,10 +63,12 @@ Public Module modNSDataMain
     'Indicates if Admin Message was successfully Saved:
     Friend gbAdminMsgSaved As Boolean
 
-    Friend moTranslation As VTVendorUtils70.CVendorsUtils
+    ' The vendors' symbol translation (VTVendorUtils70) and the server scans control are not in the
+    ' repository and nothing uses these two: they stay untyped.
+    Friend moTranslation As Object
     Friend mnTranslation As Integer
 
-    Friend gctlOmniScans As ctlOmniScans
+    Friend gctlOmniScans As Object
     Friend goSecurity As CSecurity
 
     '--Storage: the symbols databases and the history files of the Data folder

@@ -54,6 +54,7 @@ Partial Public Class CCoreLib
     Private Sub InitializeData()
         SetDataStore(goGlobals.goIni.LoadData(INI_SECTION_DATA, INI_ITEM_DATA_SOURCE, DEFAULT_DATA_SOURCE), goGlobals.goIni.LoadData(INI_SECTION_DATA, INI_ITEM_CSV_FOLDER, Path.Combine(msAppPath, "Data", "CSV")))
         InitializeOptions()
+        InitializeGroups()
         goWorld = New CWorld(PROFILE_STANDARD, enuProfileMode.enuRT)
         VTProcess70.goOTProcessCallback = Me
         VTProcess70.goProcess = Me
