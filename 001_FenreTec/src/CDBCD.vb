@@ -43,7 +43,8 @@ Partial Public Class CDBCD
                 sFile = Path.Combine(msDataFolder, "Database", "Symbols_" & sCountry & ".otd")
                 bNew = Not File.Exists(sFile)
                 oDB = New CClientDatabase(sFile)
-                If bNew Then CreateSymbolsTables(oDB, sCountry)
+                If bNew Then CreateSymbolsTables(oDB)
+                AddStoreSymbols(oDB, sCountry)
                 mcolDatabases.Add(sCountry, oDB)
             End If
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
@@ -53,24 +54,37 @@ Partial Public Class CDBCD
         Return oDB
     End Function
 
-    Private Sub CreateSymbolsTables(ByVal oDB As CClientDatabase, ByVal sCountry As String)
+    Private Sub CreateSymbolsTables(ByVal oDB As CClientDatabase)
+        oDB.ExecuteNonQuery("CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Country] TEXT(20), [Exchange] TEXT(20), [Type] LONG, [Name] TEXT(255))")
+        oDB.ExecuteNonQuery("CREATE TABLE [UnderlyingSymbols] ([Symbol] TEXT(20), [Country] TEXT(20), [Exchange] TEXT(20), [Type] LONG, [Optionable] YESNO)")
+    End Sub
+
+    ''' <summary>
+    ''' Adds to [Symbols] the price store's symbols of the country that it lacks.
+    ''' </summary>
+    Private Sub AddStoreSymbols(ByVal oDB As CClientDatabase, ByVal sCountry As String)
         Dim nNumSymbols As Integer
         Dim nNumFields As Short
         Dim asCaption() As String = Nothing
         Dim anType() As enuFieldType = Nothing
         Dim avInfo(,) As Object = Nothing
         Dim qdf As DAO.QueryDef
+        Dim colKnown As New Generic.HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
-        oDB.ExecuteNonQuery("CREATE TABLE [Symbols] ([Symbol] TEXT(20), [Country] TEXT(20), [Exchange] TEXT(20), [Type] LONG, [Name] TEXT(255))")
-        oDB.ExecuteNonQuery("CREATE TABLE [UnderlyingSymbols] ([Symbol] TEXT(20), [Country] TEXT(20), [Exchange] TEXT(20), [Type] LONG, [Optionable] YESNO)")
         If goGlobals Is Nothing OrElse goGlobals.goLoadSave Is Nothing Then Exit Sub
+        Dim rs As DAO.Recordset = oDB.Database.OpenRecordset("SELECT [Symbol], [Exchange] FROM [Symbols]")
+        Do While Not rs.EOF
+            colKnown.Add(CStr(rs.Fields("Symbol").Value) & "|" & CStr(rs.Fields("Exchange").Value))
+            rs.MoveNext()
+        Loop
+        rs.Close()
 
         goGlobals.goLoadSave.GetSymbols(String.Empty, nNumSymbols, nNumFields, asCaption, anType, avInfo)
         Dim nSymbol As Integer = Array.IndexOf(asCaption, "Symbol")
         Dim nCountry As Integer = Array.IndexOf(asCaption, "Country")
         Dim nExchange As Integer = Array.IndexOf(asCaption, "Exchange")
         For i As Integer = 0 To nNumSymbols - 1
-            If String.Equals(CStr(avInfo(i, nCountry)), sCountry, StringComparison.OrdinalIgnoreCase) Then
+            If String.Equals(CStr(avInfo(i, nCountry)), sCountry, StringComparison.OrdinalIgnoreCase) AndAlso colKnown.Add(CStr(avInfo(i, nSymbol)) & "|" & CStr(avInfo(i, nExchange))) Then
                 qdf = oDB.Database.CreateQueryDef("", "PARAMETERS parSymbol Text ( 20 ), parCountry Text ( 20 ), parExchange Text ( 20 ), parType Long; " _
                     & "INSERT INTO [Symbols] ([Symbol], [Country], [Exchange], [Type], [Name]) VALUES (parSymbol, parCountry, parExchange, parType, '')")
                 qdf.Parameters("parSymbol").Value = avInfo(i, nSymbol)

@@ -49,4 +49,12 @@ Public Class SymbolListTests
         Assert.Equal(2, CInt(goSymbolListManager.DAOSystemLists.OpenRecordset("SELECT [TotalCount] FROM [Lists] WHERE [ListID] = " & oList.ListID).Fields(0).Value))
     End Sub
 
+    <Fact>
+    Public Sub TestEditListCountsThroughTheCore()
+        Dim sLog As String = CoreTests.RunThroughCore(Sub(oCore) oCore.mnuTestEditListClick())
+
+        Assert.Contains("Edit list: 1 of the 1 symbols of Edit list symbols pass [LastVolume] >= 1000", sLog)
+        Assert.DoesNotContain("Error", sLog)
+    End Sub
+
 End Class
