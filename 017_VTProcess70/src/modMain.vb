@@ -26,7 +26,7 @@ Public Module modMain
     Friend goCOTData As CCOTData
     Friend goSeasonality As CSeasonality
     Public goGraphicalObjects As CGraphicalObjects
-    Friend goSecurity As VTBase70.CSecurity
+    Public goSecurity As VTBase70.CSecurity
     Public goUserInterface As VTBase70.IVTUserInterface
 
     Public Const COMPRESSION_LOADDATA As Short = 1 'provide DP

@@ -60,7 +60,7 @@ Partial Public Class CCoreLib
         VTProcess70.goProcess = Me
         VTProcess70.goDataServer = New VTProcess70.CDataServer
         VTProcess70.goAnalyzeServer = New VTProcess70.CAnalyzeServer
-        VTProcess70.goTransform = New VTProcess70.CTransform
+        InitializeMap()
         ' The form on this, the user-interface thread, that the analysis hands its notices to.
         VTProcess70.gfrmThreadSynch = New Form
         InitializeLists()

@@ -697,10 +697,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuViewChartsClick")
     End Sub
 
-    Public Sub mnuEditMapOptionsClick() Implements IVTMDIMain.mnuEditMapOptionsClick
-        NotJoined("mnuEditMapOptionsClick")
-    End Sub
-
     Public Sub mnuEditChartOptionsClick() Implements IVTMDIMain.mnuEditChartOptionsClick
         NotJoined("mnuEditChartOptionsClick")
     End Sub

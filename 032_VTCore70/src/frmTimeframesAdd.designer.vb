@@ -135,7 +135,6 @@ Partial Class frmTimeframesAdd
         Me.Controls.Add(Me.optDaily)
         Me.Controls.Add(Me.optMinutes)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
-        Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "frmTimeframesAdd"

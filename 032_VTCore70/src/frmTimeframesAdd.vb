@@ -12,17 +12,17 @@ Public Class frmTimeframesAdd
         nBarsLoaded = CInt(txtBarsLoaded.Text)
         Select Case True
             Case optDaily.Checked
-                nPeriodicity = VTBase70.enuPeriodicity.enuPeriodicity_Daily
+                nPeriodicity = VTBase70.enuPeriodicity.enuPeriodDaily
                 nCompression = 1
             Case optWeekly.Checked
-                nPeriodicity = VTBase70.enuPeriodicity.enuPeriodicity_Weekly
+                nPeriodicity = VTBase70.enuPeriodicity.enuPeriodWeekly
                 nCompression = 1
             Case optMinutes.Checked
-                nPeriodicity = VTBase70.enuPeriodicity.enuPeriodicity_Minute
+                nPeriodicity = VTBase70.enuPeriodicity.enuPeriodMinutes
                 nCompression = CShort(txtMinCompression.Text)
             ' Reached when no option is checked; the caller gets None with compression 1.
             Case Else
-                nPeriodicity = VTBase70.enuPeriodicity.enuPeriodicity_None
+                nPeriodicity = VTBase70.enuPeriodicity.enuPeriodInvalid
                 nCompression = 1
         End Select
     End Sub
@@ -35,8 +35,8 @@ Public Class frmTimeframesAdd
 		Try
 
 			' Minute bars are offered only to users cleared for real-time data.
-			optMinutes.Visible = goSecurity.AuthorizedRT
-			txtMinCompression.Visible = goSecurity.AuthorizedRT
+			optMinutes.Visible = VTProcess70.goSecurity.AuthorizedRT
+			txtMinCompression.Visible = VTProcess70.goSecurity.AuthorizedRT
 
 
 		Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers, sNativeErrStack)

@@ -14,6 +14,8 @@ Public Class CIni
 
     Private Const DB_LOCALE As String = ";LANGID=0x0409;CP=1252;COUNTRY=0"
     Private Const FORM_POSITION_SECTION As String = "Form Position"
+    Private Const COLOR_DIALOG_SECTION As String = "Color Dialog"
+    Private Const CUSTOM_COLORS_ITEM As String = "Custom Colors"
 
     Private moDB As DAO.Database
     Private ReadOnly msTable As String
@@ -98,6 +100,22 @@ Public Class CIni
         oForm.Location = New Point(LoadData(FORM_POSITION_SECTION, sKey & ".Left", oDefaultLocation.X), LoadData(FORM_POSITION_SECTION, sKey & ".Top", oDefaultLocation.Y))
         oForm.Size = New Size(LoadData(FORM_POSITION_SECTION, sKey & ".Width", oDefaultSize.Width), LoadData(FORM_POSITION_SECTION, sKey & ".Height", oDefaultSize.Height))
         oForm.WindowState = LoadData(FORM_POSITION_SECTION, sKey & ".WindowState", FormWindowState.Normal)
+    End Sub
+
+    ''' <summary>
+    ''' Gives the colour dialog the custom colours SaveColorDialogCustomColors kept; it keeps its
+    ''' own when none are kept.
+    ''' </summary>
+    Public Sub LoadColorDialogCustomColors(ByVal oDialog As ColorDialog)
+        Dim sColors As String = LoadData(COLOR_DIALOG_SECTION, CUSTOM_COLORS_ITEM, String.Empty)
+
+        If sColors.Length > 0 Then
+            oDialog.CustomColors = Array.ConvertAll(sColors.Split(","c), Function(s) Integer.Parse(s, CultureInfo.InvariantCulture))
+        End If
+    End Sub
+
+    Public Sub SaveColorDialogCustomColors(ByVal oDialog As ColorDialog)
+        SaveData(COLOR_DIALOG_SECTION, CUSTOM_COLORS_ITEM, String.Join(",", Array.ConvertAll(oDialog.CustomColors, Function(n) n.ToString(CultureInfo.InvariantCulture))))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

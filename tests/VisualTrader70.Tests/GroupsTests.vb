@@ -12,7 +12,7 @@ Public Class GroupsTests
     ''' name, then OK is pressed. A dialog that stays open after OK is cancelled, so the test fails
     ''' instead of waiting.
     ''' </summary>
-    Private Shared Sub AnswerDialog(ByVal aFill As Action(Of Form))
+    Friend Shared Sub AnswerDialog(ByVal aFill As Action(Of Form))
         Dim oTimer As New Timer With {.Interval = 100}
 
         AddHandler oTimer.Tick,
