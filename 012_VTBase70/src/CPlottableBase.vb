@@ -66,6 +66,36 @@ Public MustInherit Class CPlottableBase
     End Property
 
     ''' <summary>
+    ''' The lines whose color, style and width are set.
+    ''' </summary>
+    Public ReadOnly Property NumLines() As Integer
+        Get
+            If manLineColor Is Nothing Then Return 0
+            Return manLineColor.Length
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Sets the color, style and width of line nIndex (from 0); lines before it that are not set
+    ''' yet are added as solid lines of width 1.
+    ''' </summary>
+    Public Sub SetLine(ByVal nIndex As Integer, ByVal nColor As Integer, ByVal nStyle As enuLineStyle, ByVal nWidth As Short)
+        Dim nOld As Integer = NumLines
+
+        If nIndex >= nOld Then
+            ReDim Preserve manLineColor(nIndex)
+            ReDim Preserve manLineStyle(nIndex)
+            ReDim Preserve manLineWidth(nIndex)
+            For j As Integer = nOld To nIndex
+                manLineWidth(j) = 1
+            Next j
+        End If
+        manLineColor(nIndex) = nColor
+        manLineStyle(nIndex) = nStyle
+        manLineWidth(nIndex) = nWidth
+    End Sub
+
+    ''' <summary>
     ''' True when the parameters can be used; otherwise False, with the reason in
     ''' sErrorDescription. The base accepts any values.
     ''' </summary>

@@ -229,8 +229,19 @@ Public Class CSystemPlotBase
         If Not Drawing(nZone) OrElse afX.Length < 2 OrElse Not sText Is Nothing Then Exit Sub
         moPicture.LineStyle = nLineStyle
         moPicture.LineWidth = nLineWidth
-        moPicture.PolyLine(afX, afY, afX.Length, nLineColor)
+        Dim afPictureX(afX.Length - 1) As Single
+        For j As Integer = 0 To afX.Length - 1
+            afPictureX(j) = RecordX(afX(j))
+        Next j
+        moPicture.PolyLine(afPictureX, afY, afX.Length, nLineColor)
     End Sub
+
+    ''' <summary>
+    ''' The picture's X of a record; the base draws the record itself.
+    ''' </summary>
+    Protected Overridable Function RecordX(ByVal fRecord As Single) As Single
+        Return fRecord
+    End Function
 
     ''' <summary>
     ''' True, with the picture's scale set to nZone's, when there is a picture to draw on and
@@ -284,7 +295,7 @@ Public Class CSystemPlotBase
 
     Private Sub KeepText(ByVal sMember As String, ByVal nZone As enuPCDChartZone, ByVal lRecord As Integer, ByVal fValue As Single, ByVal sText As String, ByVal fWidth As Single, ByVal fHeight As Single, ByVal oColor As Object, ByVal oFont As Object, ByVal nFormat As enuTextFormat)
         Keep(sMember, nZone, New Single() {lRecord}, New Single() {fValue}, 0, enuLineStyle.enuLineStyleSolid, 0, sText)
-        If Drawing(nZone) Then moPicture.Text(sText, lRecord, fValue, fWidth, fHeight, oColor, oFont, nFormat)
+        If Drawing(nZone) Then moPicture.Text(sText, RecordX(lRecord), fValue, fWidth, fHeight, oColor, oFont, nFormat)
     End Sub
 
     ''' <summary>

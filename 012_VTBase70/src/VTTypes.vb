@@ -248,6 +248,7 @@ Public Enum enuLockType
     enuLockSymbolSubGroup   ' current symbols SubGroup
     enuLockSymbolIndex      ' Symbol set = Index.
     enuLockSymbolSymbol     ' A manually entered list of symbols
+    enuLockScale            ' The chart's price scale is locked
 End Enum
 
 ''' <summary>
@@ -652,6 +653,9 @@ Public Enum enuMode 'Mode when the Research Mode is in
     INTRADAY_PROFILE_MODE
     REPLAY_MODE
     DEMO_MODE
+    RTAS_MODE
+    TRADING_BLOTTER_MODE
+    OT_EXPERT_MODE
 End Enum
 
 ''' <summary>

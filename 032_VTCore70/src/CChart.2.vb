@@ -13,7 +13,6 @@ Imports VTUtility70
 'Provides Chart options for a time plot
 '******************************************************************************************
 
-<ComClass("377FC1B8-63FF-4F5F-BC95-9B9FA4BE9F69", "172E5511-EA46-40F7-BD4B-BED4E7543654", "DF11F9A6-396B-48A5-9DF1-B655EEA5BBDD")> _
 Partial Public Class CChart
     Implements INSChart
     Implements IOTGraph

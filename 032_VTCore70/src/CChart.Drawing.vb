@@ -66,10 +66,10 @@ Partial Public Class CChart
             ' Stop and pattern plots without an INSPlottable child are edited through the trades
             ' template or the pattern editor. Any other plot type falls through and nothing is
             ' edited.
-            If oSystemPlot.PlotType = enuPlotType.enuStop Then
+            If oSystemPlot.PlotType = enuPlotType.enuPlotTypeStops Then
                 goChartTemplateMgr.EditTemplate(moTemplate, AppPath() & "\VisualTrader.otd", CChartTemplateMgr.enuTemplateCategory.enuTrades, goGlobals.Mode)
                 Exit Sub
-            ElseIf oSystemPlot.PlotType = enuPlotType.enuPattern Then
+            ElseIf oSystemPlot.PlotType = enuPlotType.enuPlotTypePatterns Then
                 goOTProcessCallback.EditPatterns()
                 Exit Sub
             End If
@@ -148,13 +148,13 @@ Partial Public Class CChart
     Private Sub DrawPatterns(ByVal bUpdateOnly As Boolean, ByVal bDraw As Boolean)
         Dim oSystemPlot As IOTSystemPlotEx
         If moAnalyze Is Nothing Then Exit Sub
-        oSystemPlot = FindExistingPlot(enuPlotType.enuPattern)
+        oSystemPlot = FindExistingPlot(enuPlotType.enuPlotTypePatterns)
         ' With bUpdateOnly a missing pattern plot is not created. Otherwise a new one is added to
         ' mcolPlots or the existing one is terminated, and with bDraw False it is not plotted
         ' here.
         If oSystemPlot Is Nothing And bUpdateOnly Then Exit Sub
         If oSystemPlot Is Nothing Then
-            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPattern, "DrawPatterns", enuPCDChartZone.enuChartZone1)
+            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypePatterns, "DrawPatterns", enuPCDChartZone.enuChartZonePricePlot)
             mcolPlots.Add(oSystemPlot)
         Else
             oSystemPlot.Terminate(True)
@@ -168,10 +168,10 @@ Partial Public Class CChart
     Private Sub DrawStops(ByVal bUpdateOnly As Boolean, ByVal bDraw As Boolean)
         Dim oSystemPlot As IOTSystemPlotEx
         If moAnalyze Is Nothing Then Exit Sub
-        oSystemPlot = FindExistingPlot(enuPlotType.enuStop)
+        oSystemPlot = FindExistingPlot(enuPlotType.enuPlotTypeStops)
         If oSystemPlot Is Nothing And bUpdateOnly Then Exit Sub
         If oSystemPlot Is Nothing Then
-            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuStop, "DrawStops", enuPCDChartZone.enuChartZone1)
+            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypeStops, "DrawStops", enuPCDChartZone.enuChartZonePricePlot)
             mcolPlots.Add(oSystemPlot)
         Else
             oSystemPlot.Terminate(True)
@@ -184,10 +184,10 @@ Partial Public Class CChart
     Private Sub DrawTradePlans(ByVal bUpdateOnly As Boolean, ByVal bDraw As Boolean)
         Dim oSystemPlot As IOTSystemPlotEx
         If moAnalyze Is Nothing Then Exit Sub
-        oSystemPlot = FindExistingPlot(enuPlotType.enuTradePlan)
+        oSystemPlot = FindExistingPlot(enuPlotType.enuPlotTypeTradePlans)
         If oSystemPlot Is Nothing And bUpdateOnly Then Exit Sub
         If oSystemPlot Is Nothing Then
-            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuTradePlan, "DrawTradePlan", enuPCDChartZone.enuChartZone1)
+            oSystemPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypeTradePlans, "DrawTradePlan", enuPCDChartZone.enuChartZonePricePlot)
             mcolPlots.Add(oSystemPlot)
         Else
             oSystemPlot.Terminate(True)
@@ -204,15 +204,15 @@ Partial Public Class CChart
         If Not moDP Is Nothing Then
             oSystemPlot.Initialize(Me, moDP, mnPeriodicity, mnCompression, sCaption, nPlotType, nChartZone)
         Else
-            oSystemPlot.Initialize(Me, moDP, enuPeriodicity.enuDaily, 1, sCaption, nPlotType, nChartZone)
+            oSystemPlot.Initialize(Me, moDP, enuPeriodicity.enuPeriodDaily, 1, sCaption, nPlotType, nChartZone)
         End If
 
 
         'this is done so that in a "single plot" situation,
         'the only chart zone that has non-zero space is the one that we
         'see...
-        If nChartZone >= enuPCDChartZone.enuChartZone17 And _
-                nChartZone < enuPCDChartZone.enuChartZone33 Then
+        If nChartZone >= enuPCDChartZone.enuChartZonePlot1 And _
+                nChartZone < enuPCDChartZone.enuChartZonePlotScale1 Then
             'mark the chart zone as visible (so that it is counted
             'within the number of plots, etc.).
             matPlotInfo(CInt(nChartZone)).bVisible = True
@@ -317,8 +317,8 @@ Partial Public Class CChart
     ''' </summary>
     Private Function IsSignalsBasedPlot(ByVal oPlot As IOTSystemPlotEx) As Boolean
         Dim oPlottable As INSPlottable
-        If (oPlot.PlotType = enuPlotType.enuStop) Or _
-                (oPlot.PlotType = enuPlotType.enuPattern) Then
+        If (oPlot.PlotType = enuPlotType.enuPlotTypeStops) Or _
+                (oPlot.PlotType = enuPlotType.enuPlotTypePatterns) Then
             IsSignalsBasedPlot = True
         Else
             If Not oPlot.GetChild Is Nothing Then
@@ -371,7 +371,7 @@ Partial Public Class CChart
             moPicture.Line(0, fX1, fY1, fX2, fY2, lColor)
             ' The line style goes back to solid after each segment, so drawing that follows does
             ' not inherit nLineStyle.
-            moPicture.LineStyle = enuLineStyle.enuSolid
+            moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
         End If
     End Sub
     Private Sub DrawBox(ByVal fX1 As Single, ByVal fY1 As Single, ByVal fX2 As Single, ByVal fY2 As Single, _

@@ -25,7 +25,6 @@ Imports VTUtility70.modUtilityMain
 Imports VTVBA70
 
 
-<ComClass("377FC1B8-63FF-4F5F-BC95-9B9FA4BE9F69", "172E5511-EA46-40F7-BD4B-BED4E7543654", "DF11F9A6-396B-48A5-9DF1-B655EEA5BBDD")>
 Partial Public Class CChart
 	Implements VTBase70.INSChart
 	Implements VTBase70.IOTGraph
@@ -54,12 +53,12 @@ Partial Public Class CChart
 
 		oPeriodicity = New CPeriod
 		' In RTAS mode the locks buffer is neither cleared nor redrawn.
-		If goGlobals.Mode = enuMode.enuModeRTAS Then
+		If goGlobals.Mode = enuMode.RTAS_MODE Then
 			Exit Sub
 		End If
 
 		moPicture.ClearBuffer(mlLocksBuffer)
-		moPicture.EnableBuffer(mlLocksBuffer, True)
+		moPicture.EnableBuffer(mlLocksBuffer, True, 0)
 
 		' Only non-API pictures leave a one-pixel left inset.
 		If moPicture.API Then
@@ -153,7 +152,7 @@ Partial Public Class CChart
 
 			' The group button is drawn down only for a Scale lock. It is inset 5 units, 6
 			' narrower, and has no arrow.
-			DrawButton(mnLockType = VTBase70.enuLockType.Scale, matScales(eChartArea).tDevScale.fOriginX + 5, matScales(eChartArea).tDevScale.fOriginY - 2, matScales(eChartArea).tDevScale.fWidth - 6, matScales(eChartArea).tDevScale.fHeight + 4, mlColorRTStatsBackground, False)
+			DrawButton(mnLockType = VTBase70.enuLockType.enuLockScale, matScales(eChartArea).tDevScale.fOriginX + 5, matScales(eChartArea).tDevScale.fOriginY - 2, matScales(eChartArea).tDevScale.fWidth - 6, matScales(eChartArea).tDevScale.fHeight + 4, mlColorRTStatsBackground, False)
 		End If
 
 	End Sub
@@ -167,14 +166,14 @@ Partial Public Class CChart
 		Dim bShortButtons As Boolean
 		Dim nRTField As Integer
 
-		If goGlobals.Mode = enuMode.enuModeRTAS Then
+		If goGlobals.Mode = enuMode.RTAS_MODE Then
 			Exit Sub
 		End If
 		' VTD-464: We need to erase the bid-ask plot area before returning if
 		' the moRTData is not valid. This is because in the case of legend charts
 		' we do not have a moRTData set and we need to clear the bid-ask area.
 		moPicture.ClearBuffer(mlBidAskBuffer)
-		moPicture.EnableBuffer(mlBidAskBuffer, True)
+		moPicture.EnableBuffer(mlBidAskBuffer, True, 0)
 
 		' The bid-ask buffer is already cleared at this point, so charts without moRTData still
 		' get an empty strip.
@@ -190,7 +189,7 @@ Partial Public Class CChart
 		
 		' The template label is drawn only when its area ends left of the chart's right edge, and
 		' never in Trading Blotter mode.
-		If (mbTemplateDropdownVisible) AndAlso (goGlobals.Mode <> enuMode.enuModeTradingBlotter) AndAlso (matScales(eChartArea).tDevScale.fOriginX + matScales(eChartArea).tDevScale.fWidth < matScales(0).tDevScale.fOriginX + matScales(0).tDevScale.fWidth) Then
+		If (mbTemplateDropdownVisible) AndAlso (goGlobals.Mode <> enuMode.TRADING_BLOTTER_MODE) AndAlso (matScales(eChartArea).tDevScale.fOriginX + matScales(eChartArea).tDevScale.fWidth < matScales(0).tDevScale.fOriginX + matScales(0).tDevScale.fWidth) Then
 			moPicture.Text(sStatText, _
 					matScales(eChartArea).tDevScale.fOriginX + (4 * mfOnePixelSizeX), _
 					matScales(eChartArea).tDevScale.fOriginY + matScales(eChartArea).tDevScale.fHeight + (1 * mfOnePixelSizeY), _
@@ -203,7 +202,7 @@ Partial Public Class CChart
 
 		' VTD-3536: Make sure that the RT stats for streaming are not drawn in ODBC Expert or 
 		' Trading Blotter mode.
-		If (goGlobals.Mode = enuMode.enuModeOTExpert) Or (goGlobals.Mode = enuMode.enuModeTradingBlotter) Then Exit Sub
+		If (goGlobals.Mode = enuMode.OT_EXPERT_MODE) Or (goGlobals.Mode = enuMode.TRADING_BLOTTER_MODE) Then Exit Sub
 
 		eChartArea = enuChartArea.enuChartAreaBidAsk
 		If matScales(eChartArea).tDevScale.fWidth > 0 And mbShowBidAsk Then
@@ -311,7 +310,7 @@ Partial Public Class CChart
 			' 127 to 137.
 			fXt = fX + fWidth - 8
 			fYt = fY + fHeight / 2
-			moPicture.Triangle(fXt - 5, fYt - 3, fXt, fYt + 2, fXt + 5, fYt - 3, lBackgroundColor)
+			moPicture.Triangle(fXt - 5, fYt - 3, fXt, fYt + 2, fXt + 5, fYt - 3, lBackgroundColor, lBackgroundColor)
 		End If
 
 	End Sub
@@ -480,7 +479,7 @@ Partial Public Class CChart
 		' A width of 0 means the cursor is not on a record, so this exits before the buffer is
 		' enabled.
 		If fTextWidth = 0 Then Exit Sub
-		moPicture.EnableBuffer(mlDataValuesBuffer, True)
+		moPicture.EnableBuffer(mlDataValuesBuffer, True, 0)
 		' The value column starts 11 units past the width of the word Volume.
 		lColumn2 = CInt(moPicture.TextWidth("Volume")) + 11
 		' VTD-001291 changed value from 8 to 11

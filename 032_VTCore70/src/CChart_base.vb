@@ -1,4 +1,3 @@
-Imports VTBase70.IOTGraph
 Imports VTBase70
 Imports VTUtility70
 Imports System.Runtime.InteropServices
@@ -6,7 +5,6 @@ Imports VB = Microsoft.VisualBasic
 
 Imports VTUtility70.CWindow
 
-<ComClass("377FC1B8-63FF-4F5F-BC95-9B9FA4BE9F69", "172E5511-EA46-40F7-BD4B-BED4E7543654", "DF11F9A6-396B-48A5-9DF1-B655EEA5BBDD")>
 Public Partial Class CChart
     Implements VTBase70.INSChart, VTBase70.IOTGraph, VTBase70.IOTDataNotify, VTBase70.IOTAnalyzeNotify, VTBase70.IOTPicture, VTBase70.IOTGraphManager, VTBase70.IOTGraphNotify, IDisposable
 
@@ -111,7 +109,7 @@ Public Partial Class CChart
             Label = 6
             ' The line style is set back to no line so that later shapes do not inherit the
             ' polyline style.
-            moPicture.LineStyle = enuLineStyle.enuNoLine
+            moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
             Label = 7
         Catch ex As Exception
             ' The counters and scale values are logged before the exception is rethrown to the
@@ -222,7 +220,7 @@ Public Partial Class CChart
                 moPicture.PolyLine(alPtsX, alPtsY, lPtCount, lColor Or mlEXITCOLOR)
             Next lWidth
 
-            moPicture.LineStyle = enuLineStyle.enuNoLine
+            moPicture.LineStyle = enuLineStyle.enuLineStyleSolid
         Catch ex As Exception
             modOTError.Log("PolyLine: " & CStr(lNumPoints) & "; " & CStr(lZeCount) & "; " & CStr(lZnCount) & "; " & CStr(lPtCount) & "; " & CStr(fBot) & "; " & CStr(fTop) & "; " & CStr(mlDrawScale))
             modOTError.Log("PolyLine: " & CStr(matScales(mlDrawScale).tUserScale.fOriginY) & "; " & CStr(matScales(mlDrawScale).tUserScale.fHeight))
@@ -872,7 +870,7 @@ Public Partial Class CChart
         SetDirty("IOTPicture_Refresh")
         DrawGraphs()
         moPicture.DrawBuffer(mlGraphBuffer)
-        goBrokerManager.DrawBuffers(msChartID)
+        If Not goBrokerManager Is Nothing Then goBrokerManager.DrawBuffers(msChartID)
         moPicture.Refresh()
     End Sub
 

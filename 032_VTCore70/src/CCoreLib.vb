@@ -43,6 +43,7 @@ Partial Public Class CCoreLib
         Try
             goGlobals = New CGlobals
             goGlobals.goIni = New CIni(sAppPath & OTMDB, INI_TABLE)
+            goChartTemplateMgr = New CChartTemplateMgr(sAppPath & OTMDB)
             goTradePeriodMgr = New VTExchangeMgr70.CTradePeriodMgr
             modSDK.LoadPlugins(sAppPath)
             InitializeData()
