@@ -438,6 +438,27 @@ public partial class mdiMain : frmDirectX, IVTMDIMainUI
         }
     }
 
+    /// <summary>
+    /// Enter in the symbol box hands its symbol to the core, which opens its chart.
+    /// </summary>
+    public void txtSymbol_KeyPress(object eventSender, KeyPressEventArgs eventArgs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            if (eventArgs.KeyChar == (char)13)
+            {
+                eventArgs.Handled = true;
+                modMain.goConverted.txtSymbolKeyPress(txtSymbol.Text);
+            }
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
     public void mnuFileImportData_Click(object eventSender, EventArgs eventArgs)
     {
         string exceptionDetails = string.Empty;

@@ -1450,7 +1450,19 @@ namespace VisualTrader70
         public virtual TextBox txtSymbol {
             get => _txtSymbol;
             [MethodImpl(MethodImplOptions.Synchronized)]
-            set => _txtSymbol = value;
+            set {
+                KeyPressEventHandler handler = new KeyPressEventHandler(txtSymbol_KeyPress);
+                if (_txtSymbol != null)
+                {
+                    _txtSymbol.KeyPress -= handler;
+                }
+
+                _txtSymbol = value;
+                if (_txtSymbol != null)
+                {
+                    _txtSymbol.KeyPress += handler;
+                }
+            }
         }
 
         public virtual System.Windows.Forms.Timer tmrEODUpdate {

@@ -486,10 +486,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestChartBookClick")
     End Sub
 
-    Public Sub mnuTestChartingClick() Implements IVTMDIMain.mnuTestChartingClick
-        NotJoined("mnuTestChartingClick")
-    End Sub
-
     Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
         NotJoined("mnuTestSizingClick")
     End Sub
@@ -694,10 +690,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuViewCheckSpeedClick")
     End Sub
 
-    Public Sub mnuViewChartsClick() Implements IVTMDIMain.mnuViewChartsClick
-        NotJoined("mnuViewChartsClick")
-    End Sub
-
     Public Sub mnuEditChartOptionsClick() Implements IVTMDIMain.mnuEditChartOptionsClick
         NotJoined("mnuEditChartOptionsClick")
     End Sub
@@ -716,14 +708,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
         NotJoined("mnuViewPatternsFeatureClick")
-    End Sub
-
-    Public Sub txtSymbolKeyPress(ByVal sSymbol As String) Implements IVTMDIMain.txtSymbolKeyPress
-        NotJoined("txtSymbolKeyPress")
-    End Sub
-
-    Public Sub ReplaceChart(ByVal sSymbol As String, ByVal bRequireInProfile As Boolean, ByVal bAddIfNotInProfile As Boolean) Implements IVTMDIMain.ReplaceChart
-        NotJoined("ReplaceChart")
     End Sub
 
     Public Sub tmrRenderTimer() Implements IVTMDIMain.tmrRenderTimer

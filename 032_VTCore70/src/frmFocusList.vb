@@ -82,6 +82,16 @@ Public Class frmFocusList
     End Sub
 
     ''' <summary>
+    ''' The symbol of the row selected, empty when none.
+    ''' </summary>
+    Public ReadOnly Property SelectedSymbol() As String
+        Get
+            If grdList.CurrentRow Is Nothing Then Return String.Empty
+            Return CStr(grdList.CurrentRow.Cells(0).Value)
+        End Get
+    End Property
+
+    ''' <summary>
     ''' A signal as the analysis writes it (the bars in it above its low 16 bits): "Long (n)",
     ''' "Short (n)" or nothing.
     ''' </summary>

@@ -75,4 +75,14 @@ Public Class ChartTests
         Assert.Equal(100 / 3 * 1.1, tScale.fHeight, 3)
     End Sub
 
+    <Fact>
+    Public Sub TestChartingPlotsAnIndicatorAndASystemOnTheTestDataSet()
+        Dim sLog As String = CoreTests.RunThroughCore(Sub(oCore) oCore.mnuTestChartingClick())
+
+        Assert.Contains("Charting: Chart of TESTDATA: 200 bars", sLog)
+        Assert.Contains("Indicator VTIndi70.CWILLR: plotted", sLog)
+        Assert.Contains("System VTDChannelSystem70.CSystemDCC: plotted", sLog)
+        Assert.DoesNotContain("Error", sLog)
+    End Sub
+
 End Class

@@ -1,0 +1,93 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Drawing
+Imports System.Runtime.InteropServices
+Imports System.Windows.Forms
+Imports VTBase70
+Imports VTUtility70
+
+''' <summary>
+''' A chart window: a child window of the main window holding one CChart of a symbol's bars
+''' from the data server, drawn through the drawing device on the window's panel.
+''' </summary>
+Public Class frmChart
+    Inherits Form
+
+    Private Const CHART_BARS As Integer = 300
+
+    Private ReadOnly pnlChart As New Panel
+    Private ReadOnly moChart As New CChart
+    Private moPicture As IOTPicture
+    Private moRTData As VTProcess70.CRTData
+    Private ReadOnly mnPeriodicity As enuPeriodicity
+    Private ReadOnly mnCompression As Short
+
+    ''' <summary>
+    ''' The chart of a symbol's bars of a periodicity/compression.
+    ''' </summary>
+    Public Sub New(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+        mnPeriodicity = nPeriodicity
+        mnCompression = nCompression
+        Text = TL("%1 - %2", sSymbol, CPeriod.GetDescription(nPeriodicity, nCompression, CPeriod.enuCPeriodDescription.enuRegular))
+        Size = New Size(640, 420)
+        pnlChart.Dock = DockStyle.Fill
+        pnlChart.BackColor = Color.Black
+        Controls.Add(pnlChart)
+
+        moPicture = New Picture.CPicture(pnlChart)
+        moChart.Initialize(moPicture, sSymbol & "|" & CPeriod.FieldPrefix(nPeriodicity, nCompression))
+        moRTData = VTProcess70.goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, moChart)
+        moRTData.AddPCToLoad(nPeriodicity, nCompression, CHART_BARS)
+        moRTData.LoadData(String.Empty, 0)
+        moChart.SetData(moRTData.DP(nPeriodicity, nCompression), moRTData)
+        AddHandler pnlChart.Resize, AddressOf pnlChart_Resize
+    End Sub
+
+    ''' <summary>
+    ''' The chart shown.
+    ''' </summary>
+    Public ReadOnly Property Chart() As CChart
+        Get
+            Return moChart
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The symbol's data shown.
+    ''' </summary>
+    Public ReadOnly Property RTData() As VTProcess70.CRTData
+        Get
+            Return moRTData
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Sizes the chart to the panel and draws it.
+    ''' </summary>
+    Public Sub Redraw()
+        Dim sNativeInfo As String = String.Empty
+        Try
+            moChart.Resize(pnlChart.ClientSize.Width, pnlChart.ClientSize.Height)
+            moChart.Redraw()
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
+    Private Sub pnlChart_Resize(ByVal sender As Object, ByVal e As EventArgs)
+        If pnlChart.ClientSize.Width > 0 AndAlso pnlChart.ClientSize.Height > 0 Then Redraw()
+    End Sub
+
+    Protected Overrides Sub OnShown(ByVal e As EventArgs)
+        MyBase.OnShown(e)
+        Redraw()
+    End Sub
+
+    Protected Overrides Sub OnFormClosed(ByVal e As FormClosedEventArgs)
+        VTProcess70.goDataServer.FreeReference(moRTData, moChart)
+        CType(moChart, IDisposable).Dispose()
+        MyBase.OnFormClosed(e)
+    End Sub
+
+End Class
