@@ -97,6 +97,11 @@ Partial Public Class CChart
     Private ReadOnly mcolSystemPlots As New Generic.Dictionary(Of String, IOTSystemPlotEx)
     Private ReadOnly mcolFilterPlots As New Generic.Dictionary(Of String, IOTSystemPlotEx)
     Private ReadOnly mcolGraphs As New Generic.List(Of IOTGraph)
+    ''' <summary>
+    ''' Each system plot's positions from its last analysis over mnSignalCacheNumRec bars.
+    ''' </summary>
+    Private ReadOnly mcolSignalCache As New Generic.Dictionary(Of IOTSystemPlotEx, Integer())
+    Private mnSignalCacheNumRec As Integer
     Private moSelectedGraph As IOTGraph
     Private mnGraphMode As enuPCDGraphMode
     Private mnNumFullPlots As Integer
@@ -395,6 +400,43 @@ Partial Public Class CChart
             CType(oChild, CSystemBase).CreatePlot(moDP, oSignals, moIndicators, oPlot)
         End If
     End Sub
+
+    ''' <summary>
+    ''' The chart's analysis in a chart speed mode, giving the vote of its systems on the last bar:
+    ''' long or short where more systems hold that position than the other, else none. The entire
+    ''' chart plots every plot over every bar (without drawing) besides; the vote line only runs the
+    ''' systems' signals over every bar; cache signals takes each system's positions kept from its
+    ''' last run while the number of bars is the same; the focus-list signal only runs the signals
+    ''' over the last bar alone.
+    ''' </summary>
+    Public Function AnalyzeSignal(ByVal nSpeed As enuChartSpeed) As enuSignals
+        Dim nVote As Integer
+
+        If moDP Is Nothing OrElse moDP.NumRec = 0 Then Return enuSignals.enuSignalsNone
+        If nSpeed = enuChartSpeed.enuAnalyzeEntireChart Then
+            For Each oPlot As IOTSystemPlotEx In mcolPlots
+                oPlot.Terminate(True)
+                oPlot.DP = moDP
+                oPlot.DisablePlotting = True
+                PlotPlotObject(oPlot)
+                oPlot.DisablePlotting = False
+            Next
+        End If
+        If mnSignalCacheNumRec <> moDP.NumRec Then mcolSignalCache.Clear()
+        mnSignalCacheNumRec = moDP.NumRec
+        For Each oPlot As IOTSystemPlotEx In mcolSystemPlots.Values
+            Dim anPositions() As Integer = Nothing
+            If nSpeed <> enuChartSpeed.enuCacheSignals OrElse Not mcolSignalCache.TryGetValue(oPlot, anPositions) Then
+                Dim oSignals As New VTVotingEngine70.CSignals
+                CType(oPlot.GetChild, CSystemBase).CreateSignals(If(nSpeed = enuChartSpeed.enuFocusListSignalOnly, moDP.NumRec - 1, 0), moDP.NumRec - 1, moDP, oSignals, moIndicators)
+                anPositions = oSignals.Positions(moDP.NumRec)
+                If nSpeed = enuChartSpeed.enuCacheSignals Then mcolSignalCache(oPlot) = anPositions
+            End If
+            If anPositions(moDP.NumRec - 1) = enuSignals.enuSignalsLong Then nVote += 1
+            If anPositions(moDP.NumRec - 1) = enuSignals.enuSignalsShort Then nVote -= 1
+        Next
+        Return If(nVote > 0, enuSignals.enuSignalsLong, If(nVote < 0, enuSignals.enuSignalsShort, enuSignals.enuSignalsNone))
+    End Function
 
     ''' <summary>
     ''' An arrow at the entry of each trade of the signals the plot keeps: up under a long's bar,
@@ -756,6 +798,7 @@ Partial Public Class CChart
                     If matPlotInfo(n).bVisible Then DrawScaleLabels(n)
                 Next n
                 DrawDates()
+                FollowPatternsSwitch()
                 For Each oPlot As IOTSystemPlotEx In mcolPlots
                     oPlot.Terminate(True)
                     oPlot.DP = moDP
@@ -773,6 +816,21 @@ Partial Public Class CChart
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' The pattern plot follows the pattern manager's switch (View > Patterns feature): set up
+    ''' while patterns are enabled (plotted with the others, from the chart's analysis), taken off
+    ''' while they are not.
+    ''' </summary>
+    Private Sub FollowPatternsSwitch()
+        Dim oPlot As IOTSystemPlotEx = FindExistingPlot(enuPlotType.enuPlotTypePatterns)
+
+        If VTPatternEngine70.goPatternMgr.PatternsEnabled Then
+            DrawPatterns(False, False)
+        ElseIf Not oPlot Is Nothing Then
+            IOTGraphManager_DeleteSystemPlot(oPlot)
+        End If
     End Sub
 
     ''' <summary>

@@ -622,22 +622,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuPopupLeadingIndicatorDisableGeometryServerClick")
     End Sub
 
-    Public Sub mnuPopupPlaybackPropertiesClick() Implements IVTMDIMain.mnuPopupPlaybackPropertiesClick
-        NotJoined("mnuPopupPlaybackPropertiesClick")
-    End Sub
-
-    Public Sub mnuPopupPlaybackPauseClick() Implements IVTMDIMain.mnuPopupPlaybackPauseClick
-        NotJoined("mnuPopupPlaybackPauseClick")
-    End Sub
-
-    Public Sub mnuPopupPlaybackPlayClick() Implements IVTMDIMain.mnuPopupPlaybackPlayClick
-        NotJoined("mnuPopupPlaybackPlayClick")
-    End Sub
-
-    Public Sub mnuPopupPlaybackStopClick() Implements IVTMDIMain.mnuPopupPlaybackStopClick
-        NotJoined("mnuPopupPlaybackStopClick")
-    End Sub
-
     Public Sub mnuPopupAddGroupClick() Implements IVTMDIMain.mnuPopupAddGroupClick
         NotJoined("mnuPopupAddGroupClick")
     End Sub
@@ -686,10 +670,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuPopupChartBookPrintClick")
     End Sub
 
-    Public Sub mnuViewCheckSpeedClick() Implements IVTMDIMain.mnuViewCheckSpeedClick
-        NotJoined("mnuViewCheckSpeedClick")
-    End Sub
-
     Public Sub mnuEditChartOptionsClick() Implements IVTMDIMain.mnuEditChartOptionsClick
         NotJoined("mnuEditChartOptionsClick")
     End Sub
@@ -700,14 +680,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuEditLeadingIndicatorClick() Implements IVTMDIMain.mnuEditLeadingIndicatorClick
         NotJoined("mnuEditLeadingIndicatorClick")
-    End Sub
-
-    Public Sub mnuViewPlaybackFeatureClick() Implements IVTMDIMain.mnuViewPlaybackFeatureClick
-        NotJoined("mnuViewPlaybackFeatureClick")
-    End Sub
-
-    Public Sub mnuViewPatternsFeatureClick() Implements IVTMDIMain.mnuViewPatternsFeatureClick
-        NotJoined("mnuViewPatternsFeatureClick")
     End Sub
 
     Public Sub tmrRenderTimer() Implements IVTMDIMain.tmrRenderTimer

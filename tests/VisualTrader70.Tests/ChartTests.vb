@@ -1,6 +1,7 @@
 Imports System.IO
 Imports VTBase70
 Imports VTCore70
+Imports VTUtility70
 Imports VTVotingEngine70
 Imports Xunit
 
@@ -83,6 +84,61 @@ Public Class ChartTests
         Assert.Contains("Indicator VTIndi70.CWILLR: plotted", sLog)
         Assert.Contains("System VTDChannelSystem70.CSystemDCC: plotted", sLog)
         Assert.DoesNotContain("Error", sLog)
+    End Sub
+
+    ''' <summary>
+    ''' Playback starts at the first bar and steps on by the timer; Stop shows the bars up to the last.
+    ''' </summary>
+    <Fact>
+    Public Sub PlaybackStepsTheShownBarsForwardAndStopShowsAll()
+        Dim dStart, dPlayed, dStopped, dLast As Date
+
+        CoreTests.RunThroughCore(
+            Sub(oCore)
+                oCore.mnuTestChartingClick()
+                Dim oChart As INSChart = Application.OpenForms.OfType(Of frmChart).Last.Chart
+                dLast = oChart.DP.Date(oChart.DP.NumRec - 1)
+                oCore.mnuViewPlaybackFeatureClick()
+                dStart = oChart.RightDate
+                Dim oWatch As Stopwatch = Stopwatch.StartNew
+                Do While oChart.RightDate <= oChart.DP.Date(1) AndAlso oWatch.ElapsedMilliseconds < 5000
+                    Application.DoEvents()
+                Loop
+                oCore.mnuPopupPlaybackPauseClick()
+                dPlayed = oChart.RightDate
+                oCore.mnuPopupPlaybackStopClick()
+                dStopped = oChart.RightDate
+                oCore.mnuViewPlaybackFeatureClick()
+            End Sub)
+
+        Assert.True(dStart < dPlayed AndAlso dPlayed < dLast, dPlayed.ToString)
+        Assert.Equal(dLast, dStopped)
+    End Sub
+
+    ''' <summary>
+    ''' With a system that holds its position from before the last bar, the focus-list signal
+    ''' alone (the last bar's signals) loses it; the chart speed is the faster of the two modes
+    ''' that keep it.
+    ''' </summary>
+    <Fact>
+    Public Sub CheckSpeedSetsTheFastestModeKeepingTheEntireChartsSignal()
+        Dim sLog As String = CoreTests.RunThroughCore(
+            Sub(oCore)
+                oCore.mnuTestChartingClick()
+                ' Double bottoms and tops at pivot sense 1.5, as SystemTests sets them.
+                Dim oSystem As New VTPatternSystemsTwo70.CSystemPATDM
+                Dim afParameters() As Single = {1, 66, 100, 0, 0, 3, 0}
+                oSystem.NumParameters = afParameters.Length
+                For j As Integer = 0 To afParameters.Length - 1
+                    oSystem.ParameterValue(j) = afParameters(j)
+                Next j
+                Application.OpenForms.OfType(Of frmChart).Last.Chart.AddSystem(oSystem, "VTPatternSystemsTwo70.CSystemPATDM")
+                oCore.mnuViewCheckSpeedClick()
+            End Sub)
+        Dim oReport As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(sLog, "Entire chart: 1\.00, signal long\r?\nVote line only: [\d.]+, signal long\r?\nCache signals: [\d.]+, signal long\r?\nFocus-list signal only: [\d.]+, signal flat\r?\nChart speed: (Vote line only|Cache signals)")
+
+        Assert.True(oReport.Success, sLog)
+        Assert.Equal(If(oReport.Groups(1).Value = "Cache signals", enuChartSpeed.enuCacheSignals, enuChartSpeed.enuVoteLineOnly), goGlobals.ChartSpeed)
     End Sub
 
 End Class
