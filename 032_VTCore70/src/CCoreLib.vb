@@ -482,10 +482,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestAlertsClick")
     End Sub
 
-    Public Sub mnuTestChartBookClick() Implements IVTMDIMain.mnuTestChartBookClick
-        NotJoined("mnuTestChartBookClick")
-    End Sub
-
     Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
         NotJoined("mnuTestSizingClick")
     End Sub
@@ -660,30 +656,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuRemoveGroupOrSymbolClick() Implements IVTMDIMain.mnuRemoveGroupOrSymbolClick
         NotJoined("mnuRemoveGroupOrSymbolClick")
-    End Sub
-
-    Public Sub mnuPopupChartBookAddClick() Implements IVTMDIMain.mnuPopupChartBookAddClick
-        NotJoined("mnuPopupChartBookAddClick")
-    End Sub
-
-    Public Sub mnuPopupChartBookDeleteClick() Implements IVTMDIMain.mnuPopupChartBookDeleteClick
-        NotJoined("mnuPopupChartBookDeleteClick")
-    End Sub
-
-    Public Sub mnuPopupChartBookNewPageClick() Implements IVTMDIMain.mnuPopupChartBookNewPageClick
-        NotJoined("mnuPopupChartBookNewPageClick")
-    End Sub
-
-    Public Sub mnuPopupChartBookCopyLayoutClick() Implements IVTMDIMain.mnuPopupChartBookCopyLayoutClick
-        NotJoined("mnuPopupChartBookCopyLayoutClick")
-    End Sub
-
-    Public Sub mnuPopupChartBookRenameClick() Implements IVTMDIMain.mnuPopupChartBookRenameClick
-        NotJoined("mnuPopupChartBookRenameClick")
-    End Sub
-
-    Public Sub mnuPopupChartBookPrintClick() Implements IVTMDIMain.mnuPopupChartBookPrintClick
-        NotJoined("mnuPopupChartBookPrintClick")
     End Sub
 
     Public Sub mnuViewCheckSpeedClick() Implements IVTMDIMain.mnuViewCheckSpeedClick

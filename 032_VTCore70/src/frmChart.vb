@@ -63,6 +63,24 @@ Public Class frmChart
     End Property
 
     ''' <summary>
+    ''' The periodicity of the bars shown.
+    ''' </summary>
+    Public ReadOnly Property Periodicity() As enuPeriodicity
+        Get
+            Return mnPeriodicity
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The compression of the bars shown.
+    ''' </summary>
+    Public ReadOnly Property Compression() As Short
+        Get
+            Return mnCompression
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Sizes the chart to the panel and draws it.
     ''' </summary>
     Public Sub Redraw()
