@@ -320,7 +320,7 @@ Public Class COrder
 
             ' moOption must be set for option orders, since Clone is called on it. The clone
             ' replaces the shared reference assigned above.
-            If mnSymbolType = enuSymbolType.OptION Then
+            If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
 
                 .OptionContract = moOption.Clone
 
@@ -388,7 +388,7 @@ Public Class COrder
         mbSubmitted = oOrderSource.Submitted
 
         ' A new COption is created only when the source carries no contract.
-        If mnSymbolType = enuSymbolType.OptION Then
+        If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
 
 
             If moOption Is Nothing = True Then
@@ -459,10 +459,66 @@ Public Class COrder
         ' Option data follows directly after the order's own fields. A new COption always replaces
         ' any existing contract. For other symbol types no option bytes are read, and moOption
         ' keeps its previous value.
-        If Me.mnSymbolType = VTBase70.enuSymbolType.OptION Then
+        If Me.mnSymbolType = VTBase70.enuSymbolType.enuSymbolTypeOption Then
             Me.moOption = New VTBase70.COption
             Me.moOption.FromBinary(oReader)
         End If
+
+    End Sub
+
+    ''' <summary>
+    ''' Writes the fields in the order IOrder_FromBinary reads them. Strings that are Nothing are
+    ''' written as "". An option order writes its contract after the order's own fields.
+    ''' </summary>
+    Private Sub IOrder_ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements IOrder.ToBinary
+
+        Dim sStackTrace As String = String.Empty
+
+        Try
+
+            For Each sValue As String In New String() {msAccountName, msSymbol, msCountry, msExchange}
+                oWriter.Write(If(sValue, ""))
+            Next
+            oWriter.Write(CShort(mnSymbolType))
+            For Each sValue As String In New String() {msUnderlyerSymbol, msUnderlyerCountry, msUnderlyerExchange}
+                oWriter.Write(If(sValue, ""))
+            Next
+            oWriter.Write(CShort(mnUnderlyerSymbolType))
+            oWriter.Write(CShort(mnPeriodicity))
+            oWriter.Write(mnCompression)
+            For Each sValue As String In New String() {msOrderNumber, msToken, msMessage, msRoute}
+                oWriter.Write(If(sValue, ""))
+            Next
+            oWriter.Write(CShort(mnOrderClass))
+            oWriter.Write(CShort(mnOrderAction))
+            oWriter.Write(CShort(mnOrderType))
+            oWriter.Write(CShort(mnOrderEvent))
+            oWriter.Write(CShort(mnTimeInForce))
+            oWriter.Write(mnTimeLimit)
+            oWriter.Write(mbAcknowledged)
+            oWriter.Write(mdBarExecutedDate.ToOADate)
+            oWriter.Write(mdBarSubmittedDate.ToOADate)
+            oWriter.Write(mdOrderDate.ToOADate)
+            oWriter.Write(mdExecutionDate.ToOADate)
+            oWriter.Write(mdOrderAtTime.ToOADate)
+            oWriter.Write(mdExecutionPrice)
+            oWriter.Write(mdPriceFactor)
+            oWriter.Write(mdMargin)
+            oWriter.Write(mdLastPrice)
+            oWriter.Write(mdLimitPrice)
+            oWriter.Write(mdStopPrice)
+            oWriter.Write(mfQuantity)
+            oWriter.Write(mfQuantityFilled)
+            oWriter.Write(mdCommission)
+            oWriter.Write(mbSubmitted)
+
+            If mnSymbolType = VTBase70.enuSymbolType.enuSymbolTypeOption Then
+                moOption.ToBinary(oWriter)
+            End If
+
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sStackTrace) = True
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sStackTrace, False)
+        End Try
 
     End Sub
 
@@ -702,7 +758,7 @@ Public Class COrder
     ''' This property is Friend and not part of IOrder, so callers using the interface cannot reach
     ''' it and Clone does not carry it. FromBinary does read it from the stream.
     ''' </summary>
-    Friend Property TimeLimit() As Integer
+    Friend Property TimeLimit() As Integer Implements IOrder.TimeLimit
         Get
             Return mnTimeLimit
         End Get

@@ -16,6 +16,19 @@ Public Class COrderSupport
 	Private mcolStartingBalance As SortedList
 
 	''' <summary>
+	''' Creates the empty account collections and the per-symbol-type support table.
+	''' </summary>
+	Public Sub New()
+		mcolAccounts = New Specialized.StringCollection
+		mcolMargin = New SortedList
+		mcolEquity = New SortedList
+		mcolBuyingPower = New SortedList
+		mcolAllocation = New SortedList
+		mcolStartingBalance = New SortedList
+		mcolOrderSupportInfo = New Dictionary(Of enuSymbolType, COrderSupportInfo)
+	End Sub
+
+	''' <summary>
 	''' Add support for account specific info.
 	''' </summary>
 	''' <param name="sAccountName">Name of account to be supported.</param>
@@ -430,7 +443,7 @@ Public Class COrderSupport
        ''' </summary>
        ''' <value>Integer</value>
        ''' <returns>Number of supported order types.</returns>
-       Private ReadOnly Property NumOrderTypes(ByVal nSymbolType As enuSymbolType) As Integer Implements IOrderSupport.NumOrderTypes
+       Private ReadOnly Property NumOrderTypes(ByVal nSymbolType As enuSymbolType) As Integer Implements IOrderSupport.NumSupportedOrderTypes
            Get
                If mcolOrderSupportInfo.ContainsKey(nSymbolType) = True Then
                    Dim oOrderSupportInfo As COrderSupportInfo = mcolOrderSupportInfo(nSymbolType)

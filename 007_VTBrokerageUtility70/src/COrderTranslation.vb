@@ -5,6 +5,13 @@ Imports VTBase70
 ''' type and time in force.
 ''' </summary>
 Public Class COrderTranslation
+    ''' <summary>
+    ''' Creates the empty translation list.
+    ''' </summary>
+    Public Sub New()
+        mcolOrderTranslations = New SortedList
+    End Sub
+
     Public Sub AddTranslation(ByVal sBroker As String, ByVal nPaperOrderType As IOrder.enuOrderType, ByVal nPaperTIF As IOrder.enuTimeInForce, _
                               ByVal nBrokerOrderType As IOrder.enuOrderType, ByVal nBrokerTIF As IOrder.enuTimeInForce)
         Dim sFuncName As String = "AddTranslation"

@@ -31,8 +31,8 @@ Public Module modCalculations
             ' check for hourly bases dp
             Dim oDP1 As CNSDPBase
             Dim nRec1 As Integer
-            If oDP.Periodicity = enuPeriodicity.Hourly Then
-                oDP1 = oDP.GetDP(enuDPConfirmation.Confirmed, enuPeriodicity.Daily)
+            If oDP.Periodicity = enuPeriodicity.enuPeriodMinutes Then
+                oDP1 = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
                 nRec1 = oDP1.FindRecordByDate(oDP.Date(nRec))
                 If nRec1 < 0 Then
                     CalcOptionsMargin = 0
@@ -53,7 +53,7 @@ Public Module modCalculations
                 oPositionInfo.Symbol = oOption.Symbol
                 oPositionInfo.Country = oDP.Country
                 oPositionInfo.Exchange = "CTradeplanManager.CreatePositionInfo: Unknown exchange"
-                oPositionInfo.SymbolType = enuSymbolType.Option
+                oPositionInfo.SymbolType = enuSymbolType.enuSymbolTypeOption
                 oPositionInfo.EntryPrice = dPrice
                 oPositionInfo.Bid = oContract.Bid
                 oPositionInfo.Ask = oContract.Ask
@@ -71,7 +71,7 @@ Public Module modCalculations
                 End If
 
                 ' calculate margin
-                CalcOptionsMargin = VTUtility70.CTradeStats.Margin(New CPositionInfo() {oPositionInfo})
+                CalcOptionsMargin = VTUtility70.CTradeStats.Margin(New CPositionInfo() {oPositionInfo}, 1.0F)
             End If
         Catch ex As Exception
             LogError(ex, Err.Number, Err.Description, WHERE_AM_I)
@@ -85,7 +85,7 @@ Public Module modCalculations
         Dim sNative As String = String.Empty
         Try
             Dim dOpenPL As Double
-            If oPosition.SymbolType = enuSymbolType.Forex Then
+            If oPosition.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 Dim oSymbolInfo As INSSymbol
                 oOTUtility.GetSymbolInfo(oPosition.Symbol, oPosition.Country, oSymbolInfo)
                 If Not oSymbolInfo Is Nothing And oPosition.NumTransactions > 0 Then
@@ -112,7 +112,7 @@ Public Module modCalculations
         Dim sNative As String = String.Empty
         Try
             Dim dOpenPL As Double
-            If oOrder.SymbolType = enuSymbolType.Forex Then
+            If oOrder.SymbolType = enuSymbolType.enuSymbolTypeForex Then
                 Dim oSymbolInfo As INSSymbol
                 oOTUtility.GetSymbolInfo(oOrder.Symbol, oOrder.Country, oSymbolInfo)
                 If Not oSymbolInfo Is Nothing Then
