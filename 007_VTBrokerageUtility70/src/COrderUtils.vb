@@ -141,6 +141,37 @@ Public NotInheritable Class COrderUtils
     End Function
 
     ''' <summary>
+    ''' True for a trade-plan order priced at the virtual stop's level (a stop or limit offset
+    ''' in the virtual-level unit), which moves with that stop.
+    ''' </summary>
+    Public Shared Function IsVirtualDependent(ByVal oOrder As ITradePlanOrder) As Boolean
+        Return oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetVirtualLevel OrElse
+               oOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetVirtualLevel
+    End Function
+
+    ''' <summary>
+    ''' True when one of the condition's orders depends on the virtual stop.
+    ''' </summary>
+    Public Shared Function HasVirtualDependent(ByVal oCondition As ITradeCondition) As Boolean
+        For Each oOrder As ITradePlanOrder In oCondition.Orders()
+            If IsVirtualDependent(oOrder) Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' True when one of the condition's orders on leg nLegID depends on the virtual stop and
+    ''' buys (buy or cover) when bIsBuy, or sells (sell or sell short) when not.
+    ''' </summary>
+    Public Shared Function HasVirtualDependent(ByVal oCondition As ITradeCondition, ByVal nLegID As Integer, ByVal bIsBuy As Boolean) As Boolean
+        For Each oOrder As ITradePlanOrder In oCondition.LegOrders(nLegID)
+            Dim bBuys As Boolean = oOrder.OrderAction = IOrder.enuOrderAction.enuBuy OrElse oOrder.OrderAction = IOrder.enuOrderAction.enuCover
+            If bBuys = bIsBuy AndAlso IsVirtualDependent(oOrder) Then Return True
+        Next
+        Return False
+    End Function
+
+    ''' <summary>
     ''' The order support of a paper account: market, limit, stop and stop-limit orders, every
     ''' action, the default route, day and good-till-cancelled, for stocks, futures, options and
     ''' forex.
