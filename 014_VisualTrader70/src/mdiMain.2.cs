@@ -601,6 +601,34 @@ public partial class mdiMain : frmDirectX, IVTMDIMainUI
         }
     }
 
+    public void mnuViewBrokerage_Click(object eventSender, EventArgs eventArgs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            modMain.goConverted.mnuViewBrokerageClick();
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
+    public void mnuViewPositions_Click(object eventSender, EventArgs eventArgs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            modMain.goConverted.mnuViewPositionsClick();
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
     public void mnuViewPlaybackFeature_Click(object eventSender, EventArgs eventArgs)
     {
         string exceptionDetails = string.Empty;

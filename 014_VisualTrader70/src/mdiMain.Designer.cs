@@ -832,13 +832,37 @@ namespace VisualTrader70
         public virtual ToolStripMenuItem mnuViewBrokerage {
             get => _mnuViewBrokerage;
             [MethodImpl(MethodImplOptions.Synchronized)]
-            set => _mnuViewBrokerage = value;
+            set {
+                EventHandler handler = new EventHandler(mnuViewBrokerage_Click);
+                if (_mnuViewBrokerage != null)
+                {
+                    _mnuViewBrokerage.Click -= handler;
+                }
+
+                _mnuViewBrokerage = value;
+                if (_mnuViewBrokerage != null)
+                {
+                    _mnuViewBrokerage.Click += handler;
+                }
+            }
         }
 
         public virtual ToolStripMenuItem mnuViewPositions {
             get => _mnuViewPositions;
             [MethodImpl(MethodImplOptions.Synchronized)]
-            set => _mnuViewPositions = value;
+            set {
+                EventHandler handler = new EventHandler(mnuViewPositions_Click);
+                if (_mnuViewPositions != null)
+                {
+                    _mnuViewPositions.Click -= handler;
+                }
+
+                _mnuViewPositions = value;
+                if (_mnuViewPositions != null)
+                {
+                    _mnuViewPositions.Click += handler;
+                }
+            }
         }
 
         public virtual ToolStripMenuItem mnuTest {

@@ -26,6 +26,15 @@ Public Class CBrokerSettings : Implements IDisposable
 
     Private moBrokerageDB As CADOConnection
 
+    ''' <summary>
+    ''' Opens the brokerage database, making its tables when they are missing.
+    ''' </summary>
+    Friend Sub New()
+        moBrokerageDB = New CADOConnection
+        moBrokerageDB.Open("Data Source=" & CDBUtils.BrokerageDBPath)
+        CreateTables()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
 
         Dim sCallStack As String = String.Empty
@@ -147,7 +156,7 @@ Public Class CBrokerSettings : Implements IDisposable
     Friend Function GetDefaultBroker() As String
 
         Dim Ini As New CIni(CDBUtils.BrokerageDBPath, CDBUtils.INITableName)
-        Dim rsBrokers As System.Data.OleDb.OleDbDataReader
+        Dim rsBrokers As System.Data.Common.DbDataReader
         Dim sSQL As String
         Dim bDefaultBroker As Boolean
         Dim sBroker As String = ""
@@ -185,7 +194,7 @@ Public Class CBrokerSettings : Implements IDisposable
 
         Dim sCallStack As String = String.Empty
 
-        Dim rsBrokers As System.Data.OleDb.OleDbDataReader
+        Dim rsBrokers As System.Data.Common.DbDataReader
         Dim sSQL As String
         Dim nBrokerCount As Integer
 
@@ -218,7 +227,7 @@ Public Class CBrokerSettings : Implements IDisposable
     End Function
 
     Friend Function GetBroker(ByVal sName As String) As String
-        Dim rsBrokers As System.Data.OleDb.OleDbDataReader
+        Dim rsBrokers As System.Data.Common.DbDataReader
         Dim sSQL As String
         Dim sBroker As String
 
@@ -261,7 +270,7 @@ Public Class CBrokerSettings : Implements IDisposable
         ByRef sForexSpotCode As String, _
         ByRef sForexContributor As String _
     )
-        Dim rsBrokers As System.Data.OleDb.OleDbDataReader
+        Dim rsBrokers As System.Data.Common.DbDataReader
         Dim sSQL As String
 
         sSQL = "Select * From [Brokers] Where [Name] = '" & modDBUtils.SQLFixup(sName) & "'"
@@ -306,6 +315,8 @@ Public Class CBrokerSettings : Implements IDisposable
                 "[UserID]    TEXT(255) NOT NULL,  " & _
                 "[Password]  TEXT(255) NOT NULL,  " & _
                 "[Default]   BIT NOT NULL, " & _
+                "[Timeout]   LONG, [Host] TEXT(255), [Port] LONG, [ClientID] LONG, " & _
+                "[MaxLeverage] DOUBLE, [ForexSpotCode] TEXT(255), [ForexContributor] TEXT(255), " & _
                 "Primary Key ([Name])" & _
             ")"
             moBrokerageDB.ExecuteNonQuery(sSQL)

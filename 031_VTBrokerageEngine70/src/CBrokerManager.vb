@@ -1,0 +1,332 @@
+Option Strict Off
+Option Explicit On
+
+Imports System.Runtime.InteropServices
+Imports VTBase70
+Imports VTUtility70
+Imports VTBrokerageUtility70
+Imports VTBrokerageUI70
+
+''' <summary>
+''' The broker manager: the broker clients, the brokerage settings (the brokerage database), the
+''' data the brokerage reads (the data manager over the program's signal watch) and the broker
+''' window with its accounts/orders and positions lists. The core makes it at start
+''' (goGlobals.goBrokerManager); the Elite client and the trade plans come with their issue, and
+''' their members log that they are not joined yet.
+''' </summary>
+Public Class CBrokerManager
+    Implements IBrokerManager
+
+    Private ReadOnly mcolNotJoined As New Generic.HashSet(Of String)
+    Private ReadOnly moClients As New CBrokerClientCollection
+    Private moSettings As CBrokerSettings
+    Private moDataManager As CDataManager
+    Private mfrmBrokerManager As frmBrokerManager
+
+    Friend Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Makes a broker manager; the core hands it its signal watch through Initialize.
+    ''' </summary>
+    Public Shared Function Create() As CBrokerManager
+        Return New CBrokerManager
+    End Function
+
+    Private Sub NotJoined(ByVal sMember As String)
+        SyncLock mcolNotJoined
+            If Not mcolNotJoined.Add(sMember) Then Exit Sub
+        End SyncLock
+        modOTError.Log("CBrokerManager.{0}: not joined yet", sMember)
+    End Sub
+
+#Region " Joined "
+
+    ''' <summary>
+    ''' Opens the brokerage settings and makes the data manager over the program's signal watch.
+    ''' </summary>
+    Public Sub Initialize(ByVal oSignalWatch As IOTSignalWatch, ByVal oDPManager As IOTDPMgr, ByVal oOTAlertNotify As IAlertNotify, ByVal oOTFulcrumNotify As IFulcrumNotify, ByVal oOTOrderNotify As IOrderEventsNotify, ByVal oOTPositionNotify As IPositionEventsNotify, ByVal oOTOrderNotificationNotify As IOrderNotificationEventsNotify, ByVal oOTBrokerNotify As IBrokerEventsNotify, ByVal nCustNum As Integer) Implements IBrokerManager.Initialize
+        Dim sNativeInfo As String = String.Empty
+        Try
+            moSettings = New CBrokerSettings
+            moDataManager = New CDataManager(oSignalWatch, oDPManager)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+    End Sub
+
+    Public Function BrokerList(ByRef asBrokers() As String) As Integer Implements IBrokerManager.BrokerList
+        Return moSettings.GetNames(asBrokers)
+    End Function
+
+    Public Function EditSettings() As Boolean Implements IBrokerManager.EditSettings
+        Return moSettings.EditSettings(moClients, New SortedList, New SortedList)
+    End Function
+
+    Public Function SetDefaultBroker(ByVal sBroker As String, ByRef sError As String) As Boolean Implements IBrokerManager.SetDefaultBroker
+        moSettings.SetDefaultBroker(sBroker)
+        Return True
+    End Function
+
+    Public ReadOnly Property DefaultBroker() As IBrokerClient Implements IBrokerManager.DefaultBroker
+        Get
+            Dim sBroker As String = moSettings.GetDefaultBroker()
+            If moClients.ContainsClient(sBroker) Then Return moClients(sBroker)
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property BrokerClients() As IBrokerClientCollection Implements IBrokerManager.BrokerClients
+        Get
+            Return moClients
+        End Get
+    End Property
+
+    Public ReadOnly Property DataManager() As IDataManager Implements IBrokerManager.DataManager
+        Get
+            Return moDataManager
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' No Elite client is connected until it comes in with its issue.
+    ''' </summary>
+    Public ReadOnly Property EliteConnected() As Boolean Implements IBrokerManager.EliteConnected
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public ReadOnly Property BrokerageDB() As Object Implements IBrokerManager.BrokerageDB
+        Get
+            Return CDBUtils.BrokerageDBPath
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The broker window on its accounts and orders tab.
+    ''' </summary>
+    Public Sub ShowAccountInfo() Implements IBrokerManager.ShowAccountInfo
+        ShowWindow(False)
+    End Sub
+
+    Public Sub ShowOrderInfo() Implements IBrokerManager.ShowOrderInfo
+        ShowWindow(False)
+    End Sub
+
+    ''' <summary>
+    ''' The broker window on its positions tab.
+    ''' </summary>
+    Public Sub ShowPositionInfo() Implements IBrokerManager.ShowPositionInfo
+        ShowWindow(True)
+    End Sub
+
+    ''' <summary>
+    ''' Whether the broker window is open.
+    ''' </summary>
+    Public ReadOnly Property WindowVisible() As Boolean
+        Get
+            Return Not mfrmBrokerManager Is Nothing AndAlso Not mfrmBrokerManager.IsDisposed AndAlso mfrmBrokerManager.Visible
+        End Get
+    End Property
+
+    Public Sub HideWindow()
+        If WindowVisible Then mfrmBrokerManager.Close()
+    End Sub
+
+    Public Sub Shutdown() Implements IBrokerManager.Shutdown
+        HideWindow()
+        moClients.ClearClients()
+        If Not moSettings Is Nothing Then moSettings.Dispose()
+        moSettings = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' The broker clients draw their orders and positions on a chart; without clients there is
+    ''' nothing to draw.
+    ''' </summary>
+    Public Sub DrawBuffers(ByVal sChartID As String) Implements IBrokerManager.DrawBuffers
+    End Sub
+
+    Public Sub DrawIntoBuffers(ByVal oDP As CNSDPBase, ByVal oPlot As CSystemPlotBase, ByVal sChartID As String) Implements IBrokerManager.DrawIntoBuffers
+    End Sub
+
+    Public Sub DestroyPlot(ByVal sChartID As String) Implements IBrokerManager.DestroyPlot
+    End Sub
+
+    Public Function MouseMove(ByVal nButton As enuMouseButtons, ByVal Shift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal sChartID As String) As Boolean Implements IBrokerManager.MouseMove
+        Return False
+    End Function
+
+    Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal Shift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal sChartID As String) As Boolean Implements IBrokerManager.MouseDown
+        Return False
+    End Function
+
+    Public Function MouseUp(ByVal Button As enuMouseButtons, ByVal Shift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal sChartID As String) As Boolean Implements IBrokerManager.MouseUp
+        Return False
+    End Function
+
+    Public Function ChevronAreaWidth(ByVal sChartID As String, ByVal oPicture As IOTPicture, ByVal oDP As CNSDPBase) As Integer Implements IBrokerManager.ChevronAreaWidth
+        Return 0
+    End Function
+
+#End Region
+
+#Region " Not joined yet "
+
+    Public Function GenerateReport(ByVal oDPMgr As IOTDPMgr, ByVal nReportType As enuReportTypes, ByVal sAccountName As String, ByVal dBeginDate As Date, ByVal dEndDate As Date, ByVal bShortTerm As Boolean, ByVal bPrint As Boolean) As Boolean Implements IBrokerManager.GenerateReport
+        NotJoined("GenerateReport")
+        Return Nothing
+    End Function
+
+    Public Sub EditEliteTraderSettings() Implements IBrokerManager.EditEliteTraderSettings
+        NotJoined("EditEliteTraderSettings")
+    End Sub
+
+    Public Sub SynchOpenPositions() Implements IBrokerManager.SynchOpenPositions
+        NotJoined("SynchOpenPositions")
+    End Sub
+
+    Public Sub ReInitSecurity() Implements IBrokerManager.ReInitSecurity
+        NotJoined("ReInitSecurity")
+    End Sub
+
+    Public Sub ImportPortfolio(ByVal sPortfolioDBPath As String, ByVal sOTDBPath As String) Implements IBrokerManager.ImportPortfolio
+        NotJoined("ImportPortfolio")
+    End Sub
+
+    Public Sub UpdatePortfolio() Implements IBrokerManager.UpdatePortfolio
+        NotJoined("UpdatePortfolio")
+    End Sub
+
+    Public Sub ShowNotifications() Implements IBrokerManager.ShowNotifications
+        NotJoined("ShowNotifications")
+    End Sub
+
+    Public Function GetSimulationAccounts(ByRef asAccountNames() As String) As Integer Implements IBrokerManager.GetSimulationAccounts
+        NotJoined("GetSimulationAccounts")
+        Return Nothing
+    End Function
+
+    Public Function GetSimulationOrdersFromPortfolio(ByVal sAccountName As String, ByRef aoOrders() As CEquityOrder) As Integer Implements IBrokerManager.GetSimulationOrdersFromPortfolio
+        NotJoined("GetSimulationOrdersFromPortfolio")
+        Return Nothing
+    End Function
+
+    Public Function ConnectToElite() As Boolean Implements IBrokerManager.ConnectToElite
+        NotJoined("ConnectToElite")
+        Return Nothing
+    End Function
+
+    Public ReadOnly Property GlobalTradePlanManager() As ITradePlanManager Implements IBrokerManager.GlobalTradePlanManager
+        Get
+            NotJoined("GlobalTradePlanManager")
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property GlobalFulcrumManager() As IFulcrumManager Implements IBrokerManager.GlobalFulcrumManager
+        Get
+            NotJoined("GlobalFulcrumManager")
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property TradePlanManager() As ITradePlanManager Implements IBrokerManager.TradePlanManager
+        Get
+            NotJoined("TradePlanManager")
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property AlertManager() As IAlertManager Implements IBrokerManager.AlertManager
+        Get
+            NotJoined("AlertManager")
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property AnalyzeManager() As IAnalyzeManager Implements IBrokerManager.AnalyzeManager
+        Get
+            NotJoined("AnalyzeManager")
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property GameControl() As IGameControl Implements IBrokerManager.GameControl
+        Get
+            NotJoined("GameControl")
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property LabControl() As ILabControl Implements IBrokerManager.LabControl
+        Get
+            NotJoined("LabControl")
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property OTUtility() As IOTUtility Implements IBrokerManager.OTUtility
+        Get
+            NotJoined("OTUtility")
+            Return Nothing
+        End Get
+    End Property
+
+    Public ReadOnly Property PortfolioDateUpdated() As Date Implements IBrokerManager.PortfolioDateUpdated
+        Get
+            NotJoined("PortfolioDateUpdated")
+            Return Nothing
+        End Get
+    End Property
+#End Region
+
+End Class
+
+''' <summary>
+''' The broker clients by broker name.
+''' </summary>
+Public Class CBrokerClientCollection
+    Implements IBrokerClientCollection
+
+    Private ReadOnly mcolClients As New Generic.Dictionary(Of String, IBrokerClient)(StringComparer.OrdinalIgnoreCase)
+
+    Public Sub ClearClients() Implements IBrokerClientCollection.ClearClients
+        mcolClients.Clear()
+    End Sub
+
+    Public Sub RemoveClient(ByVal sBrokerName As String) Implements IBrokerClientCollection.RemoveClient
+        mcolClients.Remove(sBrokerName)
+    End Sub
+
+    Public Function ContainsClient(ByVal sBrokerName As String) As Boolean Implements IBrokerClientCollection.ContainsClient
+        Return mcolClients.ContainsKey(If(sBrokerName, String.Empty))
+    End Function
+
+    Public Sub AddClient(ByVal sBrokerName As String, ByVal oBrokerClient As IBrokerClient) Implements IBrokerClientCollection.AddClient
+        mcolClients(sBrokerName) = oBrokerClient
+    End Sub
+
+    Default Public Property Client(ByVal sBrokerName As String) As IBrokerClient Implements IBrokerClientCollection.Client
+        Get
+            Return mcolClients(sBrokerName)
+        End Get
+        Set(ByVal Value As IBrokerClient)
+            mcolClients(sBrokerName) = Value
+        End Set
+    End Property
+
+    Public ReadOnly Property Clients() As IBrokerClient() Implements IBrokerClientCollection.Clients
+        Get
+            Return New Generic.List(Of IBrokerClient)(mcolClients.Values).ToArray
+        End Get
+    End Property
+
+    Public ReadOnly Property NumClients() As Integer Implements IBrokerClientCollection.NumClients
+        Get
+            Return mcolClients.Count
+        End Get
+    End Property
+
+End Class
