@@ -54,18 +54,15 @@ Partial Friend Class ctlHistPositions
             Or System.Windows.Forms.AnchorStyles.Right)
         Me.tdbHistPositions.ExtendRightColumn = True
         Me.tdbHistPositions.GroupByCaption = "Drag a column header here to group by that column"
-        Me.tdbHistPositions.Images.Add(CType(resources.GetObject("tdbHistPositions.Images"), System.Drawing.Image))
         Me.tdbHistPositions.Location = New System.Drawing.Point(0, 0)
         Me.tdbHistPositions.Name = "tdbHistPositions"
         Me.tdbHistPositions.PreviewInfo.Location = New System.Drawing.Point(0, 0)
         Me.tdbHistPositions.PreviewInfo.Size = New System.Drawing.Size(0, 0)
         Me.tdbHistPositions.PreviewInfo.ZoomFactor = 75
-        Me.tdbHistPositions.PrintInfo.PageSettings = CType(resources.GetObject("tdbHistPositions.PrintInfo.PageSettings"), System.Drawing.Printing.PageSettings)
         Me.tdbHistPositions.RecordSelectors = False
         Me.tdbHistPositions.Size = New System.Drawing.Size(716, 288)
         Me.tdbHistPositions.TabIndex = 4
         Me.tdbHistPositions.Text = "Pending Alerts"
-        Me.tdbHistPositions.PropBag = resources.GetString("tdbHistPositions.PropBag")
         '
         'tdbHPTransactions
         '
@@ -79,17 +76,14 @@ Partial Friend Class ctlHistPositions
         Me.tdbHPTransactions.AllowUpdateOnBlur = False
         Me.tdbHPTransactions.ExtendRightColumn = True
         Me.tdbHPTransactions.GroupByCaption = "Drag a column header here to group by that column"
-        Me.tdbHPTransactions.Images.Add(CType(resources.GetObject("tdbHPTransactions.Images"), System.Drawing.Image))
         Me.tdbHPTransactions.Location = New System.Drawing.Point(12, 100)
         Me.tdbHPTransactions.Name = "tdbHPTransactions"
         Me.tdbHPTransactions.PreviewInfo.Location = New System.Drawing.Point(0, 0)
         Me.tdbHPTransactions.PreviewInfo.Size = New System.Drawing.Size(0, 0)
         Me.tdbHPTransactions.PreviewInfo.ZoomFactor = 75
-        Me.tdbHPTransactions.PrintInfo.PageSettings = CType(resources.GetObject("tdbHPTransactions.PrintInfo.PageSettings"), System.Drawing.Printing.PageSettings)
         Me.tdbHPTransactions.RecordSelectors = False
         Me.tdbHPTransactions.Size = New System.Drawing.Size(600, 68)
         Me.tdbHPTransactions.TabIndex = 6
-        Me.tdbHPTransactions.PropBag = resources.GetString("tdbHPTransactions.PropBag")
         '
         'mnuPositions
         '

@@ -1,7 +1,8 @@
 Imports System.Runtime.InteropServices
 Imports C1.Win.C1TrueDBGrid
 Imports VTBase70
-Imports VTBase70.IOrder
+Imports enuOrderAction = VTBase70.IOrder.enuOrderAction
+Imports enuOrderType = VTBase70.IOrder.enuOrderType
 Imports VTBrokerageUtility70
 Imports VTBrokerageUtility70.COrderUtils
 Imports VTUtility70
@@ -138,7 +139,7 @@ Partial Friend Class ctlHistPositions
                 nSymbolType = CType(mdvPositions(e.Row).Item("SymbolType"), enuSymbolType)
                 Dim sSymbol As String = CType(mdvPositions(e.Row).Item(sColName), String)
                 Select Case nSymbolType
-                    Case enuSymbolType.OPTION_
+                    Case enuSymbolType.enuSymbolTypeOption
                         e.Value = OptionContractDescriptionShort(sSymbol, True)
                     Case Else
                         e.Value = sSymbol
@@ -162,7 +163,7 @@ Partial Friend Class ctlHistPositions
                 dValue = mdvPositions(e.Row).Item(sColName)
                 ' Currency and spot currency prices use a 0.00001 step and everything else a 0.01
                 ' step. The same rule is used for the transactions Price column.
-                If nSymbolType = enuSymbolType.CURRENCY Or nSymbolType = enuSymbolType.CURRENCY_SPOT Then
+                If nSymbolType = enuSymbolType.enuSymbolTypeForex Or nSymbolType = enuSymbolType.enuSymbolTypeForexBase Then
                     e.Value = RoundPrice(dValue, 0.00001).ToString
                 Else
                     e.Value = RoundPrice(dValue, 0.01).ToString
@@ -224,7 +225,7 @@ Partial Friend Class ctlHistPositions
             ElseIf StrComp(sColName, "Price", CompareMethod.Text) = 0 Then
                 nSymbolType = CType(mdvTransactions(e.Row).Item("SymbolType"), enuSymbolType)
                 dValue = mdvTransactions(e.Row).Item(sColName)
-                If nSymbolType = enuSymbolType.CURRENCY Or nSymbolType = enuSymbolType.CURRENCY_SPOT Then
+                If nSymbolType = enuSymbolType.enuSymbolTypeForex Or nSymbolType = enuSymbolType.enuSymbolTypeForexBase Then
                     e.Value = RoundPrice(dValue, 0.00001).ToString
                 Else
                     e.Value = RoundPrice(dValue, 0.01).ToString

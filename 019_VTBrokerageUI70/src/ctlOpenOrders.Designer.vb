@@ -47,18 +47,15 @@ Partial Class ctlOpenOrders
                     Or System.Windows.Forms.AnchorStyles.Right, System.Windows.Forms.AnchorStyles)
         Me.tdbOpenOrders.ExtendRightColumn = True
         Me.tdbOpenOrders.GroupByCaption = "Drag a column header here to group by that column"
-        Me.tdbOpenOrders.Images.Add(CType(resources.GetObject("tdbOpenOrders.Images"), System.Drawing.Image))
         Me.tdbOpenOrders.Location = New System.Drawing.Point(0, 0)
         Me.tdbOpenOrders.Name = "tdbOpenOrders"
         Me.tdbOpenOrders.PreviewInfo.Location = New System.Drawing.Point(0, 0)
         Me.tdbOpenOrders.PreviewInfo.Size = New System.Drawing.Size(0, 0)
         Me.tdbOpenOrders.PreviewInfo.ZoomFactor = 75
-        Me.tdbOpenOrders.PrintInfo.PageSettings = CType(resources.GetObject("tdbOpenOrders.PrintInfo.PageSettings"), System.Drawing.Printing.PageSettings)
         Me.tdbOpenOrders.RecordSelectors = False
         Me.tdbOpenOrders.Size = New System.Drawing.Size(572, 288)
         Me.tdbOpenOrders.TabIndex = 2
         Me.tdbOpenOrders.Text = "Pending Alerts"
-        Me.tdbOpenOrders.PropBag = resources.GetString("tdbOpenOrders.PropBag")
         '
         'mnuOrders
         '

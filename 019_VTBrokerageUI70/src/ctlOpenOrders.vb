@@ -139,16 +139,16 @@ Friend Class ctlOpenOrders
             ' The Int16 column is cast to the enum. Actions not listed keep the default style.
             Select Case CType(mdvOpenOrders.Item(e.Row).Item("Order Action"), IOrder.enuOrderAction)
 
-                Case IOrder.enuOrderAction.Buy
+                Case IOrder.enuOrderAction.enuBuy
                     e.CellStyle.BackColor = ColorTranslator.FromOle(BUY_COLOR)
 
-                Case IOrder.enuOrderAction.Sell
+                Case IOrder.enuOrderAction.enuSell
                     e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
 
-                Case IOrder.enuOrderAction.Cover
+                Case IOrder.enuOrderAction.enuCover
                     e.CellStyle.BackColor = ColorTranslator.FromOle(STOP_COLOR)
 
-                Case IOrder.enuOrderAction.ShortSell
+                Case IOrder.enuOrderAction.enuSellShort
                     e.CellStyle.BackColor = Color.Tomato
 
             End Select
@@ -206,7 +206,7 @@ Friend Class ctlOpenOrders
 
                 ' Forex prices use a 0.00001 step and all other symbols use 0.01. For example,
                 ' 1.2345 shows as 1.2345 for forex but 1.23 otherwise.
-                If (eSymbolType = enuSymbolType.ForexSpot) Or (eSymbolType = enuSymbolType.ForexForward) Then
+                If (eSymbolType = enuSymbolType.enuSymbolTypeForex) Or (eSymbolType = enuSymbolType.enuSymbolTypeForexBase) Then
                     e.Value = COrderUtils.RoundPrice(dPrice, 0.00001).ToString
                 Else
                     e.Value = COrderUtils.RoundPrice(dPrice, 0.01).ToString

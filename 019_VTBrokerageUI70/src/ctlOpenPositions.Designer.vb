@@ -53,18 +53,15 @@ Partial Class ctlOpenPositions
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.tdbOpenPositions.ExtendRightColumn = True
         Me.tdbOpenPositions.GroupByCaption = "Drag a column header here to group by that column"
-        Me.tdbOpenPositions.Images.Add(CType(resources.GetObject("tdbOpenPositions.Images"), System.Drawing.Image))
         Me.tdbOpenPositions.Location = New System.Drawing.Point(0, 0)
         Me.tdbOpenPositions.Name = "tdbOpenPositions"
         Me.tdbOpenPositions.PreviewInfo.Location = New System.Drawing.Point(0, 0)
         Me.tdbOpenPositions.PreviewInfo.Size = New System.Drawing.Size(0, 0)
         Me.tdbOpenPositions.PreviewInfo.ZoomFactor = 75
-        Me.tdbOpenPositions.PrintInfo.PageSettings = CType(resources.GetObject("tdbOpenPositions.PrintInfo.PageSettings"), System.Drawing.Printing.PageSettings)
         Me.tdbOpenPositions.RecordSelectors = False
         Me.tdbOpenPositions.Size = New System.Drawing.Size(624, 288)
         Me.tdbOpenPositions.TabIndex = 3
         Me.tdbOpenPositions.Text = "Pending Alerts"
-        Me.tdbOpenPositions.PropBag = resources.GetString("tdbOpenPositions.PropBag")
         '
         'mnuPositions
         '
@@ -134,17 +131,14 @@ Partial Class ctlOpenPositions
         Me.tdbOPTransactions.AllowUpdateOnBlur = False
         Me.tdbOPTransactions.ExtendRightColumn = True
         Me.tdbOPTransactions.GroupByCaption = "Drag a column header here to group by that column"
-        Me.tdbOPTransactions.Images.Add(CType(resources.GetObject("tdbOPTransactions.Images"), System.Drawing.Image))
         Me.tdbOPTransactions.Location = New System.Drawing.Point(14, 110)
         Me.tdbOPTransactions.Name = "tdbOPTransactions"
         Me.tdbOPTransactions.PreviewInfo.Location = New System.Drawing.Point(0, 0)
         Me.tdbOPTransactions.PreviewInfo.Size = New System.Drawing.Size(0, 0)
         Me.tdbOPTransactions.PreviewInfo.ZoomFactor = 75
-        Me.tdbOPTransactions.PrintInfo.PageSettings = CType(resources.GetObject("tdbOPTransactions.PrintInfo.PageSettings"), System.Drawing.Printing.PageSettings)
         Me.tdbOPTransactions.RecordSelectors = False
         Me.tdbOPTransactions.Size = New System.Drawing.Size(606, 68)
         Me.tdbOPTransactions.TabIndex = 14
-        Me.tdbOPTransactions.PropBag = resources.GetString("tdbOPTransactions.PropBag")
         '
         'ctlOpenPositions
         '

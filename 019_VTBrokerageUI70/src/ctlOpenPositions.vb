@@ -213,7 +213,7 @@ Friend Class ctlOpenPositions
 
                 ' Only the displayed text changes, so sorting and filtering still use the stored
                 ' symbol.
-                If nType = VTBase70.enuSymbolType.enuOption Then
+                If nType = VTBase70.enuSymbolType.enuSymbolTypeOption Then
 
                     e.Value = VTUtility70.modOptionsUtils.OptionContractDescriptionShort(sSymbol, True)
 
@@ -238,7 +238,7 @@ Friend Class ctlOpenPositions
             ElseIf StrComp(sField, "Last Price", CompareMethod.Text) = 0 Or StrComp(sField, "Entry Price", CompareMethod.Text) = 0 Then
                 nType = CType(mdvPositions(e.Row).Item("SymbolType"), VTBase70.enuSymbolType)
                 dPrice = CDbl(mdvPositions(e.Row).Item(sField))
-                If nType = VTBase70.enuSymbolType.enuForex Or nType = VTBase70.enuSymbolType.enuForexFuture Then
+                If nType = VTBase70.enuSymbolType.enuSymbolTypeForex Or nType = VTBase70.enuSymbolType.enuSymbolTypeForexBase Then
                     ' Forex and forex futures are rounded with an increment of 0.00001 and
                     ' everything else with 0.01. Only the display text changes, and the stored
                     ' value keeps full precision.
@@ -330,7 +330,7 @@ Friend Class ctlOpenPositions
             ElseIf StrComp(sField, "Price", CompareMethod.Text) = 0 Then
                 nType = CType(mdvTransactions(e.Row).Item("SymbolType"), VTBase70.enuSymbolType)
                 dPrice = CDbl(mdvTransactions(e.Row).Item(sField))
-                If nType = VTBase70.enuSymbolType.enuForex Or nType = VTBase70.enuSymbolType.enuForexFuture Then
+                If nType = VTBase70.enuSymbolType.enuSymbolTypeForex Or nType = VTBase70.enuSymbolType.enuSymbolTypeForexBase Then
                     e.Value = RoundPrice(dPrice, 0.00001).ToString()
                 Else
                     e.Value = RoundPrice(dPrice, 0.01).ToString()
@@ -413,7 +413,6 @@ Friend Class ctlOpenPositions
         Dim sError As String = String.Empty
 
         Try
-            Dim frmNewPos As New frmNewPosition
 
             If tdbOpenPositions.SelectedRows.Count <= 0 Then
                 MsgBox(TL("Select a position to edit."), MsgBoxStyle.Information, TL("Edit Position"))

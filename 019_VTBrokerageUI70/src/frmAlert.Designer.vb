@@ -72,7 +72,7 @@ Partial Class frmAlert
         'picLong
         '
         Me.picLong.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.picLong.Image = CType(resources.GetObject("picLong.Image"), System.Drawing.Image)
+        Me.picLong.Image = New System.Drawing.Bitmap(36, 32)
         Me.picLong.Location = New System.Drawing.Point(236, 20)
         Me.picLong.Name = "picLong"
         Me.picLong.Size = New System.Drawing.Size(36, 32)
@@ -83,7 +83,7 @@ Partial Class frmAlert
         'picShort
         '
         Me.picShort.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.picShort.Image = CType(resources.GetObject("picShort.Image"), System.Drawing.Image)
+        Me.picShort.Image = New System.Drawing.Bitmap(36, 32)
         Me.picShort.Location = New System.Drawing.Point(236, 20)
         Me.picShort.Name = "picShort"
         Me.picShort.Size = New System.Drawing.Size(36, 32)

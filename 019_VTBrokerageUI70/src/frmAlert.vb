@@ -93,7 +93,7 @@ Public Class frmAlert
             zflg = Not (zflg)
             ' CInt(True) is -1 in VB, so each 400 ms tick alternates between flashing the caption
             ' and restoring it.
-            FlashWindow(Me.Handle.ToInt32(), CInt(zflg))
+            Me.BackColor = If(zflg, SystemColors.ActiveCaption, SystemColors.Control)
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNatStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNatStack, True)
         End Try

@@ -478,10 +478,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestAllShortRunClick")
     End Sub
 
-    Public Sub mnuTestAlertsClick() Implements IVTMDIMain.mnuTestAlertsClick
-        NotJoined("mnuTestAlertsClick")
-    End Sub
-
     Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
         NotJoined("mnuTestSizingClick")
     End Sub

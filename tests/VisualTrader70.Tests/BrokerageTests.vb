@@ -1,0 +1,101 @@
+Imports System.Runtime.Remoting.Messaging
+Imports System.Runtime.Remoting.Proxies
+Imports VTBase70
+Imports VTBrokerageUI70
+Imports Xunit
+
+Public Class BrokerageTests
+
+    ''' <summary>
+    ''' A broker client's account, order or position (their classes come with the broker
+    ''' clients): an object of interface T whose properties give the values named here and keep
+    ''' what is set on them; any other property gives its type's empty value.
+    ''' </summary>
+    Private Class CBrokerObject
+        Inherits RealProxy
+
+        Private ReadOnly mcolValues As New Dictionary(Of String, Object)
+
+        Private Sub New(ByVal oType As Type, ByVal aoValues() As Object)
+            MyBase.New(oType)
+            For n As Integer = 0 To aoValues.Length - 1 Step 2
+                mcolValues(CStr(aoValues(n))) = aoValues(n + 1)
+            Next
+        End Sub
+
+        Public Shared Function Make(Of T)(ByVal ParamArray aoValues() As Object) As T
+            Return CType(New CBrokerObject(GetType(T), aoValues).GetTransparentProxy(), T)
+        End Function
+
+        Public Overrides Function Invoke(ByVal oMessage As IMessage) As IMessage
+            Dim oCall As IMethodCallMessage = CType(oMessage, IMethodCallMessage)
+            Dim oReturnType As Type = CType(oCall.MethodBase, Reflection.MethodInfo).ReturnType
+            Dim oValue As Object = Nothing
+
+            If oCall.MethodName.StartsWith("set_") Then
+                mcolValues(oCall.MethodName.Substring(4)) = oCall.InArgs(oCall.InArgCount - 1)
+            ElseIf Not mcolValues.TryGetValue(oCall.MethodName.Replace("get_", ""), oValue) AndAlso oReturnType.IsValueType AndAlso oReturnType IsNot GetType(Void) Then
+                oValue = Activator.CreateInstance(oReturnType)
+            End If
+            Return New ReturnMessage(oValue, Nothing, 0, oCall.LogicalCallContext, oCall)
+        End Function
+
+    End Class
+
+    Private Shared Function Rows(ByVal oGrid As C1.Win.C1TrueDBGrid.C1TrueDBGrid) As Integer
+        Return CType(oGrid.DataSource, DataView).Count
+    End Function
+
+    <Fact>
+    Public Sub OrderAccountAndPositionEventsReachTheBrokerWindowsLists()
+        Dim oAccount As IAccount = CBrokerObject.Make(Of IAccount)("AccountName", "Test")
+        Dim colAccounts As IAccountCollection = CBrokerObject.Make(Of IAccountCollection)("Accounts", New List(Of IAccount) From {oAccount}, "DefaultAccount", oAccount, "Account", oAccount)
+        Dim oOrder As IOrder = CBrokerObject.Make(Of IOrder)("AccountName", "Test", "OrderNumber", "1", "Token", "T1", "Symbol", "MSFT", "Country", "US", "Exchange", "NASDAQ")
+        Dim oPosition As IPosition = CBrokerObject.Make(Of IPosition)("AccountName", "Test", "Symbol", "MSFT", "Country", "US", "Exchange", "NASDAQ",
+                                                                      "ManagerID", "M1", "Memo", "", "Transactions", New IPosition.TypePositionTransaction() {})
+
+        Using frmManager As New frmBrokerManager
+            frmManager.Initialize(colAccounts, False, False, 0)
+            Dim oOrders As IOrderEventsNotify = frmManager
+            Dim oPositions As IPositionEventsNotify = frmManager
+            Dim oAccounts As IAccountEventsNotify = frmManager
+
+            oOrders.OrderSubmitted(oOrder)
+            oPositions.PositionAdded(oPosition)
+            oPositions.PositionHistoryAdded(oPosition)
+            oAccounts.AccountAdded(CBrokerObject.Make(Of IAccount)("AccountName", "Other"))
+            Assert.Equal(1, Rows(frmManager.ctlOrders.tdbOpenOrders))
+            Assert.Equal(1, Rows(frmManager.ctlPositions.tdbOpenPositions))
+            Assert.Equal(1, Rows(frmManager.ctlHistory.tdbHistPositions))
+            Assert.Equal({"Test", "Other"}, frmManager.cboAccounts.Items.Cast(Of String).ToArray)
+
+            ' An executed order leaves the open orders, a closed position the open positions; a
+            ' removed account takes its rows with it.
+            oOrders.OrderExecuted(oOrder)
+            oPositions.PositionRemoved(oPosition)
+            Assert.Equal(0, Rows(frmManager.ctlOrders.tdbOpenOrders))
+            Assert.Equal(0, Rows(frmManager.ctlPositions.tdbOpenPositions))
+            oAccounts.AccountRemoved(oAccount)
+            Assert.Equal(0, Rows(frmManager.ctlHistory.tdbHistPositions))
+            Assert.Equal({"Other"}, frmManager.cboAccounts.Items.Cast(Of String).ToArray)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TestAlertsShowsTheAlertWithItsCountdown()
+        Dim frmAlertShown As frmAlert = Nothing
+        Dim sLog As String = CoreTests.RunThroughCore(Sub(oCore)
+                                                          oCore.mnuTestAlertsClick()
+                                                          frmAlertShown = Application.OpenForms.OfType(Of frmAlert).Last
+                                                      End Sub)
+
+        ' The alert is not modal: the call came back with it open, counting down from 10 seconds.
+        Assert.Equal("Test Alert", frmAlertShown.Text)
+        Assert.True(frmAlertShown.Visible)
+        Assert.True(frmAlertShown.lblElapsed.Visible)
+        Assert.Equal("10", frmAlertShown.lblElapsed.Text)
+        frmAlertShown.Close()
+        Assert.DoesNotContain("Error", sLog)
+    End Sub
+
+End Class
