@@ -89,6 +89,7 @@ Public Class frmBrokerManager
 
         mcolAccounts = colAccounts
         cboAccounts.Items.Clear()
+        If colAccounts Is Nothing Then Exit Sub
         For Each oAccount In colAccounts.Accounts
             cboAccounts.Items.Add(oAccount.AccountName)
         Next oAccount

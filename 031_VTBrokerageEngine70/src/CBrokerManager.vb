@@ -122,6 +122,24 @@ Public Class CBrokerManager
     End Sub
 
     ''' <summary>
+    ''' Shows the broker window, made at the first use with the default broker's accounts, on its
+    ''' positions tab or its accounts and orders tab.
+    ''' </summary>
+    Private Sub ShowWindow(ByVal bPositions As Boolean)
+        Dim sNativeInfo As String = String.Empty
+        Try
+            If mfrmBrokerManager Is Nothing OrElse mfrmBrokerManager.IsDisposed Then
+                mfrmBrokerManager = New frmBrokerManager
+                Dim oBroker As IBrokerClient = DefaultBroker
+                mfrmBrokerManager.Initialize(If(oBroker Is Nothing, Nothing, oBroker.AccountCollection), False, False, 0)
+            End If
+            If bPositions Then mfrmBrokerManager.ShowPositionInfo() Else mfrmBrokerManager.ShowAccountInfo()
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Whether the broker window is open.
     ''' </summary>
     Public ReadOnly Property WindowVisible() As Boolean
@@ -131,11 +149,11 @@ Public Class CBrokerManager
     End Property
 
     Public Sub HideWindow()
-        If WindowVisible Then mfrmBrokerManager.Close()
+        If WindowVisible Then mfrmBrokerManager.Hide()
     End Sub
 
-    Public Sub Shutdown() Implements IBrokerManager.Shutdown
-        HideWindow()
+    Public Sub Shutdown() Implements IBrokerManager.Shutdown, IDisposable.Dispose
+        If Not mfrmBrokerManager Is Nothing AndAlso Not mfrmBrokerManager.IsDisposed Then mfrmBrokerManager.Shutdown()
         moClients.ClearClients()
         If Not moSettings Is Nothing Then moSettings.Dispose()
         moSettings = Nothing

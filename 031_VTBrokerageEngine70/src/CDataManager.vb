@@ -230,15 +230,15 @@ Public Class CDataManager
 			' History is reloaded when the requested series is missing, or when the daily
 			' series is missing or has zero records.
 			If oData.DP(nPeriodicity, nCompression) Is Nothing OrElse
-					oData.DP(VTBase70.enuPeriodicity.Daily, 1) Is Nothing OrElse
-					oData.DP(VTBase70.enuPeriodicity.Daily, 1).NumRec = 0 Then
+					oData.DP(VTBase70.enuPeriodicity.enuPeriodDaily, 1) Is Nothing OrElse
+					oData.DP(VTBase70.enuPeriodicity.enuPeriodDaily, 1).NumRec = 0 Then
 				' Loading needs at least one of these globals; without both, the result is
 				' Nothing.
 				If modUtilityMain.goWorld Is Nothing AndAlso modUtilityMain.goProfile Is Nothing Then
 					Return Nothing
 				End If
 
-				If nSymbolType = VTBase70.enuSymbolType.Basket OrElse nSymbolType = VTBase70.enuSymbolType.KCBT_SPREAD Then
+				If nSymbolType = VTBase70.enuSymbolType.enuSymbolTypeBasketIndex OrElse nSymbolType = VTBase70.enuSymbolType.enuSymbolTypeFutureSpread Then
 					' Baskets and spreads are loaded with an empty path and source 0.
 					oData.LoadData("", 0)
 				Else
@@ -246,7 +246,7 @@ Public Class CDataManager
 					If Not (oSym Is Nothing) Then
 						' A symbol with no "Path" field is not loaded, so the series returned
 						' below may still be Nothing.
-						If oSym.FieldExists("Path") Then
+						If oSym.FieldExists("Path", enuFieldType.enuFieldTypeString) Then
 							oData.LoadData(oSym.GetString("Path"), oSym.GetLong("source"))
 						End If
 						oSym.Dispose()
@@ -282,13 +282,13 @@ Public Class CDataManager
 				GetRTFieldValueEx = oRTData.GetRTStatistic(nRTField)
 				' The timestamp is the 1-minute trade date for one minute past the current
 				' clock time.
-				dTimeStamp = oRTData.TradePeriodPC(VTBase70.enuPeriodicity.Minutes, 1).MakeTradeDate(Now.AddMinutes(1))
+				dTimeStamp = oRTData.TradePeriodPC(VTBase70.enuPeriodicity.enuPeriodMinutes, 1).MakeTradeDate(Now.AddMinutes(1))
 			Else
 				' End-of-day values need the daily series, so it is loaded on demand first.
-				If oRTData.DP(VTBase70.enuPeriodicity.Daily, 1) Is Nothing Then
+				If oRTData.DP(VTBase70.enuPeriodicity.enuPeriodDaily, 1) Is Nothing Then
 					Dim oSym As INSSymbol
 					oSym = moSignalWatch.GetSymbol(oRTData.Symbol, oRTData.Country)
-					If oSym IsNot Nothing AndAlso oSym.FieldExists("Path") Then
+					If oSym IsNot Nothing AndAlso oSym.FieldExists("Path", enuFieldType.enuFieldTypeString) Then
 						oRTData.LoadData(oSym.GetString("Path"), oSym.GetLong("source"))
 					End If
 					If oSym IsNot Nothing Then
@@ -314,12 +314,12 @@ Public Class CDataManager
 			Exit Sub
 		End If
 
-		If goGlobals.Mode = VTBase70.enuMode.RealTime Or goGlobals.Mode = VTBase70.enuMode.EODViewer Or goGlobals.Mode = VTBase70.enuMode.IntradayViewer Or goGlobals.Mode = VTBase70.enuMode.Demo Then
+		If goGlobals.Mode = VTBase70.enuMode.REAL_MODE Or goGlobals.Mode = VTBase70.enuMode.EOD_PROFILE_MODE Or goGlobals.Mode = VTBase70.enuMode.INTRADAY_PROFILE_MODE Or goGlobals.Mode = VTBase70.enuMode.DEMO_MODE Then
 			'Set the end record to the last bar...
 			nEndRec = oDP.NumRec - 1
 			dEndDate = oDP.Date(nEndRec)
 			dLastClose = oDP.Close(nEndRec)
-		ElseIf goGlobals.Mode = VTBase70.enuMode.Lab Then
+		ElseIf goGlobals.Mode = VTBase70.enuMode.LAB_MODE Then
 			dMarketDate = goGlobals.LabMarketDate()
 			' In Lab and Game modes the bar is the one matching the simulated market date, not
 			' the last bar.
@@ -330,7 +330,7 @@ Public Class CDataManager
 				dEndDate = oDP.Date(nEndRec)
 				dLastClose = oDP.Close(nEndRec)
 			End If
-		ElseIf goGlobals.Mode = VTBase70.enuMode.Game Then
+		ElseIf goGlobals.Mode = VTBase70.enuMode.GAME_MODE Then
 			dMarketDate = goGlobals.GameMarketDate()
 			nEndRec = oDP.FindRecordByDate(dMarketDate)
 			If nEndRec >= 0 Then 'The market may have been open by this time (i.e. avoid non bar time...)

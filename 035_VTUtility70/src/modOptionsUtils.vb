@@ -15,6 +15,20 @@ Public Module modOptionsUtils
     Private Const DAYS_PER_YEAR As Double = 365.0#
 
     ''' <summary>
+    ''' A short description of an option contract from its symbol: underlying, expiration, strike
+    ''' and C or P ("IBM 01/15/27 150 C"); bShort leaves out the underlying. A symbol that is no
+    ''' option symbol comes back as it is.
+    ''' </summary>
+    Public Function OptionContractDescriptionShort(ByVal sOptionSymbol As String, ByVal bShort As Boolean) As String
+        Dim bCall As Boolean
+        Dim sUnderlyer As String = String.Empty
+        Dim dExpiration As Date
+        Dim fStrike As Single
+        If Not ParseOptionSymbol(sOptionSymbol, bCall, sUnderlyer, dExpiration, fStrike) Then Return sOptionSymbol
+        Return If(bShort, String.Empty, sUnderlyer & " ") & dExpiration.ToString("MM/dd/yy") & " " & fStrike.ToString("0.##") & " " & If(bCall, "C", "P")
+    End Function
+
+    ''' <summary>
     ''' Splits an option symbol into call or put, underlying, expiration and strike; False when
     ''' sOptionSymbol is not an option symbol, and the outputs are then left as they were.
     ''' </summary>
