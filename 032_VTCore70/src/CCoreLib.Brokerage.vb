@@ -3,14 +3,63 @@ Option Explicit On
 
 Imports System.Runtime.InteropServices
 Imports VTBase70
+Imports VTUtility70
 Imports VTBrokerageUI70
 
 ''' <summary>
-''' The core's brokerage windows: Test > Alerts.
+''' The core's brokerage: the broker manager, View > Brokerage and Positions, Test > Alerts.
 ''' </summary>
 Partial Public Class CCoreLib
 
     Private Const ALERT_TEST_TIMEOUT As Integer = 10
+
+    ''' <summary>
+    ''' Makes the broker manager over this core's signal watch and the data of the analysis.
+    ''' </summary>
+    Private Sub InitializeBrokerage()
+        Dim oBrokerManager As VTBrokerageEngine70.CBrokerManager = VTBrokerageEngine70.CBrokerManager.Create()
+        oBrokerManager.Initialize(Me, New VTProcess70.CDPMgr, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0)
+        modUtilityMain.goBrokerManager = oBrokerManager
+    End Sub
+
+    ''' <summary>
+    ''' View > Brokerage: opens the broker window on its accounts and orders, or closes it.
+    ''' </summary>
+    Public Sub mnuViewBrokerageClick() Implements IVTMDIMain.mnuViewBrokerageClick
+        Dim bOpen As Boolean = ToggleBrokerWindow(False)
+        moMainUI.mnuViewBrokerageChecked = bOpen
+        If Not bOpen Then moMainUI.mnuViewPositionsChecked = False
+    End Sub
+
+    ''' <summary>
+    ''' View > Positions: opens the broker window on its positions, or closes it.
+    ''' </summary>
+    Public Sub mnuViewPositionsClick() Implements IVTMDIMain.mnuViewPositionsClick
+        Dim bOpen As Boolean = ToggleBrokerWindow(True)
+        moMainUI.mnuViewPositionsChecked = bOpen
+        If Not bOpen Then moMainUI.mnuViewBrokerageChecked = False
+    End Sub
+
+    ''' <summary>
+    ''' Closes the broker window when it is open, else opens it on the tab asked; whether it is
+    ''' open now.
+    ''' </summary>
+    Private Function ToggleBrokerWindow(ByVal bPositions As Boolean) As Boolean
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Dim oBrokerManager As VTBrokerageEngine70.CBrokerManager = CType(modUtilityMain.goBrokerManager, VTBrokerageEngine70.CBrokerManager)
+            If oBrokerManager.WindowVisible Then
+                oBrokerManager.HideWindow()
+            ElseIf bPositions Then
+                oBrokerManager.ShowPositionInfo()
+            Else
+                oBrokerManager.ShowAccountInfo()
+            End If
+            Return oBrokerManager.WindowVisible
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
+        End Try
+    End Function
 
     ''' <summary>
     ''' Test > Alerts: shows the alert window as the trade-plan engine does, with a test title and

@@ -64,6 +64,7 @@ Partial Public Class CCoreLib
         ' The form on this, the user-interface thread, that the analysis hands its notices to.
         VTProcess70.gfrmThreadSynch = New Form
         InitializeLists()
+        InitializeBrokerage()
     End Sub
 
     ''' <summary>

@@ -106,6 +106,7 @@ Partial Public Class CCoreLib
             modOTError.Log("CloseVT: {0}", nMethod)
 
             TerminateOptions()
+            If Not modUtilityMain.goBrokerManager Is Nothing Then modUtilityMain.goBrokerManager.Shutdown()
             goGlobals.goIni.Dispose()
             goGlobals.gbExit = True
             Application.Exit()
@@ -384,14 +385,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuHolidayEditClick() Implements IVTMDIMain.mnuHolidayEditClick
         NotJoined("mnuHolidayEditClick")
-    End Sub
-
-    Public Sub mnuViewBrokerageClick() Implements IVTMDIMain.mnuViewBrokerageClick
-        NotJoined("mnuViewBrokerageClick")
-    End Sub
-
-    Public Sub mnuViewPositionsClick() Implements IVTMDIMain.mnuViewPositionsClick
-        NotJoined("mnuViewPositionsClick")
     End Sub
 
     Public Sub mnuViewFulcrumManagerClick() Implements IVTMDIMain.mnuViewFulcrumManagerClick

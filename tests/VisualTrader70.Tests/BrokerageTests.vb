@@ -98,4 +98,40 @@ Public Class BrokerageTests
         Assert.DoesNotContain("Error", sLog)
     End Sub
 
+    ''' <summary>
+    ''' A broker saved with its credential encrypted, as the brokerage database keeps it, reads
+    ''' back through the broker settings decrypted, with the connection columns the clients use
+    ''' and the 60-second timeout in place of none.
+    ''' </summary>
+    <Fact>
+    Public Sub BrokerSettingsReadBackWithDecryptedCredential()
+        Using oSettings As New VTBrokerageEngine70.CBrokerSettings
+            Using oDB As New VTUtility70.CADOConnection
+                oDB.Open("Data Source=" & VTBrokerageUtility70.CDBUtils.BrokerageDBPath)
+                oDB.ExecuteNonQuery("Delete From [Brokers]")
+                Dim dtBrokers As New DataTable("Brokers")
+                For Each sColumn As String In New String() {"Name", "Broker", "UserID", "Password", "Host", "ForexSpotCode", "ForexContributor"}
+                    dtBrokers.Columns.Add(sColumn, GetType(String))
+                Next
+                dtBrokers.Columns.Add("Default", GetType(Boolean))
+                For Each sColumn As String In New String() {"Timeout", "Port", "ClientID"}
+                    dtBrokers.Columns.Add(sColumn, GetType(Integer))
+                Next
+                dtBrokers.Columns.Add("MaxLeverage", GetType(Double))
+                dtBrokers.Rows.Add("Broker A", "Elite", Convert.ToBase64String(VTBrokerageUtility70.modCommGlobal.EncryptTripleDES("trader")), _
+                    Convert.ToBase64String(VTBrokerageUtility70.modCommGlobal.EncryptTripleDES("s3cret")), "localhost", "EUR", "ECB", True, 0, 7496, 3, 50.0)
+                oDB.Update(dtBrokers, "Select * From [Brokers]")
+            End Using
+
+            Dim sUserID As String = "", sPassword As String = "", sHost As String = "", sSpot As String = "", sContributor As String = ""
+            Dim nPort, nClientID, nTimeout As Integer
+            Dim fMaxLeverage As Single
+            oSettings.GetBrokerInfo("Broker A", sUserID, sPassword, sHost, nPort, nClientID, nTimeout, fMaxLeverage, sSpot, sContributor)
+            Assert.Equal({"trader", "s3cret", "localhost", "EUR", "ECB"}, {sUserID, sPassword, sHost, sSpot, sContributor})
+            Assert.Equal({7496, 3, 60}, {nPort, nClientID, nTimeout})
+            Assert.Equal(50.0F, fMaxLeverage)
+            Assert.Equal("Broker A", oSettings.GetDefaultBroker())
+        End Using
+    End Sub
+
 End Class
