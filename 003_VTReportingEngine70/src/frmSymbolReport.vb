@@ -131,10 +131,10 @@ Friend Class frmSymbolReport
 
                 Select Case mnReportType
 
-                    Case enuReportTypes.PERFORMANCE_DETAIL
+                    Case enuReportTypes.enuSymbolPerformanceDetail
                         crvReport.ReportSource = moPerfDetail.GetSymbolReport(sSymbol)
 
-                    Case enuReportTypes.PERFORMANCE_SUMMARY
+                    Case enuReportTypes.enuSymbolPerformanceSummary
                         crvReport.ReportSource = moPerfSummary.GetSymbolReport(sSymbol)
 
                 End Select
@@ -156,7 +156,7 @@ Friend Class frmSymbolReport
     Public Sub Initialize(ByVal oPerfDetail As CPerformanceDetail, ByVal asSymbols() As String)
         Me.Text = TL("Symbol Performance Detail Viewer")
         moPerfDetail = oPerfDetail
-        mnReportType = enuReportTypes.PERFORMANCE_DETAIL
+        mnReportType = enuReportTypes.enuSymbolPerformanceDetail
         ' DataSource is set last because binding can raise SelectedIndexChanged, which needs the
         ' report object and type already in place.
         lstSymbols.DataSource = asSymbols
@@ -165,7 +165,7 @@ Friend Class frmSymbolReport
     Public Sub Initialize(ByVal oPerfSummary As CPerformanceSummary, ByVal asSymbols() As String)
         Me.Text = TL("Symbol Performance Summary Viewer")
         moPerfSummary = oPerfSummary
-        mnReportType = enuReportTypes.PERFORMANCE_SUMMARY
+        mnReportType = enuReportTypes.enuSymbolPerformanceSummary
         ' Drill-down is turned off for summary reports; the detail overload leaves it as designed.
         crvReport.EnableDrillDown = False
         lstSymbols.DataSource = asSymbols
@@ -174,7 +174,7 @@ Friend Class frmSymbolReport
     Public Sub Initialize(ByVal oEquity As CEquity, ByVal asSymbols() As String)
         Me.Text = TL("Symbol Performance Summary Viewer")
         moEquity = oEquity
-        mnReportType = enuReportTypes.PERFORMANCE_EQUITY
+        mnReportType = enuReportTypes.enuSymbolPortfolioSimulation
         crvReport.EnableDrillDown = False
         lstSymbols.DataSource = asSymbols
     End Sub
