@@ -7,6 +7,18 @@ Imports VTBase70
 Public Class CReportBrokerageAccounts
     Inherits CrystalDecisions.CrystalReports.Engine.ReportClass
 
+    ''' <summary>
+    ''' The .rpt layout is missing: the report's parameters and its sort field are named here; its
+    ''' other fields come with the rows the caller sets (SetDataSource).
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+        DataDefinition.ParameterFields.Add("REPORT_TITLE")
+        DataDefinition.ParameterFields.Add("Broker")
+        DataDefinition.SortFields.Add(Database.Tables(0).Fields.Add("AccountName"))
+    End Sub
+
+
 	Public Overrides Property ResourceName() As String
 		Get
 			Dim sNativeStack As String = String.Empty

@@ -13,6 +13,21 @@ Public Class CReportBrokerageClosedPositions
     Inherits CrystalDecisions.CrystalReports.Engine.ReportClass
 
     ''' <summary>
+    ''' The .rpt layout is missing: the report's parameters and its sort field are named here; its
+    ''' other fields come with the rows the caller sets (SetDataSource).
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+        DataDefinition.ParameterFields.Add("REPORT_TITLE")
+        DataDefinition.ParameterFields.Add("Broker")
+        DataDefinition.ParameterFields.Add("Account_Name")
+        DataDefinition.ParameterFields.Add("Begin_Date")
+        DataDefinition.ParameterFields.Add("End_Date")
+        DataDefinition.SortFields.Add(Database.Tables(0).Fields.Add("ExitDate"))
+    End Sub
+
+
+    ''' <summary>
     ''' File name only. Keep it in step with FullResourceName.
     ''' </summary>
     Public Overrides Property ResourceName() As String

@@ -134,35 +134,35 @@ Friend Class frmReport
 		'set the report to be displayed
 		crvReport.ReportSource = oReport
 		' Drill-down is turned off for the strategy summary and portfolio simulation reports.
-		crvReport.EnableDrillDown = (mnReportType <> enuReportTypes.StrategyPerformanceSummary And mnReportType <> enuReportTypes.StrategyPortfolioSimulation)
+		crvReport.EnableDrillDown = (mnReportType <> enuReportTypes.enuStrategyPerformanceSummary And mnReportType <> enuReportTypes.enuStrategyPortfolioSimulation)
 		
 	End Sub
 	
 	Private Shared Function TranslateReportType(ByVal nReportType As enuReportTypes) As String
 		
 		Select Case nReportType
-			Case enuReportTypes.GARuleSummary : TranslateReportType = "GARuleSummary"
-			Case enuReportTypes.StrategyPerformanceSummary : TranslateReportType = "StrategyPerformanceSummary"
-			Case enuReportTypes.StrategyPerformanceDetail : TranslateReportType = "StrategyPerformanceDetail"
-			Case enuReportTypes.StrategyPortfolioSimulation : TranslateReportType = "StrategyPortfolioSimulation"
-			Case enuReportTypes.SymbolPerformanceSummary : TranslateReportType = "SymbolPerformanceSummary"
-			Case enuReportTypes.SymbolPerformanceDetail : TranslateReportType = "SymbolPerformanceDetail"
-			Case enuReportTypes.SymbolPortfolioSimulation : TranslateReportType = "SymbolPortfolioSimulation"
-			Case enuReportTypes.SystemPerformance : TranslateReportType = "SystemsPerformance"
-			Case enuReportTypes.SystemSelectionSummary : TranslateReportType = "SystemsSummary"
-			Case enuReportTypes.VoteLineReport : TranslateReportType = "VoteLineReport"
-			Case enuReportTypes.VoteLineSummary : TranslateReportType = "VoteLineSummary"
-			Case enuReportTypes.AccountExecutionSummary : TranslateReportType = "PortfolioAccountSummary"
-			Case enuReportTypes.OrdersPending : TranslateReportType = "PortfolioOrdersPending"
-			Case enuReportTypes.OpenPositions : TranslateReportType = "PortfolioOpenPositions"
-			Case enuReportTypes.ClosedPositionsBrief : TranslateReportType = "PortfolioClosedPositions"
+			Case enuReportTypes.enuGARuleSummary : TranslateReportType = "GARuleSummary"
+			Case enuReportTypes.enuStrategyPerformanceSummary : TranslateReportType = "StrategyPerformanceSummary"
+			Case enuReportTypes.enuStrategyPerformanceDetail : TranslateReportType = "StrategyPerformanceDetail"
+			Case enuReportTypes.enuStrategyPortfolioSimulation : TranslateReportType = "StrategyPortfolioSimulation"
+			Case enuReportTypes.enuSymbolPerformanceSummary : TranslateReportType = "SymbolPerformanceSummary"
+			Case enuReportTypes.enuSymbolPerformanceDetail : TranslateReportType = "SymbolPerformanceDetail"
+			Case enuReportTypes.enuSymbolPortfolioSimulation : TranslateReportType = "SymbolPortfolioSimulation"
+			Case enuReportTypes.enuSystemsPerformance : TranslateReportType = "SystemsPerformance"
+			Case enuReportTypes.enuSystemsSummary : TranslateReportType = "SystemsSummary"
+			Case enuReportTypes.enuVoteLineReport : TranslateReportType = "VoteLineReport"
+			Case enuReportTypes.enuVoteLineSummary : TranslateReportType = "VoteLineSummary"
+			Case enuReportTypes.enuPortfolioAccountSummary : TranslateReportType = "PortfolioAccountSummary"
+			Case enuReportTypes.enuPortfolioOrdersPending : TranslateReportType = "PortfolioOrdersPending"
+			Case enuReportTypes.enuPortfolioOpenPositions : TranslateReportType = "PortfolioOpenPositions"
+			Case enuReportTypes.enuPortfolioClosedPositions : TranslateReportType = "PortfolioClosedPositions"
 			' Brief and detail closed-position reports share one key, so they share a saved
 			' size and position.
-			Case enuReportTypes.ClosedPositionsDetail : TranslateReportType = "PortfolioClosedPositions"
-			Case enuReportTypes.ScheduleD : TranslateReportType = "PortfolioScheduleD"
-			Case enuReportTypes.EquityTradeReports : TranslateReportType = "Equity Trade Report"
-			Case enuReportTypes.EquityTradeStatistics : TranslateReportType = "Equity Trades Statistics Report"
-			Case enuReportTypes.ConsensusReport : TranslateReportType = "Consensus Report"
+			Case enuReportTypes.enuPortfolioClosedPositionsDetail : TranslateReportType = "PortfolioClosedPositions"
+			Case enuReportTypes.enuPortfolioScheduleD : TranslateReportType = "PortfolioScheduleD"
+			Case enuReportTypes.enuTradeReport : TranslateReportType = "Equity Trade Report"
+			Case enuReportTypes.enuTradesStatsReport : TranslateReportType = "Equity Trades Statistics Report"
+			Case enuReportTypes.enuConsensusReport : TranslateReportType = "Consensus Report"
 			Case Else : TranslateReportType = "UnknownReport"
 		End Select
 		
@@ -183,7 +183,7 @@ Friend Class frmReport
 
 			oRD = CType(crvReport.ReportSource, ReportDocument)
 			' For this report an EntryDate sort is run on TradeID instead.
-			If mnReportType = enuReportTypes.EquityTradeReports AndAlso sSortField = "EntryDate" Then
+			If mnReportType = enuReportTypes.enuTradeReport AndAlso sSortField = "EntryDate" Then
 				sSortField = "TradeID"
 			End If
 			' Only the first sort field is replaced. The report must already define a sort

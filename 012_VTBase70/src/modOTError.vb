@@ -146,6 +146,18 @@ Public Module modOTError
         WriteToLog(String.Concat(Now.ToString("yyyy-MM-dd HH:mm:ss"), "  ", sText, vbCrLf))
     End Sub
 
+    ''' <summary>
+    ''' Level of a message written with ADDMESSAGE.
+    ''' </summary>
+    Public Const INFORMATIONAL As Integer = 0
+
+    ''' <summary>
+    ''' Writes a message of the given level to the log.
+    ''' </summary>
+    Public Sub ADDMESSAGE(ByVal sMessage As String, ByVal nLevel As Integer)
+        Log("[{0}] {1}", nLevel, sMessage)
+    End Sub
+
     Private Sub WriteToLog(ByVal sText As String)
         SyncLock moLock
             If Len(msLogFile) = 0 Then

@@ -281,7 +281,7 @@ End Enum
 <System.Runtime.InteropServices.Guid("E2B7B76B-0DB5-4C38-A640-2504D4A3E4C2")> _
 Public Enum enuReportTypes
     ''' <summary>
-    ''' Values are implicit, 0 to 20, following list order. Inserting or reordering members
+    ''' Values are implicit, 0 to 21, following list order. Inserting or reordering members
     ''' renumbers every later report type.
     ''' </summary>
     enuStrategyPerformanceDetail
@@ -305,6 +305,7 @@ Public Enum enuReportTypes
     enuTradeReport
     enuTradesStatsReport
     enuConsensusReport
+    enuPortfolioClosedPositionsDetail
 End Enum
 
 <System.Runtime.InteropServices.Guid("33D1B63A-EA6F-4958-98A6-13381C370B01")> _

@@ -37,6 +37,14 @@ Partial Public Class CCoreLib
         Call New VTControls70.CVTControlsLib().TestErrorHandling(False)
     End Sub
 
+    Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
+        Call New VTReportingEngine70.CReportingEngineLib().TestErrorHandling(True)
+    End Sub
+
+    Public Sub mnuTestErrorHandlingReportingEngineUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineUnsolvedClick
+        Call New VTReportingEngine70.CReportingEngineLib().TestErrorHandling(False)
+    End Sub
+
     ''' <summary>
     ''' The core's own error: raises -1 when marked solved, else -2, and logs it as the libraries'
     ''' TestErrorHandling do.

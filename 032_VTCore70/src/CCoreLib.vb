@@ -491,14 +491,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestLocaleResetToEnglishClick")
     End Sub
 
-    Public Sub mnuTestErrorHandlingReportingEngineSolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineSolvedClick
-        NotJoined("mnuTestErrorHandlingReportingEngineSolvedClick")
-    End Sub
-
-    Public Sub mnuTestErrorHandlingReportingEngineUnsolvedClick() Implements IVTMDIMain.mnuTestErrorHandlingReportingEngineUnsolvedClick
-        NotJoined("mnuTestErrorHandlingReportingEngineUnsolvedClick")
-    End Sub
-
     Public Sub mnuTestLinksClick() Implements IVTMDIMain.mnuTestLinksClick
         NotJoined("mnuTestLinksClick")
     End Sub
