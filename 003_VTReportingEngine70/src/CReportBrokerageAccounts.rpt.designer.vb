@@ -18,7 +18,6 @@ Public Class CReportBrokerageAccounts
         DataDefinition.SortFields.Add(Database.Tables(0).Fields.Add("AccountName"))
     End Sub
 
-
 	Public Overrides Property ResourceName() As String
 		Get
 			Dim sNativeStack As String = String.Empty
