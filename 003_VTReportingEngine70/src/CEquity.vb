@@ -52,10 +52,8 @@ Public Class CEquity
             Dim colValue As New Dictionary(Of String, Double)(StringComparer.OrdinalIgnoreCase)
 
             If Not aoOrders Is Nothing Then
-                Dim aoSorted() As CEquityOrder = CType(aoOrders.Clone(), CEquityOrder())
                 ' A stable sort, so orders of one date keep their given sequence.
-                aoSorted = aoSorted.OrderBy(Function(o) o.dDate).ToArray()
-                For Each oOrder As CEquityOrder In aoSorted
+                For Each oOrder As CEquityOrder In aoOrders.OrderBy(Function(o) o.dDate)
                     Dim dFactor As Double = oOrder.dPriceFactor
                     If dFactor = 0 Then dFactor = 1.0#
                     Dim sKey As String = oOrder.sSymbol & "|" & oOrder.sExchange
