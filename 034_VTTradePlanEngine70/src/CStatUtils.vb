@@ -192,9 +192,9 @@ Friend Class COptionFinderSettings
     Private Const DEFAULT_PROFIT_TARGET As Single = 2.0
     Private Const DEFAULT_TIME_TARGET As Short = 5
     ''' <summary>
-    ''' The Max member is the fixed profit unit here and also the default LossUnit in Load.
+    ''' The percent unit is the fixed profit unit here and also the default LossUnit in Load.
     ''' </summary>
-    Private Const DEFAULT_PROFIT_UNIT As VTBase70.IOrder.enuOffsetUnit = IOrder.enuOffsetUnit.Max
+    Private Const DEFAULT_PROFIT_UNIT As VTBase70.IOrder.enuOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitPercent
 
     Private mnLossUnit As VTBase70.IOrder.enuOffsetUnit
     Private mnLossDirection As VTBase70.IOrder.enuOffsetDirection
@@ -269,7 +269,7 @@ Friend Class COptionFinderSettings
         mdLossAmount = oIni.LoadData(SECTION_SETTINGS, "LossAmount", 2.0)
         ' LossUnit is stored as its integer value. The integer read back is cast to the enum
         ' without checking that it names a defined member.
-        mnLossUnit = CType(oIni.LoadData(SECTION_SETTINGS, "LossUnit", CInt(IOrder.enuOffsetUnit.Max)), IOrder.enuOffsetUnit)
+        mnLossUnit = CType(oIni.LoadData(SECTION_SETTINGS, "LossUnit", CInt(IOrder.enuOffsetUnit.enuOffsetUnitPercent)), IOrder.enuOffsetUnit)
 
         ' Strike and expiration offsets default to 3 on each side when no key is stored.
         mnStrikeMinOffset = oIni.LoadData(SECTION_SETTINGS, "StrikeMinOffset", 3)

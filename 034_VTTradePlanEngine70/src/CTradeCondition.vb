@@ -45,6 +45,51 @@ Public Class CTradeCondition
     End Function
 
     ''' <summary>
+    ''' Writes the fields in the order ITradeCondition_FromBinary reads them.
+    ''' </summary>
+    Private Sub ITradeCondition_ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements ITradeCondition.ToBinary
+
+        Dim i As Integer
+
+        oWriter.Write(CShort(mnConditionType))
+        oWriter.Write(CShort(mnVirtualType))
+
+        If mnConditionType = ITradeCondition.enuConditionType.ConditionType_Order Or _
+            mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder Then
+            oWriter.Write(mlistOrders.Count)
+            For Each oOrder As ITradePlanOrder In mlistOrders
+                oOrder.ToBinary(oWriter)
+            Next
+        End If
+
+        If mnConditionType = ITradeCondition.enuConditionType.ConditionType_Virtual Or _
+        (mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder And mnVirtualType = ITradeCondition.enuVirtualType.VirtualType_Stop) Then
+            oWriter.Write(CByte(Len(mtStopInfo.sName)))
+            oWriter.Write(CStr(mtStopInfo.sName).ToCharArray)
+            oWriter.Write(mtStopInfo.nNumParams)
+            For i = 0 To mtStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(mtStopInfo.asParamNames(i))))
+                oWriter.Write(CStr(mtStopInfo.asParamNames(i)).ToCharArray)
+                oWriter.Write(mtStopInfo.afParamValues(i))
+            Next i
+            oWriter.Write(CInt(mtStopInfo.nEntryCalcOption))
+            oWriter.Write(mtStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(mtStopInfo.nUnit))
+        End If
+
+        oWriter.Write(mdCurrentLevel)
+        oWriter.Write(mdDateSatisfied.ToOADate)
+        oWriter.Write(mdDateModified.ToOADate)
+        oWriter.Write(mbConditionMet)
+        oWriter.Write(mbSatisfied)
+        oWriter.Write(mnNextStep)
+        oWriter.Write(CStr(msVBARule))
+        oWriter.Write(mbStopAlwaysActive)
+        oWriter.Write(mbSimBasedTesting)
+
+    End Sub
+
+    ''' <summary>
     ''' Fields are read in a fixed order that must match the writer exactly. Orders are present only
     ''' for Order and VirtualAndOrder types. The stop block is present for every Virtual condition,
     ''' whatever its virtual type, but for VirtualAndOrder only when the virtual type is Stop. The

@@ -58,6 +58,24 @@ Partial Public Class CTradePlanTemplate
     End Function
 
     ''' <summary>
+    ''' Writes in the order ITradePlanTemplate_FromBinary reads: the short plan only when it is not
+    ''' a copy of the long one.
+    ''' </summary>
+    Private Sub ITradePlanTemplate_ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements ITradePlanTemplate.ToBinary
+
+        oWriter.Write(CShort(mnTarget))
+        oWriter.Write(CShort(mnOptionsClass))
+        oWriter.Write(CStr(msTemplateName))
+        oWriter.Write(mbCopyLong)
+
+        moLongPlan.ToBinary(oWriter)
+        If Not mbCopyLong Then
+            moShortPlan.ToBinary(oWriter)
+        End If
+
+    End Sub
+
+    ''' <summary>
     ''' Reads in a fixed order: Int16 target, Int16 options class, name string, copy-long flag, the
     ''' long plan, then the short plan only if the flag is false. Any writer must use the same
     ''' order, or every later field is misread.
@@ -130,7 +148,7 @@ Partial Public Class CTradePlanTemplate
     ''' <param name="oTemplate">Template to be compared</param>
     ''' <returns>0 if equal, non-zero result of comparison if not equal (see Visual Basic documentation)</returns>
     ''' <remarks></remarks>
-    Public Function CompareTo(ByVal oTemplate As ITradePlanTemplate) As Integer
+    Public Function CompareTo(ByVal oTemplate As ITradePlanTemplate) As Integer Implements ITradePlanTemplate.CompareTo
 
         Dim sNativeStack As String = String.Empty
 

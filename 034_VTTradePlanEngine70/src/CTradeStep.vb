@@ -258,7 +258,7 @@ Public Class CTradeStep
     End Property
 
     ''' <summary>Returns the requested condition object by index</summary>
-    Private ReadOnly Property Condition(ByVal nIndex As Integer) As ITradeCondition Implements ITradeStep.Condition
+    Private ReadOnly Property Condition(ByVal nIndex As Integer) As ITradeCondition Implements ITradeStep.ConditionByIndex
         Get
             ' An index outside 0 to NumConditions - 1 throws, unlike RemoveConditionByIndex, which
             ' ignores it.

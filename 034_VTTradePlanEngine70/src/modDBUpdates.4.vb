@@ -6,7 +6,8 @@ Imports System.Math
 Imports VB = Microsoft.VisualBasic
 
 Imports VTBase70
-Imports VTBase70.ITradeCondition
+Imports enuConditionType = VTBase70.ITradeCondition.enuConditionType
+Imports enuVirtualType = VTBase70.ITradeCondition.enuVirtualType
 Imports VTBrokerageUtility70
 Imports VTVBA70
 Imports VTCore70
