@@ -76,7 +76,11 @@ Partial Public Class CCoreLib
         NotJoined("IOTUtility.GetCurrentPC")
     End Sub
 
+    ''' <summary>
+    ''' The stops' ProgIDs by name (modSDK); the indicator and system collections are not joined yet.
+    ''' </summary>
     Private Function IOTUtility_GetSDKCollection(ByVal nType As IOTUtility.enuSDKCollectionType) As SortedList Implements IOTUtility.GetSDKCollection
+        If nType = IOTUtility.enuSDKCollectionType.enuStops Then Return gcolAllStops
         NotJoined("IOTUtility.GetSDKCollection")
         Return Nothing
     End Function

@@ -7,7 +7,7 @@ Imports System.Runtime.InteropServices
 Imports VTBase70
 
 ''' <summary>
-''' The registry of the plug-ins: one object of each trading system and each measurement that the
+''' The registry of the plug-ins: one object of each trading system and each measurement, and the stops' names, that the
 ''' plug-in assemblies in the program's folder hold, made once at start (LoadPlugins, called by
 ''' CCoreLib.PreInit).
 ''' </summary>
@@ -25,13 +25,19 @@ Public Module modSDK
     Public gcolAllMeasurements As SortedList
 
     ''' <summary>
+    ''' The stops (CStopBase), their ProgIDs keyed by name, as IOTUtility.CreateStop takes them.
+    ''' </summary>
+    Public gcolAllStops As SortedList
+
+    ''' <summary>
     ''' Loads every DLL of sAppPath and makes one object of each public class there that
-    ''' inherits CSystemBase or CMeasurementBase. A file that is no .NET assembly is passed over;
+    ''' inherits CSystemBase, CMeasurementBase or CStopBase. A file that is no .NET assembly is passed over;
     ''' one that fails to load or whose plug-ins fail to be made is logged and passed over.
     ''' </summary>
     Public Sub LoadPlugins(ByVal sAppPath As String)
         gcolAllSystemObjects = New Generic.SortedList(Of String, CSystemBase)
         gcolAllMeasurements = New SortedList
+        gcolAllStops = New SortedList
 
         For Each sFile As String In Directory.GetFiles(sAppPath, "*.dll")
             Dim sNativeInfo As String = String.Empty
@@ -43,6 +49,9 @@ Public Module modSDK
                     ElseIf oType.IsSubclassOf(GetType(CMeasurementBase)) Then
                         Dim oMeasurement As CMeasurementBase = CType(Activator.CreateInstance(oType), CMeasurementBase)
                         If Not gcolAllMeasurements.ContainsKey(oMeasurement.DisplayName) Then gcolAllMeasurements.Add(oMeasurement.DisplayName, oMeasurement)
+                    ElseIf oType.IsSubclassOf(GetType(CStopBase)) Then
+                        Dim oStop As CStopBase = CType(Activator.CreateInstance(oType), CStopBase)
+                        If Not gcolAllStops.ContainsKey(oStop.Name) Then gcolAllStops.Add(oStop.Name, oType.FullName)
                     End If
                 Next
             Catch ex As BadImageFormatException
