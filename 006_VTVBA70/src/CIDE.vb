@@ -17,4 +17,12 @@ Public MustInherit Class CIDE
     ''' </summary>
     Public MustOverride ReadOnly Property GlobalErrorString() As String
 
+    ''' <summary>
+    ''' The folder, below the program's VBA folder, that holds the compiled scripts of one module of
+    ''' the given script type, e.g. "\TradePlans\_Alpha_B1". Begins with a backslash.
+    ''' </summary>
+    Public Shared Function GetScriptDirectory(ByVal nScriptType As VTBase70.enumVBAScriptType, ByVal sModule As String) As String
+        Return "\" & [Enum].GetName(GetType(VTBase70.enumVBAScriptType), nScriptType).Substring(3) & "\" & sModule
+    End Function
+
 End Class

@@ -31,7 +31,7 @@ Friend Class CFulcrumUtil
 
 	Friend Shared ReadOnly Property DefaultSymbolType() As enuSymbolType
 		Get
-			Return enuSymbolType.Stock
+			Return enuSymbolType.enuSymbolTypeStock
 		End Get
 	End Property
 

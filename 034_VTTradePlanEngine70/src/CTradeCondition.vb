@@ -31,11 +31,11 @@ Public Class CTradeCondition
     Friend Shared Function ConditionTypeToString(ByVal nConditionType As ITradeCondition.enuConditionType) As String
 
         Select Case nConditionType
-            Case ITradeCondition.enuConditionType.ConditionType_Virtual
+            Case ITradeCondition.enuConditionType.enuVirtual
                 ConditionTypeToString = "Virtual Condition"
-            Case ITradeCondition.enuConditionType.ConditionType_Order
+            Case ITradeCondition.enuConditionType.enuOrder
                 ConditionTypeToString = "Order"
-            Case ITradeCondition.enuConditionType.ConditionType_VirualAndOrder
+            Case ITradeCondition.enuConditionType.enuBoth
                 ConditionTypeToString = "Virtual Condition + Order"
             Case Else
                 ' Unknown values include their number, e.g. "Unknown condition type(7)".
@@ -54,16 +54,16 @@ Public Class CTradeCondition
         oWriter.Write(CShort(mnConditionType))
         oWriter.Write(CShort(mnVirtualType))
 
-        If mnConditionType = ITradeCondition.enuConditionType.ConditionType_Order Or _
-            mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder Then
+        If mnConditionType = ITradeCondition.enuConditionType.enuOrder Or _
+            mnConditionType = ITradeCondition.enuConditionType.enuBoth Then
             oWriter.Write(mlistOrders.Count)
             For Each oOrder As ITradePlanOrder In mlistOrders
                 oOrder.ToBinary(oWriter)
             Next
         End If
 
-        If mnConditionType = ITradeCondition.enuConditionType.ConditionType_Virtual Or _
-        (mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder And mnVirtualType = ITradeCondition.enuVirtualType.VirtualType_Stop) Then
+        If mnConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+        (mnConditionType = ITradeCondition.enuConditionType.enuBoth And mnVirtualType = ITradeCondition.enuVirtualType.enuStop) Then
             oWriter.Write(CByte(Len(mtStopInfo.sName)))
             oWriter.Write(CStr(mtStopInfo.sName).ToCharArray)
             oWriter.Write(mtStopInfo.nNumParams)
@@ -106,8 +106,8 @@ Public Class CTradeCondition
 
         mnVirtualType = CType(oReader.ReadInt16(), ITradeCondition.enuVirtualType)
 
-        If mnConditionType = ITradeCondition.enuConditionType.ConditionType_Order Or _
-            mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder Then
+        If mnConditionType = ITradeCondition.enuConditionType.enuOrder Or _
+            mnConditionType = ITradeCondition.enuConditionType.enuBoth Then
 
             nCount = oReader.ReadInt32
 
@@ -121,8 +121,8 @@ Public Class CTradeCondition
 
         End If
 
-        If mnConditionType = ITradeCondition.enuConditionType.ConditionType_Virtual Or _
-        (mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder And mnVirtualType = ITradeCondition.enuVirtualType.VirtualType_Stop) Then
+        If mnConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+        (mnConditionType = ITradeCondition.enuConditionType.enuBoth And mnVirtualType = ITradeCondition.enuVirtualType.enuStop) Then
 
             ' Names are prefixed by a single length byte, so they hold at most 255 characters.
             nLength = oReader.ReadByte
@@ -229,8 +229,8 @@ Public Class CTradeCondition
             mdCurrentLevel = dCurrentStopLevel
             mdNextLevel = dNextStopLevel
 
-            ' Any exit signal counts as met except no signal and the initial long stop-loss code.
-            mbConditionMet = oStopExitInfo.nSigExit <> enuStops.STS_NoSignal And oStopExitInfo.nSigExit <> enuStops.STS_SL_InitialLong
+            ' Any exit signal counts as met; a stop that gives none leaves the code at 0.
+            mbConditionMet = CInt(oStopExitInfo.nSigExit) <> 0
 
         End If
 
@@ -350,7 +350,7 @@ Public Class CTradeCondition
                     Else
                         ' Position-based stops and a zero stop level fall back to the signal code,
                         ' using the same rule as TestStop.
-                        mbConditionMet = oStopExitInfo.nSigExit <> enuStops.STS_NoSignal And oStopExitInfo.nSigExit <> enuStops.STS_SL_InitialLong
+                        mbConditionMet = CInt(oStopExitInfo.nSigExit) <> 0
                     End If
 
                 Else
@@ -372,7 +372,7 @@ Public Class CTradeCondition
 
         Dim oFunction As VTVBA70.CVBAFuncBool
 
-        oFunction = CVBAUtils.FunctionObject(nMode, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, nStep, nCondition)
+        oFunction = VTVBA70.CVBAUtils.FunctionObject(nMode, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, nStep, nCondition)
         ITradeCondition_TestVBA = TestVBARule(oFunction, oDP, oIndicators, nEntryRec, anLongScore, anShortScore, nExitRec)
 
     End Function
@@ -386,8 +386,8 @@ Public Class CTradeCondition
 
         ' For example, strategy "Alpha" with block "B1" gives module "_Alpha_B1".
         sModule = "_" & sStrategyName & "_" & sBlockID
-        sPath = AppPath() & "\VBA" & VTVBA70.CIDE.GetScriptDirectory(enumVBAScriptType.SCRIPTTYPE_ASBUILTSTRATEGY, sModule)
-        sName = CVBAUtils.GetFunctionName(sModule, nStep, nCondition)
+        sPath = AppPath() & "\VBA" & VTVBA70.CIDE.GetScriptDirectory(enumVBAScriptType.enuTradePlans, sModule)
+        sName = VTVBA70.CVBAUtils.GetFunctionName(sModule, nStep, nCondition)
         oFunction = New VTVBA70.CVBAFuncBool(sPath & "\" & sName)
 
         ITradeCondition_TestVBA_Strategy = TestVBARule(oFunction, oDP, oIndicators, nEntryRec, anLongScore, anShortScore, nExitRec)
@@ -407,8 +407,8 @@ Public Class CTradeCondition
         Dim abVBAResults() As Boolean
 
         sModule = "_" & sStrategyName & "_" & sBlockID
-        sPath = AppPath() & "\VBA" & VTVBA70.CIDE.GetScriptDirectory(enumVBAScriptType.SCRIPTTYPE_ASBUILTSTRATEGY, sModule)
-        sName = CVBAUtils.GetFunctionName(sModule, nStep, nCondition)
+        sPath = AppPath() & "\VBA" & VTVBA70.CIDE.GetScriptDirectory(enumVBAScriptType.enuTradePlans, sModule)
+        sName = VTVBA70.CVBAUtils.GetFunctionName(sModule, nStep, nCondition)
         oFunction = New VTVBA70.CVBAFuncBool(sPath & "\" & sName)
 
         ReDim abVBAResults(oDP.NumRec - 1)
@@ -466,13 +466,13 @@ Public Class CTradeCondition
         'There is no point of adding virtual enter and exit descriptions here 
         'because the string is inherited from the CVirtual object and set to 
         'the condition item at runtime in VirtualsWorksheet.IterateNodes().
-        If (mnConditionType = ITradeCondition.enuConditionType.ConditionType_Virtual) Or _
-            (mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder) Then
+        If (mnConditionType = ITradeCondition.enuConditionType.enuVirtual) Or _
+            (mnConditionType = ITradeCondition.enuConditionType.enuBoth) Then
 
             Select Case mnVirtualType
-                Case ITradeCondition.enuVirtualType.VirtualType_Stop
+                Case ITradeCondition.enuVirtualType.enuStop
                     ITradeCondition_ConditionSummary = mtStopInfo.sName
-                Case ITradeCondition.enuVirtualType.VirtualType_VBA
+                Case ITradeCondition.enuVirtualType.enuVBA
                     ITradeCondition_ConditionSummary = "OmniScript"
             End Select
 
@@ -525,7 +525,7 @@ Public Class CTradeCondition
             Return Nothing
         End If
 
-        colStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.SDKCollectionTypeStop)
+        colStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         If colStops Is Nothing Then
             Return Nothing
@@ -535,8 +535,8 @@ Public Class CTradeCondition
         oTC.VirtualType = mnVirtualType
 
         'loop through all condition's orders and store them
-        If mnConditionType = ITradeCondition.enuConditionType.ConditionType_Order Or _
-            mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder Then
+        If mnConditionType = ITradeCondition.enuConditionType.enuOrder Or _
+            mnConditionType = ITradeCondition.enuConditionType.enuBoth Then
 
             For Each oOrder In mlistOrders
                 oTC.Orders().Add(oOrder.Clone)
@@ -546,8 +546,8 @@ Public Class CTradeCondition
 
         'if this is a virtual condition, extract the stop information (if this virtual
         'is a stop) or the rule information (if this virtual is VBA)
-        If (mnConditionType = ITradeCondition.enuConditionType.ConditionType_Virtual) Or _
-        (mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder And oTC.VirtualType = ITradeCondition.enuVirtualType.VirtualType_Stop) Then
+        If (mnConditionType = ITradeCondition.enuConditionType.enuVirtual) Or _
+        (mnConditionType = ITradeCondition.enuConditionType.enuBoth And oTC.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
 
             ' With no stop name, the clone gets neither a stop nor stop info.
             If (Not mtStopInfo.sName Is Nothing) AndAlso (mtStopInfo.sName.Length > 0) Then
@@ -663,7 +663,7 @@ Public Class CTradeCondition
             If bInvertFormulae Then
                 ' With bInvertFormulae, this condition's rule is inverted before being compared
                 ' with the argument's rule.
-                ITradeCondition_CompareTo = oTradeCondition.VBARule.CompareTo(CVBAUtils.InvertVBAFormula(msVBARule))
+                ITradeCondition_CompareTo = oTradeCondition.VBARule.CompareTo(VTVBA70.CVBAUtils.InvertVBAFormula(msVBARule))
             Else
                 ITradeCondition_CompareTo = oTradeCondition.VBARule.CompareTo(msVBARule)
             End If
@@ -715,7 +715,7 @@ Public Class CTradeCondition
     Private Function ITradeCondition_ValidateCondition(ByVal nCurrentStep As Integer, ByVal nCurrentCondition As Integer, ByVal nTotalSteps As Integer, ByRef sError As String) As Boolean Implements ITradeCondition.ValidateCondition
 
         ' No Filters Set
-        If (mnConditionType = ITradeCondition.enuConditionType.ConditionType_None) Then
+        If (mnConditionType = ITradeCondition.enuConditionType.enuUndefined) Then
             ' Step and condition numbers are shown 1-based in messages.
             sError = modLocalize.TL("The condition number (%1) in step number (%2) does not have a condition or order.", CInt(nCurrentCondition + 1), CInt(nCurrentStep + 1)) & _
                                    vbCrLf & modLocalize.TL("Make sure it is either removed or setup properly before saving the trade plan.")
@@ -729,21 +729,21 @@ Public Class CTradeCondition
             Return (False)
         End If
 
-        If (mnConditionType = ITradeCondition.enuConditionType.ConditionType_Virtual) Or _
-            (mnConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder) Then
+        If (mnConditionType = ITradeCondition.enuConditionType.enuVirtual) Or _
+            (mnConditionType = ITradeCondition.enuConditionType.enuBoth) Then
 
             ' Check for bad stop usage
-            If (mnVirtualType = ITradeCondition.enuVirtualType.VirtualType_Stop) Then
+            If (mnVirtualType = ITradeCondition.enuVirtualType.enuStop) Then
                 If (moStop Is Nothing) Then
                     ' No Stop is set for the condition
                     sError = modLocalize.TL("No stop is set for the stop based condition number (%1) in step (%2).", CInt(nCurrentCondition + 1), CInt(nCurrentStep + 1))
                     Return (False)
-                ElseIf (nCurrentStep = 0) And (moStop.EntryCalcOption = INSStops.enuEntryCalcOptions.ENT_TrueLast) Then
+                ElseIf (nCurrentStep = 0) And (moStop.EntryCalcOption = INSStops.enuEntryCalcOptions.enuEntry) Then
                     ' Sub step condition cannot refer to the entry level... it doesn't make sense in the context of the trade plan.
                     sError = modLocalize.TL("The condition number (%1) in step (%2) is invalid because you cannot " & vbNewLine & "base the stop level on entry level as you are not entered at that point.", CInt(nCurrentCondition + 1), CInt(nCurrentStep + 1))
                     Return (False)
                 End If
-            ElseIf (mnVirtualType = ITradeCondition.enuVirtualType.VirtualType_VBA) Then
+            ElseIf (mnVirtualType = ITradeCondition.enuVirtualType.enuVBA) Then
                 ' Check for VBA rule set
                 If (msVBARule Is Nothing) OrElse (msVBARule.Length = 0) Then
                     sError = modLocalize.TL("VBA rule has not been set for condition number (%1) in step (%2).", CInt(nCurrentCondition + 1), CInt(nCurrentStep + 1))
@@ -766,31 +766,31 @@ Public Class CTradeCondition
 
         Dim oOrder As ITradePlanOrder
 
-        If (ITradeCondition_ConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder) Or (ITradeCondition_ConditionType = ITradeCondition.enuConditionType.ConditionType_Order) Then
+        If (ITradeCondition_ConditionType = ITradeCondition.enuConditionType.enuBoth) Or (ITradeCondition_ConditionType = ITradeCondition.enuConditionType.enuOrder) Then
             'Attached orders bound to virtual conditions not executing at the price desired but instead executing with a fill at the close of the high/low/entry/offset bar of the virtual condition rather than poductively at the open of the next bar.
             For Each oOrder In mlistOrders
                 ' Stop or limit orders with an offset need current data, unless the offset is a
                 ' plain number measured from the entry level.
                 If (COrderUtils.IsStopOrder(oOrder.OrderType) And _
-                      (oOrder.StopOffsetUnit <> IOrder.enuOffsetUnit.OrderOffsetUnit_Null) And _
-                      ((oOrder.StopOffsetUnit <> IOrder.enuOffsetUnit.OrderOffsetUnit_Number) Or (oOrder.StopOffsetDirection <> IOrder.enuOffsetDirection.OrderOffsetDirection_EntryLevel))) OrElse _
+                      (oOrder.StopOffsetUnit <> IOrder.enuOffsetUnit.enuOffsetUnitNone) And _
+                      ((oOrder.StopOffsetUnit <> IOrder.enuOffsetUnit.enuOffsetUnitPoints) Or (oOrder.StopOffsetDirection <> IOrder.enuOffsetDirection.enuAbovePriorFill And oOrder.StopOffsetDirection <> IOrder.enuOffsetDirection.enuBelowPriorFill))) OrElse _
                       (COrderUtils.IsLimitOrder(oOrder.OrderType) And _
-                      (oOrder.LimitOffsetUnit <> IOrder.enuOffsetUnit.OrderOffsetUnit_Null) And _
-                      ((oOrder.LimitOffsetUnit <> IOrder.enuOffsetUnit.OrderOffsetUnit_Number) Or (oOrder.LimitOffsetDirection <> IOrder.enuOffsetDirection.OrderOffsetDirection_EntryLevel))) Then
+                      (oOrder.LimitOffsetUnit <> IOrder.enuOffsetUnit.enuOffsetUnitNone) And _
+                      ((oOrder.LimitOffsetUnit <> IOrder.enuOffsetUnit.enuOffsetUnitPoints) Or (oOrder.LimitOffsetDirection <> IOrder.enuOffsetDirection.enuAbovePriorFill And oOrder.LimitOffsetDirection <> IOrder.enuOffsetDirection.enuBelowPriorFill))) Then
                     Return True
                 End If
             Next
         End If
 
         'We need new stop levels if we're changing entry number...
-        If (ITradeCondition_ConditionType = ITradeCondition.enuConditionType.ConditionType_VirualAndOrder) Or (ITradeCondition_ConditionType = ITradeCondition.enuConditionType.ConditionType_Virtual) Then
+        If (ITradeCondition_ConditionType = ITradeCondition.enuConditionType.enuBoth) Or (ITradeCondition_ConditionType = ITradeCondition.enuConditionType.enuVirtual) Then
             Dim oSTI As ITradeCondition.TypeStopInfo
             oSTI = ITradeCondition_StopInfo
             ' A Nothing stop name means no stop info has been loaded or assigned.
             If Not oSTI.sName Is Nothing Then
                 ' Any stop whose entry calculation option is not the plain entry option needs
                 ' fresh levels.
-                If ITradeCondition_StopInfo.nEntryCalcOption <> GetEnumFromAnother(Of enuEntryCalcOptions, INSStops.enuEntryCalcOptions)(enuEntryCalcOptions.NSEntryCalcOptions_Entry) Then Return True
+                If ITradeCondition_StopInfo.nEntryCalcOption <> INSStops.enuEntryCalcOptions.enuEntry Then Return True
             End If
         End If
 

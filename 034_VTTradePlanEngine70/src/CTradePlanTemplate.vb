@@ -35,11 +35,11 @@ Partial Public Class CTradePlanTemplate
 
             Select Case nOptionClass
 
-                Case ITradePlanTemplate.enuOptionsClass.OC_BullBear
+                Case ITradePlanTemplate.enuOptionsClass.enuBullishBearish
 
                     OptionsClassToString = "Bullish\Bearish"
 
-                Case ITradePlanTemplate.enuOptionsClass.OC_Neutral
+                Case ITradePlanTemplate.enuOptionsClass.enuNeutral
 
                     OptionsClassToString = "Neutral"
 
@@ -99,7 +99,7 @@ Partial Public Class CTradePlanTemplate
             moShortPlan = moLongPlan.Clone(colStops, oOTUtility)
             ' The clone keeps the long plan's direction, so it is switched to short before
             ' LongSide is cleared.
-            moShortPlan.SetDirection(VTBase70.IOrder.enuOrderAction.TP_Short)
+            moShortPlan.SetDirection(VTBase70.IOrder.enuOrderAction.enuSellShort)
             moShortPlan.LongSide = False
 
         Else
@@ -284,7 +284,7 @@ Partial Public Class CTradePlanTemplate
 
         Dim oOrderSupport As IOrderSupport = VTBrokerageUtility70.COrderUtils.GetBaseOrderSupport()
 
-        Return Validate(oOrderSupport, nError, sError)
+        Return ITradePlanTemplate_Validate(oOrderSupport, nError, sError)
 
     End Function
 

@@ -56,11 +56,11 @@ Friend Class CTradePlanUtils
             If oDP.NumRec > 0 Then
                 With goGlobals
                     Select Case .Mode
-                        Case enuMode.PlayOut, enuMode.PlayForward, enuMode.Clinical, enuMode.RealTime
+                        Case enuMode.REAL_MODE, enuMode.REPLAY_MODE, enuMode.SIMULATION_MODE
                             Return oDP.NumRec - 1
-                        Case enuMode.Lab
+                        Case enuMode.LAB_MODE
                             Return oDP.FindRecordByDate(.LabMarketDate)
-                        Case enuMode.Game
+                        Case enuMode.GAME_MODE
                             Return oDP.FindRecordByDate(.GameMarketDate)
                     End Select
                 End With
@@ -76,11 +76,11 @@ Friend Class CTradePlanUtils
             ' Unlisted modes fall back to the wall-clock date. Only the date part is returned in
             ' every case.
             Select Case .Mode
-                Case enuMode.PlayOut, enuMode.PlayForward, enuMode.Clinical, enuMode.RealTime
+                Case enuMode.REAL_MODE, enuMode.REPLAY_MODE, enuMode.SIMULATION_MODE
                     Return Now.Date
-                Case enuMode.Lab
+                Case enuMode.LAB_MODE
                     Return .LabMarketDate.Date
-                Case enuMode.Game
+                Case enuMode.GAME_MODE
                     Return .GameMarketDate.Date
                 Case Else
                     Return Now.Date

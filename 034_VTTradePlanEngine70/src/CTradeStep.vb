@@ -34,7 +34,7 @@ Public Class CTradeStep
 
         oWriter.Write(mlistConditions.Count)
         For Each oCondition As ITradeCondition In mlistConditions
-            If oCondition.ConditionType = ITradeCondition.enuConditionType.NONE Then
+            If oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined Then
                 'Skip these
             Else
                 oCondition.ToBinary(oWriter)
@@ -154,7 +154,7 @@ Public Class CTradeStep
                     For Each oTradeOrder As ITradePlanOrder In oCondition.Orders
                         ' Only a BROKER-class order of a stop type counts; a stop kept by the plan
                         ' itself does not.
-                        bHasStopOrder = oTradeOrder.OrderClass = IOrder.enuOrderClass.BROKER AndAlso COrderUtils.IsStopOrder(oTradeOrder.OrderType)
+                        bHasStopOrder = oTradeOrder.OrderClass = IOrder.enuOrderClass.enuStockFuture AndAlso COrderUtils.IsStopOrder(oTradeOrder.OrderType)
                         If bHasStopOrder Then Exit For
                     Next
                 Else

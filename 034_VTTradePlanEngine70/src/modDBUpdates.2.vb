@@ -29,8 +29,8 @@ Partial Module modDBUpdates
       If Not (oBin Is Nothing) Then
         oTradePlan = New CTradePlan
 
-        TradePlanFromBinary5K("", "", "", "", enuSymbolType.Unknown, _
-                              enuPeriodicity.UnknownPeriodicity, _
+        TradePlanFromBinary5K("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, _
+                              enuPeriodicity.enuPeriodInvalid, _
                               0, oOTUtility, oBin, oTradePlan)
         ' The reader is closed before Edit so the field is no longer being read when it is
         ' replaced.
@@ -40,7 +40,7 @@ Partial Module modDBUpdates
         ' the new bytes are lost when the recordset closes.
         oRS.Edit()
         TradePlanToBinary5K(oTradePlan, oRS.Fields("TradePlanData"))
-        oRS.Update(UpdateTypeEnum.dbUpdateRegular)
+        oRS.Update()
       End If
     End If
 
@@ -179,7 +179,7 @@ Partial Module modDBUpdates
     oWriter.Write(oTradeStep.NumConditions)
 
     For Each oTradeCondition In oTradeStep.Conditions
-      If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.NoConditionSpecified Then
+      If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
         TradeConditionToBinary5K(oTradeCondition, oWriter)
       End If
     Next
@@ -193,24 +193,24 @@ Partial Module modDBUpdates
                                   ByVal oOTUtility As IOTUtility, _
                                   ByRef oTradeCondition As ITradeCondition)
 
-    Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+    Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
     oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
     oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
     ' The order block comes before the stop block, so limit-with-stop conditions read the order
     ' first. The single order always sits at index 0.
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrderCondition _
-        Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder _
+        Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
       oTradeCondition.Orders.Add(New CTradePlanOrder)
       OrderDetailsFromBinary5K(oReader, oTradeCondition.Orders(0))
     End If
 
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrderCondition Or _
-        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
       ' Only non-virtual stops have a stop block in the stream. For any other VirtualType
       ' nothing is read here, and the condition keeps its type with no stop attached.
-      If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None Then
+      If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
         Dim nLen As Integer
         Dim sInPresets As String
         Dim sInProperty As String
@@ -252,10 +252,10 @@ Partial Module modDBUpdates
           ' stop is dropped. A limit-with-stop condition keeps its order and becomes a plain
           ' limit condition; a stop-only condition has nothing left and becomes
           ' NoConditionSpecified, which TradeStepToBinary5K leaves out of the rewritten step.
-          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrderCondition
+          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
           Else
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.NoConditionSpecified
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
           End If
 
           For i = 0 To nNumInParams - 1
@@ -346,14 +346,14 @@ Partial Module modDBUpdates
       If Not (oBin Is Nothing) Then
         oTradePlan = New CTradePlan
 
-        TradePlanFromBinary20072C("", "", "", "", enuSymbolType.Unknown, _
-                              enuPeriodicity.UnknownPeriodicity, _
+        TradePlanFromBinary20072C("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, _
+                              enuPeriodicity.enuPeriodInvalid, _
                               0, oOTUtility, oBin, oTradePlan)
         oBin.Close()
 
         oRS.Edit()
         TradePlanToBinary20072C(oTradePlan, oRS.Fields("TradePlanData"))
-        oRS.Update(UpdateTypeEnum.dbUpdateRegular)
+        oRS.Update()
       End If
     End If
 
@@ -476,7 +476,7 @@ Partial Module modDBUpdates
     oWriter.Write(oTradeStep.NumConditions)
 
     For Each oTradeCondition In oTradeStep.Conditions
-      If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.NoConditionSpecified Then
+      If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
         TradeConditionToBinary20072C(oTradeCondition, oWriter)
       End If
     Next
@@ -486,20 +486,20 @@ Partial Module modDBUpdates
                                   ByVal oOTUtility As IOTUtility, _
                                   ByRef oTradeCondition As ITradeCondition)
 
-    Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+    Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
     oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
     oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrderCondition _
-        Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder _
+        Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
       oTradeCondition.Orders.Add(New CTradePlanOrder)
       OrderDetailsFromBinary20072C(oReader, oTradeCondition.Orders(0))
     End If
 
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrderCondition Or _
-        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
-      If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+      If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
         Dim nLen As Integer
         Dim sInPresets As String
         Dim sInProperty As String
@@ -538,10 +538,10 @@ Partial Module modDBUpdates
           ' limit condition; a stop-only condition has nothing left and becomes
           ' NoConditionSpecified, which TradeStepToBinary20072C leaves out of the rewritten
           ' step.
-          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrderCondition
+          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
           Else
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.NoConditionSpecified
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
           End If
 
           For i = 0 To nNumInParams - 1
@@ -626,14 +626,14 @@ Partial Module modDBUpdates
       If Not (oBin Is Nothing) Then
         oTradePlan = New CTradePlan
 
-        TradePlanFromBinary2007PR3A("", "", "", "", enuSymbolType.Unknown, _
-                              enuPeriodicity.UnknownPeriodicity, _
+        TradePlanFromBinary2007PR3A("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, _
+                              enuPeriodicity.enuPeriodInvalid, _
                               0, oOTUtility, oBin, oTradePlan)
         oBin.Close()
 
         oRS.Edit()
         TradePlanToBinary2007PR3A(oTradePlan, True, oRS.Fields("TradePlanData"))
-        oRS.Update(UpdateTypeEnum.dbUpdateRegular)
+        oRS.Update()
       End If
     End If
 

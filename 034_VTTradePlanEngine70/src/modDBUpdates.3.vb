@@ -27,26 +27,26 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.NumConditions)
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionTypeNone Then
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2007PR3A(oTradeCondition, oWriter)
             End If
         Next
     End Sub
     Private Sub TradeConditionFromBinary2007PR3A(oReader As BinaryReader, oOTUtility As IOTUtility, ByRef oTradeCondition As ITradeCondition)
-        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopTypes)
+        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         oTradeCondition.ConditionType = oReader.ReadInt16
         oTradeCondition.VirtualType = oReader.ReadInt16
         Dim dSingle As Single, nLen As Integer, nNumParameters As Integer, nParameter As Integer, sStopName As String, sParameterName As String
         ' Only these two condition types carry an order record, and it is always stored as the
         ' condition's first order.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.PricePlaceOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             Call OrderDetailsFromBinary2007PR3A(oReader, oTradeCondition.Orders(0))
         End If
         ' Same stop rule as the PR3E reader. The stop block exists only for a plotted-price stop
         ' or an unvirtualised conditions-met order, and unknown stops still have their bytes
         ' skipped.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.PricePlotStop Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.VirtualTypeNone) Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
             nLen = oReader.ReadByte
             sStopName = oReader.ReadChars(nLen)
             nNumParameters = oReader.ReadInt32
@@ -68,10 +68,10 @@ Partial Friend Module modDBUpdates
                 oTradeCondition.Stop.Unit = oReader.ReadInt16
             Else
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionTypeNone
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
                 For nParameter = 0 To nNumParameters - 1
                     nLen = oReader.ReadByte
@@ -131,7 +131,7 @@ Partial Friend Module modDBUpdates
         ' The PR3D data is written straight out in the PR3E layout, so the recorded version jumps
         ' to PR3E.
         sVersion = "2007 PR3E"
-        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopTypes)
+        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         ' There is no filter, so only the first row is read and rewritten. Any further rows keep
         ' their old layout.
         sSQL = "Select [TradePlanData] From [TemplateData]" 'This is just the one Template we're after...
@@ -328,27 +328,27 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.NumConditions)
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionTypeNone Then
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2007PR3E(oTradeCondition, oWriter)
             End If
         Next
     End Sub
     Private Sub TradeConditionFromBinary2007PR3E(oReader As BinaryReader, oOTUtility As IOTUtility, ByRef oTradeCondition As ITradeCondition)
-        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopTypes)
+        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         oTradeCondition.ConditionType = oReader.ReadInt16
         oTradeCondition.VirtualType = oReader.ReadInt16
         ' This Boolean follows VirtualType in the PR3E layout only. The PR3A reader has no such
         ' field.
         Call oReader.ReadBoolean() 'Was Reversing Condition
         Dim dSingle As Single, nLen As Integer, nNumParameters As Integer, nParameter As Integer, sStopName As String, sParameterName As String
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.PricePlaceOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             Call OrderDetailsFromBinary2007PR3E(oReader, oTradeCondition.Orders(0))
         End If
         ' The stop block is present only for a plotted-price stop, or for a conditions-met order
         ' with no virtual type. Any other combination has no stop bytes, so this test must match
         ' the writer exactly or every later field is misread.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.PricePlotStop Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.VirtualTypeNone) Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
             nLen = oReader.ReadByte
             sStopName = oReader.ReadChars(nLen)
             nNumParameters = oReader.ReadInt32
@@ -378,10 +378,10 @@ Partial Friend Module modDBUpdates
                 ' stop, while a plotted-price stop becomes ConditionTypeNone, and the writer skips
                 ' such conditions.
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionTypeNone
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
                 ' These reads only advance the stream past the unusable parameters and the
                 ' UseClosePrice and Unit values.

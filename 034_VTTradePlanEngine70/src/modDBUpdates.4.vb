@@ -175,7 +175,7 @@ Partial Module modDBUpdates
         For Each oTradeCond In oTradeStep.Conditions
             ' Conditions the reader downgraded to None, from an unresolvable indicator stop, are
             ' not written.
-            If oTradeCond.ConditionType = enuConditionType.None Then Continue For
+            If oTradeCond.ConditionType = enuConditionType.enuUndefined Then Continue For
 
             Call TradeConditionToBinary2007PR3I(oTradeCond, oWriter)
         Next
@@ -199,7 +199,7 @@ Partial Module modDBUpdates
 
         Dim oSDKPrefToken As SortedList
 
-        oSDKPrefToken = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopToPrefix)
+        oSDKPrefToken = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         ' Enum values are stored as Int16 and widened before the cast.
         oTradeCondition.ConditionType = DirectCast(CInt(oReader.ReadInt16), enuConditionType)
@@ -207,17 +207,17 @@ Partial Module modDBUpdates
         Call oReader.ReadBoolean() 'expirationRequired
 
         ' A broker stop carries both order details and a stop block, in that order.
-        If oTradeCondition.ConditionType = enuConditionType.BrokerOrder Or _
-            oTradeCondition.ConditionType = enuConditionType.BrokerStop Then
+        If oTradeCondition.ConditionType = enuConditionType.enuOrder Or _
+            oTradeCondition.ConditionType = enuConditionType.enuBoth Then
 
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             Call OrderDetailsFromBinary2007PR3I(oReader, oTradeCondition.Orders(0))
         End If
 
         ' Virtual stops have no stop block in the stream.
-        If (oTradeCondition.ConditionType = enuConditionType.IndicatorStop Or _
-            oTradeCondition.ConditionType = enuConditionType.BrokerStop) AndAlso _
-            oTradeCondition.VirtualType = enuVirtualType.None Then
+        If (oTradeCondition.ConditionType = enuConditionType.enuVirtual Or _
+            oTradeCondition.ConditionType = enuConditionType.enuBoth) AndAlso _
+            oTradeCondition.VirtualType = enuVirtualType.enuStop Then
 
             ' The token length is a single byte, so at most 255 characters.
             nStringLen = oReader.ReadByte
@@ -252,10 +252,10 @@ Partial Module modDBUpdates
                 ' The stop is unusable here. A broker stop keeps its order as a plain broker
                 ' order, and an indicator stop becomes None so the step writer drops it.
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = enuConditionType.BrokerStop Then
-                    oTradeCondition.ConditionType = enuConditionType.BrokerOrder
+                If oTradeCondition.ConditionType = enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = enuConditionType.None
+                    oTradeCondition.ConditionType = enuConditionType.enuUndefined
                 End If
                 ' The stop block is still consumed in full so the common tail that follows is read
                 ' from the right offset.
@@ -374,8 +374,8 @@ Partial Module modDBUpdates
                 oTradePlanTemplate.LongPlan = New CTradePlan
                 oTradePlanTemplate.ShortPlan = New CTradePlan
                 oTradePlanTemplate.TemplateName = oBin.ReadString
-                Call TradePlanFromBinary2007PR3K("", "", "", "", -1, enuPeriodicity.UndefinedPeriodicity, 0, oOTUtility, oBin, oTradePlanTemplate.LongPlan)
-                Call TradePlanFromBinary2007PR3K("", "", "", "", -1, enuPeriodicity.UndefinedPeriodicity, 0, oOTUtility, oBin, oTradePlanTemplate.ShortPlan)
+                Call TradePlanFromBinary2007PR3K("", "", "", "", -1, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oBin, oTradePlanTemplate.LongPlan)
+                Call TradePlanFromBinary2007PR3K("", "", "", "", -1, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oBin, oTradePlanTemplate.ShortPlan)
                 ' The reader is closed once both plans are in memory, before the field is
                 ' rewritten.
                 oBin.Close()
@@ -536,7 +536,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
         oWriter.Write(oTradeStep.NumConditions)
         For Each oTradeCond In oTradeStep.Conditions
-            If oTradeCond.ConditionType = enuConditionType.None Then Continue For
+            If oTradeCond.ConditionType = enuConditionType.enuUndefined Then Continue For
 
             Call TradeConditionToBinary2007PR3K(oTradeCond, oWriter)
         Next
@@ -560,22 +560,22 @@ Partial Module modDBUpdates
 
         Dim oSDKPrefToken As SortedList
 
-        oSDKPrefToken = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopToPrefix)
+        oSDKPrefToken = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         oTradeCondition.ConditionType = DirectCast(CInt(oReader.ReadInt16), enuConditionType)
         oTradeCondition.VirtualType = DirectCast(CInt(oReader.ReadInt16), enuVirtualType)
         Call oReader.ReadBoolean() 'expirationRequired
 
-        If oTradeCondition.ConditionType = enuConditionType.BrokerOrder Or _
-            oTradeCondition.ConditionType = enuConditionType.BrokerStop Then
+        If oTradeCondition.ConditionType = enuConditionType.enuOrder Or _
+            oTradeCondition.ConditionType = enuConditionType.enuBoth Then
 
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             Call OrderDetailsFromBinary2007PR3K(oReader, oTradeCondition.Orders(0))
         End If
 
-        If (oTradeCondition.ConditionType = enuConditionType.IndicatorStop Or _
-            oTradeCondition.ConditionType = enuConditionType.BrokerStop) AndAlso _
-            oTradeCondition.VirtualType = enuVirtualType.None Then
+        If (oTradeCondition.ConditionType = enuConditionType.enuVirtual Or _
+            oTradeCondition.ConditionType = enuConditionType.enuBoth) AndAlso _
+            oTradeCondition.VirtualType = enuVirtualType.enuStop Then
 
             nStringLen = oReader.ReadByte
             sTokenn = New String(oReader.ReadChars(nStringLen))
@@ -601,10 +601,10 @@ Partial Module modDBUpdates
                 oTradeCondition.Stop.Unit = DirectCast(CInt(oReader.ReadInt16), enuPriceUnit) ' PriceUnit
             Else
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = enuConditionType.BrokerStop Then
-                    oTradeCondition.ConditionType = enuConditionType.BrokerOrder
+                If oTradeCondition.ConditionType = enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = enuConditionType.None
+                    oTradeCondition.ConditionType = enuConditionType.enuUndefined
                 End If
                 For nIndex = 0 To nParamCount - 1
                     nStringLen = oReader.ReadByte

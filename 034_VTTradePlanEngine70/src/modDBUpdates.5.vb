@@ -51,10 +51,10 @@ Partial Friend Module modDBUpdates
                 oTradePlanTemplateNew.TemplateName = oReader.ReadString
 
                 'Load long plan
-                TradePlanFromBinary2010PR3G("", "", "", "", -1, enuPeriodicity.UnknownPeriodicity, 0, oOTUtility, oReader, oTradePlanTemplateNew.LongPlan)
+                TradePlanFromBinary2010PR3G("", "", "", "", -1, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplateNew.LongPlan)
 
                 'Load short plan
-                TradePlanFromBinary2010PR3G("", "", "", "", -1, enuPeriodicity.UnknownPeriodicity, 0, oOTUtility, oReader, oTradePlanTemplateNew.ShortPlan)
+                TradePlanFromBinary2010PR3G("", "", "", "", -1, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplateNew.ShortPlan)
 
                 'Close reader.
                 oReader.Close()
@@ -241,22 +241,22 @@ Partial Friend Module modDBUpdates
         Dim snVal As Single
 
         ' The stop collection is used below to look up a stop by its stored name.
-        oStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuSDKStops)
+        oStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         'Reconstruct this condition from the passed binary data.
         oTradeCondition.ConditionType = oReader.ReadInt16
         oTradeCondition.VirtualType = oReader.ReadInt16
         oReader.ReadBoolean()   'was Decrease Proximity boolean
 
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conOrderFill Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conStopEntryAndOrderExecuted Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             ' The order block comes before the stop block in the stream, so this read must stay
             ' ahead of the stop branch below.
             OrderDetailsFromBinary2010PR3G(oReader, oTradeCondition.Orders(0))
         End If
 
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conStopEntry Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conStopEntryAndOrderExecuted Then
-            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.TradeConditionVirtualOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
                 ' The stop name has a one-byte length prefix, so it holds at most 255 characters;
                 ' ReadChars counts characters, not bytes.
                 nStrLen = oReader.ReadByte
@@ -287,10 +287,10 @@ Partial Friend Module modDBUpdates
                     ' Without a usable stop, a stop-and-order condition becomes a plain order fill
                     ' because its order was already read above, and a plain stop entry becomes
                     ' user driven.
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conStopEntryAndOrderExecuted Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conOrderFill
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conUserDriven
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
                     ' The stored parameters are read and thrown away so the reader stays aligned
                     ' with the condition fields that follow.
@@ -404,10 +404,10 @@ Partial Friend Module modDBUpdates
                 oTradePlanTemplateNew.TemplateName = oReader.ReadString
 
                 'Load long plan
-                TradePlanFromBinary2010PR3H("", "", "", "", -1, enuPeriodicity.UnknownPeriodicity, 0, oOTUtility, oReader, oTradePlanTemplateNew.LongPlan)
+                TradePlanFromBinary2010PR3H("", "", "", "", -1, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplateNew.LongPlan)
 
                 'Load short plan
-                TradePlanFromBinary2010PR3H("", "", "", "", -1, enuPeriodicity.UnknownPeriodicity, 0, oOTUtility, oReader, oTradePlanTemplateNew.ShortPlan)
+                TradePlanFromBinary2010PR3H("", "", "", "", -1, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplateNew.ShortPlan)
 
                 'Close reader.
                 oReader.Close()
@@ -570,7 +570,7 @@ Partial Friend Module modDBUpdates
         Dim sStr, sSDKStopName As String
         Dim snVal As Single
 
-        oStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuSDKStops)
+        oStops = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         'Reconstruct this condition from the passed binary data.
         oTradeCondition.ConditionType = oReader.ReadInt16
@@ -579,7 +579,7 @@ Partial Friend Module modDBUpdates
         ' boolean byte.
         oReader.ReadInt32()
 
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conOrderFill Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conStopEntryAndOrderExecuted Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             ' In this layout an Int32 comes before the order details and is skipped; only one
             ' order is read, into Orders(0).
             oReader.ReadInt32()
@@ -587,8 +587,8 @@ Partial Friend Module modDBUpdates
             OrderDetailsFromBinary2010PR3H(oReader, oTradeCondition.Orders(0))
         End If
 
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conStopEntry Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conStopEntryAndOrderExecuted Then
-            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.TradeConditionVirtualOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
                 nStrLen = oReader.ReadByte
                 sSDKStopName = oReader.ReadChars(nStrLen)
                 nNumPrms = oReader.ReadInt32
@@ -607,10 +607,10 @@ Partial Friend Module modDBUpdates
                     oTradeCondition.Stop.Unit = oReader.ReadInt16
                 Else
                     oTradeCondition.Stop = Nothing
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conStopEntryAndOrderExecuted Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conOrderFill
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.conUserDriven
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
                     For i = 0 To nNumPrms - 1
                         nStrLen = oReader.ReadByte

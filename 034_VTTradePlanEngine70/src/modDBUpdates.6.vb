@@ -49,8 +49,8 @@ Partial Module modDBUpdates
         Dim vSymbolType As Short
         vSymbolType = oBin.ReadInt16
         oBin.ReadInt16()
-        Dim vOptionType As IOrder.enuOptionType
-        vOptionType = CType(oBin.ReadInt32, IOrder.enuOptionType)
+        Dim vOptionType As IOption.enuOptionType
+        vOptionType = CType(oBin.ReadInt32, IOption.enuOptionType)
         oTradePlanOrder.TriggerAtTime = oBin.ReadBoolean
         oTradePlanOrder.AllorNone = CBool(oBin.ReadBoolean)
         oTradePlanOrder.DateSubmitted = Date.FromOADate(oBin.ReadDouble)
@@ -152,7 +152,7 @@ Partial Module modDBUpdates
         Dim oSDKCollection As SortedList
         ' The discipline collection maps a stored name to the value handed to CreateStop; a name
         ' missing from it leaves the condition without a stop.
-        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.DisciplineCollection)
+        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
         oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
         Dim vConstruct As Integer
@@ -160,7 +160,7 @@ Partial Module modDBUpdates
         vConstruct = oReader.ReadInt32
         ' Orders are stored only for market-action and market-action-stop conditions, and always
         ' before any stop block.
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionCondition Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionStopCondition) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) Then
             Dim nNumOrders As Integer
             nNumOrders = oReader.ReadInt32
             Dim nOrder As Integer
@@ -175,7 +175,7 @@ Partial Module modDBUpdates
         Dim nNameCount As Integer
         ' Only plottable discipline or market-action-stop conditions carry a stop block; every
         ' other condition goes from its orders straight to CurrentLevel.
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.DisciplineCondition Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionStopCondition) AndAlso (oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.Plottable) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) AndAlso (oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
             Dim nCount As Integer
             Dim nPar As Integer
             Dim nParNo As Integer
@@ -211,10 +211,10 @@ Partial Module modDBUpdates
                 ' MarketActionStopCondition becomes a plain MarketActionCondition and keeps its
                 ' orders; a DisciplineCondition becomes NoCondition.
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionStopCondition Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionCondition
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.NoCondition
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
                 Dim vEntryCalcOption As Integer
                 Dim vUseClosePrice As Boolean
@@ -280,7 +280,7 @@ Partial Module modDBUpdates
         oTradePlanOrder.ExecutedPrice = CDbl(oBin.ReadDouble)
         ' Only option and option-stop orders carry the roll, expiration and discarded Int32. Every
         ' other order ends after ExecutedPrice.
-        If (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.Option OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.OptionStop) Then
+        If (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuCall OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuPut) Then
             oTradePlanOrder.OptionRoll = oBin.ReadInt32
             oTradePlanOrder.OptionExpiration = oBin.ReadInt32
             oBin.ReadInt32()       'previously option type which is reset
@@ -379,12 +379,12 @@ Partial Module modDBUpdates
     'This method restores the trade condition from the binary stream
     Private Sub TradeConditionFromBinary2010PR3K(ByVal oReader As BinaryReader, ByVal oOTUtility As VTBase70.IOTUtility, ByRef oTradeCondition As ITradeCondition)
         Dim oSDKCollection As SortedList
-        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.DisciplineCollection)
+        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
         oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
         Dim vConstruct As Integer
         vConstruct = oReader.ReadInt32
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionCondition Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionStopCondition) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) Then
             Dim nNumOrders As Integer
             nNumOrders = oReader.ReadInt32
             Dim nOrder As Integer
@@ -398,7 +398,7 @@ Partial Module modDBUpdates
         Dim sName As String
         Dim nNameCount As Integer
         ' Only plottable discipline or market-action-stop conditions carry a stop block here.
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.DisciplineCondition Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionStopCondition) AndAlso (oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.Plottable) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) AndAlso (oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
             Dim nCount As Integer
             Dim nPar As Integer
             Dim nParNo As Integer
@@ -432,10 +432,10 @@ Partial Module modDBUpdates
                 ' A missing or uncompiled stop downgrades the condition: MarketActionStopCondition
                 ' to MarketActionCondition, DisciplineCondition to NoCondition.
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionStopCondition Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.MarketActionCondition
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.NoCondition
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
                 Dim vEntryCalcOption As Integer
                 Dim vUseClosePrice As Boolean
@@ -498,14 +498,14 @@ Partial Module modDBUpdates
         oTradePlanOrder.ExecutedPrice = CDbl(oBin.ReadDouble)
         ' Only option and option-stop orders carry the roll, expiration and discarded Int32; a
         ' contract follows only for submitted orders.
-        If (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.Option OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.OptionStop) Then
+        If (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuCall OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuPut) Then
             oTradePlanOrder.OptionRoll = oBin.ReadInt32
             oTradePlanOrder.OptionExpiration = oBin.ReadInt32
             oBin.ReadInt32()       'previously option type which is reset
             ' This layout stores no in-the-money or money-offset fields, so each option order gets
             ' ITM set, no offset and an offset amount of 1.
             oTradePlanOrder.OptionITM = True
-            oTradePlanOrder.OptionOffset = IOptionable.enuMoneyOffset.None
+            oTradePlanOrder.OptionOffset = IOptionable.enuMoneyOffset.enuStrike
             oTradePlanOrder.OptionOffsetAmount = 1
             If oTradePlanOrder.OrderSubmitted Then
                 oTradePlanOrder.OptionContract = New COption

@@ -45,7 +45,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.NumConditions)
 
         For Each oTradeCondition As ITradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2010PR3L(oTradeCondition, oWriter)
             End If
         Next
@@ -67,7 +67,7 @@ Partial Module modDBUpdates
         Dim fParamValue As Single
 
         ' The stop is looked up in this collection by the name stored in the file.
-        oStopCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopCollection)
+        oStopCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
         oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
@@ -75,8 +75,8 @@ Partial Module modDBUpdates
         oReader.ReadInt32()
 
         ' Only order-bearing condition types carry an order list in the stream.
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Orders) Or _
-            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.OrdersActiveStop) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder) Or _
+            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) Then
             nCount = oReader.ReadInt32
             For i = 0 To nCount - 1
                 oOrder = New CTradePlanOrder
@@ -86,11 +86,11 @@ Partial Module modDBUpdates
 
         End If
 
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ActiveStop) Or _
-            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.OrdersActiveStop) Then
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual) Or _
+            (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) Then
             ' A stop block follows only when VirtualType is None; otherwise the stream goes
             ' straight to the trailing fields.
-            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None Then
+            If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
                 ' Names are prefixed by a single length byte, so at most 255 characters are read.
                 nStringSize = oReader.ReadByte
                 sStopName = New String(oReader.ReadChars(nStringSize))
@@ -126,10 +126,10 @@ Partial Module modDBUpdates
 
                     ' Without its stop the condition keeps just its orders, or becomes None if it
                     ' had only the stop.
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.OrdersActiveStop Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.Orders
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
                     'Stop has Been Deleted, Read the rest of the String and throw it away.
                     For i = 0 To nNumParams - 1
@@ -199,7 +199,7 @@ Partial Module modDBUpdates
         oTradePlanOrder.ExecutedPrice = oBin.ReadDouble
                 
         ' Option settings exist in the stream only for call and put orders.
-        If (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.Call_) Or (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.Put) Then
+        If (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuCall) Or (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuPut) Then
 
             oTradePlanOrder.OptionRoll = oBin.ReadInt32
             oTradePlanOrder.OptionExpiration = oBin.ReadInt32

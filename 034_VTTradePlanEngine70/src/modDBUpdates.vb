@@ -144,6 +144,21 @@ Partial Module modDBUpdates
         oDB.Execute(sSQL)
     End Sub
 
+    ''' <summary>
+    ''' True when the database holds a table of that name.
+    ''' </summary>
+    Private Function TableExists(ByVal oDatabase As dao.Database, ByVal sTable As String) As Boolean
+        Dim oRecordSet As dao.Recordset
+
+        Try
+            oRecordSet = oDatabase.OpenRecordset("Select * From [" & sTable & "] Where 1 = 0", dao.RecordsetTypeEnum.dbOpenForwardOnly, dao.RecordsetOptionEnum.dbReadOnly)
+            oRecordSet.Close()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
     Private Function GetVersionNumber(ByVal oDatabase As dao.Database) As String
         '       Given a database that initially does not have a Version table
         '       Assumes 6.1 if no version table found
@@ -217,8 +232,8 @@ Partial Module modDBUpdates
                 ' are the only condition types whose reader creates an order.
                 For Each oStep In oPlan.Steps
                     For Each oCondition In oStep.Conditions
-                        If oCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder Or _
-                            oCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrder Then
+                        If oCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Or _
+                            oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
                             For Each oOrder In oCondition.Orders
                                 oOrder.TimeLimit = 5
                             Next
@@ -431,7 +446,7 @@ Partial Module modDBUpdates
         For Each oCondition In oTradeStep.Conditions
             ' Conditions whose type is None are not written. The reader sets None when a
             ' StopOrder's stop cannot be loaded.
-            If oCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary5A(oCondition, oWriter)
             End If
         Next oCondition
@@ -462,15 +477,15 @@ Partial Module modDBUpdates
         Dim oSDKCollection As SortedList
 
         ' The stop lookup is fetched once per condition, before any bytes are read.
-        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         ' Each condition starts with two Int16 values: the type, then the virtual type.
         oTradeCondition.ConditionType = oReader.ReadInt16
         oTradeCondition.VirtualType = oReader.ReadInt16
 
         'If this condition has orders, read the order
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder Or _
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Or _
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
             ' The order is read before the stop block, so a StopOrder that later becomes None has
             ' still consumed its order bytes.
             oTradeCondition.Orders.Add(New CTradePlanOrder)
@@ -478,11 +493,11 @@ Partial Module modDBUpdates
         End If
 
         'If this condition has a stop, read the stop information.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Or _
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder And _
-            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.DisplayEntry Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And _
+            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
-            ' And binds tighter than Or. This block runs for CheckStopSingleOrder, or for
+            ' And binds tighter than Or. This block runs for a stop condition, or for
             ' StopOrder only when VirtualType is DisplayEntry. The name length is one byte, so a
             ' stop name is at most 255 characters.
             lStopNameLen = oReader.ReadByte
@@ -519,14 +534,14 @@ Partial Module modDBUpdates
                     oTradeCondition.Stop.Unit = oReader.ReadInt16
 
                 Else
-                    ' The stop is unusable, so the condition is downgraded: CheckStopSingleOrder
-                    ' becomes StopOrder, and StopOrder becomes None. A None condition is then
+                    ' The stop is unusable, so the condition is downgraded: a stop-and-order
+                    ' condition keeps its order, and a stop-only one becomes None. A None condition is then
                     ' dropped on write.
                     oTradeCondition.Stop = Nothing
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     ' The stop data is still consumed and discarded so that the fields after the
@@ -541,10 +556,10 @@ Partial Module modDBUpdates
                 End If
             Else
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
 
                 For lStopParamIndex = 0 To lStopParamCount - 1
@@ -849,7 +864,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.NumConditions)
 
         For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary5D(oCondition, oWriter)
             End If
         Next oCondition
@@ -879,22 +894,22 @@ Partial Module modDBUpdates
         Dim lStopParamIndex As Int32
         Dim oSDKCollection As SortedList
 
-        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         oTradeCondition.ConditionType = oReader.ReadInt16()
         oTradeCondition.VirtualType = oReader.ReadInt16()
 
         'If this condition has orders, read the order
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder Or _
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Or _
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             OrderDetailsFromBinary5D(oReader, oTradeCondition.Orders(0))
         End If
 
         'If this condition has a stop, read the stop information.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Or _
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder And _
-            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.DisplayEntry Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And _
+            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
             ' Same layout and rules as TradeConditionFromBinary5A: a byte length, then the name
             ' characters, then the parameter count.
@@ -924,10 +939,10 @@ Partial Module modDBUpdates
 
                 Else
                     oTradeCondition.Stop = Nothing
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     For lStopParamIndex = 0 To lStopParamCount - 1
@@ -940,10 +955,10 @@ Partial Module modDBUpdates
                 End If
             Else
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
 
                 For lStopParamIndex = 0 To lStopParamCount - 1

@@ -140,7 +140,7 @@ Public Module modTradePlanEngine
         Try
 
             If Not goSecurity Is Nothing Then
-                goSecurity.Initialize()
+                goSecurity = New CSecurity
             End If
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sExceptionInfo)
@@ -150,6 +150,24 @@ Public Module modTradePlanEngine
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Compares two prices: -1, 0 or 1 as dA is below, equal to or above dB, where values closer than
+    ''' 1E-07 count as equal, so 101.5 and 101.50000001 compare as 0.
+    ''' </summary>
+    Friend Function CompareDoubles(ByVal dA As Double, ByVal dB As Double) As Integer
+        If Math.Abs(dA - dB) < 0.0000001 Then Return 0
+        Return If(dA < dB, -1, 1)
+    End Function
+
+    ''' <summary>
+    ''' Compares a Double price with a Single level at the Single's precision.
+    ''' </summary>
+    Friend Function CompareDoubleToSingle(ByVal dA As Double, ByVal fB As Single) As Integer
+        Dim fA As Single = CSng(dA)
+        If fA = fB Then Return 0
+        Return If(fA < fB, -1, 1)
+    End Function
 
     Friend ReadOnly msLanguageDll() As String = New String() {"\Dlls\OTLanguage70.dll"}
 
