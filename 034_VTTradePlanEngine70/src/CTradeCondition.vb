@@ -26,7 +26,7 @@ Public Class CTradeCondition
     Private mbSimBasedTesting As Boolean 'Flag for sim based testing of the TradeCondition object.
     Private mbAdjusting As Boolean
     Private mdAdjustedOffset As Double
-    Private msVBARule As String
+    Private msVBARule As String = String.Empty
 
     Friend Shared Function ConditionTypeToString(ByVal nConditionType As ITradeCondition.enuConditionType) As String
 
@@ -65,11 +65,11 @@ Public Class CTradeCondition
         If mnConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
         (mnConditionType = ITradeCondition.enuConditionType.enuBoth And mnVirtualType = ITradeCondition.enuVirtualType.enuStop) Then
             oWriter.Write(CByte(Len(mtStopInfo.sName)))
-            oWriter.Write(CStr(mtStopInfo.sName).ToCharArray)
+            oWriter.Write(If(mtStopInfo.sName, String.Empty).ToCharArray)
             oWriter.Write(mtStopInfo.nNumParams)
             For i = 0 To mtStopInfo.nNumParams - 1
                 oWriter.Write(CByte(Len(mtStopInfo.asParamNames(i))))
-                oWriter.Write(CStr(mtStopInfo.asParamNames(i)).ToCharArray)
+                oWriter.Write(If(mtStopInfo.asParamNames(i), String.Empty).ToCharArray)
                 oWriter.Write(mtStopInfo.afParamValues(i))
             Next i
             oWriter.Write(CInt(mtStopInfo.nEntryCalcOption))
@@ -83,7 +83,7 @@ Public Class CTradeCondition
         oWriter.Write(mbConditionMet)
         oWriter.Write(mbSatisfied)
         oWriter.Write(mnNextStep)
-        oWriter.Write(CStr(msVBARule))
+        oWriter.Write(If(msVBARule, String.Empty))
         oWriter.Write(mbStopAlwaysActive)
         oWriter.Write(mbSimBasedTesting)
 

@@ -32,7 +32,8 @@ Public Class CTradeStep
         oWriter.Write(mdStartDate.ToOADate)
         oWriter.Write(mdCompletedDate.ToOADate)
 
-        oWriter.Write(mlistConditions.Count)
+        ' Undefined conditions are skipped below, so they are not counted either.
+        oWriter.Write(mlistConditions.FindAll(Function(oCondition) oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined).Count)
         For Each oCondition As ITradeCondition In mlistConditions
             If oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined Then
                 'Skip these

@@ -176,7 +176,7 @@ Partial Module modDBUpdates
     oWriter.Write(oTradeStep.StartDate.ToOADate)
     oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-    oWriter.Write(oTradeStep.NumConditions)
+    oWriter.Write(WrittenConditionCount(oTradeStep))
 
     For Each oTradeCondition In oTradeStep.Conditions
       If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
@@ -278,6 +278,75 @@ Partial Module modDBUpdates
     oTradeCondition.Satisfied = oReader.ReadBoolean
     oTradeCondition.NextStep = oReader.ReadInt32
   End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary20072C reads: the step's next reader.
+    ''' </summary>
+    Private Sub TradeConditionToBinary5K(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary5K(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary20072C reads.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary5K(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
+    End Sub
 
   ''' <summary>
   ''' Fixed part of an order record: 3 bools (3 bytes), 4 Int16 (8), Int32 (4), 2 Singles (8),
@@ -473,7 +542,7 @@ Partial Module modDBUpdates
     oWriter.Write(oTradeStep.StartDate.ToOADate)
     oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-    oWriter.Write(oTradeStep.NumConditions)
+    oWriter.Write(WrittenConditionCount(oTradeStep))
 
     For Each oTradeCondition In oTradeStep.Conditions
       If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
@@ -567,6 +636,75 @@ Partial Module modDBUpdates
     ' does not have.
     oTradeCondition.VBARule = oReader.ReadString
   End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3A reads: the step's next reader.
+    ''' </summary>
+    Private Sub TradeConditionToBinary20072C(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary20072C(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3A reads.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary20072C(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
+    End Sub
 
   Public Sub OrderDetailsFromBinary20072C(ByVal oBin As BinaryReader, _
                                     ByRef oTradePlanOrder As ITradePlanOrder)

@@ -24,7 +24,7 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
@@ -89,6 +89,76 @@ Partial Friend Module modDBUpdates
         oTradeCondition.Satisfied = oReader.ReadBoolean
         oTradeCondition.NextStep = oReader.ReadInt32
         oTradeCondition.VBARule = oReader.ReadString
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3E reads: the step's next reader.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2007PR3A(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(False)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary2007PR3A(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3E reads.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2007PR3A(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
     ''' <summary>
     ''' This reads the same order record as the PR3E version, but it leaves the limit offset
@@ -325,7 +395,7 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
@@ -401,6 +471,86 @@ Partial Friend Module modDBUpdates
         oTradeCondition.Satisfied = oReader.ReadBoolean
         oTradeCondition.NextStep = oReader.ReadInt32
         oTradeCondition.VBARule = oReader.ReadString
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3I reads: the step's next reader.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2007PR3E(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(False)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary2007PR3E(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+        oWriter.Write(oTradeCondition.StopAlwaysActive)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3I reads.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2007PR3E(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.ATRPeriods))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetUnit))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
     Public Sub OrderDetailsFromBinary2007PR3E(oBin As BinaryReader, ByRef oTradePlanOrder As ITradePlanOrder)
         oTradePlanOrder.OrderSubmitted = oBin.ReadBoolean

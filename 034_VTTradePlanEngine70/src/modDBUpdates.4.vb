@@ -171,7 +171,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         For Each oTradeCond In oTradeStep.Conditions
             ' Conditions the reader downgraded to None, from an unresolvable indicator stop, are
             ' not written.
@@ -279,6 +279,87 @@ Partial Module modDBUpdates
         oTradeCondition.VBARule = oReader.ReadString
         oTradeCondition.StopAlwaysActive = oReader.ReadBoolean
 
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3K reads: the step's next reader.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2007PR3I(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(False)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary2007PR3I(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(CInt(tStopInfo.nEntryCalcOption))
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+        oWriter.Write(oTradeCondition.StopAlwaysActive)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3K reads.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2007PR3I(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.ATRPeriods))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetUnit))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
 
     ''' <summary>
@@ -534,7 +615,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         For Each oTradeCond In oTradeStep.Conditions
             If oTradeCond.ConditionType = enuConditionType.enuUndefined Then Continue For
 
@@ -628,6 +709,89 @@ Partial Module modDBUpdates
         oTradeCondition.VBARule = oReader.ReadString
         oTradeCondition.StopAlwaysActive = oReader.ReadBoolean
 
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3G reads: the step's next reader.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2007PR3K(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(False)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary2007PR3K(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(CInt(tStopInfo.nEntryCalcOption))
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+        oWriter.Write(oTradeCondition.StopAlwaysActive)
+        oWriter.Write(oTradeCondition.SimBasedTesting)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3G reads.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2007PR3K(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.ATRPeriods))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(oTradePlanOrder.TriggerTime.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedStopPrice))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetUnit))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CBool(oTradePlanOrder.TriggerAtTime))
+        oWriter.Write(CBool(oTradePlanOrder.AllorNone))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
 
     ''' <summary>

@@ -65,9 +65,81 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
+    ''' Rewrites the template of a "2010 PR3H" file in the 2010 PR3I layout; the two Int16 values and the name in front of the plans are kept.
+    ''' </summary>
+    Private Sub UpdateTemplate2010PR3I(ByVal oDatabase As dao.Database, ByVal oOTUtility As IOTUtility, ByVal sTemplateName As String, ByRef sVersion As String)
+        Dim sSQL As String
+        Dim rs As dao.Recordset
+        Dim oReader As BinaryReader
+        Dim oTradePlanTemplate As ITradePlanTemplate
+        Dim oMemStream As MemoryStream
+        Dim oWriter As BinaryWriter
+        Dim nFirst As Short
+        Dim nSecond As Short
+
+        sVersion = "2010 PR3I"
+
+        sSQL = "Select [TradePlanData] From [TemplateData]"
+        rs = oDatabase.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
+
+        If rs.EOF = False Then
+
+            oReader = CDBUtils.ReadBinaryData(rs.Fields("TradePlanData"))
+
+            If oReader Is Nothing = False Then
+
+                oTradePlanTemplate = New CTradePlanTemplate
+                oTradePlanTemplate.LongPlan = New CTradePlan
+                oTradePlanTemplate.ShortPlan = New CTradePlan
+
+                nFirst = oReader.ReadInt16
+                nSecond = oReader.ReadInt16
+                oTradePlanTemplate.TemplateName = oReader.ReadString
+                TradePlanFromBinary2010PR3I("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplate.LongPlan)
+                TradePlanFromBinary2010PR3I("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplate.ShortPlan)
+                oReader.Close()
+
+                oMemStream = New MemoryStream
+                oWriter = New BinaryWriter(oMemStream)
+
+                oWriter.Write(nFirst)
+                oWriter.Write(nSecond)
+                oWriter.Write(oTradePlanTemplate.TemplateName)
+                TradePlanToBinary2010PR3I(oTradePlanTemplate.LongPlan, oWriter)
+                TradePlanToBinary2010PR3I(oTradePlanTemplate.ShortPlan, oWriter)
+
+                rs.Edit()
+                CDBUtils.AppendBinaryData(oMemStream, rs.Fields("TradePlanData"))
+                rs.Update()
+
+                oWriter.Close()
+
+            End If
+
+        End If
+
+        rs.Close()
+
+        SetVersionNumber(oDatabase, sVersion)
+
+    End Sub
+
+    ''' <summary>
     ''' Rebuilds a plan from the PR3I layout. Identity fields come from the caller; everything else
     ''' comes from the reader in stored order.
     ''' </summary>
+    ''' <summary>
+    ''' Stores the version the file has been brought to in its single Version row.
+    ''' </summary>
+    Private Sub SetVersionNumber(ByVal oDatabase As dao.Database, ByVal sVersion As String)
+        Dim oQueryDef As dao.QueryDef
+
+        oQueryDef = oDatabase.CreateQueryDef("", "PARAMETERS pNumber Text ( 32 ); Update [Version] Set [Number] = pNumber")
+        oQueryDef.Parameters("pNumber").Value = sVersion
+        oQueryDef.Execute()
+        oQueryDef.Close()
+    End Sub
+
     Friend Sub TradePlanFromBinary2010PR3I(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oOTUtility As VTBase70.IOTUtility, ByVal oReader As BinaryReader, ByRef oTradePlan As VTBase70.ITradePlan)
         oTradePlan.AccountName = sAccountName
         oTradePlan.Symbol = sSymbol
@@ -113,6 +185,26 @@ Partial Module modDBUpdates
         oBin.Close()
     End Sub
 
+    ''' <summary>
+    ''' Writes the plan in the layout TradePlanFromBinary2010PR3K reads.
+    ''' </summary>
+    Friend Sub TradePlanToBinary2010PR3I(ByRef oTradePlan As ITradePlan, ByVal oWriter As BinaryWriter)
+        oWriter.Write(CShort(oTradePlan.TemplateTarget))
+        oWriter.Write(If(oTradePlan.TradePlanBase, String.Empty))
+        oWriter.Write(False)
+        oWriter.Write(oTradePlan.Started)
+        oWriter.Write(oTradePlan.Completed)
+        oWriter.Write(oTradePlan.StartDate.ToOADate)
+        oWriter.Write(oTradePlan.CompletedDate.ToOADate)
+        oWriter.Write(oTradePlan.CurrentStep)
+        oWriter.Write(oTradePlan.PreviousStep)
+        oWriter.Write(oTradePlan.InitialQuantity)
+        oWriter.Write(oTradePlan.NumSteps)
+        For Each oTradeStep As ITradeStep In oTradePlan.Steps
+            TradeStepToBinary2010PR3I(oTradeStep, oWriter)
+        Next
+    End Sub
+
     'This method restores the trade step from the binary stream
     Private Sub TradeStepFromBinary2010PR3I(ByVal oReader As BinaryReader, ByVal oOTUtility As VTBase70.IOTUtility, ByRef oTradeStep As ITradeStep)
         oTradeStep.Started = oReader.ReadBoolean
@@ -138,7 +230,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> 0 Then
@@ -246,6 +338,94 @@ Partial Module modDBUpdates
         oTradeCondition.SimBasedTesting = oReader.ReadBoolean
     End Sub
 
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3K reads: the step's next reader.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2010PR3I(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(0)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            oWriter.Write(oTradeCondition.Orders.Count)
+            For Each oOrder As ITradePlanOrder In oTradeCondition.Orders
+                OrderDetailsToBinary2010PR3I(oWriter, oOrder)
+            Next
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(CInt(tStopInfo.nEntryCalcOption))
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+        oWriter.Write(oTradeCondition.StopAlwaysActive)
+        oWriter.Write(oTradeCondition.SimBasedTesting)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3K reads.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2010PR3I(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CShort(oTradePlanOrder.OrderClass))
+        oWriter.Write(CInt(oTradePlanOrder.LegID))
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.ATRPeriods))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(oTradePlanOrder.TriggerTime.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedStopPrice))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetUnit))
+        oWriter.Write(CBool(oTradePlanOrder.TriggerAtTime))
+        oWriter.Write(CBool(oTradePlanOrder.AllorNone))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
+        If (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuCall OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuPut) Then
+            oWriter.Write(CInt(oTradePlanOrder.OptionRoll))
+            oWriter.Write(CInt(oTradePlanOrder.OptionExpiration))
+            oWriter.Write(0)
+            If oTradePlanOrder.OrderSubmitted Then
+                If oTradePlanOrder.OptionContract Is Nothing Then oTradePlanOrder.OptionContract = New COption
+                oTradePlanOrder.OptionContract.ToBinary(oWriter)
+            End If
+        End If
+    End Sub
+
     'This method restores the trading order details from the binary stream
     Public Sub OrderDetailsFromBinary2010PR3I(ByVal oBin As BinaryReader, ByRef oTradePlanOrder As ITradePlanOrder)
         oTradePlanOrder.OrderClass = CType(oBin.ReadInt16, IOrder.enuOrderClass)
@@ -299,6 +479,66 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
+    ''' Rewrites the template of a "2010 PR3I" file in the 2010 PR3K layout; the two Int16 values and the name in front of the plans are kept.
+    ''' </summary>
+    Private Sub UpdateTemplate2010PR3K(ByVal oDatabase As dao.Database, ByVal oOTUtility As IOTUtility, ByVal sTemplateName As String, ByRef sVersion As String)
+        Dim sSQL As String
+        Dim rs As dao.Recordset
+        Dim oReader As BinaryReader
+        Dim oTradePlanTemplate As ITradePlanTemplate
+        Dim oMemStream As MemoryStream
+        Dim oWriter As BinaryWriter
+        Dim nFirst As Short
+        Dim nSecond As Short
+
+        sVersion = "2010 PR3K"
+
+        sSQL = "Select [TradePlanData] From [TemplateData]"
+        rs = oDatabase.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
+
+        If rs.EOF = False Then
+
+            oReader = CDBUtils.ReadBinaryData(rs.Fields("TradePlanData"))
+
+            If oReader Is Nothing = False Then
+
+                oTradePlanTemplate = New CTradePlanTemplate
+                oTradePlanTemplate.LongPlan = New CTradePlan
+                oTradePlanTemplate.ShortPlan = New CTradePlan
+
+                nFirst = oReader.ReadInt16
+                nSecond = oReader.ReadInt16
+                oTradePlanTemplate.TemplateName = oReader.ReadString
+                TradePlanFromBinary2010PR3K("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplate.LongPlan)
+                TradePlanFromBinary2010PR3K("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplate.ShortPlan)
+                oReader.Close()
+
+                oMemStream = New MemoryStream
+                oWriter = New BinaryWriter(oMemStream)
+
+                oWriter.Write(nFirst)
+                oWriter.Write(nSecond)
+                oWriter.Write(oTradePlanTemplate.TemplateName)
+                TradePlanToBinary2010PR3K(oTradePlanTemplate.LongPlan, oWriter)
+                TradePlanToBinary2010PR3K(oTradePlanTemplate.ShortPlan, oWriter)
+
+                rs.Edit()
+                CDBUtils.AppendBinaryData(oMemStream, rs.Fields("TradePlanData"))
+                rs.Update()
+
+                oWriter.Close()
+
+            End If
+
+        End If
+
+        rs.Close()
+
+        SetVersionNumber(oDatabase, sVersion)
+
+    End Sub
+
+    ''' <summary>
     ''' Same as the PR3I reader, except that a template target Int16 precedes TradePlanBase.
     ''' </summary>
     Friend Sub TradePlanFromBinary2010PR3K(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oOTUtility As VTBase70.IOTUtility, ByVal oReader As BinaryReader, ByRef oTradePlan As VTBase70.ITradePlan)
@@ -343,6 +583,27 @@ Partial Module modDBUpdates
         oBin.Close()
     End Sub
 
+    ''' <summary>
+    ''' Writes the plan in the layout TradePlanFromBinary2010PR3L reads.
+    ''' </summary>
+    Friend Sub TradePlanToBinary2010PR3K(ByRef oTradePlan As ITradePlan, ByVal oWriter As BinaryWriter)
+        oWriter.Write(CShort(oTradePlan.TemplateTarget))
+        oWriter.Write(CShort(oTradePlan.OptionsClass))
+        oWriter.Write(If(oTradePlan.TradePlanBase, String.Empty))
+        oWriter.Write(False)
+        oWriter.Write(oTradePlan.Started)
+        oWriter.Write(oTradePlan.Completed)
+        oWriter.Write(oTradePlan.StartDate.ToOADate)
+        oWriter.Write(oTradePlan.CompletedDate.ToOADate)
+        oWriter.Write(oTradePlan.CurrentStep)
+        oWriter.Write(oTradePlan.PreviousStep)
+        oWriter.Write(oTradePlan.InitialQuantity)
+        oWriter.Write(oTradePlan.NumSteps)
+        For Each oTradeStep As ITradeStep In oTradePlan.Steps
+            TradeStepToBinary2010PR3K(oTradeStep, oWriter)
+        Next
+    End Sub
+
     'This method restores the trade step from the binary stream
     Private Sub TradeStepFromBinary2010PR3K(ByVal oReader As BinaryReader, ByVal oOTUtility As VTBase70.IOTUtility, ByRef oTradeStep As ITradeStep)
         oTradeStep.Started = oReader.ReadBoolean
@@ -367,7 +628,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> 0 Then
@@ -464,6 +725,96 @@ Partial Module modDBUpdates
         oTradeCondition.SimBasedTesting = oReader.ReadBoolean
     End Sub
 
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3L reads: the step's next reader.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2010PR3K(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(0)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            oWriter.Write(oTradeCondition.Orders.Count)
+            For Each oOrder As ITradePlanOrder In oTradeCondition.Orders
+                OrderDetailsToBinary2010PR3K(oWriter, oOrder)
+            Next
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(CInt(tStopInfo.nEntryCalcOption))
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+        oWriter.Write(oTradeCondition.StopAlwaysActive)
+        oWriter.Write(oTradeCondition.SimBasedTesting)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3L reads.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2010PR3K(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CShort(oTradePlanOrder.OrderClass))
+        oWriter.Write(CInt(oTradePlanOrder.LegID))
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.ATRPeriods))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(oTradePlanOrder.TriggerTime.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedStopPrice))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetUnit))
+        oWriter.Write(CBool(oTradePlanOrder.TriggerAtTime))
+        oWriter.Write(CBool(oTradePlanOrder.AllorNone))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
+        If (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuCall) Or (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuPut) Then
+            oWriter.Write(CInt(oTradePlanOrder.OptionRoll))
+            oWriter.Write(CInt(oTradePlanOrder.OptionExpiration))
+            oWriter.Write(CBool(oTradePlanOrder.OptionITM))
+            oWriter.Write(CShort(oTradePlanOrder.OptionOffset))
+            oWriter.Write(CSng(oTradePlanOrder.OptionOffsetAmount))
+            If oTradePlanOrder.OrderSubmitted Then
+                If oTradePlanOrder.OptionContract Is Nothing Then oTradePlanOrder.OptionContract = New COption
+                oTradePlanOrder.OptionContract.ToBinary(oWriter)
+            End If
+        End If
+    End Sub
+
     'This method restores the trading order details from the binary stream
     Public Sub OrderDetailsFromBinary2010PR3K(ByVal oBin As BinaryReader, ByRef oTradePlanOrder As ITradePlanOrder)
         oTradePlanOrder.OrderClass = CType(oBin.ReadInt16, IOrder.enuOrderClass)
@@ -520,6 +871,69 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
+    ''' Rewrites the template of a "2010 PR3K" file in the current layout (target, options class, name, copy-long flag, long plan, short plan), which the template loader reads.
+    ''' </summary>
+    Private Sub UpdateTemplate2010PR3L(ByVal oDatabase As dao.Database, ByVal oOTUtility As IOTUtility, ByVal sTemplateName As String, ByRef sVersion As String)
+        Dim sSQL As String
+        Dim rs As dao.Recordset
+        Dim oReader As BinaryReader
+        Dim oTradePlanTemplate As ITradePlanTemplate
+        Dim oMemStream As MemoryStream
+        Dim oWriter As BinaryWriter
+        Dim nFirst As Short
+        Dim nSecond As Short
+
+        sVersion = "2010 PR3L"
+
+        sSQL = "Select [TradePlanData] From [TemplateData]"
+        rs = oDatabase.OpenRecordset(sSQL, dao.RecordsetTypeEnum.dbOpenDynaset)
+
+        If rs.EOF = False Then
+
+            oReader = CDBUtils.ReadBinaryData(rs.Fields("TradePlanData"))
+
+            If oReader Is Nothing = False Then
+
+                oTradePlanTemplate = New CTradePlanTemplate
+                oTradePlanTemplate.LongPlan = New CTradePlan
+                oTradePlanTemplate.ShortPlan = New CTradePlan
+
+                nFirst = oReader.ReadInt16
+                nSecond = oReader.ReadInt16
+                oTradePlanTemplate.TemplateName = oReader.ReadString
+                TradePlanFromBinary2010PR3L("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplate.LongPlan)
+                TradePlanFromBinary2010PR3L("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oReader, oTradePlanTemplate.ShortPlan)
+                oReader.Close()
+
+                oMemStream = New MemoryStream
+                oWriter = New BinaryWriter(oMemStream)
+
+                ' The plans carry the target and options class from here on; the template takes them
+                ' from its long plan, and the short plan is stored, not copied.
+                oWriter.Write(CShort(oTradePlanTemplate.LongPlan.TemplateTarget))
+                oWriter.Write(CShort(oTradePlanTemplate.LongPlan.OptionsClass))
+                oWriter.Write(oTradePlanTemplate.TemplateName)
+                oWriter.Write(False)
+                TradePlanToBinary2010PR3L(oTradePlanTemplate.LongPlan, oWriter)
+                TradePlanToBinary2010PR3L(oTradePlanTemplate.ShortPlan, oWriter)
+
+                rs.Edit()
+                CDBUtils.AppendBinaryData(oMemStream, rs.Fields("TradePlanData"))
+                rs.Update()
+
+                oWriter.Close()
+
+            End If
+
+        End If
+
+        rs.Close()
+
+        SetVersionNumber(oDatabase, sVersion)
+
+    End Sub
+
+    ''' <summary>
     ''' Same as the PR3K reader, except that an options class Int16 follows the template target.
     ''' </summary>
     Friend Sub TradePlanFromBinary2010PR3L(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oOTUtility As VTBase70.IOTUtility, ByVal oReader As BinaryReader, ByRef oTradePlan As VTBase70.ITradePlan)
@@ -563,6 +977,27 @@ Partial Module modDBUpdates
             CDBUtils.AppendBinaryData(oStream, oField)
         End If
         oBin.Close()
+    End Sub
+
+    ''' <summary>
+    ''' Writes the plan in the layout CTradePlan.FromBinary (the current layout) reads.
+    ''' </summary>
+    Friend Sub TradePlanToBinary2010PR3L(ByRef oTradePlan As ITradePlan, ByVal oWriter As BinaryWriter)
+        oWriter.Write(CShort(oTradePlan.TemplateTarget))
+        oWriter.Write(CShort(oTradePlan.OptionsClass))
+        oWriter.Write(If(oTradePlan.TradePlanBase, String.Empty))
+        oWriter.Write(oTradePlan.LongSide)
+        oWriter.Write(oTradePlan.Started)
+        oWriter.Write(oTradePlan.Completed)
+        oWriter.Write(oTradePlan.StartDate.ToOADate)
+        oWriter.Write(oTradePlan.CompletedDate.ToOADate)
+        oWriter.Write(oTradePlan.CurrentStep)
+        oWriter.Write(oTradePlan.PreviousStep)
+        oWriter.Write(oTradePlan.InitialQuantity)
+        oWriter.Write(oTradePlan.NumSteps)
+        For Each oTradeStep As ITradeStep In oTradePlan.Steps
+            TradeStepToBinary2010PR3L(oTradeStep, oWriter)
+        Next
     End Sub
 
 End Module
