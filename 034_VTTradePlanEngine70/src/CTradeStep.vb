@@ -12,7 +12,7 @@ Public Class CTradeStep
     Implements VTBase70.ITradeStep
 
 #Region "Members"
-    Private mlistConditions As List(Of VTBase70.ITradeCondition)
+    Private mlistConditions As New List(Of VTBase70.ITradeCondition)
     Private mbStarted As Boolean
     Private mbCompleted As Boolean
     Private mdStartDate As Date
