@@ -280,7 +280,7 @@ Partial Module modDBUpdates
   End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary20072C reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary20072C reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary5K(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -317,7 +317,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary20072C reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary20072C reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary5K(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
@@ -638,7 +638,7 @@ Partial Module modDBUpdates
   End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3A reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3A reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary20072C(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -675,7 +675,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3A reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3A reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary20072C(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))

@@ -92,7 +92,7 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3E reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3E reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary2007PR3A(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -130,7 +130,7 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3E reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3E reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary2007PR3A(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
@@ -474,7 +474,7 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3I reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3I reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary2007PR3E(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -513,7 +513,7 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3I reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3I reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary2007PR3E(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))

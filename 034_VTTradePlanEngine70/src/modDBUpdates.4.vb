@@ -282,7 +282,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3K reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3K reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary2007PR3I(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -322,7 +322,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3K reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3K reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary2007PR3I(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
@@ -712,7 +712,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3G reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3G reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary2007PR3K(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -753,7 +753,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3G reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3G reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary2007PR3K(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))

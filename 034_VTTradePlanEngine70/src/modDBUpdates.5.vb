@@ -318,7 +318,7 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3H reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3H reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary2010PR3G(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -360,7 +360,7 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3H reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3H reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary2010PR3G(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CShort(oTradePlanOrder.OrderClass))
@@ -718,7 +718,7 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3I reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3I reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary2010PR3H(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -761,7 +761,7 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3I reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3I reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary2010PR3H(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CShort(oTradePlanOrder.OrderClass))

@@ -339,7 +339,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3K reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3K reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary2010PR3I(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -382,7 +382,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3K reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3K reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary2010PR3I(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CShort(oTradePlanOrder.OrderClass))
@@ -726,7 +726,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3L reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3L reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary2010PR3K(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -769,7 +769,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3L reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3L reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary2010PR3K(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CShort(oTradePlanOrder.OrderClass))

@@ -161,7 +161,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the current layout, the one CTradeCondition reads: the step's next reader.
+    ''' Writes a condition in the current layout, the one CTradeCondition.FromBinary reads.
     ''' </summary>
     Private Sub TradeConditionToBinary2010PR3L(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo

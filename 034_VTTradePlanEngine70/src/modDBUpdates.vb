@@ -592,7 +592,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary5D reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary5D reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary5A(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -628,7 +628,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary5D reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary5D reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary5A(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
@@ -1057,7 +1057,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary5K reads: the step's next reader.
+    ''' Writes a condition in the layout TradeConditionFromBinary5K reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary5D(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
@@ -1093,7 +1093,7 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary5K reads.
+    ''' Writes an order in the layout OrderDetailsFromBinary5K reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub OrderDetailsToBinary5D(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
