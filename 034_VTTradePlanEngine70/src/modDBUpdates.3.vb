@@ -388,13 +388,15 @@ Partial Friend Module modDBUpdates
         Next
     End Sub
     Private Sub TradeStepToBinary2007PR3E(oTradeStep As ITradeStep, oWriter As BinaryWriter)
-        ' The order of fields here must mirror TradeStepFromBinary2007PR3E field for field.
+        ' The order of fields here must mirror TradeStepFromBinary2007PR3I, the reader of the next
+        ' upgrade step, field for field.
         oWriter.Write(CSng(0)) 'was Proportion
         oWriter.Write(False) 'was IsRunning
         oWriter.Write(oTradeStep.Started)
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
+        oWriter.Write(CDbl(0)) ' version placeholder, which the next step reader skips
         oWriter.Write(WrittenConditionCount(oTradeStep))
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions

@@ -171,6 +171,7 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
+        oWriter.Write(CDbl(0)) ' version placeholder, which the next step reader skips
         oWriter.Write(WrittenConditionCount(oTradeStep))
         For Each oTradeCond In oTradeStep.Conditions
             ' Conditions the reader downgraded to None, from an unresolvable indicator stop, are
