@@ -12,7 +12,7 @@ Public Class CTradeStep
     Implements VTBase70.ITradeStep
 
 #Region "Members"
-    Private mlistConditions As List(Of VTBase70.ITradeCondition)
+    Private mlistConditions As New List(Of VTBase70.ITradeCondition)
     Private mbStarted As Boolean
     Private mbCompleted As Boolean
     Private mdStartDate As Date
@@ -32,9 +32,10 @@ Public Class CTradeStep
         oWriter.Write(mdStartDate.ToOADate)
         oWriter.Write(mdCompletedDate.ToOADate)
 
-        oWriter.Write(mlistConditions.Count)
+        ' Undefined conditions are skipped below, so they are not counted either.
+        oWriter.Write(mlistConditions.FindAll(Function(oCondition) oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined).Count)
         For Each oCondition As ITradeCondition In mlistConditions
-            If oCondition.ConditionType = ITradeCondition.enuConditionType.NONE Then
+            If oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined Then
                 'Skip these
             Else
                 oCondition.ToBinary(oWriter)
@@ -154,7 +155,7 @@ Public Class CTradeStep
                     For Each oTradeOrder As ITradePlanOrder In oCondition.Orders
                         ' Only a BROKER-class order of a stop type counts; a stop kept by the plan
                         ' itself does not.
-                        bHasStopOrder = oTradeOrder.OrderClass = IOrder.enuOrderClass.BROKER AndAlso COrderUtils.IsStopOrder(oTradeOrder.OrderType)
+                        bHasStopOrder = oTradeOrder.OrderClass = IOrder.enuOrderClass.enuStockFuture AndAlso COrderUtils.IsStopOrder(oTradeOrder.OrderType)
                         If bHasStopOrder Then Exit For
                     Next
                 Else

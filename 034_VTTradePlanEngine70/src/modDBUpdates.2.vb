@@ -29,8 +29,8 @@ Partial Module modDBUpdates
       If Not (oBin Is Nothing) Then
         oTradePlan = New CTradePlan
 
-        TradePlanFromBinary5K("", "", "", "", enuSymbolType.Unknown, _
-                              enuPeriodicity.UnknownPeriodicity, _
+        TradePlanFromBinary5K("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, _
+                              enuPeriodicity.enuPeriodInvalid, _
                               0, oOTUtility, oBin, oTradePlan)
         ' The reader is closed before Edit so the field is no longer being read when it is
         ' replaced.
@@ -40,7 +40,7 @@ Partial Module modDBUpdates
         ' the new bytes are lost when the recordset closes.
         oRS.Edit()
         TradePlanToBinary5K(oTradePlan, oRS.Fields("TradePlanData"))
-        oRS.Update(UpdateTypeEnum.dbUpdateRegular)
+        oRS.Update()
       End If
     End If
 
@@ -176,10 +176,10 @@ Partial Module modDBUpdates
     oWriter.Write(oTradeStep.StartDate.ToOADate)
     oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-    oWriter.Write(oTradeStep.NumConditions)
+    oWriter.Write(WrittenConditionCount(oTradeStep))
 
     For Each oTradeCondition In oTradeStep.Conditions
-      If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.NoConditionSpecified Then
+      If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
         TradeConditionToBinary5K(oTradeCondition, oWriter)
       End If
     Next
@@ -193,24 +193,24 @@ Partial Module modDBUpdates
                                   ByVal oOTUtility As IOTUtility, _
                                   ByRef oTradeCondition As ITradeCondition)
 
-    Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+    Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
     oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
     oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
     ' The order block comes before the stop block, so limit-with-stop conditions read the order
     ' first. The single order always sits at index 0.
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrderCondition _
-        Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder _
+        Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
       oTradeCondition.Orders.Add(New CTradePlanOrder)
       OrderDetailsFromBinary5K(oReader, oTradeCondition.Orders(0))
     End If
 
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrderCondition Or _
-        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
       ' Only non-virtual stops have a stop block in the stream. For any other VirtualType
       ' nothing is read here, and the condition keeps its type with no stop attached.
-      If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None Then
+      If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
         Dim nLen As Integer
         Dim sInPresets As String
         Dim sInProperty As String
@@ -252,10 +252,10 @@ Partial Module modDBUpdates
           ' stop is dropped. A limit-with-stop condition keeps its order and becomes a plain
           ' limit condition; a stop-only condition has nothing left and becomes
           ' NoConditionSpecified, which TradeStepToBinary5K leaves out of the rewritten step.
-          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrderCondition
+          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
           Else
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.NoConditionSpecified
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
           End If
 
           For i = 0 To nNumInParams - 1
@@ -278,6 +278,75 @@ Partial Module modDBUpdates
     oTradeCondition.Satisfied = oReader.ReadBoolean
     oTradeCondition.NextStep = oReader.ReadInt32
   End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary20072C reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub TradeConditionToBinary5K(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary5K(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary20072C reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary5K(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
+    End Sub
 
   ''' <summary>
   ''' Fixed part of an order record: 3 bools (3 bytes), 4 Int16 (8), Int32 (4), 2 Singles (8),
@@ -346,14 +415,14 @@ Partial Module modDBUpdates
       If Not (oBin Is Nothing) Then
         oTradePlan = New CTradePlan
 
-        TradePlanFromBinary20072C("", "", "", "", enuSymbolType.Unknown, _
-                              enuPeriodicity.UnknownPeriodicity, _
+        TradePlanFromBinary20072C("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, _
+                              enuPeriodicity.enuPeriodInvalid, _
                               0, oOTUtility, oBin, oTradePlan)
         oBin.Close()
 
         oRS.Edit()
         TradePlanToBinary20072C(oTradePlan, oRS.Fields("TradePlanData"))
-        oRS.Update(UpdateTypeEnum.dbUpdateRegular)
+        oRS.Update()
       End If
     End If
 
@@ -473,10 +542,10 @@ Partial Module modDBUpdates
     oWriter.Write(oTradeStep.StartDate.ToOADate)
     oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-    oWriter.Write(oTradeStep.NumConditions)
+    oWriter.Write(WrittenConditionCount(oTradeStep))
 
     For Each oTradeCondition In oTradeStep.Conditions
-      If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.NoConditionSpecified Then
+      If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
         TradeConditionToBinary20072C(oTradeCondition, oWriter)
       End If
     Next
@@ -486,20 +555,20 @@ Partial Module modDBUpdates
                                   ByVal oOTUtility As IOTUtility, _
                                   ByRef oTradeCondition As ITradeCondition)
 
-    Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+    Dim oSDKCollection As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
     oTradeCondition.ConditionType = CType(oReader.ReadInt16, ITradeCondition.enuConditionType)
     oTradeCondition.VirtualType = CType(oReader.ReadInt16, ITradeCondition.enuVirtualType)
 
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrderCondition _
-        Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder _
+        Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
       oTradeCondition.Orders.Add(New CTradePlanOrder)
       OrderDetailsFromBinary20072C(oReader, oTradeCondition.Orders(0))
     End If
 
-    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrderCondition Or _
-        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
-      If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.None Then
+    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+      If oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
         Dim nLen As Integer
         Dim sInPresets As String
         Dim sInProperty As String
@@ -538,10 +607,10 @@ Partial Module modDBUpdates
           ' limit condition; a stop-only condition has nothing left and becomes
           ' NoConditionSpecified, which TradeStepToBinary20072C leaves out of the rewritten
           ' step.
-          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitWithStopOrderCondition Then
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrderCondition
+          If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
           Else
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.NoConditionSpecified
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
           End If
 
           For i = 0 To nNumInParams - 1
@@ -567,6 +636,75 @@ Partial Module modDBUpdates
     ' does not have.
     oTradeCondition.VBARule = oReader.ReadString
   End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3A reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub TradeConditionToBinary20072C(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary20072C(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3A reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary20072C(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
+    End Sub
 
   Public Sub OrderDetailsFromBinary20072C(ByVal oBin As BinaryReader, _
                                     ByRef oTradePlanOrder As ITradePlanOrder)
@@ -626,14 +764,14 @@ Partial Module modDBUpdates
       If Not (oBin Is Nothing) Then
         oTradePlan = New CTradePlan
 
-        TradePlanFromBinary2007PR3A("", "", "", "", enuSymbolType.Unknown, _
-                              enuPeriodicity.UnknownPeriodicity, _
+        TradePlanFromBinary2007PR3A("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, _
+                              enuPeriodicity.enuPeriodInvalid, _
                               0, oOTUtility, oBin, oTradePlan)
         oBin.Close()
 
         oRS.Edit()
         TradePlanToBinary2007PR3A(oTradePlan, True, oRS.Fields("TradePlanData"))
-        oRS.Update(UpdateTypeEnum.dbUpdateRegular)
+        oRS.Update()
       End If
     End If
 

@@ -144,6 +144,28 @@ Partial Module modDBUpdates
         oDB.Execute(sSQL)
     End Sub
 
+    ''' <summary>
+    ''' True when the database holds a table of that name.
+    ''' </summary>
+    Private Function TableExists(ByVal oDatabase As dao.Database, ByVal sTable As String) As Boolean
+        Dim oRecordSet As dao.Recordset
+
+        Try
+            oRecordSet = oDatabase.OpenRecordset("Select * From [" & sTable & "] Where 1 = 0", dao.RecordsetTypeEnum.dbOpenForwardOnly, dao.RecordsetOptionEnum.dbReadOnly)
+            oRecordSet.Close()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' How many of the step's conditions the step writers store: those of type Undefined are left out.
+    ''' </summary>
+    Private Function WrittenConditionCount(ByVal oTradeStep As ITradeStep) As Integer
+        Return oTradeStep.Conditions.FindAll(Function(oCondition) oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined).Count
+    End Function
+
     Private Function GetVersionNumber(ByVal oDatabase As dao.Database) As String
         '       Given a database that initially does not have a Version table
         '       Assumes 6.1 if no version table found
@@ -217,8 +239,8 @@ Partial Module modDBUpdates
                 ' are the only condition types whose reader creates an order.
                 For Each oStep In oPlan.Steps
                     For Each oCondition In oStep.Conditions
-                        If oCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder Or _
-                            oCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrder Then
+                        If oCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Or _
+                            oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
                             For Each oOrder In oCondition.Orders
                                 oOrder.TimeLimit = 5
                             Next
@@ -426,12 +448,12 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
 
         For Each oCondition In oTradeStep.Conditions
             ' Conditions whose type is None are not written. The reader sets None when a
             ' StopOrder's stop cannot be loaded.
-            If oCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary5A(oCondition, oWriter)
             End If
         Next oCondition
@@ -462,15 +484,15 @@ Partial Module modDBUpdates
         Dim oSDKCollection As SortedList
 
         ' The stop lookup is fetched once per condition, before any bytes are read.
-        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         ' Each condition starts with two Int16 values: the type, then the virtual type.
         oTradeCondition.ConditionType = oReader.ReadInt16
         oTradeCondition.VirtualType = oReader.ReadInt16
 
         'If this condition has orders, read the order
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder Or _
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Or _
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
             ' The order is read before the stop block, so a StopOrder that later becomes None has
             ' still consumed its order bytes.
             oTradeCondition.Orders.Add(New CTradePlanOrder)
@@ -478,11 +500,11 @@ Partial Module modDBUpdates
         End If
 
         'If this condition has a stop, read the stop information.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Or _
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder And _
-            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.DisplayEntry Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And _
+            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
-            ' And binds tighter than Or. This block runs for CheckStopSingleOrder, or for
+            ' And binds tighter than Or. This block runs for a stop condition, or for
             ' StopOrder only when VirtualType is DisplayEntry. The name length is one byte, so a
             ' stop name is at most 255 characters.
             lStopNameLen = oReader.ReadByte
@@ -519,14 +541,14 @@ Partial Module modDBUpdates
                     oTradeCondition.Stop.Unit = oReader.ReadInt16
 
                 Else
-                    ' The stop is unusable, so the condition is downgraded: CheckStopSingleOrder
-                    ' becomes StopOrder, and StopOrder becomes None. A None condition is then
+                    ' The stop is unusable, so the condition is downgraded: a stop-and-order
+                    ' condition keeps its order, and a stop-only one becomes None. A None condition is then
                     ' dropped on write.
                     oTradeCondition.Stop = Nothing
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     ' The stop data is still consumed and discarded so that the fields after the
@@ -541,10 +563,10 @@ Partial Module modDBUpdates
                 End If
             Else
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
 
                 For lStopParamIndex = 0 To lStopParamCount - 1
@@ -567,6 +589,74 @@ Partial Module modDBUpdates
         oTradeCondition.Satisfied = oReader.ReadBoolean
         oTradeCondition.NextStep = oReader.ReadInt32
 
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary5D reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub TradeConditionToBinary5A(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary5A(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary5D reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary5A(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
 
     Public Sub OrderDetailsFromBinary5A(ByVal oBin As BinaryReader, ByRef oTradePlanOrder As ITradePlanOrder)
@@ -846,10 +936,10 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
 
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
 
         For Each oCondition In oTradeStep.Conditions
-            If oCondition.ConditionType <> ITradeCondition.enuConditionType.None Then
+            If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary5D(oCondition, oWriter)
             End If
         Next oCondition
@@ -879,22 +969,22 @@ Partial Module modDBUpdates
         Dim lStopParamIndex As Int32
         Dim oSDKCollection As SortedList
 
-        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.Stop)
+        oSDKCollection = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         oTradeCondition.ConditionType = oReader.ReadInt16()
         oTradeCondition.VirtualType = oReader.ReadInt16()
 
         'If this condition has orders, read the order
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder Or _
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.LimitOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Or _
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             OrderDetailsFromBinary5D(oReader, oTradeCondition.Orders(0))
         End If
 
         'If this condition has a stop, read the stop information.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Or _
-            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder And _
-            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.DisplayEntry Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
+            oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And _
+            oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
 
             ' Same layout and rules as TradeConditionFromBinary5A: a byte length, then the name
             ' characters, then the parameter count.
@@ -924,10 +1014,10 @@ Partial Module modDBUpdates
 
                 Else
                     oTradeCondition.Stop = Nothing
-                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Then
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder
+                    If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                     Else
-                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                        oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                     End If
 
                     For lStopParamIndex = 0 To lStopParamCount - 1
@@ -940,10 +1030,10 @@ Partial Module modDBUpdates
                 End If
             Else
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.CheckStopSingleOrder Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.StopOrder
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.None
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
 
                 For lStopParamIndex = 0 To lStopParamCount - 1
@@ -964,6 +1054,74 @@ Partial Module modDBUpdates
         oTradeCondition.Satisfied = oReader.ReadBoolean()
         oTradeCondition.NextStep = oReader.ReadInt32()
 
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary5K reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub TradeConditionToBinary5D(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary5D(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary5K reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary5D(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
 
     Public Sub OrderDetailsFromBinary5D(ByVal oBin As BinaryReader, ByRef oTradePlanOrder As ITradePlanOrder)
