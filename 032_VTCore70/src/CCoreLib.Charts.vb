@@ -75,6 +75,14 @@ Partial Public Class CCoreLib
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The open chart window of a symbol's bars of a periodicity/compression; Nothing while none
+    ''' is.
+    ''' </summary>
+    Private Shared Function FindChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) As frmChart
+        Return Application.OpenForms.OfType(Of frmChart).FirstOrDefault(Function(frm) String.Equals(frm.RTData.Symbol, sSymbol, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(frm.RTData.Country, sCountry, StringComparison.OrdinalIgnoreCase) AndAlso frm.RTData.SymbolType = nSymbolType AndAlso frm.Periodicity = nPeriodicity AndAlso frm.Compression = nCompression)
+    End Function
+
     Private Sub ChartClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
         If sender Is mfrmChart Then mfrmChart = Nothing
         If mfrmChart Is Nothing AndAlso Not moMainUI Is Nothing Then moMainUI.mnuViewChartsChecked = False

@@ -472,8 +472,7 @@ Partial Public Class CCoreLib
     End Function
 
     Private Function IOTSignalWatch_AddGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTSignalWatch.AddGraph
-        NotJoined("IOTSignalWatch.AddGraph")
-        Return Nothing
+        Return IOTUtility_AddGraph(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, oGraph)
     End Function
 
     Private Function IOTSignalWatch_ChangeGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTSignalWatch.ChangeGraph
@@ -492,8 +491,7 @@ Partial Public Class CCoreLib
     End Function
 
     Private Function IOTSignalWatch_SelectGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTSignalWatch.SelectGraph
-        NotJoined("IOTSignalWatch.SelectGraph")
-        Return Nothing
+        Return IOTUtility_SelectGraph(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression, oGraph)
     End Function
 
     Private Sub IOTSignalWatch_RemoveAllSymbols() Implements IOTSignalWatch.RemoveAllSymbols

@@ -106,9 +106,17 @@ Partial Public Class CCoreLib
         NotJoined("IOTUtility.UnSubscribeAnalyzeNotification")
     End Sub
 
+    ''' <summary>
+    ''' Adds the graph to the price plot of the open chart of the symbol's bars of that timeframe
+    ''' and draws it; False while no such chart is open.
+    ''' </summary>
     Private Function IOTUtility_AddGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTUtility.AddGraph
-        NotJoined("IOTUtility.AddGraph")
-        Return Nothing
+        Dim frm As frmChart = FindChart(sSymbol, sCountry, nSymbolType, nPeriodicity, nCompression)
+
+        If frm Is Nothing Then Return False
+        frm.Chart.AddGraph(oGraph, enuPCDChartZone.enuChartZonePricePlot)
+        frm.Redraw()
+        Return True
     End Function
 
     Private Function IOTUtility_ChangeGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTUtility.ChangeGraph
@@ -126,9 +134,17 @@ Partial Public Class CCoreLib
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Selects the graph on the open chart of the symbol's bars of that timeframe that holds it;
+    ''' False while no such chart holds it.
+    ''' </summary>
     Private Function IOTUtility_SelectGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTUtility.SelectGraph
-        NotJoined("IOTUtility.SelectGraph")
-        Return Nothing
+        Dim frm As frmChart = FindChart(sSymbol, sCountry, nSymbolType, nPeriodicity, nCompression)
+
+        If frm Is Nothing OrElse Not oGraph.PictureObject Is frm.Chart Then Return False
+        CType(frm.Chart, IOTPicture).GraphSelChange(oGraph)
+        frm.Redraw()
+        Return True
     End Function
 
     Private Function IOTUtility_GetMarketDate(ByVal oTP As INSTradePeriodPC) As Date Implements IOTUtility.GetMarketDate

@@ -124,4 +124,44 @@ Public Class GraphsTests
         Assert.Contains("Graphical objects: 22 drawing tools saved and reloaded, 0 did not come back equal", sLog)
     End Sub
 
+    ''' <summary>
+    ''' The option finder's target: added through the core to the open chart of its symbol (to no
+    ''' chart of another), set to a bar's date and a price, it gives that bar's TBO and the price,
+    ''' and is drawn once selected.
+    ''' </summary>
+    <Fact>
+    Public Sub TargetAddedThroughTheCoreToTheOpenChartGivesItsBarAndPrice()
+        Dim oTarget As IOTGraph = New CDrawTarget
+        Dim bOther, bAdded, bSelected As Boolean
+        Dim aoPoints() As PointF = Nothing
+        Dim lTBO As Integer
+
+        Dim sLog As String = CoreTests.RunThroughCore(
+            Sub(oCore)
+                Dim oUtility As IOTUtility = oCore
+                oCore.mnuTestChartingClick()
+                Dim oChartDP As IOTDP = CType(Application.OpenForms.OfType(Of frmChart).Last.Chart, INSChart).DP
+                With oChartDP
+                    bOther = oUtility.AddGraph("OTHER", .Country, .Exchange, .SymbolType, .Periodicity, .Compression, oTarget)
+                    bAdded = oUtility.AddGraph(.Symbol, .Country, .Exchange, .SymbolType, .Periodicity, .Compression, oTarget)
+                End With
+                Dim oDP As IOTDP = oTarget.DataObject
+                lTBO = oDP.TBO(oDP.NumRec - 5)
+                oTarget.SetProperties(enuGraphProp.enuGraphPropChartZone, enuPCDChartZone.enuChartZonePricePlot)
+                oTarget.SetProperties(enuTrendlineProp.enuLinePropDate1, oDP.Date(oDP.NumRec - 5))
+                oTarget.SetProperties(enuTrendlineProp.enuLinePropPrice1, 123.5!)
+                oTarget.SetProperties(-9991S, True)
+                aoPoints = CType(oTarget.GetProperties(enuGraphProp.enuGraphPoints), PointF())
+                bSelected = oUtility.SelectGraph(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, oDP.Periodicity, oDP.Compression, oTarget)
+            End Sub)
+
+        Assert.False(bOther)
+        Assert.True(bAdded)
+        Assert.Equal({New PointF(lTBO, 123.5!)}, aoPoints)
+        Assert.True(bSelected)
+        Assert.True(oTarget.Selected)
+        Assert.False(oTarget.Dirty)
+        Assert.DoesNotContain("Error", sLog)
+    End Sub
+
 End Class
