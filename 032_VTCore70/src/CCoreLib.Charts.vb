@@ -115,9 +115,12 @@ Partial Public Class CCoreLib
             oSystem.ParameterValue(1) = 4
             sResult &= vbCrLf & TL("System %1: %2", CHART_TEST_SYSTEM, If(oChart.AddSystem(oSystem, CHART_TEST_SYSTEM) Is Nothing, TL("failed"), TL("plotted")))
 
-            ' The drawing tools of 030 are settings classes; no class of the program is a graph
-            ' (IOTGraph) that the chart could take.
-            sResult &= vbCrLf & TL("Drawing tool: failed, no drawing tool class exists")
+            Dim oDP As COTDPBase = mfrmChart.RTData.DP(enuPeriodicity.enuPeriodDaily, 1)
+            Dim oTarget As IOTGraph = New VTGraphs70.CDrawTarget
+            oChart.AddGraph(oTarget, enuPCDChartZone.enuChartZonePricePlot)
+            oTarget.SetProperties(enuTrendlineProp.enuLinePropDate1, oDP.[Date](oDP.NumRec - 1))
+            oTarget.SetProperties(enuTrendlineProp.enuLinePropPrice1, oDP.Close(oDP.NumRec - 1))
+            sResult &= vbCrLf & TL("Drawing tool %1: %2", oTarget.Name, If(oTarget.IsEmpty, TL("failed"), TL("drawn")))
 
             mfrmChart.Redraw()
             sResult &= vbCrLf & TL("Redrawn")
