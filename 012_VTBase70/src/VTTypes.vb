@@ -299,6 +299,10 @@ Public Enum enuGraphProp
     enuGraphPoints = -9994
     enuGraphTPExchange = -9993
     enuGraphPropShowAcrossAllTimeframes = -9992
+    ''' <summary>
+    ''' Set (to True) after the other properties, so the graph rebuilds itself from them.
+    ''' </summary>
+    enuGraphPropUpdateModel = -9991
 End Enum
 
 <System.Runtime.InteropServices.Guid("17FFF827-ECD5-4988-AC10-C40A87EF24F6")> _

@@ -3,6 +3,8 @@ Imports System.Drawing
 Imports VTBase70
 Imports VTBrokerageUtility70
 Imports VTUtility70
+Imports enuOrderAction = VTBase70.IOrder.enuOrderAction
+Imports enuOrderClass = VTBase70.IOrder.enuOrderClass
 
 Partial Friend Class COptionFinder
 	
@@ -88,7 +90,7 @@ Partial Friend Class COptionFinder
 		moDPCurrent = oDP
 		' Daily data supplies the historical closes and dates used for pricing, whatever the
 		' chart's periodicity.
-		moDailyDP = CType(oDP.GetDP(enuDPConfirmation.NSData, enuPeriodicity.Daily, 1), COTDPBase)
+		moDailyDP = CType(oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1), COTDPBase)
 	End Sub
 	
 	Friend Shared Function RankByToShortString(ByVal nRankBy As COptionFinder.enuRankBy) As String
@@ -198,7 +200,7 @@ Partial Friend Class COptionFinder
 						oThread.Start(oFinderData)
 						
 						Do While oFinderData.Processed = False
-							goProcess.DoEvents(False)
+							VTProcess70.modMain.goProcess.DoEvents(False)
 							Thread.Sleep(100)
 						Loop
 					End If
@@ -253,7 +255,7 @@ Partial Friend Class COptionFinder
 			
 			dFirstExpiration = Date.MaxValue
 			For Each oPos In aoPositions
-				If oPos.SymbolType = enuSymbolType.Option Then
+				If oPos.SymbolType = enuSymbolType.enuSymbolTypeOption Then
 					If oPos.Contract.ExpirationDate.CompareTo(dFirstExpiration) < 0 Then
 						dFirstExpiration = oPos.Contract.ExpirationDate
 					End If
@@ -294,7 +296,7 @@ Partial Friend Class COptionFinder
 	Private Function GetPlansToRun(ByVal nDirection As enuDirection, ByVal oTemplate As ITradePlanTemplate, ByVal bAlwaysRunAll As Boolean) As List(Of ITradePlan)
 		Dim oPlans As List(Of ITradePlan) = New List(Of ITradePlan)
 		
-		If oTemplate.OptionsClass = ITradePlanTemplate.enuOptionsClass.Singles Then
+		If oTemplate.OptionsClass = ITradePlanTemplate.enuOptionsClass.enuBullishBearish Then
 			Select Case nDirection
 				Case enuDirection.enuBearish
 					oPlans.Add(moTradePlanManager.CloneTradePlan(oTemplate.ShortPlan))
@@ -342,7 +344,7 @@ Partial Friend Class COptionFinder
 		
 		Try
 			For Each oOrder In oFinderData.TPOrderCopies.Values
-				If oOrder.OrderClass <> enuOrderClass.Stock Then
+				If oOrder.OrderClass <> enuOrderClass.enuStockFuture Then
 					oFinderData.BaseContracts.Add(oOrder.LegID, GetContractFromOrder(oOrder, oFinderData, True))
 				End If
 			Next
@@ -372,7 +374,7 @@ Partial Friend Class COptionFinder
 		
 		For nOrderIndex = nStartOrder To oFinderData.TPOrders.Count - 1
 			oOptionOrder = oFinderData.TPOrders(nOrderIndex)
-			If oOptionOrder.OrderClass <> enuOrderClass.Stock Then
+			If oOptionOrder.OrderClass <> enuOrderClass.enuStockFuture Then
 				oOptionOrderCopy = oFinderData.TPOrderCopies(oOptionOrder.LegID)
 				
 				For nExp = nStartExpOffset To oFinderData.ExpOffsetMax
@@ -497,7 +499,7 @@ Partial Friend Class COptionFinder
 		For nIndex = nStart - 1 To 0 Step -1
 			oInsideOrder = oFinderData.TPOrders(nIndex)
 			
-			If oOutsideOrder.OrderClass <> enuOrderClass.Stock AndAlso oInsideOrder.OrderClass <> enuOrderClass.Stock Then
+			If oOutsideOrder.OrderClass <> enuOrderClass.enuStockFuture AndAlso oInsideOrder.OrderClass <> enuOrderClass.enuStockFuture Then
 				oInsideOrderCopy = oFinderData.TPOrderCopies(oInsideOrder.LegID)
 				
 				oInsideContract = GetContractFromOrder(oInsideOrder, oFinderData, False)
@@ -570,7 +572,7 @@ Partial Friend Class COptionFinder
 		Dim oPosition As CPositionInfo
 		
 		' Slope templates get a quantity of at least 100, others at least 1.
-		If oPlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Slope Then
+		If oPlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
 			fInitialQuantity = Math.Max(oPlan.InitialQuantity, 100)
 		Else
 			fInitialQuantity = Math.Max(oPlan.InitialQuantity, 1)
@@ -579,7 +581,7 @@ Partial Friend Class COptionFinder
 		For Each oOrder In oFinderData.TPOrders
 			' Buys and covers are positive, other actions negative, e.g. initial 200 with
 			' QuantityPercent 50 gives +100 for a buy and -100 for a sell.
-			If oOrder.OrderAction = enuOrderAction.Buy OrElse oOrder.OrderAction = enuOrderAction.Cover Then
+			If oOrder.OrderAction = enuOrderAction.enuBuy OrElse oOrder.OrderAction = enuOrderAction.enuCover Then
 				'Leave as positive, to this is positve.
 				fOrderQuantity = fInitialQuantity * (oOrder.QuantityPercent / 100.0!)
 			Else
@@ -593,7 +595,7 @@ Partial Friend Class COptionFinder
 			If oFinderData.PositionsCache.ContainsKey(sKey) Then
 				aoPositions.Add(oFinderData.PositionsCache(sKey))
 			Else
-				If oOrder.OrderClass <> enuOrderClass.Stock Then
+				If oOrder.OrderClass <> enuOrderClass.enuStockFuture Then
 					oContract = GetContractFromOrder(oOrder, oFinderData, False)
 					
 					If Not (oContract Is Nothing) Then
@@ -602,7 +604,7 @@ Partial Friend Class COptionFinder
 						If oContract.Contract.IsFromRealChain AndAlso _
 							oContract.Date.Date = moDPCurrent.Date(oFinderData.CurrentRec) Then
 							
-							If oOrder.OrderAction = enuOrderAction.Buy OrElse oOrder.OrderAction = enuOrderAction.Cover Then
+							If oOrder.OrderAction = enuOrderAction.enuBuy OrElse oOrder.OrderAction = enuOrderAction.enuCover Then
 								dPrice = oContract.Ask
 							Else
 								dPrice = oContract.Bid
@@ -616,7 +618,7 @@ Partial Friend Class COptionFinder
 						oPosition.Symbol = oContract.Contract.Symbol
 						oPosition.Country = moDPCurrent.Country
 						oPosition.Exchange = "CTradeplanManager.CreatePositionInfo: Unknown exchange"
-						oPosition.SymbolType = enuSymbolType.Option
+						oPosition.SymbolType = enuSymbolType.enuSymbolTypeOption
 						oPosition.EntryPrice = CSng(dPrice)
 						oPosition.Bid = oContract.Bid
 						oPosition.Ask = oContract.Ask
@@ -679,7 +681,7 @@ Partial Friend Class COptionFinder
 		If aoPositions Is Nothing OrElse aoPositions.Length <> oFinderData.TPOrders.Count Then Return False
 		
 		For nIndex = 0 To aoPositions.Length - 1
-			If aoPositions(nIndex).SymbolType = enuSymbolType.Option Then
+			If aoPositions(nIndex).SymbolType = enuSymbolType.enuSymbolTypeOption Then
 				' Every option leg must expire on or after the target start; unless
 				' AllowExpiration is set, it must also last until the target end.
 				If aoPositions(nIndex).Contract.ExpirationDate < oFinderData.TargetStartDate Then Return False
@@ -704,7 +706,7 @@ Partial Friend Class COptionFinder
 		
 		If oFinderData.Settings.ApplyFilters Then
 			For Each oOrder In oFinderData.TPOrders
-				If oOrder.OrderClass <> enuOrderClass.Stock Then
+				If oOrder.OrderClass <> enuOrderClass.enuStockFuture Then
 					oContract = GetContractFromOrder(oOrder, oFinderData, False)
 					bResult = bResult AndAlso (Not (oContract Is Nothing))
 					
@@ -715,7 +717,7 @@ Partial Friend Class COptionFinder
 						
 						' Research and Study modes check price against the historical daily close
 						' and skip the volume and spread limits.
-						If goGlobals.Mode <> enuMode.Research AndAlso goGlobals.Mode <> enuMode.Study Then
+						If goGlobals.Mode <> enuMode.LAB_MODE AndAlso goGlobals.Mode <> enuMode.GAME_MODE Then
 							bResult = bResult AndAlso (oContract.Last >= oFinderData.Settings.PriceMin) AndAlso (oContract.Last <= oFinderData.Settings.PriceMax)
 							bResult = bResult AndAlso (oContract.Volume >= oFinderData.Settings.VolumeMin) AndAlso (oContract.Volume <= oFinderData.Settings.VolumeMax)
 						Else
@@ -730,7 +732,7 @@ Partial Friend Class COptionFinder
 				If Not bResult Then Exit For
 			Next
 			
-			If goGlobals.Mode <> enuMode.Research AndAlso goGlobals.Mode <> enuMode.Study Then
+			If goGlobals.Mode <> enuMode.LAB_MODE AndAlso goGlobals.Mode <> enuMode.GAME_MODE Then
 				bResult = bResult AndAlso (fBidAskSpread >= oFinderData.Settings.BidAskSpreadMin) AndAlso (fBidAskSpread <= oFinderData.Settings.BidAskSpreadMax)
 			End If
 		End If
@@ -750,7 +752,7 @@ Partial Friend Class COptionFinder
 			
 			' For a Neutral-class template the position must test neutral; other classes pass here
 			' without that test.
-			bResult = (bResult AndAlso oFinderData.Template.OptionsClass <> ITradePlanTemplate.enuOptionsClass.Neutral) OrElse IsNeutralPosition(aoPositions, moDailyDP)
+			bResult = (bResult AndAlso oFinderData.Template.OptionsClass <> ITradePlanTemplate.enuOptionsClass.enuNeutral) OrElse IsNeutralPosition(aoPositions, moDailyDP)
 			
 			bResult = bResult AndAlso (oFinderData.Settings.MarginMin <= oFinderData.Margin) AndAlso (oFinderData.Settings.MarginMax >= oFinderData.Margin)
 		End If
@@ -774,7 +776,7 @@ Partial Friend Class COptionFinder
 		' none.
 		dFirstExpiration = Date.MaxValue
 		For Each oPos In aoPositions
-			If oPos.SymbolType = enuSymbolType.Option Then
+			If oPos.SymbolType = enuSymbolType.enuSymbolTypeOption Then
 				If oPos.Contract.ExpirationDate.CompareTo(dFirstExpiration) < 0 Then
 					dFirstExpiration = oPos.Contract.ExpirationDate
 				End If
@@ -926,7 +928,7 @@ Partial Friend Class COptionFinder
 		
 		If oResult.ValueAtEntry = 0 Then Exit Sub
 		
-		' The loss level is the configured offset from the current close.
+		' The loss level is the configured offset from the current bar's open.
 		oResult.LossLevel = CSng(COrderUtils.GetPriceFromOffset(moDPCurrent, nCurrentRec, COrderUtils.DefaultATRPeriods, oSettings.AdjustedLossAmount, oSettings.LossDirection, oSettings.LossUnit, CDbl(moDPCurrent.Close(nCurrentRec)), True))
 		
 		' Baseline risk: value at the loss level on the current date with no IV change.
@@ -1068,13 +1070,68 @@ Partial Friend Class COptionFinder
 			oContract = oFinderData.ContractsCache(sKey)
 		Else
 			With oTPOrder
-				oContract = moDPCurrent.OptionData.GetContractsByInTheMoney(.OptionOffsetAmount, .OptionITM, .OptionOffset, .OptionRoll, .OptionExpiration, (.OrderClass = enuOrderClass.LongCall), moDPCurrent.Close(oFinderData.CurrentRec), CTradePlanUtils.GetOptionsNowDate, moDPCurrent.Symbol)
+				oContract = moDPCurrent.OptionData.GetContractsByInTheMoney(.OptionOffsetAmount, .OptionITM, .OptionOffset, .OptionRoll, .OptionExpiration, (.OrderClass = enuOrderClass.enuCall), moDPCurrent.Close(oFinderData.CurrentRec), CTradePlanUtils.GetOptionsNowDate, moDPCurrent.Symbol)
 			End With
 			oFinderData.ContractsCache.Add(sKey, oContract)
 		End If
 		' Reached only when the LegID is absent, so Add cannot collide.
 		oFinderData.RunContracts.Add(oTPOrder.LegID, oContract)
 		Return oContract
+	End Function
+	
+	''' <summary>
+	''' The price targets the positions are measured against, as points of TBO (X) and price (Y).
+	''' The chart's target graph gives them when it has points. Without them one target is made from
+	''' the settings: PriceTargetAmount (in PriceTargetUnit) above the close of record nCurrentRec,
+	''' below it for a short bias, TimeTarget bars later; bSetTarget then tells the caller to keep
+	''' it, since nothing else holds it.
+	''' </summary>
+	Friend Shared Function GetTargetPoints(ByVal bLongBias As Boolean, ByVal oDP As COTDPBase, ByVal oSettings As COptionFinderSettings, ByVal aoGraphPoints() As PointF, ByVal nCurrentRec As Integer, ByRef bSetTarget As Boolean) As PointF()
+		Dim aoPoints(NUM_POINTS_TARGET - 1) As PointF
+		Dim nDirection As IOrder.enuOffsetDirection
+		
+		If aoGraphPoints IsNot Nothing AndAlso aoGraphPoints.Length > 0 Then
+			bSetTarget = False
+			Return aoGraphPoints
+		End If
+		
+		nDirection = CType(IIf(bLongBias, IOrder.enuOffsetDirection.enuAboveClose, IOrder.enuOffsetDirection.enuBelowClose), IOrder.enuOffsetDirection)
+		aoPoints(0).X = oDP.ConvertDateToTBO(oDP.Date(nCurrentRec), oDP.Periodicity, oDP.Compression) + oSettings.TimeTarget
+		aoPoints(0).Y = CSng(COrderUtils.GetPriceFromOffset(oDP, nCurrentRec, COrderUtils.DefaultATRPeriods, oSettings.PriceTargetAmount, nDirection, oSettings.PriceTargetUnit, oDP.Close(nCurrentRec), True))
+		bSetTarget = True
+		Return aoPoints
+	End Function
+	
+	Friend Shared Function GetTargetPoints(ByVal bLongBias As Boolean, ByVal oDP As COTDPBase, ByVal oSettings As COptionFinderSettings, ByVal aoGraphPoints() As PointF, ByVal nCurrentRec As Integer) As PointF()
+		Dim bSetTarget As Boolean
+		
+		Return GetTargetPoints(bLongBias, oDP, oSettings, aoGraphPoints, nCurrentRec, bSetTarget)
+	End Function
+	
+	''' <summary>
+	''' A position is neutral when its value hardly moves with the underlying on the last record of
+	''' oDP: its delta, measured over 1% either side of the close, is below 0.1 per unit of the
+	''' underlying held (a long straddle at the money is neutral, a long call is not).
+	''' </summary>
+	Private Shared Function IsNeutralPosition(ByVal aoPositions() As CPositionInfo, ByVal oDP As COTDPBase) As Boolean
+		Const MAX_NEUTRAL_DELTA As Double = 0.1
+		Dim nRec As Integer
+		Dim fClose As Single
+		Dim dDelta As Double
+		Dim dUnits As Double
+		Dim oPos As CPositionInfo
+		
+		nRec = CTradePlanUtils.GetLastRec(oDP)
+		If aoPositions Is Nothing OrElse aoPositions.Length = 0 OrElse nRec < 0 Then Return False
+		fClose = oDP.Close(nRec)
+		
+		For Each oPos In aoPositions
+			dUnits = dUnits + Math.Abs(oPos.Quantity)
+		Next
+		If dUnits = 0 OrElse fClose <= 0 Then Return False
+		
+		dDelta = (CTradeStats.PositionValue(aoPositions, oDP, oDP.Date(nRec), fClose * 1.01!) - CTradeStats.PositionValue(aoPositions, oDP, oDP.Date(nRec), fClose * 0.99!)) / (fClose * 0.02!)
+		Return Math.Abs(dDelta) / dUnits < MAX_NEUTRAL_DELTA
 	End Function
 	
 	''' <summary>

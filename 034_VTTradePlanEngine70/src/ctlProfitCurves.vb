@@ -69,7 +69,7 @@ Friend Class ctlProfitCurves
         If moDP Is Nothing Then Exit Sub
         If moDP.NumRec <= 0 Then Exit Sub
         For i = 0 To maoPositions.Length - 1
-            If maoPositions(i).SymbolType = enuSymbolType.stOption Then
+            If maoPositions(i).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 ' #1/1/1970# marks "no expiration found yet", so the earliest option expiration
                 ' wins.
                 If (maoPositions(i).Contract.ExpirationDate < dtExpiration) OrElse (dtExpiration = #1/1/1970#) Then
@@ -214,7 +214,7 @@ Friend Class ctlProfitCurves
         oGraphics.DrawLine(Pens.Black, mtDevScale.fOriginX, fYDev, mtDevScale.fOriginX + mtDevScale.fWidth, fYDev)
 
         For i = 0 To maoPositions.Length - 1
-            If maoPositions(i).SymbolType = enuSymbolType.stOption Then
+            If maoPositions(i).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                 CUtility.ScaleCoordinates(mtUserScale, False, mtDevScale, False, maoPositions(i).Contract.StrikePrice, 0, fXDev, 0)
                 oGraphics.DrawLine(Pens.Black, fXDev, mtDevScale.fOriginY, fXDev, mtDevScale.fOriginY + mtDevScale.fHeight)
             End If

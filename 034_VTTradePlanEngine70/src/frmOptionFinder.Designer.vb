@@ -118,17 +118,14 @@ Partial Class frmOptionFinder
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.tdbPlans.ExtendRightColumn = True
         Me.tdbPlans.GroupByCaption = "Drag a column header here to group by that column"
-        Me.tdbPlans.Images.Add(CType(resources.GetObject("tdbPlans.Images"), System.Drawing.Image))
         Me.tdbPlans.Location = New System.Drawing.Point(6, 44)
         Me.tdbPlans.Name = "tdbPlans"
         Me.tdbPlans.PreviewInfo.Location = New System.Drawing.Point(0, 0)
         Me.tdbPlans.PreviewInfo.Size = New System.Drawing.Size(0, 0)
         Me.tdbPlans.PreviewInfo.ZoomFactor = 75
-        Me.tdbPlans.PrintInfo.PageSettings = CType(resources.GetObject("tdbPlans.PrintInfo.PageSettings"), System.Drawing.Printing.PageSettings)
         Me.tdbPlans.RecordSelectors = False
         Me.tdbPlans.Size = New System.Drawing.Size(674, 224)
         Me.tdbPlans.TabIndex = 4
-        Me.tdbPlans.PropBag = resources.GetString("tdbPlans.PropBag")
         '
         'lblRankBy
         '
@@ -167,17 +164,14 @@ Partial Class frmOptionFinder
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.tdbPositions.ExtendRightColumn = True
         Me.tdbPositions.GroupByCaption = "Drag a column header here to group by that column"
-        Me.tdbPositions.Images.Add(CType(resources.GetObject("tdbPositions.Images"), System.Drawing.Image))
         Me.tdbPositions.Location = New System.Drawing.Point(6, 16)
         Me.tdbPositions.Name = "tdbPositions"
         Me.tdbPositions.PreviewInfo.Location = New System.Drawing.Point(0, 0)
         Me.tdbPositions.PreviewInfo.Size = New System.Drawing.Size(0, 0)
         Me.tdbPositions.PreviewInfo.ZoomFactor = 75
-        Me.tdbPositions.PrintInfo.PageSettings = CType(resources.GetObject("tdbPositions.PrintInfo.PageSettings"), System.Drawing.Printing.PageSettings)
         Me.tdbPositions.RecordSelectors = False
         Me.tdbPositions.Size = New System.Drawing.Size(674, 228)
         Me.tdbPositions.TabIndex = 0
-        Me.tdbPositions.PropBag = resources.GetString("tdbPositions.PropBag")
         '
         'cmdSettings
         '
@@ -289,17 +283,14 @@ Partial Class frmOptionFinder
                     Or System.Windows.Forms.AnchorStyles.Left) _
                     Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.tdbPrices.GroupByCaption = "Drag a column header here to group by that column"
-        Me.tdbPrices.Images.Add(CType(resources.GetObject("tdbPrices.Images"), System.Drawing.Image))
         Me.tdbPrices.Location = New System.Drawing.Point(0, 0)
         Me.tdbPrices.Name = "tdbPrices"
         Me.tdbPrices.PreviewInfo.Location = New System.Drawing.Point(0, 0)
         Me.tdbPrices.PreviewInfo.Size = New System.Drawing.Size(0, 0)
         Me.tdbPrices.PreviewInfo.ZoomFactor = 75
-        Me.tdbPrices.PrintInfo.PageSettings = CType(resources.GetObject("tdbPrices.PrintInfo.PageSettings"), System.Drawing.Printing.PageSettings)
         Me.tdbPrices.Size = New System.Drawing.Size(678, 142)
         Me.tdbPrices.TabIndex = 0
         Me.tdbPrices.Text = "C1TrueDBGrid1"
-        Me.tdbPrices.PropBag = resources.GetString("tdbPrices.PropBag")
         '
         'cmdFilters
         '

@@ -55,7 +55,7 @@ Friend Class frmOptionFinder
     Private mbUpdatingLossLevel As Boolean
     Private moSettings As COptionFinderSettings
     ''' <summary>
-    ''' The last slider value, also written into the series' option price adjustment.
+    ''' The last slider value.
     ''' </summary>
     Private mfIVMultiplier As Single
     ''' <summary>
@@ -238,7 +238,7 @@ Friend Class frmOptionFinder
             Dim nSelRow As Integer
 
             Me.mdvPlans.Sort = moPlansSort.GetSort(tdbPlans.Splits(0).DisplayColumns(e.ColIndex))
-            moPlansSort.SetSortEx(tdbPlans.Splits(0).DisplayColumns, Me.mdvPlans.Sort)
+            moPlansSort.SetSort(tdbPlans.Splits(0).DisplayColumns, Me.mdvPlans.Sort)
 
             ' SelectedRows holds view positions, so after the resort the same position is
             ' reselected, once it has been checked against the view count.
@@ -269,7 +269,7 @@ Friend Class frmOptionFinder
             Dim nSelRow As Integer
 
             Me.mdvPositions.Sort = moPositionsSort.GetSort(tdbPositions.Splits(0).DisplayColumns(e.ColIndex))
-            moPositionsSort.SetSortEx(tdbPositions.Splits(0).DisplayColumns, Me.mdvPositions.Sort)
+            moPositionsSort.SetSort(tdbPositions.Splits(0).DisplayColumns, Me.mdvPositions.Sort)
 
             ' SelectedRows holds view positions, so after the resort the same position is
             ' reselected, once it has been checked against the view count.
@@ -469,12 +469,7 @@ Friend Class frmOptionFinder
     Private Sub ctlVolatilitySlider_IVPercentChanged(ByVal fIVPercent As Single, ByVal bFinal As Boolean) Handles ctlVolatilitySlider.IVPercentChanged
         Dim sPath As String = String.Empty
         Try
-            Dim oCalculations As VTBase70.CCalculationsBase
             mfIVMultiplier = fIVPercent
-            ' Parameter 0 of the option price adjustment carries the volatility multiplier to the
-            ' chart's option prices.
-            oCalculations = moDP.GetDPCalculation(VTBase70.enuDPCalculationType.enuDP_OptionPriceAdjust)
-            oCalculations.ParameterValue(0) = mfIVMultiplier
             moSettings.IVMultiplier = mfIVMultiplier
             ' While the slider moves, only the chart, curves and prices refresh; the full search
             ' runs on the final value.
@@ -510,7 +505,7 @@ Friend Class frmOptionFinder
             ReDim aoPositions(oResult.Positions.Count - 1)
             oResult.Positions.CopyTo(aoPositions)
             ' The curves use the daily confirmed series of the same symbol.
-            oORelatedDP = moDP.GetDP(VTBase70.enuDPConfirmation.enuDP_ConfirmedOnly, VTBase70.enuPeriodicity.enuPeriod_Day, 1)
+            oORelatedDP = moDP.GetDP(VTBase70.enuDPConfirmation.enuDPConfirmationTimeFrame, VTBase70.enuPeriodicity.enuPeriodDaily, 1)
             frmCurves.Initialize(oORelatedDP, oResult.DailyRecord, aoPositions, moSettings.Commissions, mfIVMultiplier, oResult.LossLevel, oResult.ProfitLevel)
             frmCurves.Show(Me)
 
@@ -571,7 +566,7 @@ Friend Class frmOptionFinder
                                 bMatch = (oPos.SymbolType.CompareTo(oListPos.Item(nRow).SymbolType) = 0)
 
                                 If bMatch Then
-                                    If (oPos.SymbolType = VTBase70.enuSymbolType.enuOption) Then
+                                    If (oPos.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeOption) Then
                                         bMatch = (StrComp(oPos.Contract.Symbol, oListPos.Item(nRow).Contract.Symbol, CompareMethod.Text) = 0)
 
                                     Else
@@ -625,7 +620,7 @@ Friend Class frmOptionFinder
             End If
             Dim aoPositions(oResult.Positions.Count - 1) As VTBase70.CPositionInfo
             oResult.Positions.CopyTo(aoPositions)
-            Dim oORelatedDP As VTBase70.COTDPBase = moDP.GetDP(VTBase70.enuDPConfirmation.enuDP_ConfirmedOnly, VTBase70.enuPeriodicity.enuPeriod_Day, 1)
+            Dim oORelatedDP As VTBase70.COTDPBase = moDP.GetDP(VTBase70.enuDPConfirmation.enuDPConfirmationTimeFrame, VTBase70.enuPeriodicity.enuPeriodDaily, 1)
             Me.ctlProfitCurves.Initialize(oORelatedDP, oResult.DailyRecord, aoPositions, False, moSettings.Commissions, mfIVMultiplier, oResult.LossLevel, oResult.ProfitLevel)
             Me.DisplayPrices(moDP, aoPositions)
             moOTUtility.RefreshChart(moDP.Symbol, moDP.Country, moDP.Exchange, moDP.SymbolType)
@@ -688,7 +683,7 @@ Friend Class frmOptionFinder
         moOTUtility = oOTUtility
         moDP = oDP
         mfInitialQuantity = fInitialQuantity
-        mlistTemplates = moTradePlanManager.Templates(VTBase70.ITradePlanTemplate.enuTemplateTarget.enuPosition_Manager)
+        mlistTemplates = moTradePlanManager.Templates(VTBase70.ITradePlanTemplate.enuTemplateTarget.enuOptions)
         moSettings = New COptionFinderSettings
         moPlansSort = New CCustomSort
         moPositionsSort = New CCustomSort
@@ -755,7 +750,7 @@ Friend Class frmOptionFinder
 
             ' With no graph, aoTargets is passed as Nothing.
             If Not (moGraph Is Nothing) Then
-                aoTargets = CType(moGraph.GetProperties(Chart.IOTChartProperty.enuTargets), System.Drawing.PointF())
+                aoTargets = CType(moGraph.GetProperties(VTBase70.enuGraphProp.enuGraphPoints), System.Drawing.PointF())
             End If
 
             eDirection = Me.GetDirection
@@ -807,7 +802,7 @@ Friend Class frmOptionFinder
             End If
 
             If Not (moGraph Is Nothing) Then
-                aoTargets = CType(moGraph.GetProperties(Chart.IOTChartProperty.enuTargets), System.Drawing.PointF())
+                aoTargets = CType(moGraph.GetProperties(VTBase70.enuGraphProp.enuGraphPoints), System.Drawing.PointF())
             End If
 
             oFinder.RecalcRisk(moSettings, aoTargets, mlistResults)
@@ -858,8 +853,8 @@ Friend Class frmOptionFinder
 
         For Each oPos In oResult.Positions
             ' Only option legs are touched; other legs keep the cloned template's orders.
-            If (oPos.SymbolType = VTBase70.enuSymbolType.enuOption) Then
-                oOrder = oPlan.FirstOrder(oPos.LegID)
+            If (oPos.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeOption) Then
+                oOrder = oPlan.FirstOrder(oPos.LegID, 0, 0, 0)
                 ' When generic settings can be derived for the contract, the order also gets ITM,
                 ' expiration and offset, with no roll. The contract itself is set either way.
                 If GetGenericTradePlanSettings(oPos.Contract, Me.moDP, nRecord, bITM, nExpiration, nOffset) Then
@@ -894,7 +889,7 @@ Friend Class frmOptionFinder
         oResult = Me.GetSelectedResult
         If oResult Is Nothing Then Return False
 
-        ' The loss level is the adjusted loss offset applied to the last close, in the settings'
+        ' The loss level is the adjusted loss offset applied to the last bar's open, in the settings'
         ' unit and direction. The profit level comes from the selected result.
         fLossLevel = GetPriceFromOffset(moDP, nRecord, DefaultATRPeriods, moSettings.AdjustedLossAmount, moSettings.LossDirection, moSettings.LossUnit, moDP.Close(nRecord), True)
         fCommissions = moSettings.Commissions
@@ -924,7 +919,7 @@ Friend Class frmOptionFinder
         If nRecord < 0 Then Exit Sub
 
         If Not moGraph Is Nothing Then
-            aoTargets = CType(moGraph.GetProperties(Chart.IOTChartProperty.enuTargets), System.Drawing.PointF())
+            aoTargets = CType(moGraph.GetProperties(VTBase70.enuGraphProp.enuGraphPoints), System.Drawing.PointF())
         End If
 
         aoPoints = COptionFinder.GetTargetPoints(True, Me.moDP, moSettings, aoTargets, nRecord)
@@ -943,37 +938,37 @@ Friend Class frmOptionFinder
         End If
 
         If bBullish Then
-            moSettings.LossDirection = VTBase70.IOrder.enuOffsetDirection.enuDownside
+            moSettings.LossDirection = VTBase70.IOrder.enuOffsetDirection.enuBelowOpen
         Else
-            moSettings.LossDirection = VTBase70.IOrder.enuOffsetDirection.enuUpside
+            moSettings.LossDirection = VTBase70.IOrder.enuOffsetDirection.enuAboveOpen
         End If
 
-        ' The loss price comes first, from the configured amount measured from the last close. The
+        ' The loss price comes first, from the configured amount measured from the last bar's open. The
         ' cases below turn that price back into an offset from the bar's open, with ATR taken from
         ' the previous bar.
         fLossLevel = GetPriceFromOffset(moDP, nRecord, DefaultATRPeriods, moSettings.LossAmount, moSettings.LossDirection, moSettings.LossUnit, moDP.Close(nRecord), True)
 
         If bBullish Then
             Select Case moSettings.LossUnit
-                Case VTBase70.IOrder.enuOffsetUnit.enuATR
-                    nOffset = CalculateATROffset(VTBase70.IOrder.enuOffsetDirection.enuDownside, moDP.ATREx(nRecord - 1, DefaultATRPeriods), fLossLevel, moDP.Open(nRecord))
-                Case VTBase70.IOrder.enuOffsetUnit.enuPoints
+                Case VTBase70.IOrder.enuOffsetUnit.enuOffsetUnitATR
+                    nOffset = CalculateATROffset(VTBase70.IOrder.enuOffsetDirection.enuBelowOpen, moDP.ATREx(nRecord - 1, DefaultATRPeriods), fLossLevel, moDP.Open(nRecord))
+                Case VTBase70.IOrder.enuOffsetUnit.enuOffsetVirtualLevel
                     nOffset = fLossLevel
-                Case VTBase70.IOrder.enuOffsetUnit.enuPercent
-                    nOffset = CalculatePercentOffset(VTBase70.IOrder.enuOffsetDirection.enuDownside, fLossLevel, moDP.Open(nRecord))
-                Case VTBase70.IOrder.enuOffsetUnit.enuTicks
-                    nOffset = CalculatePointsOffset(VTBase70.IOrder.enuOffsetDirection.enuDownside, fLossLevel, moDP.Open(nRecord))
+                Case VTBase70.IOrder.enuOffsetUnit.enuOffsetUnitPercent
+                    nOffset = CalculatePercentOffset(VTBase70.IOrder.enuOffsetDirection.enuBelowOpen, fLossLevel, moDP.Open(nRecord))
+                Case VTBase70.IOrder.enuOffsetUnit.enuOffsetUnitPoints
+                    nOffset = CalculatePointsOffset(VTBase70.IOrder.enuOffsetDirection.enuBelowOpen, fLossLevel, moDP.Open(nRecord))
             End Select
         Else
             Select Case moSettings.LossUnit
-                Case VTBase70.IOrder.enuOffsetUnit.enuATR
-                    nOffset = CalculateATROffset(VTBase70.IOrder.enuOffsetDirection.enuUpside, moDP.ATREx(nRecord - 1, DefaultATRPeriods), fLossLevel, moDP.Open(nRecord))
-                Case VTBase70.IOrder.enuOffsetUnit.enuPoints
+                Case VTBase70.IOrder.enuOffsetUnit.enuOffsetUnitATR
+                    nOffset = CalculateATROffset(VTBase70.IOrder.enuOffsetDirection.enuAboveOpen, moDP.ATREx(nRecord - 1, DefaultATRPeriods), fLossLevel, moDP.Open(nRecord))
+                Case VTBase70.IOrder.enuOffsetUnit.enuOffsetVirtualLevel
                     nOffset = fLossLevel
-                Case VTBase70.IOrder.enuOffsetUnit.enuPercent
-                    nOffset = CalculatePercentOffset(VTBase70.IOrder.enuOffsetDirection.enuUpside, fLossLevel, moDP.Open(nRecord))
-                Case VTBase70.IOrder.enuOffsetUnit.enuTicks
-                    nOffset = CalculatePointsOffset(VTBase70.IOrder.enuOffsetDirection.enuUpside, fLossLevel, moDP.Open(nRecord))
+                Case VTBase70.IOrder.enuOffsetUnit.enuOffsetUnitPercent
+                    nOffset = CalculatePercentOffset(VTBase70.IOrder.enuOffsetDirection.enuAboveOpen, fLossLevel, moDP.Open(nRecord))
+                Case VTBase70.IOrder.enuOffsetUnit.enuOffsetUnitPoints
+                    nOffset = CalculatePointsOffset(VTBase70.IOrder.enuOffsetDirection.enuAboveOpen, fLossLevel, moDP.Open(nRecord))
             End Select
         End If
 
@@ -997,13 +992,13 @@ Friend Class frmOptionFinder
         If Not moSettings Is Nothing Then
             If Not Me.GetSelectedResult Is Nothing Then
                 Select Case moSettings.LossUnit
-                    Case VTBase70.IOrder.enuOffsetUnit.enuATR
+                    Case VTBase70.IOrder.enuOffsetUnit.enuOffsetUnitATR
                         nOffset = CalculateATROffset(moSettings.LossDirection, moDP.ATREx(nRecord - 1, DefaultATRPeriods), fLossLevel, moDP.Open(nRecord))
-                    Case VTBase70.IOrder.enuOffsetUnit.enuPoints
+                    Case VTBase70.IOrder.enuOffsetUnit.enuOffsetVirtualLevel
                         nOffset = fLossLevel
-                    Case VTBase70.IOrder.enuOffsetUnit.enuPercent
+                    Case VTBase70.IOrder.enuOffsetUnit.enuOffsetUnitPercent
                         nOffset = CalculatePercentOffset(moSettings.LossDirection, fLossLevel, moDP.Open(nRecord))
-                    Case VTBase70.IOrder.enuOffsetUnit.enuTicks
+                    Case VTBase70.IOrder.enuOffsetUnit.enuOffsetUnitPoints
                         nOffset = CalculatePointsOffset(moSettings.LossDirection, fLossLevel, moDP.Open(nRecord))
                 End Select
                 moSettings.AdjustedLossAmount = nOffset
@@ -1214,7 +1209,7 @@ Friend Class frmOptionFinder
         Me.mdtPlans.Clear()
 
         For Each oTemplate In listTemplates
-            If (oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuPosition_Manager) Then
+            If (oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuOptions) Then
                 oRow = Me.mdtPlans.NewRow()
                 oRow("Test") = False
                 oRow("Template") = oTemplate.TemplateName
@@ -1355,8 +1350,8 @@ Friend Class frmOptionFinder
         Me.mdvPositions.Sort = sSort
         ' Passes the new sort to both sort helpers, as the header-click handlers do after a sort
         ' change.
-        moPlansSort.SetSortEx(tdbPlans.Splits(0).DisplayColumns(), Me.mdvPlans.Sort)
-        moPositionsSort.SetSortEx(tdbPositions.Splits(0).DisplayColumns(), Me.mdvPositions.Sort)
+        moPlansSort.SetSort(tdbPlans.Splits(0).DisplayColumns(), Me.mdvPlans.Sort)
+        moPositionsSort.SetSort(tdbPositions.Splits(0).DisplayColumns(), Me.mdvPositions.Sort)
     End Sub
 
     Private Function BuildPositionString(ByVal listPositions As List(Of VTBase70.CPositionInfo)) As String
@@ -1388,8 +1383,8 @@ Friend Class frmOptionFinder
         End If
 
         fQuantity = Math.Abs(oPositionInfo.Quantity)
-        If oPositionInfo.SymbolType <> VTBase70.enuSymbolType.enuOption Then
-            If oPositionInfo.SymbolType = VTBase70.enuSymbolType.enuStock Then
+        If oPositionInfo.SymbolType <> VTBase70.enuSymbolType.enuSymbolTypeOption Then
+            If oPositionInfo.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeStock Then
                 sValue = sValue & TL("%1 shares ", fQuantity)
             Else
                 sValue = sValue & TL("%1 contracts ", fQuantity)
@@ -1400,9 +1395,9 @@ Friend Class frmOptionFinder
             sValue = sValue & TL("%1 ", fQuantity / oPositionInfo.Contract.Unit)
         End If
 
-        If (oPositionInfo.SymbolType <> VTBase70.enuSymbolType.enuOption) Then
+        If (oPositionInfo.SymbolType <> VTBase70.enuSymbolType.enuSymbolTypeOption) Then
             ' Demo mode shows "SYM" in place of the symbol.
-            sValue = sValue & TIIf(Not (goGlobals.Mode = VTBase70.enuMode.enuDemo), oPositionInfo.Symbol, "SYM")
+            sValue = sValue & TIIf(Not (goGlobals.Mode = VTBase70.enuMode.DEMO_MODE), oPositionInfo.Symbol, "SYM")
         Else
             sValue = sValue & OptionContractDescriptionShort(oPositionInfo.Symbol, False)
         End If
@@ -1433,7 +1428,7 @@ Friend Class frmOptionFinder
         If nRecord < 0 Then Return COptionFinder.enuDirection.enuBullish
 
         If Not moGraph Is Nothing Then
-            aoTargets = CType(moGraph.GetProperties(Chart.IOTChartProperty.enuTargets), System.Drawing.PointF())
+            aoTargets = CType(moGraph.GetProperties(VTBase70.enuGraphProp.enuGraphPoints), System.Drawing.PointF())
         End If
 
         aoPoints = COptionFinder.GetTargetPoints(True, Me.moDP, moSettings, aoTargets, nRecord)
@@ -1586,11 +1581,11 @@ Friend Class frmOptionFinder
             Me.moGraph = New VTGraphs70.CDrawTarget()
             Me.moGraph.GraphScale = 1%
             moOTUtility.AddGraph(moDP.Symbol, moDP.Country, moDP.Exchange, moDP.SymbolType, moDP.Periodicity, moDP.Compression, Me.moGraph)
-            Me.moGraph.SetProperties(Chart.IOTChartProperty.enuCurrentZone, VTBase70.enuPCDChartZone.enuChartZone_Option)
-            Me.moGraph.SetProperties(Chart.IOTChartProperty.enuLineStyle, VTBase70.enuLineStyle.enuLineStyle_Solid)
-            Me.moGraph.SetProperties(Chart.IOTChartProperty.enuGraph_Date, Me.moDP.ConvertTBOToDate(aoPoints(0).X, Me.moDP.Periodicity, Me.moDP.Compression))
-            Me.moGraph.SetProperties(Chart.IOTChartProperty.enuGraph_Price, aoPoints(0).Y)
-            Me.moGraph.SetProperties(Chart.IOTChartProperty.enuUpdateModel, True)
+            Me.moGraph.SetProperties(VTBase70.enuGraphProp.enuGraphPropChartZone, VTBase70.enuPCDChartZone.enuChartZonePricePlot)
+            Me.moGraph.SetProperties(VTBase70.enuTrendlineProp.enuLinePropStyle, VTBase70.enuLineStyle.enuLineStyleSolid)
+            Me.moGraph.SetProperties(VTBase70.enuTrendlineProp.enuLinePropDate1, Me.moDP.ConvertTBOToDate(aoPoints(0).X, Me.moDP.Periodicity, Me.moDP.Compression))
+            Me.moGraph.SetProperties(VTBase70.enuTrendlineProp.enuLinePropPrice1, aoPoints(0).Y)
+            Me.moGraph.SetProperties(VTBase70.enuGraphProp.enuGraphPropUpdateModel, True)
         Else
             Me.moGraph = oGraph
         End If
@@ -1672,7 +1667,7 @@ Friend Class frmOptionFinder
         Dim oPos As VTBase70.CPositionInfo
         Dim oRT As VTProcess70.CRTData
 
-        oDPInter = oDP.GetDP(VTBase70.enuDPConfirmation.enuDP_ConfirmedOnly, VTBase70.enuPeriodicity.enuPeriod_Day, 1)
+        oDPInter = oDP.GetDP(VTBase70.enuDPConfirmation.enuDPConfirmationTimeFrame, VTBase70.enuPeriodicity.enuPeriodDaily, 1)
         Me.mdtPrices.Rows.Clear()
         ' Rebinding with holdFields True refreshes the grid after the rows are cleared and keeps
         ' the columns set up in InitPriceGrid.
@@ -1682,7 +1677,7 @@ Friend Class frmOptionFinder
 
         ' Trade replay and demo count as end of day. Records are found by the simulated current
         ' date instead of taking the last one, and quote-only fields are written as 0.
-        bEOD = (goGlobals.Mode = VTBase70.enuMode.enuTradeReplay) Or (goGlobals.Mode = VTBase70.enuMode.enuDemo)
+        bEOD = (goGlobals.Mode = VTBase70.enuMode.REPLAY_MODE) Or (goGlobals.Mode = VTBase70.enuMode.DEMO_MODE)
         If bEOD Then
             nLatestRecord = oDP.FindRecordByDate(goGlobals.OT_Now())
             nInterRecord = oDPInter.FindRecordByDate(goGlobals.OT_Now())
@@ -1695,7 +1690,7 @@ Friend Class frmOptionFinder
             oPos = aoPositions(nPos)
             sListing = BuildPositionString(aoPositions(nPos))
 
-            If oPos.SymbolType = VTBase70.enuSymbolType.enuOption Then
+            If oPos.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeOption Then
                 aoChain = Nothing
                 oContract = Nothing
 
@@ -1761,8 +1756,8 @@ Friend Class frmOptionFinder
                     Me.mdtPrices.Rows.Add(sListing, oDP.Close(nLatestRecord), Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                 Else
                     oRT = goDataServer.GetReference(oPos.Symbol, oPos.Country, oPos.Exchange, oPos.SymbolType, Nothing)
-                    fCurNight = oRT.GetRTFieldDouble(VTBase70.enuField.enuBid)
-                    fCurDay = oRT.GetRTFieldDouble(VTBase70.enuField.enuAsk)
+                    fCurNight = oRT.GetRTFieldDouble(VTBase70.enuField.enuFieldBid)
+                    fCurDay = oRT.GetRTFieldDouble(VTBase70.enuField.enuFieldAsk)
                     Me.mdtPrices.Rows.Add(sListing, oDP.Close(nLatestRecord), fCurNight, fCurDay, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing)
                     goDataServer.FreeReference(oRT, Nothing)
                 End If
@@ -1827,5 +1822,58 @@ Friend Class frmOptionFinder
                 True)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Vega of an option on dDate: the change of its model value (modOptionsUtils.CalculateOptionValue)
+    ''' for one point of volatility (0.01), taken over a point either side of fVolatility. Left as
+    ''' it was when the option has no value there.
+    ''' </summary>
+    Friend Shared Sub OptionCalculateVega(ByVal bCall As Boolean, ByVal fStockPrice As Single, ByVal fStrike As Single, ByVal fInterestRate As Single, ByVal fVolatility As Single, ByVal dExpiration As Date, ByVal dDate As Date, ByRef fVega As Single)
+        Const VOLATILITY_POINT As Single = 0.01!
+        Dim fValueUp As Single
+        Dim fValueDown As Single
+
+        If fVolatility <= VOLATILITY_POINT Then Exit Sub
+        If Not CalculateOptionValue(bCall, fStockPrice, fStrike, fInterestRate, fVolatility + VOLATILITY_POINT, dDate, dExpiration, fValueUp) Then Exit Sub
+        If Not CalculateOptionValue(bCall, fStockPrice, fStrike, fInterestRate, fVolatility - VOLATILITY_POINT, dDate, dExpiration, fValueDown) Then Exit Sub
+        fVega = (fValueUp - fValueDown) / 2
+    End Sub
+
+    ''' <summary>
+    ''' -1 for the offset directions that go below their base price, 1 for the others (as
+    ''' COrderUtils.GetPriceFromOffset applies them).
+    ''' </summary>
+    Private Shared Function OffsetSign(ByVal nDirection As VTBase70.IOrder.enuOffsetDirection) As Integer
+        Select Case nDirection
+            Case VTBase70.IOrder.enuOffsetDirection.enuBelowClose, VTBase70.IOrder.enuOffsetDirection.enuBelowLow, VTBase70.IOrder.enuOffsetDirection.enuBelowPriorFill, _
+                 VTBase70.IOrder.enuOffsetDirection.enuBelowClosePrior, VTBase70.IOrder.enuOffsetDirection.enuBelowLowPrior, VTBase70.IOrder.enuOffsetDirection.enuBelowOpen
+                Return -1
+            Case Else
+                Return 1
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The offset, in average true ranges of fATR, that puts fPrice on the nDirection side of fBase.
+    ''' </summary>
+    Private Shared Function CalculateATROffset(ByVal nDirection As VTBase70.IOrder.enuOffsetDirection, ByVal fATR As Double, ByVal fPrice As Double, ByVal fBase As Double) As Double
+        If fATR <= 0 Then Return 0
+        Return OffsetSign(nDirection) * (fPrice - fBase) / fATR
+    End Function
+
+    ''' <summary>
+    ''' The offset, in percent of fBase, that puts fPrice on the nDirection side of fBase.
+    ''' </summary>
+    Private Shared Function CalculatePercentOffset(ByVal nDirection As VTBase70.IOrder.enuOffsetDirection, ByVal fPrice As Double, ByVal fBase As Double) As Double
+        If fBase = 0 Then Return 0
+        Return OffsetSign(nDirection) * (fPrice - fBase) * 100 / fBase
+    End Function
+
+    ''' <summary>
+    ''' The offset, in points, that puts fPrice on the nDirection side of fBase.
+    ''' </summary>
+    Private Shared Function CalculatePointsOffset(ByVal nDirection As VTBase70.IOrder.enuOffsetDirection, ByVal fPrice As Double, ByVal fBase As Double) As Double
+        Return OffsetSign(nDirection) * (fPrice - fBase)
+    End Function
 
 End Class

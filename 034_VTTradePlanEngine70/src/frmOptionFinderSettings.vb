@@ -1,6 +1,6 @@
 Imports VTBase70.modLocalize
 Imports VTBase70.modOTError
-Imports VTBase70.IOrder
+Imports enuOffsetUnit = VTBase70.IOrder.enuOffsetUnit
 
 
 Friend Class frmOptionFinderSettings
@@ -110,7 +110,7 @@ Friend Class frmOptionFinderSettings
 
         ' Items are added in enum order, so the combo index is what LossUnit stores. Reordering
         ' this loop changes the meaning of saved settings.
-        For oOffsetUnit = enuOffsetUnit.offsetEQUITY To enuOffsetUnit.offsetNONE
+        For oOffsetUnit = enuOffsetUnit.enuOffsetUnitNone To enuOffsetUnit.enuOffsetVirtualLevel
 
             cmbLossUnits.Items.Add(VTBrokerageUtility70.COrderUtils.OffsetUnitToString(oOffsetUnit))
 

@@ -255,4 +255,45 @@ Public Module modOptionsUtils
         Return True
     End Function
 
+    ''' <summary>
+    ''' The generic plan settings that name oContract on record nRec of oDP, the reverse of
+    ''' BuildHistoricalContract with no roll: bITM, the strikes nOffset from the one next to the
+    ''' record's close (by StrikeInterval) and the months nExpiration after the first monthly
+    ''' expiration following the record's date. False for no contract, or one that is no whole number
+    ''' of strikes from there or expires before that first expiration.
+    ''' </summary>
+    Public Function GetGenericTradePlanSettings(ByVal oContract As VTBase70.IOption, ByVal oDP As VTBase70.CNSDPBase, ByVal nRec As Integer, ByRef bITM As Boolean, ByRef nExpiration As Integer, ByRef nOffset As Integer) As Boolean
+        Dim fStockPrice As Single
+        Dim fInterval As Single
+        Dim fBase As Single
+        Dim dFirst As Date
+        Dim fSteps As Double
+        Dim nMonths As Integer
+
+        If oContract Is Nothing OrElse oDP Is Nothing OrElse nRec < 0 Then Return False
+        fStockPrice = oDP.Close(nRec)
+        If fStockPrice <= 0 Then Return False
+        fInterval = StrikeInterval(fStockPrice)
+
+        ' A call below the price and a put above it are in the money; the base strike is the one
+        ' BuildHistoricalContract starts from on that side.
+        bITM = If(oContract.Call, oContract.StrikePrice <= fStockPrice, oContract.StrikePrice >= fStockPrice)
+        If oContract.Call = bITM Then
+            fBase = CSng(Math.Floor(fStockPrice / fInterval) * fInterval)
+        Else
+            fBase = CSng(Math.Ceiling(fStockPrice / fInterval) * fInterval)
+        End If
+        fSteps = Math.Abs(oContract.StrikePrice - fBase) / fInterval
+        If Math.Abs(fSteps - Math.Round(fSteps)) > 0.001 Then Return False
+
+        dFirst = MakeMonthThirdSaturday(oDP.Date(nRec))
+        If dFirst.Subtract(oDP.Date(nRec).Date).TotalDays <= 0 Then dFirst = MakeMonthThirdSaturday(dFirst.AddMonths(1))
+        nMonths = (oContract.ExpirationDate.Year - dFirst.Year) * 12 + oContract.ExpirationDate.Month - dFirst.Month
+        If nMonths < 0 Then Return False
+
+        nOffset = CInt(Math.Round(fSteps))
+        nExpiration = nMonths
+        Return True
+    End Function
+
 End Module
