@@ -210,7 +210,7 @@ Partial Friend Class COptionFinder
 					If mbCancel Then Exit For
 				Next
 				
-				oFinder.UpdateProgress(CInt(nIndex + 1 / listTemplates.Count))
+				oFinder.UpdateProgress(CInt((nIndex + 1) * 100 / listTemplates.Count))
 				If mbCancel Then Exit For
 			Next
 			
