@@ -34,10 +34,7 @@ Friend Class frmProgress
         End If
     End Sub
 
-    Friend Property Message() As String
-        Get
-            Return Me.lblMessage.Text
-        End Get
+    Friend WriteOnly Property Message() As String
         Set(ByVal sValue As String)
             Me.lblMessage.Text = sValue
             Me.lblMessage.Refresh()
