@@ -656,6 +656,10 @@ Public Enum enuMode 'Mode when the Research Mode is in
     RTAS_MODE
     TRADING_BLOTTER_MODE
     OT_EXPERT_MODE
+    ''' <summary>
+    ''' Serves option data and trade plans to others, with no chart symbol of its own.
+    ''' </summary>
+    OPTION_SERVER_MODE
 End Enum
 
 ''' <summary>

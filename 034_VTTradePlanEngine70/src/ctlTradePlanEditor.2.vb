@@ -58,7 +58,7 @@ Partial Public Class ctlTradePlanEditor
 
 #Region " INITIALIZATION OF USER CONTROL/GRID "
 
-    Private Sub tdbStopParams_BeforeColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs)
+    Private Sub tdbStopParams_BeforeColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs) Handles tdbStopParams.BeforeColUpdate
         Dim sNativeStack As String = String.Empty
         Try
             Dim tdb As C1TrueDBGrid
@@ -79,7 +79,7 @@ Partial Public Class ctlTradePlanEditor
         End Try
     End Sub
 
-    Private Sub tdbStopParams_AfterColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs)
+    Private Sub tdbStopParams_AfterColUpdate(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs) Handles tdbStopParams.AfterColUpdate
         Dim sNativeStack As String = String.Empty
         Try
             UpdateStopData()
@@ -88,7 +88,7 @@ Partial Public Class ctlTradePlanEditor
         End Try
     End Sub
 
-    Private Sub tdbStopParams_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+    Private Sub tdbStopParams_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tdbStopParams.MouseUp
         Dim sNativeStack As String = String.Empty
         Dim sFieldInfo() As String
         Try
@@ -124,7 +124,7 @@ Partial Public Class ctlTradePlanEditor
                 sFieldInfo(5) = sCondition
                 sFieldInfo(6) = sFieldName
 
-                mdelAddParam(sFieldInfo, VTBase70.enuFieldType.StopParam, False, 0, 0, 0)
+                mdelAddParam(sFieldInfo, VTBase70.enuFieldType.enuFieldTypeSingle, False, 0, 0, 0)
 
             ElseIf e.Button = Windows.Forms.MouseButtons.Right Then
                 ' This handler is also wired into frmStopParameters, where the sender is a
@@ -143,7 +143,7 @@ Partial Public Class ctlTradePlanEditor
 #End Region
 
 
-    Private Sub Virtuals_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Virtuals_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbVirtualUnits.SelectedIndexChanged
         Dim sNativeStack As String = String.Empty
         Try
             UpdateStopData()
@@ -154,7 +154,7 @@ Partial Public Class ctlTradePlanEditor
 
     Private Sub Virtuals_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
     Handles optEntryOpen.CheckedChanged, optEntryHighLow.CheckedChanged, optEntryEntry.CheckedChanged, _
-        optEntryClose.CheckedChanged, optUseThreshold.CheckedChanged, optTestBar.CheckedChanged
+        optEntryClose.CheckedChanged, optUseThreshold.CheckedChanged, optTestBar.CheckedChanged, optClosePrice.CheckedChanged
         Dim sNativeStack As String = String.Empty
         Try
             UpdateStopData()
@@ -177,6 +177,7 @@ Partial Public Class ctlTradePlanEditor
         Dim view As DataView
 
         Try
+            If mbInit Then Exit Sub
             view = New DataView(mdtStopOptionsBase)
             iLegNumber = moTradePlan.UnderlyerLegID()
             ' A plan with no underlyer leg has no leg to attach the broker order to.
@@ -185,9 +186,9 @@ Partial Public Class ctlTradePlanEditor
             GetCurrentSelections(iStep, iCondition, bIsOrder)
             If iStep < 0 OrElse iCondition < 0 Then Exit Sub
             oCondition = moTradePlan.Steps(iStep).Conditions.Item(iCondition)
-            ' Only conditions of type VirtualBrokerStop get a linked broker order; all other types
-            ' are ignored.
-            If oCondition.VirtualType <> VTBase70.ITradeCondition.enuVirtualType.VirtualBrokerStop Then Exit Sub
+            ' Only conditions with a stop virtual get a linked broker order; all other types are
+            ' ignored.
+            If oCondition.VirtualType <> VTBase70.ITradeCondition.enuVirtualType.enuStop Then Exit Sub
 
             ' This filters the options to the current stop's row. If there is no row, nothing is
             ' changed, because StopLossType cannot be read.
@@ -219,13 +220,13 @@ Partial Public Class ctlTradePlanEditor
                     copy = New CTradePlanOrder()
                     copy.LegID = iLegNumber
 
-                    ' Fx templates need the fxorder class; every other target uses normal orders.
-                    If Me.moTradePlan.TemplateTarget = VTBase70.ITradePlanTemplate.enuTemplateTarget.Fx Then
-                        copy.OrderClass = VTBase70.IOrder.enuOrderClass.fxorder
+                    ' The underlyer's leg takes the stock/future class on every target.
+                    If Me.moTradePlan.TemplateTarget = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuStocksFutures Then
+                        copy.OrderClass = VTBase70.IOrder.enuOrderClass.enuStockFuture
                     Else
-                        copy.OrderClass = VTBase70.IOrder.enuOrderClass.normal
+                        copy.OrderClass = VTBase70.IOrder.enuOrderClass.enuStockFuture
                     End If
-                    copy.OrderTIF = VTBase70.IOrder.enuTimeInForce.Undefined
+                    copy.OrderTIF = VTBase70.IOrder.enuTimeInForce.enuNone
 
                     copy.OrderRoute = Me.moOrderSupport.DefaultRoute
                     SetOrderAction(copy, iStep)
@@ -233,14 +234,13 @@ Partial Public Class ctlTradePlanEditor
                     oCondition.Orders.Add(copy)
 
                     ' StopLossType from the options row picks the order type: True gives a Stop
-                    ' order and False gives a Limit order, with that order type's offset unit left
-                    ' Undefined.
+                    ' order and False gives a Limit order, priced at the virtual stop's level.
                     If bIsBuy Then
-                        copy.OrderType = VTBase70.IOrder.enuOrderType.Stop
-                        copy.StopOffsetUnit = VTBase70.IOrder.enuOffsetUnit.Undefined
+                        copy.OrderType = VTBase70.IOrder.enuOrderType.enuStopMarket
+                        copy.StopOffsetUnit = VTBase70.IOrder.enuOffsetUnit.enuOffsetVirtualLevel
                     Else
-                        copy.OrderType = VTBase70.IOrder.enuOrderType.Limit
-                        copy.LimitOffsetUnit = VTBase70.IOrder.enuOffsetUnit.Undefined
+                        copy.OrderType = VTBase70.IOrder.enuOrderType.enuLimit
+                        copy.LimitOffsetUnit = VTBase70.IOrder.enuOffsetUnit.enuOffsetVirtualLevel
                     End If
 
                     ConditionDataChanged(True)
@@ -263,7 +263,7 @@ Partial Public Class ctlTradePlanEditor
         End Try
     End Sub
 
-    Private Sub cmdVirtualDefaults_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cmdVirtualDefaults_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdVirtualDefaults.Click
         Dim sNativeStack As String = String.Empty
         Try
             If mbInit Then Exit Sub
@@ -295,17 +295,17 @@ Partial Public Class ctlTradePlanEditor
                 ' Without an underlyer leg, the entry calculation is forced to Close, whatever the
                 ' stop's default is.
                 If moTradePlan.UnderlyerLegID() < 0 Then
-                    oStopBase.EntryCalcOption = VTBase70.INSStops.enuEntryCalcOptions.Close
+                    oStopBase.EntryCalcOption = VTBase70.INSStops.enuEntryCalcOptions.enuClose
                 End If
 
                 Select Case oStopBase.EntryCalcOption
-                    Case VTBase70.INSStops.enuEntryCalcOptions.HighLow
+                    Case VTBase70.INSStops.enuEntryCalcOptions.enuHighLow
                         optEntryHighLow.Checked = True
-                    Case VTBase70.INSStops.enuEntryCalcOptions.Close
+                    Case VTBase70.INSStops.enuEntryCalcOptions.enuClose
                         optEntryClose.Checked = True
-                    Case VTBase70.INSStops.enuEntryCalcOptions.Entry
+                    Case VTBase70.INSStops.enuEntryCalcOptions.enuEntry
                         optEntryEntry.Checked = True
-                    Case VTBase70.INSStops.enuEntryCalcOptions.Open
+                    Case VTBase70.INSStops.enuEntryCalcOptions.enuOpen
                         optEntryOpen.Checked = True
                 End Select
 
@@ -332,7 +332,7 @@ Partial Public Class ctlTradePlanEditor
 
 #Region "Events from Editor Control"
 
-    Private Sub moTextEditorControl_DocumentChanged(ByVal sender As Object, ByVal e As Editor.Document.DocumentEventArgs)
+    Private Sub moTextEditorControl_DocumentChanged(ByVal sender As Object, ByVal e As Editor.Document.DocumentEventArgs) Handles moTextEditorControl.DocumentChanged
         Dim sNativeStack As String = String.Empty
         Try
 
@@ -372,7 +372,7 @@ Partial Public Class ctlTradePlanEditor
 
 #End Region
 
-    Private Sub cmdApply_Click( sender As Object,  e As EventArgs)
+    Private Sub cmdApply_Click( sender As Object,  e As EventArgs) Handles cmdApply.Click
         Dim sNativeStack As String = String.Empty
         Try
             ApplyVBA()
@@ -455,6 +455,7 @@ Partial Public Class ctlTradePlanEditor
 
     Private Sub InitTradePlanGrid()
         VTUtility70.CGrid.InitGrid(tdbTPView)
+        tdbTPView.AllowUpdate = True
         moGridTradePlan = New VTUtility70.CGrid(tdbTPView, VTUtility70.CGrid.enuMultiSelect.ColumnSelect, False)
 
         tdbTPView.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.NoMarquee
@@ -506,6 +507,7 @@ Partial Public Class ctlTradePlanEditor
 
     Private Sub InitVirtualsGrid()
         VTUtility70.CGrid.InitGrid(tdbVirtuals)
+        tdbVirtuals.AllowUpdate = True
         moGridVirtuals = New VTUtility70.CGrid(tdbVirtuals, VTUtility70.CGrid.enuMultiSelect.ColumnSelect, False)
         ' Column 2 is Show.
         moGridVirtuals.AddColToNoSelectList(2)
@@ -545,6 +547,7 @@ Partial Public Class ctlTradePlanEditor
 
     Private Sub InitStopParamsGrid()
         VTUtility70.CGrid.InitGrid(tdbStopParams)
+        tdbStopParams.AllowUpdate = True
         moGridStopParams = New VTUtility70.CGrid(tdbStopParams, VTUtility70.CGrid.enuMultiSelect.ColumnSelect, False)
 
         tdbStopParams.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.NoMarquee
@@ -571,14 +574,14 @@ Partial Public Class ctlTradePlanEditor
         Else
             oRow = mdtStopOptionsBase.NewRow
             oRow.Item("StopName") = "OmniScript"
-            oRow.Item("EntryCalcOption") = VTBase70.INSStops.enuEntryCalcOptions.Entry
+            oRow.Item("EntryCalcOption") = VTBase70.INSStops.enuEntryCalcOptions.enuEntry
             oRow.Item("UseClose") = False
             oRow.Item("UseInitialOrderLevel") = False
             oRow.Item("UseThreshold") = False
             oRow.Item("TestTick") = False
             oRow.Item("PriceBased") = False
             oRow.Item("StopLossType") = False
-            oRow.Item("StopUnit") = VTBase70.enuPriceUnit.Points
+            oRow.Item("StopUnit") = VTBase70.enuPriceUnit.enuPriceUnitPoints
             oRow.Item("VBARule") = ""
             mdtStopOptionsBase.Rows.Add(oRow)
 
@@ -607,7 +610,7 @@ Partial Public Class ctlTradePlanEditor
         oRow.Item("StopName") = oStop.Name
         ' Real stops default to HighLow entry calculation with threshold and tick testing on.
         ' OmniScript defaults to Entry with both off.
-        oRow.Item("EntryCalcOption") = VTBase70.INSStops.enuEntryCalcOptions.HighLow
+        oRow.Item("EntryCalcOption") = VTBase70.INSStops.enuEntryCalcOptions.enuHighLow
         oRow.Item("UseClose") = oStop.UseClosePrice
         oRow.Item("UseInitialOrderLevel") = False
         oRow.Item("UseThreshold") = True
@@ -625,7 +628,7 @@ Partial Public Class ctlTradePlanEditor
         ' down.
         mdelAddParam = Nothing
 
-        CVBAUtils.DeleteAllVBAFiles(VTBase70.enuMode.TradePlan, "VBA_EDIT_PLAN", "", "", VTBase70.enuSymbolType.TradePlan)
+        CVBAUtils.DeleteAllVBAFiles(VTBase70.enuMode.REAL_MODE, "VBA_EDIT_PLAN", "", "", VTBase70.enuSymbolType.enuSymbolTypeInvalid)
 
         RemoveHandler mnuInsertStep.Click, AddressOf InsertTradeStep
         RemoveHandler mnuDeleteStep.Click, AddressOf DeleteTradeStep

@@ -14,21 +14,31 @@ Partial Public Class ctlTradePlanEditor
 
     'Virtual Stop Data
     Private mdtStopOptions As DataTable
-    Private mcolStopParams As SortedList
-    Private mcolStopOptions As SortedList
+    Private mcolStopParams As New SortedList
+    Private mcolStopOptions As New SortedList
 
     'Order Data
-    Private mcolOrderLegs As SortedList(Of Int32, String)
-    Private mlistOrderContols As List(Of ctlOrder)
+    Private mcolOrderLegs As New SortedList(Of Int32, String)
+    Private mlistOrderContols As New List(Of ctlOrder)
 
     'Internal use
     Private mnAllowedClass As IOrder.enuOrderClass
     Private mbLockEditing As Boolean
+    Private moDP As CNSDPBase
 
     Friend WithEvents fraVirtuals As GroupBox
     Friend WithEvents fraStopParams As GroupBox
 
 #Region " Public properties and methods "
+
+    ''' <summary>
+    ''' The chart's data that the order editor prices the plan's orders on.
+    ''' </summary>
+    Friend WriteOnly Property DP() As CNSDPBase
+        Set(ByVal value As CNSDPBase)
+            moDP = value
+        End Set
+    End Property
 
     Friend Sub EditTradePlan(ByRef oTradePlan As ITradePlan, ByVal nSelectedStep As Int32, ByVal nSelectedCondition As Int32, ByVal bReApply As Boolean, ByVal bLockEditing As Boolean)
         ' mbInit stays True while the plan is loaded, so UpdateCondition, UpdateOrder and
@@ -45,12 +55,12 @@ Partial Public Class ctlTradePlanEditor
 
             ' Step0 plans take entry orders, Step1 plans take ExitA orders, and any other
             ' target takes ExitB orders.
-            If moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Step0 Then
-                mnAllowedClass = IOrder.enuOrderClass.Entry
-            ElseIf moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Step1 Then
-                mnAllowedClass = IOrder.enuOrderClass.ExitA
+            If moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuStocksFutures Then
+                mnAllowedClass = IOrder.enuOrderClass.enuStockFuture
+            ElseIf moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
+                mnAllowedClass = IOrder.enuOrderClass.enuCall
             Else
-                mnAllowedClass = IOrder.enuOrderClass.ExitB
+                mnAllowedClass = IOrder.enuOrderClass.enuSpread
             End If
 
             mnuStartStep.Visible = bReApply
@@ -81,7 +91,7 @@ Partial Public Class ctlTradePlanEditor
             flpOrders.Controls.Clear()
             mlistOrderContols.Clear()
 
-            CVBAUtils.DeleteAllVBAFiles(enuMode.Actuate, "VBA_EDIT_PLAN", "", "", enuSymbolType.None)
+            CVBAUtils.DeleteAllVBAFiles(enuMode.REAL_MODE, "VBA_EDIT_PLAN", "", "", enuSymbolType.enuSymbolTypeInvalid)
 
         Finally
             mbInit = False
@@ -335,7 +345,7 @@ Partial Public Class ctlTradePlanEditor
             ' Orders can be added only when editing is unlocked and no strategy-wizard
             ' parameter delegate is set. Outside Step1 plans, the condition must also have no
             ' orders yet.
-            cmdOrderAdd.Enabled = Not mbLockEditing AndAlso mdelAddParam Is Nothing AndAlso (moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Step1 OrElse oCondition.Orders.Count = 0)
+            cmdOrderAdd.Enabled = Not mbLockEditing AndAlso mdelAddParam Is Nothing AndAlso (moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions OrElse oCondition.Orders.Count = 0)
         End If
     End Sub
 
@@ -406,7 +416,7 @@ Partial Public Class ctlTradePlanEditor
         asDescriptions(5) = "Order " & (nOrderIndex + 1).ToString
         asDescriptions(6) = sField
 
-        mdelAddParam(asDescriptions, enuFieldType.Long, False, 0, 0, 0)
+        mdelAddParam(asDescriptions, enuFieldType.enuFieldTypeLong, False, 0, 0, 0)
     End Sub
 
     Private Sub AddTradePlanRow(ByVal nStepNumber As Int32, ByVal nConditionNumber As Int32, ByVal sConditionDesc As String, ByVal sOrderDesc As String, ByVal nNextStep As Int32, ByVal bLocked As Boolean)
@@ -588,7 +598,7 @@ Partial Public Class ctlTradePlanEditor
             oStep = moTradePlan.Steps(nStepIndex)
 
             oCondition = New CTradeCondition
-            oCondition.ConditionType = ITradeCondition.enuConditionType.Order
+            oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
             ' A condition added to step 0 points to step 1. Elsewhere Nothing sets NextStep to
             ' 0.
             If nStepIndex = 0 Then
@@ -673,7 +683,7 @@ Partial Public Class ctlTradePlanEditor
         oStep = New CTradeStep
         'Create new condition
         oCondition = New CTradeCondition
-        oCondition.ConditionType = ITradeCondition.enuConditionType.Order
+        oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
 
         If nSelectedStep < 0 Then
             oCondition.NextStep = 1
@@ -761,6 +771,363 @@ Partial Public Class ctlTradePlanEditor
                 UpdateStep(nNextStep, moTradePlan.GetStepSummary(nNextStep))
             End If
         End If
+    End Sub
+
+#End Region
+
+#Region " Virtuals "
+
+    ''' <summary>
+    ''' Shows the condition's own virtual: its row is the one enabled, its stop's parameters and
+    ''' options (or its script) come from the condition, and the entry-stop options apply to the
+    ''' first step only. Read-only while bLocked or editing is locked.
+    ''' </summary>
+    Private Sub ShowVirtualData(ByVal oCondition As ITradeCondition, ByVal nStep As Int32, ByVal bLocked As Boolean)
+        Dim sName As String = String.Empty
+        Dim tStopInfo As ITradeCondition.TypeStopInfo
+        Dim nParam As Int32
+        Dim nRow As Int32
+        Dim aoRows() As DataRow
+        Dim bInit As Boolean = mbInit
+
+        If oCondition.VirtualType = ITradeCondition.enuVirtualType.enuVBA Then
+            sName = "OmniScript"
+        ElseIf oCondition.VirtualType <> ITradeCondition.enuVirtualType.enuNone AndAlso oCondition.StopInfo.sName IsNot Nothing Then
+            sName = oCondition.StopInfo.sName
+        End If
+
+        mbInit = True
+        Try
+            ' The condition's saved values go into its own tables, so the grids show them.
+            If sName = "OmniScript" Then
+                aoRows = mdtStopOptions.Select("[StopName] = 'OmniScript'")
+                If aoRows.Length > 0 Then aoRows(0).Item("VBARule") = oCondition.VBARule
+            ElseIf sName.Length > 0 Then
+                tStopInfo = oCondition.StopInfo
+                For nParam = 0 To tStopInfo.nNumParams - 1
+                    aoRows = mdtStopParams.Select("[StopName] = '" & SQLFixup(sName) & "' AND [Parameter Num] = " & nParam)
+                    If aoRows.Length > 0 Then aoRows(0).Item("Value") = tStopInfo.afParamValues(nParam)
+                Next
+                aoRows = mdtStopOptions.Select("[StopName] = '" & SQLFixup(sName) & "'")
+                If aoRows.Length > 0 Then
+                    aoRows(0).Item("EntryCalcOption") = tStopInfo.nEntryCalcOption
+                    aoRows(0).Item("UseClose") = tStopInfo.bUseClosePrice
+                    aoRows(0).Item("StopUnit") = tStopInfo.nUnit
+                    aoRows(0).Item("UseThreshold") = Not oCondition.StopAlwaysActive
+                    aoRows(0).Item("TestTick") = Not oCondition.SimBasedTesting
+                End If
+            End If
+            mdtStopParams.AcceptChanges()
+            mdtStopOptions.AcceptChanges()
+
+            For nRow = 0 To mdvVirtuals.Count - 1
+                mdvVirtuals(nRow).Item("Enabled") = (StrComp(CStr(mdvVirtuals(nRow).Item("Condition")), sName, CompareMethod.Text) = 0)
+                If CBool(mdvVirtuals(nRow).Item("Enabled")) Then moGridVirtuals.SelectRow(nRow)
+            Next
+            mdtVirtuals.AcceptChanges()
+
+            If bLocked OrElse mbLockEditing Then
+                moRenderVirtuals = oCondition
+            Else
+                moRenderVirtuals = Nothing
+            End If
+
+            ShowVirtualParameters(oCondition, sName)
+
+            fraAdjustEntryStop.Enabled = (nStep = 0) AndAlso moRenderVirtuals Is Nothing
+            chkVirtualBrokerStop.Checked = COrderUtils.HasVirtualDependent(oCondition)
+        Finally
+            mbInit = bInit
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Shows the parameters and options of the virtual sVirtualName as this condition's tables
+    ''' hold them (the stop's defaults until changed), or the script editor for OmniScript.
+    ''' </summary>
+    Private Sub ShowVirtualParameters(ByVal oCondition As ITradeCondition, ByVal sVirtualName As String)
+        Dim bScript As Boolean = (StrComp(sVirtualName, "OmniScript", CompareMethod.Text) = 0)
+        Dim bEditable As Boolean = moRenderVirtuals Is Nothing
+        Dim bInit As Boolean = mbInit
+
+        mdvStopParams.RowFilter = "[StopName] = '" & SQLFixup(sVirtualName) & "'"
+        mdvStopOptions.RowFilter = "[StopName] = '" & SQLFixup(sVirtualName) & "'"
+
+        fraVBAEditor.Visible = bScript
+        fraStopParams.Visible = Not bScript
+
+        mbInit = True
+        Try
+            If bScript Then
+                If mdvStopOptions.Count > 0 Then moTextEditorControl.Text = CStr(mdvStopOptions(0).Item("VBARule"))
+                moTextEditorControl.Enabled = bEditable
+                cmdApply.Enabled = bEditable
+            ElseIf mdvStopOptions.Count > 0 Then
+                With mdvStopOptions(0)
+                    Select Case CType(.Item("EntryCalcOption"), INSStops.enuEntryCalcOptions)
+                        Case INSStops.enuEntryCalcOptions.enuHighLow
+                            optEntryHighLow.Checked = True
+                        Case INSStops.enuEntryCalcOptions.enuClose
+                            optEntryClose.Checked = True
+                        Case INSStops.enuEntryCalcOptions.enuEntry
+                            optEntryEntry.Checked = True
+                        Case INSStops.enuEntryCalcOptions.enuOpen
+                            optEntryOpen.Checked = True
+                    End Select
+                    optClosePrice.Checked = CBool(.Item("UseClose"))
+                    optHighLowPrice.Checked = Not optClosePrice.Checked
+                    optUseThreshold.Checked = CBool(.Item("UseThreshold"))
+                    optIgnoreThreshold.Checked = Not optUseThreshold.Checked
+                    optTestTick.Checked = CBool(.Item("TestTick"))
+                    optTestBar.Checked = Not optTestTick.Checked
+                    ' Units 1 to 3 (ATR, Percent, Points) are the combo's items 0 to 2.
+                    If CInt(.Item("StopUnit")) >= 1 AndAlso CInt(.Item("StopUnit")) <= cmbVirtualUnits.Items.Count Then
+                        cmbVirtualUnits.SelectedIndex = CInt(.Item("StopUnit")) - 1
+                    End If
+                    ' A price-based stop sets its level in prices, not in units.
+                    cmbVirtualUnits.Enabled = bEditable AndAlso Not CBool(.Item("PriceBased"))
+                End With
+            End If
+            tdbStopParams.Enabled = bEditable
+            cmdVirtualDefaults.Enabled = bEditable AndAlso mdvStopParams.Count > 0
+            fraAdjustStop.Enabled = bEditable
+            fraThresholdStop.Enabled = bEditable
+            fraTestStop.Enabled = bEditable
+            chkVirtualBrokerStop.Enabled = bEditable
+        Finally
+            mbInit = bInit
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Puts the options shown into the shown virtual's row and, when it is the condition's
+    ''' enabled virtual, into the condition's stop.
+    ''' </summary>
+    Private Sub UpdateStopData()
+        Dim nStep As Int32
+        Dim nCondition As Int32
+        Dim bLocked As Boolean
+        Dim oCondition As ITradeCondition
+
+        If mbInit OrElse moTradePlan Is Nothing OrElse mdvStopOptions.Count = 0 Then Exit Sub
+
+        With mdvStopOptions(0)
+            If optEntryHighLow.Checked Then
+                .Item("EntryCalcOption") = INSStops.enuEntryCalcOptions.enuHighLow
+            ElseIf optEntryClose.Checked Then
+                .Item("EntryCalcOption") = INSStops.enuEntryCalcOptions.enuClose
+            ElseIf optEntryEntry.Checked Then
+                .Item("EntryCalcOption") = INSStops.enuEntryCalcOptions.enuEntry
+            ElseIf optEntryOpen.Checked Then
+                .Item("EntryCalcOption") = INSStops.enuEntryCalcOptions.enuOpen
+            End If
+            .Item("UseClose") = optClosePrice.Checked
+            .Item("UseThreshold") = optUseThreshold.Checked
+            .Item("TestTick") = optTestTick.Checked
+            If cmbVirtualUnits.SelectedIndex >= 0 Then .Item("StopUnit") = cmbVirtualUnits.SelectedIndex + 1
+        End With
+        mdtStopOptions.AcceptChanges()
+
+        GetCurrentSelections(nStep, nCondition, bLocked)
+        If nStep < 0 OrElse nCondition < 0 Then Exit Sub
+        oCondition = moTradePlan.Steps(nStep).Conditions(nCondition)
+        If oCondition.Stop Is Nothing OrElse StrComp(oCondition.Stop.Name, CStr(mdvStopOptions(0).Item("StopName")), CompareMethod.Text) <> 0 Then Exit Sub
+
+        GetVirtualParameters(oCondition)
+        ConditionDataChanged(True)
+    End Sub
+
+    ''' <summary>
+    ''' Sets the condition's stop from this condition's tables: its parameter values, its entry,
+    ''' close-price and unit options, and the condition's threshold and test settings.
+    ''' </summary>
+    Private Sub GetVirtualParameters(ByVal oCondition As ITradeCondition)
+        Dim oStop As CStopBase = oCondition.Stop
+        Dim oRow As DataRow
+        Dim aoRows() As DataRow
+        Dim nParam As Int32
+
+        If oStop Is Nothing Then Exit Sub
+
+        For Each oRow In mdtStopParams.Select("[StopName] = '" & SQLFixup(oStop.Name) & "'")
+            nParam = CInt(oRow.Item("Parameter Num"))
+            If nParam < oStop.NumParameters AndAlso Not IsDBNull(oRow.Item("Value")) Then oStop.ParameterValue(nParam) = CSng(oRow.Item("Value"))
+        Next
+
+        aoRows = mdtStopOptions.Select("[StopName] = '" & SQLFixup(oStop.Name) & "'")
+        If aoRows.Length > 0 Then
+            oStop.EntryCalcOption = CType(aoRows(0).Item("EntryCalcOption"), INSStops.enuEntryCalcOptions)
+            oStop.UseClosePrice = CBool(aoRows(0).Item("UseClose"))
+            oStop.Unit = CType(aoRows(0).Item("StopUnit"), enuPriceUnit)
+            oCondition.StopAlwaysActive = Not CBool(aoRows(0).Item("UseThreshold"))
+            oCondition.SimBasedTesting = Not CBool(aoRows(0).Item("TestTick"))
+        End If
+
+        oCondition.RefreshStopInfo()
+    End Sub
+
+    ''' <summary>
+    ''' Sets the condition's type from what it holds: a virtual, orders, both or neither.
+    ''' </summary>
+    Private Sub EnsureConditionType(ByVal oCondition As ITradeCondition)
+        Dim bVirtual As Boolean
+        Dim bOrders As Boolean = oCondition.Orders.Count > 0
+
+        Select Case oCondition.VirtualType
+            Case ITradeCondition.enuVirtualType.enuNone
+                bVirtual = False
+            Case ITradeCondition.enuVirtualType.enuStop
+                bVirtual = oCondition.Stop IsNot Nothing OrElse Not String.IsNullOrEmpty(oCondition.StopInfo.sName)
+            Case Else
+                bVirtual = True
+        End Select
+
+        If bVirtual AndAlso bOrders Then
+            oCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth
+        ElseIf bVirtual Then
+            oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual
+        ElseIf bOrders Then
+            oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
+        Else
+            oCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
+        End If
+    End Sub
+
+#End Region
+
+#Region " Orders "
+
+    ''' <summary>
+    ''' Adds a default order to the selected condition and shows the condition's orders.
+    ''' </summary>
+    Private Sub AddOrder()
+        Dim nStep As Int32
+        Dim nCondition As Int32
+        Dim bLocked As Boolean
+        Dim oCondition As ITradeCondition
+
+        GetCurrentSelections(nStep, nCondition, bLocked)
+        If nStep < 0 OrElse nCondition < 0 Then Exit Sub
+        If bLocked Then
+            MsgBox(TL("The current condition cannot be edited due to an order in it being submitted or filled."), MsgBoxStyle.Information, TL("Condition Locked"))
+            Exit Sub
+        End If
+
+        oCondition = moTradePlan.Steps(nStep).Conditions(nCondition)
+        AddOrderToCondition(oCondition, nStep)
+        DisplayOrders(nStep, oCondition, bLocked)
+        ConditionDataChanged(True)
+    End Sub
+
+    ''' <summary>
+    ''' Adds the plan's default order to the condition: a day market order for the whole initial
+    ''' quantity on the underlyer's leg, of the class the plan takes, entering in step 0 and
+    ''' exiting after it.
+    ''' </summary>
+    Private Sub AddOrderToCondition(ByVal oCondition As ITradeCondition, ByVal nStep As Int32)
+        Dim oOrder As ITradePlanOrder = New CTradePlanOrder()
+
+        oOrder.LegID = Math.Max(moTradePlan.UnderlyerLegID(), 0)
+        oOrder.OrderClass = mnAllowedClass
+        oOrder.OrderType = IOrder.enuOrderType.enuMarket
+        oOrder.OrderTIF = IOrder.enuTimeInForce.enuDay
+        oOrder.OrderRoute = moOrderSupport.DefaultRoute
+        oOrder.QuantityPercent = 100.0!
+        SetOrderAction(oOrder, nStep)
+
+        oCondition.Orders.Add(oOrder)
+        EnsureConditionType(oCondition)
+    End Sub
+
+    ''' <summary>
+    ''' Step 0 enters the plan's side (buy long, sell short); later steps leave it (sell, cover).
+    ''' </summary>
+    Private Sub SetOrderAction(ByVal oOrder As ITradePlanOrder, ByVal nStep As Int32)
+        If nStep = 0 Then
+            oOrder.OrderAction = If(moTradePlan.LongSide, IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSellShort)
+        Else
+            oOrder.OrderAction = If(moTradePlan.LongSide, IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuCover)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' One order control for each of the condition's orders, in the order of oCondition.Orders.
+    ''' </summary>
+    Private Sub DisplayOrders(ByVal nStep As Int32, ByVal oCondition As ITradeCondition, ByVal bLocked As Boolean)
+        Dim oOrder As ITradePlanOrder
+        Dim ctlNew As ctlOrder
+
+        For Each ctlNew In mlistOrderContols
+            RemoveHandler ctlNew.OnOrderChanged, AddressOf ctlOrder_OnOrderChanged
+            RemoveHandler ctlNew.OnRemoveOrder, AddressOf ctlOrder_OnRemoveOrder
+            ctlNew.Dispose()
+        Next
+        flpOrders.Controls.Clear()
+        mlistOrderContols.Clear()
+
+        For Each oOrder In oCondition.Orders
+            ctlNew = New ctlOrder()
+            ctlNew.Initialize(moOrderSupport, moDP, moTradePlan.TemplateTarget, moTradePlan.InitialQuantity, mdCurrentClose, mcolOrderLegs, bLocked OrElse mbLockEditing)
+            ctlNew.SetValues(nStep, oOrder)
+            AddHandler ctlNew.OnOrderChanged, AddressOf ctlOrder_OnOrderChanged
+            AddHandler ctlNew.OnRemoveOrder, AddressOf ctlOrder_OnRemoveOrder
+            mlistOrderContols.Add(ctlNew)
+            flpOrders.Controls.Add(ctlNew)
+        Next
+
+        ShowHideOrders(mlistOrderContols.Count > 0)
+    End Sub
+
+    ''' <summary>
+    ''' The orders list, or the notice that there are none.
+    ''' </summary>
+    Private Sub ShowHideOrders(ByVal bShow As Boolean)
+        flpOrders.Visible = bShow
+        lblNoOrders.Visible = Not bShow
+    End Sub
+
+    Private Sub ctlOrder_OnOrderChanged(ByVal oSender As ctlOrder)
+        Dim sNativeStack As String = String.Empty
+        Try
+            ConditionDataChanged(True)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
+        End Try
+    End Sub
+
+    Private Sub ctlOrder_OnRemoveOrder(ByVal oSender As ctlOrder)
+        Dim sNativeStack As String = String.Empty
+        Dim nStep As Int32
+        Dim nCondition As Int32
+        Dim bLocked As Boolean
+        Dim oCondition As ITradeCondition
+        Try
+            GetCurrentSelections(nStep, nCondition, bLocked)
+            If nStep < 0 OrElse nCondition < 0 OrElse bLocked Then Exit Sub
+
+            oCondition = moTradePlan.Steps(nStep).Conditions(nCondition)
+            oCondition.Orders.Remove(oSender.Order)
+            EnsureConditionType(oCondition)
+            DisplayOrders(nStep, oCondition, bLocked)
+            ConditionDataChanged(True)
+        Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
+            LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
+        End Try
+    End Sub
+
+#End Region
+
+#Region " Script editor "
+
+    ''' <summary>
+    ''' The OmniScript editor, in the place the designer keeps for it (lblVBAEditor).
+    ''' </summary>
+    Private Sub CreateScriptEditor()
+        moTextEditorControl = New Editor.TextEditorControl()
+        moTextEditorControl.Bounds = lblVBAEditor.Bounds
+        moTextEditorControl.Anchor = lblVBAEditor.Anchor
+        moTextEditorControl.TabIndex = lblVBAEditor.TabIndex
+        fraVBAEditor.Controls.Add(moTextEditorControl)
     End Sub
 
 #End Region

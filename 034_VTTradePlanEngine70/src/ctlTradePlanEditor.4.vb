@@ -14,9 +14,9 @@ Partial Public Class ctlTradePlanEditor
 
 #Region " Events "
 
-    Friend Delegate Sub OnCreateStopEventHandler(ByRef oStop As CStopBase, ByVal sName As String)
+    Public Delegate Sub OnCreateStopEventHandler(ByRef oStop As CStopBase, ByVal sName As String)
 
-    Friend Delegate Sub OnRefreshChartEventHandler()
+    Public Delegate Sub OnRefreshChartEventHandler()
 
 #End Region
 

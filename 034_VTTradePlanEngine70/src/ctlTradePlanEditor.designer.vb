@@ -1,6 +1,21 @@
 Partial Class ctlTradePlanEditor
     Inherits VTBase70.ctlBase
 
+    Public Sub New()
+        MyBase.New()
+        InitializeComponent()
+        CreateScriptEditor()
+    End Sub
+
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    Private components As System.ComponentModel.IContainer
+
     Friend WithEvents optUseThreshold As System.Windows.Forms.RadioButton
     Friend WithEvents optIgnoreThreshold As System.Windows.Forms.RadioButton
     Friend WithEvents optEntryClose As System.Windows.Forms.RadioButton
@@ -27,4 +42,17 @@ Partial Class ctlTradePlanEditor
     Friend WithEvents optTestTick As System.Windows.Forms.RadioButton
     Friend WithEvents mnuStopParams As System.Windows.Forms.ContextMenu
     Friend WithEvents mnuStopParamsExpandedView As System.Windows.Forms.MenuItem
+    Friend WithEvents fraTradePlanView As System.Windows.Forms.GroupBox
+    Friend WithEvents lblLinkVirtualsInfo As System.Windows.Forms.LinkLabel
+    Friend WithEvents lblVirtualMsg As System.Windows.Forms.Label
+    Friend WithEvents fraThresholdStop As System.Windows.Forms.GroupBox
+    Friend WithEvents cmdVirtualDefaults As System.Windows.Forms.Button
+    Friend WithEvents fraAdjustStop As System.Windows.Forms.GroupBox
+    Friend WithEvents optHighLowPrice As System.Windows.Forms.RadioButton
+    Friend WithEvents fraVBAEditor As System.Windows.Forms.GroupBox
+    Friend WithEvents cmdApply As System.Windows.Forms.Button
+    Friend WithEvents lblVBAEditor As System.Windows.Forms.Label
+    Friend WithEvents cmdFormulaBuilder As System.Windows.Forms.Button
+    Friend WithEvents ttMain As System.Windows.Forms.ToolTip
+    Friend WithEvents mnuTradePlan As System.Windows.Forms.ContextMenu
 End Class

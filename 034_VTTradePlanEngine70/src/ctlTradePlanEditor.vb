@@ -57,10 +57,32 @@ Partial Public Class ctlTradePlanEditor
 
 #Region "Private constants"
 	Private Const STR_ORDERSSUMMARY As String = "ORDERSSUMMARY"
+	''' <summary>
+	''' The notice on virtual conditions under the program's folder, opened by the "More Info.." link.
+	''' </summary>
+	Private Const VIRTUAL_NOTICE_FILE As String = "\Help\VirtualConditions.htm"
+
+	''' <summary>
+	''' Back colours of the plan view's rows: locked (orders submitted or step passed), step
+	''' headers, and cells that fail validation; locked also greys the disabled grids.
+	''' </summary>
+	Private Shared ReadOnly LOCKED_COLOR As Color = Color.LightGray
+	Private Shared ReadOnly STEPCOLOR As Color = Color.LightSteelBlue
+	Private Shared ReadOnly INVALIDCOLOR As Color = Color.LightCoral
+
+	''' <summary>
+	''' True once the grids' column widths and the panel height have been loaded.
+	''' </summary>
+	Private mbSizeInfoSet As Boolean
+	''' <summary>
+	''' The locked condition whose virtuals are shown for reading only; Nothing while they can be
+	''' edited.
+	''' </summary>
+	Private moRenderVirtuals As ITradeCondition
 
 #End Region
 
-	Private Sub ctlTradePlanEditor_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub ctlTradePlanEditor_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.VisibleChanged
 
 		Dim sBugInfo As String = String.Empty
 
@@ -135,7 +157,7 @@ Partial Public Class ctlTradePlanEditor
 		End Try
 	End Sub
 
-	Private Sub moGridTradePlan_SelectionChanged()
+	Private Sub moGridTradePlan_SelectionChanged() Handles moGridTradePlan.SelectionChanged
 
 		Dim sBugInfo As String = String.Empty
 
@@ -149,7 +171,7 @@ Partial Public Class ctlTradePlanEditor
 	End Sub
 
 #Region "TRADE PLAN GRID EVENT HANDLERS"
-	Private Sub tdbTPView_FormatText(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.FormatTextEventArgs)
+	Private Sub tdbTPView_FormatText(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.FormatTextEventArgs) Handles tdbTPView.FormatText
 
 		Dim sBugInfo As String = String.Empty
 
@@ -201,7 +223,7 @@ Partial Public Class ctlTradePlanEditor
 	End Sub
 
 
-	Private Sub tdbTPView_FetchRowStyle(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.FetchRowStyleEventArgs)
+	Private Sub tdbTPView_FetchRowStyle(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.FetchRowStyleEventArgs) Handles tdbTPView.FetchRowStyle
 
 		Dim sBugInfo As String = String.Empty
 
@@ -222,7 +244,7 @@ Partial Public Class ctlTradePlanEditor
 		End Try
 
 	End Sub
-	Private Sub tdbTPView_FetchCellStyle(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.FetchCellStyleEventArgs)
+	Private Sub tdbTPView_FetchCellStyle(ByVal sender As Object, ByVal e As C1.Win.C1TrueDBGrid.FetchCellStyleEventArgs) Handles tdbTPView.FetchCellStyle
 
 		Dim sBugInfo As String = String.Empty
 
@@ -244,7 +266,7 @@ Partial Public Class ctlTradePlanEditor
 				' orders summary cell shows an order amount failure, and only the Next cell
 				' shows a next failure.
 				moTradePlan.ValidateCondition(moTradePlan.SymbolType, iStep, iCondition, moOrderSupport, eValidError, "")
-				If (bIsOrderColumn And eValidError = ITradePlan.enuValidationError.ValidationError_LastSubmittedOrderAmountFailure) Or (bIsNextColumn And eValidError = ITradePlan.enuValidationError.ValidationError_NextFailure) Then
+				If (bIsOrderColumn And eValidError = ITradePlan.enuValidationError.enuOrderError) Or (bIsNextColumn And eValidError = ITradePlan.enuValidationError.enuNextStepError) Then
 					e.CellStyle.BackColor = INVALIDCOLOR
 				End If
 			End If
@@ -255,7 +277,7 @@ Partial Public Class ctlTradePlanEditor
 
 	End Sub
 
-	Private Sub tdbTPView_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+	Private Sub tdbTPView_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles tdbTPView.MouseUp
 
 		Dim sBugInfo As String = String.Empty
 
@@ -287,7 +309,7 @@ Partial Public Class ctlTradePlanEditor
 
 	End Sub
 
-	Private Sub tdbTPView_BeforeColUpdate(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs)
+	Private Sub tdbTPView_BeforeColUpdate(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs) Handles tdbTPView.BeforeColUpdate
 
 		Dim sBugInfo As String = String.Empty
 
@@ -340,7 +362,7 @@ Partial Public Class ctlTradePlanEditor
 		End Try
 	End Sub
 
-	Private Sub tdbTPView_AfterColUpdate(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs)
+	Private Sub tdbTPView_AfterColUpdate(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs) Handles tdbTPView.AfterColUpdate
 
 		Dim sBugInfo As String = String.Empty
 
@@ -373,7 +395,7 @@ Partial Public Class ctlTradePlanEditor
 #End Region
 
 #Region "VIRTUALS GRID EVENT HANDLERS"
-	Private Sub lblLinkVirtualsInfo_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs)
+	Private Sub lblLinkVirtualsInfo_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lblLinkVirtualsInfo.LinkClicked
 
 		Dim sBugInfo As String = String.Empty
 
@@ -388,7 +410,7 @@ Partial Public Class ctlTradePlanEditor
 
 	End Sub
 
-	Private Sub tdbVirtuals_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub tdbVirtuals_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tdbVirtuals.EnabledChanged
 
 		Dim sBugInfo As String = String.Empty
 
@@ -405,7 +427,7 @@ Partial Public Class ctlTradePlanEditor
 		End Try
 	End Sub
 
-	Private Sub tdbStopParams_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub tdbStopParams_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tdbStopParams.EnabledChanged
 
 		Dim sBugInfo As String = String.Empty
 
@@ -421,7 +443,7 @@ Partial Public Class ctlTradePlanEditor
 		End Try
 
 	End Sub
-	Private Sub moGridVirtuals_SelectionChanged()
+	Private Sub moGridVirtuals_SelectionChanged() Handles moGridVirtuals.SelectionChanged
 
 		Dim sBugInfo As String = String.Empty
 
@@ -484,7 +506,7 @@ Partial Public Class ctlTradePlanEditor
 
 	End Sub
 
-	Private Sub tdbVirtuals_BeforeColUpdate(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs)
+	Private Sub tdbVirtuals_BeforeColUpdate(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.BeforeColUpdateEventArgs) Handles tdbVirtuals.BeforeColUpdate
 
 		Dim sBugInfo As String = String.Empty
 
@@ -520,7 +542,7 @@ Partial Public Class ctlTradePlanEditor
 		End Try
 	End Sub
 
-	Private Sub tdbVirtuals_AfterColUpdate(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs)
+	Private Sub tdbVirtuals_AfterColUpdate(ByVal sender As System.Object, ByVal e As C1.Win.C1TrueDBGrid.ColEventArgs) Handles tdbVirtuals.AfterColUpdate
 
 		Dim sBugInfo As String = String.Empty
 
@@ -536,7 +558,7 @@ Partial Public Class ctlTradePlanEditor
 		End Try
 	End Sub
 
-	Private Sub tdbVirtuals_AfterUpdate(ByVal sender As Object, ByVal e As System.EventArgs)
+	Private Sub tdbVirtuals_AfterUpdate(ByVal sender As Object, ByVal e As System.EventArgs) Handles tdbVirtuals.AfterUpdate
 
 		Dim sBugInfo As String = String.Empty
 
@@ -570,14 +592,14 @@ Partial Public Class ctlTradePlanEditor
 					loCondition.VirtualType = -1
 				ElseIf StrComp(sVirtualName, "OmniScript", CompareMethod.Text) = 0 Then
 					loCondition.Stop = Nothing
-					loCondition.VirtualType = ITradeCondition.enuVirtualType.UseOmniScript
+					loCondition.VirtualType = ITradeCondition.enuVirtualType.enuVBA
 				Else
 					' The stop must be created by name before GetVirtualParameters fills it
 					' from the parameters grid; reversing these two calls would fill the old
 					' stop.
 					RaiseEvent OnCreateStop(loCondition.Stop, sVirtualName)
 					Call GetVirtualParameters(loCondition)
-					loCondition.VirtualType = ITradeCondition.enuVirtualType.UseVirtual
+					loCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop
 				End If
 			Else
 				loCondition.Stop = Nothing

@@ -5,7 +5,7 @@ Imports VTBrokerageUtility70
 Public Class frmOrderEditor
     Inherits VTBase70.frmBase
 
-    Private mlistOrderClasses As List(Of IOrderClassInfo)
+    Private mlistOrderClasses As New List(Of IOrderClassInfo)
     Private moOrderSupport As IOrderSupport
     Private moOptionContract As IOption
     Private moDP As CNSDPBase
@@ -162,16 +162,16 @@ Public Class frmOrderEditor
             oOrderClass = Me.mlistOrderClasses.Item(Me.cmbOrderClasses.SelectedIndex)
 
             ' Only option classes can use the chain picker.
-            Me.cmdOptionChain.Enabled = (oOrderClass.OrderClass <> IOrder.enuOrderClass.normOrderClassUnk)
+            Me.cmdOptionChain.Enabled = (oOrderClass.OrderClass <> IOrder.enuOrderClass.enuStockFuture)
 
-            If (oOrderClass.OrderClass = IOrder.enuOrderClass.normOrderClassUnk) Then
-                Me.lblSymbol.Text = TIIf((modUtilityMain.goGlobals.Mode <> enuMode.OptionServer), CStr(Me.moDP.Symbol), "SYM")
+            If (oOrderClass.OrderClass = IOrder.enuOrderClass.enuStockFuture) Then
+                Me.lblSymbol.Text = TIIf((modUtilityMain.goGlobals.Mode <> enuMode.OPTION_SERVER_MODE), CStr(Me.moDP.Symbol), "SYM")
             Else
                 If (oOrderClass.OptionContract IsNot Nothing) Then
                     Me.lblSymbol.Text = OptionContractDescriptionShort(oOrderClass.OptionContract.Symbol, False)
-                ElseIf ((Me.moOptionContract IsNot Nothing) AndAlso (Me.moOptionContract.Call)) AndAlso (oOrderClass.OrderClass = IOrder.enuOrderClass.normOrderClassCall) Then
+                ElseIf ((Me.moOptionContract IsNot Nothing) AndAlso (Me.moOptionContract.Call)) AndAlso (oOrderClass.OrderClass = IOrder.enuOrderClass.enuCall) Then
                     Me.lblSymbol.Text = OptionContractDescriptionShort(Me.moOptionContract.Symbol, False)
-                ElseIf ((Me.moOptionContract IsNot Nothing) AndAlso (Not Me.moOptionContract.Call)) AndAlso (oOrderClass.OrderClass = IOrder.enuOrderClass.normOrderClassPut) Then
+                ElseIf ((Me.moOptionContract IsNot Nothing) AndAlso (Not Me.moOptionContract.Call)) AndAlso (oOrderClass.OrderClass = IOrder.enuOrderClass.enuPut) Then
                     Me.lblSymbol.Text = OptionContractDescriptionShort(Me.moOptionContract.Symbol, False)
                 Else
                     ' A stored contract for the other side, call or put, does not fit the new
@@ -203,7 +203,7 @@ Public Class frmOrderEditor
             If (Me.moOptionContract Is Nothing) Then
                 nSymbolType = Me.moDP.SymbolType
             Else
-                nSymbolType = enuSymbolType.Options
+                nSymbolType = enuSymbolType.enuSymbolTypeOption
             End If
 
             Me.moOrderSupport.GetOrderTypes(nSymbolType, nOrderTypes)
@@ -216,17 +216,17 @@ Public Class frmOrderEditor
             ' blanked, because ValidateInput skips them and GetValues stores zero offsets for
             ' them.
             Select Case nOrderType
-                Case IOrder.enuOrderType.normOrderTypeLO
+                Case IOrder.enuOrderType.enuLimit
                     Me.txtLimitPrice.Enabled = True
 
                     Me.txtStopPrice.Text = ""
                     Me.txtStopPrice.Enabled = False
 
-                Case IOrder.enuOrderType.normOrderTypeSL
+                Case IOrder.enuOrderType.enuStopLimit
                     Me.txtLimitPrice.Enabled = True
                     Me.txtStopPrice.Enabled = True
 
-                Case IOrder.enuOrderType.normOrderTypeSM
+                Case IOrder.enuOrderType.enuStopMarket
                     Me.txtLimitPrice.Text = ""
                     Me.txtLimitPrice.Enabled = False
 
@@ -267,16 +267,16 @@ Public Class frmOrderEditor
 
             ' Only an options-only target lists the classes from normOrderClassUnk through
             ' normOrderClassPut. Any other target gets just normOrderClassUnk.
-            If (nTemplateTarget = ITradePlanTemplate.enuTemplateTarget.OptionsOnly) Then
-                nMaxClass = IOrder.enuOrderClass.normOrderClassPut
+            If (nTemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions) Then
+                nMaxClass = IOrder.enuOrderClass.enuPut
                 mbSupportOption = True
             Else
-                nMaxClass = IOrder.enuOrderClass.normOrderClassUnk
+                nMaxClass = IOrder.enuOrderClass.enuStockFuture
                 mbSupportOption = False
             End If
 
             mlistOrderClasses.Clear()
-            For nClass = IOrder.enuOrderClass.normOrderClassUnk To nMaxClass
+            For nClass = IOrder.enuOrderClass.enuStockFuture To nMaxClass
                 oOrderClass = New COrderClassInfo
                 oOrderClass.IsLeg = False
                 oOrderClass.LegID = -1
@@ -312,11 +312,11 @@ Public Class frmOrderEditor
             Me.moOptionContract = oTPOrder.GetOptionContract(Me.moDP, nRec)
 
             With oTPOrder
-                If (.OrderClass = IOrder.enuOrderClass.normOrderClassUnk) Then
+                If (.OrderClass = IOrder.enuOrderClass.enuStockFuture) Then
                     nSymbolType = Me.moDP.SymbolType
-                    Me.lblSymbol.Text = TIIf((modUtilityMain.goGlobals.Mode <> enuMode.OptionServer), CStr(Me.moDP.Symbol), "SYM")
+                    Me.lblSymbol.Text = TIIf((modUtilityMain.goGlobals.Mode <> enuMode.OPTION_SERVER_MODE), CStr(Me.moDP.Symbol), "SYM")
                 Else
-                    nSymbolType = enuSymbolType.Options
+                    nSymbolType = enuSymbolType.enuSymbolTypeOption
                     Me.lblSymbol.Text = OptionContractDescriptionShort(Me.moOptionContract.Symbol, False)
                 End If
 
@@ -331,7 +331,7 @@ Public Class frmOrderEditor
                 If (.OrderSubmitted = True) Then
                     Me.txtQuantity.Text = .Quantity
                 ElseIf (fInitialQuantity <> 0.0!) Then
-                    If .OrderClass = IOrder.enuOrderClass.normOrderClassUnk Then
+                    If .OrderClass = IOrder.enuOrderClass.enuStockFuture Then
                         Me.txtQuantity.Text = (.QuantityPercent * fInitialQuantity / 100.0!).ToString()
                     Else
                         ' This is the reverse of GetValues, e.g. 50 percent of 400 divided by 100
@@ -347,11 +347,11 @@ Public Class frmOrderEditor
                 ' it.
                 Me.cmbOrderTypes.SelectedItem = COrderUtils.OrderTypeToString(.OrderType)
 
-                If (.OrderType = IOrder.enuOrderType.normOrderTypeLO) Or (.OrderType = IOrder.enuOrderType.normOrderTypeSL) Then
+                If (.OrderType = IOrder.enuOrderType.enuLimit) Or (.OrderType = IOrder.enuOrderType.enuStopLimit) Then
                     Me.txtLimitPrice.Text = COrderUtils.GetPriceFromOffset(Me.moDP, nRec, .ATRPeriods, .LimitOffset, .LimitOffsetDirection, .LimitOffsetUnit, dEntryValue, True).ToString()
                 End If
 
-                If (.OrderType = IOrder.enuOrderType.normOrderTypeSL) Or (.OrderType = IOrder.enuOrderType.normOrderTypeSM) Then
+                If (.OrderType = IOrder.enuOrderType.enuStopLimit) Or (.OrderType = IOrder.enuOrderType.enuStopMarket) Then
                     Me.txtStopPrice.Text = COrderUtils.GetPriceFromOffset(Me.moDP, nRec, .ATRPeriods, .StopOffset, .StopOffsetDirection, .StopOffsetUnit, dEntryValue, True).ToString()
                 End If
 
@@ -392,7 +392,7 @@ Public Class frmOrderEditor
                 ' list keeps the order Initialize gives it, with no leg entries ahead of the plain
                 ' classes.
                 .OrderClass = CType(Me.cmbOrderClasses.SelectedIndex, IOrder.enuOrderClass)
-                If (.OrderClass <> IOrder.enuOrderClass.normOrderClassUnk) Then
+                If (.OrderClass <> IOrder.enuOrderClass.enuStockFuture) Then
                     .OptionContract = Me.moOptionContract
                     ' Option settings are updated only when this returns True. Otherwise the order
                     ' keeps its previous ITM, expiration and offset values.
@@ -406,7 +406,7 @@ Public Class frmOrderEditor
                     .OptionContract = Nothing
                 End If
 
-                If (.OrderClass = IOrder.enuOrderClass.normOrderClassUnk) Then
+                If (.OrderClass = IOrder.enuOrderClass.enuStockFuture) Then
                     ' The quantity is stored as a percent of fInitialQuantity, e.g. 50 shares of
                     ' 200 gives 25. A zero fInitialQuantity yields an infinite or NaN Single, not
                     ' an exception.
@@ -419,10 +419,10 @@ Public Class frmOrderEditor
 
                 .Quantity = CSng(Me.txtQuantity.Text)
 
-                If (.OrderClass = IOrder.enuOrderClass.normOrderClassUnk) Then
+                If (.OrderClass = IOrder.enuOrderClass.enuStockFuture) Then
                     nSymbolType = Me.moDP.SymbolType
                 Else
-                    nSymbolType = enuSymbolType.Options
+                    nSymbolType = enuSymbolType.enuSymbolTypeOption
                 End If
 
                 ' The symbol type must match the one used to fill cmbOrderTypes, or the combo
@@ -436,18 +436,18 @@ Public Class frmOrderEditor
 
                 .OrderAction = nOrderActions(Me.cmbOrderActions.SelectedIndex)
 
-                If (.OrderType = IOrder.enuOrderType.normOrderTypeLO) Or (.OrderType = IOrder.enuOrderType.normOrderTypeSL) Then
+                If (.OrderType = IOrder.enuOrderType.enuLimit) Or (.OrderType = IOrder.enuOrderType.enuStopLimit) Then
                     ' The typed price is stored as the offset with a price unit. SetValues turns
                     ' it back into a price through GetPriceFromOffset.
                     .LimitOffset = CDbl(Me.txtLimitPrice.Text)
-                    .LimitOffsetUnit = IOrder.enuOffsetUnit.normOffsetPrice
+                    .LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetVirtualLevel
                 Else
                     .LimitOffset = 0.0#
                 End If
 
-                If (.OrderType = IOrder.enuOrderType.normOrderTypeSL) Or (.OrderType = IOrder.enuOrderType.normOrderTypeSM) Then
+                If (.OrderType = IOrder.enuOrderType.enuStopLimit) Or (.OrderType = IOrder.enuOrderType.enuStopMarket) Then
                     .StopOffset = CDbl(Me.txtStopPrice.Text)
-                    .StopOffsetUnit = IOrder.enuOffsetUnit.normOffsetPrice
+                    .StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetVirtualLevel
                 Else
                     .StopOffset = 0.0#
                 End If
@@ -481,7 +481,7 @@ Public Class frmOrderEditor
         ' An unsupported type falls back to market order, so the actions and TIFs lists are still
         ' filled.
         If (Not moOrderSupport.IsOrderTypeSupported(nSymbolType, nOrderType)) Then
-            nOrderType = IOrder.enuOrderType.normOrderTypeMO
+            nOrderType = IOrder.enuOrderType.enuMarket
         End If
 
         moOrderSupport.GetOrderTypeSupport(nSymbolType, nOrderType, anOrderActions, asOrderMessages, anOrderTIFs, bSuccess)
@@ -673,7 +673,7 @@ Public Class frmOrderEditor
 
         oOrderClass = mlistOrderClasses(Me.cmbOrderClasses.SelectedIndex)
 
-        If oOrderClass.OrderClass <> IOrder.enuOrderClass.normOrderClassUnk Then
+        If oOrderClass.OrderClass <> IOrder.enuOrderClass.enuStockFuture Then
             ' Leg entries have LegID 0 or more and do not need a contract here. Non-leg option
             ' classes must have one picked from the chain.
             If oOrderClass.LegID < 0 Then

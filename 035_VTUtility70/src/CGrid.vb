@@ -25,6 +25,14 @@ Public Class CGrid
     Public Event SelectionChanged()
 
     ''' <summary>
+    ''' Columns whose clicks leave the selected row as it is (a check box column, say), and that
+    ''' row.
+    ''' </summary>
+    Private ReadOnly mlistNoSelectCols As New Generic.List(Of Integer)
+    Private mnSelectedRow As Integer = -1
+    Private mbRestoring As Boolean
+
+    ''' <summary>
     ''' Page up/down moves one row.
     ''' </summary>
     Public PageOneRow As Boolean
@@ -37,7 +45,8 @@ Public Class CGrid
         moGrid.MultiSelect = (nMultiSelect = enuMultiSelect.enuSimple)
         Select Case nMultiSelect
             Case enuMultiSelect.SingleCell : moGrid.SelectionMode = DataGridViewSelectionMode.CellSelect
-            Case enuMultiSelect.ColumnSelect : moGrid.SelectionMode = DataGridViewSelectionMode.ColumnHeaderSelect
+            ' A click in any column selects its row, but in the columns of the no-select list.
+            Case enuMultiSelect.ColumnSelect : moGrid.SelectionMode = DataGridViewSelectionMode.FullRowSelect
             Case Else : moGrid.SelectionMode = If(bFullRow, DataGridViewSelectionMode.FullRowSelect, DataGridViewSelectionMode.RowHeaderSelect)
         End Select
     End Sub
@@ -51,7 +60,43 @@ Public Class CGrid
         RaiseEvent SelectionChanged()
     End Sub
 
+    ''' <summary>
+    ''' Clicks in column nCol leave the selected row as it is.
+    ''' </summary>
+    Public Sub AddColToNoSelectList(ByVal nCol As Integer)
+        If Not mlistNoSelectCols.Contains(nCol) Then mlistNoSelectCols.Add(nCol)
+    End Sub
+
+    Public Sub ClearRowSelections()
+        moGrid.ClearSelection()
+        RaiseEvent SelectionChanged()
+    End Sub
+
+    ''' <summary>
+    ''' True when sText reads as a value of oType, the type of the column that e edits.
+    ''' </summary>
+    Public Shared Function ValidateGridData(ByVal e As BeforeColUpdateEventArgs, ByVal oType As Type, ByVal sText As String) As Boolean
+        Try
+            Convert.ChangeType(sText, oType)
+            Return True
+        Catch ex As Exception When TypeOf ex Is FormatException OrElse TypeOf ex Is InvalidCastException OrElse TypeOf ex Is OverflowException
+            Return False
+        End Try
+    End Function
+
     Private Sub moGrid_SelectionChanged(ByVal sender As Object, ByVal e As EventArgs) Handles moGrid.SelectionChanged
+        If mbRestoring Then Exit Sub
+        If moGrid.CurrentCell IsNot Nothing AndAlso mlistNoSelectCols.Contains(moGrid.CurrentCell.ColumnIndex) AndAlso mnSelectedRow >= 0 AndAlso mnSelectedRow < moGrid.Rows.Count Then
+            mbRestoring = True
+            Try
+                moGrid.ClearSelection()
+                moGrid.Rows(mnSelectedRow).Selected = True
+            Finally
+                mbRestoring = False
+            End Try
+            Exit Sub
+        End If
+        mnSelectedRow = If(moGrid.SelectedRows.Count > 0, moGrid.SelectedRows(0), -1)
         RaiseEvent SelectionChanged()
     End Sub
 
