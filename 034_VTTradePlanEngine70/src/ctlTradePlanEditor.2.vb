@@ -552,6 +552,10 @@ Partial Public Class ctlTradePlanEditor
 
         tdbStopParams.MarqueeStyle = C1.Win.C1TrueDBGrid.MarqueeEnum.NoMarquee
         tdbStopParams.Splits(0).DisplayColumns("Parameter Name").Locked = True
+        ' The stop's name and the parameter's number only key the rows (the layout the designer's
+        ' resources held).
+        tdbStopParams.Splits(0).DisplayColumns("StopName").Visible = False
+        tdbStopParams.Splits(0).DisplayColumns("Parameter Num").Visible = False
         tdbStopParams.SetDataBinding(mdvStopParams, "", True)
     End Sub
 

@@ -780,7 +780,8 @@ Partial Public Class ctlTradePlanEditor
     ''' <summary>
     ''' Shows the condition's own virtual: its row is the one enabled, its stop's parameters and
     ''' options (or its script) come from the condition, and the entry-stop options apply to the
-    ''' first step only. Read-only while bLocked or editing is locked.
+    ''' first step only. Read-only while bLocked or editing is locked. The virtuals tab is filled
+    ''' only while it is shown (SetupTabs fills it when it is chosen).
     ''' </summary>
     Private Sub ShowVirtualData(ByVal oCondition As ITradeCondition, ByVal nStep As Int32, ByVal bLocked As Boolean)
         Dim sName As String = String.Empty
@@ -789,6 +790,8 @@ Partial Public Class ctlTradePlanEditor
         Dim nRow As Int32
         Dim aoRows() As DataRow
         Dim bInit As Boolean = mbInit
+
+        If tabCondition.SelectedTab IsNot tpVirtual OrElse mdtStopParams Is Nothing Then Exit Sub
 
         If oCondition.VirtualType = ITradeCondition.enuVirtualType.enuVBA Then
             sName = "OmniScript"
@@ -909,7 +912,9 @@ Partial Public Class ctlTradePlanEditor
         Dim bLocked As Boolean
         Dim oCondition As ITradeCondition
 
-        If mbInit OrElse moTradePlan Is Nothing OrElse mdvStopOptions.Count = 0 Then Exit Sub
+        If mbInit OrElse moTradePlan Is Nothing Then Exit Sub
+        GetCurrentSelections(nStep, nCondition, bLocked)
+        If nStep < 0 OrElse nCondition < 0 OrElse mdvStopOptions.Count = 0 Then Exit Sub
 
         With mdvStopOptions(0)
             If optEntryHighLow.Checked Then
@@ -928,8 +933,6 @@ Partial Public Class ctlTradePlanEditor
         End With
         mdtStopOptions.AcceptChanges()
 
-        GetCurrentSelections(nStep, nCondition, bLocked)
-        If nStep < 0 OrElse nCondition < 0 Then Exit Sub
         oCondition = moTradePlan.Steps(nStep).Conditions(nCondition)
         If oCondition.Stop Is Nothing OrElse StrComp(oCondition.Stop.Name, CStr(mdvStopOptions(0).Item("StopName")), CompareMethod.Text) <> 0 Then Exit Sub
 

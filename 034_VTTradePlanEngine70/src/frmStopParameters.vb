@@ -31,6 +31,8 @@ Public Class frmStopParameters
         CGrid.InitGrid(tdbStopParams)
         tdbStopParams.AllowUpdate = True
         tdbStopParams.Splits(0).DisplayColumns("Parameter Name").Locked = True
+        tdbStopParams.Splits(0).DisplayColumns("StopName").Visible = False
+        tdbStopParams.Splits(0).DisplayColumns("Parameter Num").Visible = False
         tdbStopParams.SetDataBinding(dvStopParams, "", True)
 
         AddHandler tdbStopParams.BeforeColUpdate, mdelBeforeColUpdate
