@@ -53,8 +53,8 @@ Partial Public Class ctlTradePlanEditor
             tdbTPView.SelectedRows.Clear()
             tdbVirtuals.SelectedRows.Clear()
 
-            ' Step0 plans take entry orders, Step1 plans take ExitA orders, and any other
-            ' target takes ExitB orders.
+            ' Stock and future plans take stock/future orders, option plans take option (call)
+            ' orders, and spread plans take spread orders.
             If moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuStocksFutures Then
                 mnAllowedClass = IOrder.enuOrderClass.enuStockFuture
             ElseIf moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
@@ -343,7 +343,7 @@ Partial Public Class ctlTradePlanEditor
             mnuAddCondition.Enabled = Not mbLockEditing
             mnuRemoveCondition.Enabled = Not mbLockEditing
             ' Orders can be added only when editing is unlocked and no strategy-wizard
-            ' parameter delegate is set. Outside Step1 plans, the condition must also have no
+            ' parameter delegate is set. Outside option plans, the condition must also have no
             ' orders yet.
             cmdOrderAdd.Enabled = Not mbLockEditing AndAlso mdelAddParam Is Nothing AndAlso (moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions OrElse oCondition.Orders.Count = 0)
         End If

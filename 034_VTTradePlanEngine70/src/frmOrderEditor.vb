@@ -44,7 +44,7 @@ Public Class frmOrderEditor
             nCurrRec = CTradePlanUtils.GetLastRec(moDP)
             If (nCurrRec < 0) Then Exit Sub
 
-            oDlg.Initialize(moDP, nCurrRec, True, Me)
+            If Not oDlg.Initialize(moDP, nCurrRec, True, Me) Then oDlg.Dispose() : Exit Sub
 
             dlgRes = oDlg.ShowDialog(Me)
             If (dlgRes = System.Windows.Forms.DialogResult.OK) Then
@@ -212,7 +212,7 @@ Public Class frmOrderEditor
 
             InitOrderParameters(nSymbolType, nOrderType)
 
-            ' Limit is used only for LO and SL, and stop only for SL and SM. Disabled fields are
+            ' Limit is used only for limit and stop-limit, and stop only for stop-limit and stop-market. Disabled fields are
             ' blanked, because ValidateInput skips them and GetValues stores zero offsets for
             ' them.
             Select Case nOrderType
@@ -265,8 +265,8 @@ Public Class frmOrderEditor
             moOrderSupport = oOrderSupport
             moDP = oDP
 
-            ' Only an options-only target lists the classes from normOrderClassUnk through
-            ' normOrderClassPut. Any other target gets just normOrderClassUnk.
+            ' Only an options target lists the classes from enuStockFuture through enuPut. Any
+            ' other target gets just enuStockFuture.
             If (nTemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions) Then
                 nMaxClass = IOrder.enuOrderClass.enuPut
                 mbSupportOption = True
