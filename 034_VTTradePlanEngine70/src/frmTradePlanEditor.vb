@@ -116,12 +116,13 @@ Public Class frmTradePlanEditor
     End Sub
 
     ''' <summary>
-    ''' The user's close is a Cancel; only Shutdown closes the window.
+    ''' The user's close is a Cancel; only Shutdown, the owner's close and the program's end close
+    ''' the window.
     ''' </summary>
     Private Sub frmTradePlanEditor_FormClosing(ByVal sender As Object, ByVal e As FormClosingEventArgs) Handles Me.FormClosing
         Dim sCookie As String = String.Empty
         Try
-            If mbShutdown Then Exit Sub
+            If mbShutdown OrElse e.CloseReason <> CloseReason.UserClosing Then Exit Sub
             e.Cancel = True
             Me.Hide()
             RaiseEvent OnCancelEdit()
