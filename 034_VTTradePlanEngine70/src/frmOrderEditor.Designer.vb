@@ -239,6 +239,7 @@ Partial Class frmOrderEditor
         Me.Controls.Add(Me.cmdSave)
         Me.Controls.Add(Me.fraDetails)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
+        Me.KeyPreview = True
         Me.MaximizeBox = False
         Me.Name = "frmOrderEditor"
         Me.Text = "Order Setup"

@@ -110,7 +110,7 @@ Public Class frmOrderEditor
 
     End Sub
 
-    Private Sub frmOrderEditor_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
+    Private Sub frmOrderEditor_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
 
         Const sPROC As String = "frmOrderEditor_KeyDown"
         Dim sCookie As String = String.Empty
