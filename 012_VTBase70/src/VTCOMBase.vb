@@ -364,6 +364,10 @@ Public Interface IOrder
         enuTTOOrder
         enuLimitStop
         enuBarOpen
+        ''' <summary>
+        ''' An entry order sent with its protective stop (at the order's stop level) as one bracket.
+        ''' </summary>
+        enuBracketEntry
     End Enum
 
     ' Time in force definitions

@@ -367,6 +367,10 @@ Public Enum enuLineStyle
     enuLineStyleDashDot = 3
     enuLineStyleDashDotDot = 4
     enuLineStyleLast = 4
+    ''' <summary>
+    ''' No line: shapes are filled without an outline. Outside the range of the styles a user picks.
+    ''' </summary>
+    enuLineStyleTransparent = 5
 End Enum
 
 <System.Runtime.InteropServices.Guid("56076811-A41B-4BB8-9ACE-48BE94FDB997")> _

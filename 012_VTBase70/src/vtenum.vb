@@ -756,6 +756,22 @@ Public Enum enuVotingStrategy
     enuVotingStrategyARM2R3
     enuVotingStrategyARM2R4
 End Enum
+''' <summary>
+''' Scales of a chart's picture (IOTPicture.UserScales, GetScaleInfo, DrawScale, YUserToDev) that
+''' the overlays of the price plot draw against: the price plot's bars and prices.
+''' </summary>
+Public Enum enuScaleBoundaries
+    enuScaleBoundaryData = 1
+End Enum
+
+''' <summary>
+''' The strip between the price plot and its price scale where the trade plans' chevrons are drawn;
+''' its user scale is the price plot's, so a price has the same height there.
+''' </summary>
+Public Enum enuUserScales
+    enuDataPlusTitleVolma = 57
+End Enum
+
 <System.Runtime.InteropServices.Guid("211FE66B-34DD-4DE3-B14F-58910251DFB1")> _
 Public Enum enuZOrder
     enuZOrderBack = 0

@@ -12,6 +12,7 @@ Imports VTBase70
 ''' </summary>
 <ComClass(CChartTemplateClassID, CChartTemplateInterfaceID, CChartTemplateEventID)> _
 Public Class CChartTemplate
+    Implements INSDisplaySettings
 
     ''' <summary>
     ''' Raised by Refresh: the charts of the template draw it again.
@@ -66,6 +67,27 @@ Public Class CChartTemplate
     Public Sub Refresh()
         RaiseEvent Changed()
     End Sub
+
+    ''' <summary>
+    ''' The line settings of the plots drawn on the template's charts (a trade plan's stops and
+    ''' markers). The template keeps no settings of its own for them, so each gives the caller's
+    ''' default.
+    ''' </summary>
+    Public Function GetDisplaySettings() As INSDisplaySettings
+        Return Me
+    End Function
+
+    Private Function INSDisplaySettings_LineWidth(ByVal sSection As String, ByVal sItem As String, ByVal nDefaultLineWidth As Short) As Short Implements INSDisplaySettings.LineWidth
+        Return nDefaultLineWidth
+    End Function
+
+    Private Function INSDisplaySettings_LineColor(ByVal sSection As String, ByVal sItem As String, ByVal lDefaultColor As Integer) As Integer Implements INSDisplaySettings.LineColor
+        Return lDefaultColor
+    End Function
+
+    Private Function INSDisplaySettings_LineStyle(ByVal sSection As String, ByVal sItem As String, ByVal nDefaultLineStyle As enuLineStyle) As enuLineStyle Implements INSDisplaySettings.LineStyle
+        Return nDefaultLineStyle
+    End Function
 
     ''' <summary>
     ''' A copy with copies of the plots, which raises its own Changed.

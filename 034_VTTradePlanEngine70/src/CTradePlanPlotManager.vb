@@ -492,7 +492,7 @@ Public Class CTradePlanPlotManager
                        .SymbolType <> enuSymbolType.enuSymbolTypeForex AndAlso _
                        .SymbolType <> enuSymbolType.enuSymbolTypeFund AndAlso _
                        .SymbolType <> enuSymbolType.enuSymbolTypeFuture AndAlso _
-                       .SymbolType <> enuSymbolType.enuSymbolTypeOptionCombination Then Exit Sub
+                       .SymbolType <> enuSymbolType.enuSymbolTypeOptionableEquity Then Exit Sub
                 End With
                 ' Refreshes mnEndRec before anything that reads it runs.
                 moDataManager.GetLastBarInfo(CType(moDP, CNSDPBase), mnEndRec, LastBarDate, LastBarClose)
@@ -739,7 +739,7 @@ Public Class CTradePlanPlotManager
                 End If
                 mbMovingTradingChevron = False
                 mtState.nClicked = -1
-                If VTBase70.modMain.goMouse.Dragging Then VTBase70.modMain.goMouse.Dragging = False
+                If goMouse.Dragging Then goMouse.Dragging = False
             End If
             ' Runs after the move state is cleared. Zeroing slot 0's price makes the next
             ' InitializeChevrons see bInitial and park the "T" tag back at the bottom of the price
@@ -836,7 +836,7 @@ Public Class CTradePlanPlotManager
         If moDP Is Nothing OrElse CType(moDP, CNSDPBase).NumRec <= 0 Then Exit Sub
         If moTradePlanManager Is Nothing Then Exit Sub
         moPicture.DrawScale = 0
-        moPicture.LineStyle = enuLineStyle.enuTransparent
+        moPicture.LineStyle = enuLineStyle.enuLineStyleTransparent
         moPicture.LineWidth = 1
         moDataManager.GetLastBarInfo(CType(moDP, CNSDPBase), nLastRecord, dLastDate, dLastClose)
         Dim nTBORightDate As Integer = moPicture.RightTBO
@@ -869,7 +869,7 @@ Public Class CTradePlanPlotManager
 
         ' True when slot 0 has no price (within 1e-5 of zero) or lies at or below the bottom edge.
         ' In that case the "T" tag rests in its home position instead of having been dragged up.
-        bInitial = (CompareSingles(matTradingChevron(0).fCurrentPrice, 0.0, 1.0E-05!) = 0) Or (matTradingChevron(0).fCurrentPrice <= fInitialPrice)
+        bInitial = (Math.Abs(matTradingChevron(0).fCurrentPrice) < 1.0E-05!) Or (matTradingChevron(0).fCurrentPrice <= fInitialPrice)
 
         InitializeTradingChevrons(bInitial, tStateInfo, nTBORightDate, dLastClose)
         InitializeFulcrumChevrons(tStateInfo)
@@ -907,7 +907,7 @@ Public Class CTradePlanPlotManager
             If Not moTradePlanManager.TradePlanState(CType(moDP, CNSDPBase), mtState.fOrderLevel).bCompleted Then
                 ' The last bar is used as the plan's starting record.
                 moDataManager.GetLastBarInfo(CType(moDP, CNSDPBase), nNullifyingRecord, NullifyingDate, NullifyingClose)
-                If Not moTradePlanManager.CreateTradePlan(CType(moDP, CNSDPBase), nNullifyingRecord, fPrice, IOrder.enuOrderAction.enuOrderActionEntry, moOTUtility.ProfileName, True, errString) Then
+                If Not moTradePlanManager.CreateTradePlan(CType(moDP, CNSDPBase), nNullifyingRecord, fPrice, IOrder.enuOrderAction.enuBuy, moOTUtility.ProfileName, True, errString) Then
                     If Len(errString) > 0 Then
                         MsgBox(errString, MsgBoxStyle.Information, TL("Could not create or edit Trade Plan!"))
                     End If
@@ -1219,7 +1219,7 @@ Public Class CTradePlanPlotManager
         Dim fBottom, fTop As Single
         Dim nColor As Integer
         ' Marker color taken from the template setting and made opaque.
-        nColor = VTUtility70.CUtility.ReverseColor(moTemplate.GetDisplaySettings.LineColor("ChartOptions", "ColorTPMarkersBrokerage", Drawing.Color.White.ToArgb)) Or &HFF000000
+        nColor = VTUtility70.CUtility.ReverseColor(moTemplate.GetDisplaySettings().LineColor("ChartOptions", "ColorTPMarkersBrokerage", Drawing.Color.White.ToArgb)) Or &HFF000000
         fTop = moPicture.UserScales(enuScaleBoundaries.enuScaleBoundaryData).tDevScale.fOriginY
         fBottom = moPicture.UserScales(enuScaleBoundaries.enuScaleBoundaryData).tDevScale.fOriginY + moPicture.UserScales(enuScaleBoundaries.enuScaleBoundaryData).tDevScale.fHeight
         For i = 0 To tStateInfo.nNumSteps - 1
@@ -1533,7 +1533,7 @@ CheckNextOrd:
 
                     ' Bracket entries get a second "ST" tag at the stop level, linked to the order
                     ' tag as its threshold.
-                    If tOrder.nOrderType = IOrder.enuOrderType.enuOrderTypeBracketEntry Then
+                    If tOrder.nOrderType = IOrder.enuOrderType.enuBracketEntry Then
                         ReDim Preserve matTradingChevron(matTradingChevron.Length + 1 - 1)
                         SetTypeInfo(matTradingChevron.Length - 1, _
                                     tOrder.fStopLevel, _
@@ -1674,12 +1674,12 @@ CheckNextOrd:
             ' Armed fulcrums color the side or sides that match the armed condition. Fulcrums
             ' being edited use the edit color. All others are white.
             If tFulcrum.bArmed Then
-                If tFulcrum.nArmedCondition = IFulcrum.enuFulcrumTradeCondition.enuTradeIfTouchAndCross Then
+                If tFulcrum.nArmedCondition = IFulcrum.enuFulcrumTradeCondition.enuBoth Then
                     nUpperFillColor = nTradeTypeColor
                     nUpperTextColor = nWhite
                     nLowerFillColor = nTradeTypeTextColor
                     nLowerTextColor = nWhite
-                ElseIf tFulcrum.nArmedCondition = IFulcrum.enuFulcrumTradeCondition.enuTradeIfCross Then
+                ElseIf tFulcrum.nArmedCondition = IFulcrum.enuFulcrumTradeCondition.enuLong Then
                     nUpperFillColor = nTradeTypeColor
                     nUpperTextColor = nWhite
                     nLowerFillColor = nWhite
@@ -1702,16 +1702,16 @@ CheckNextOrd:
                 nLowerTextColor = nNullifyingCtrlColor
             End If
             Select Case tFulcrum.nTradeCondition
-                Case IFulcrum.enuFulcrumTradeCondition.enuTradeIfTouchAndCross
+                Case IFulcrum.enuFulcrumTradeCondition.enuBoth
                     SetTypeInfo(matTradingChevron.Length - 1, tFulcrum.fUpperTradingLevel, 0, 0, 0, desc, True, _
                                 enuChevronTypes.enuChevron, nUpperFillColor, nUpperTextColor, True, False, -1, True, tFulcrum.nID, False, False, tFulcrum.nPeriodicity, tFulcrum.nCompression, tStateInfo.sTPExchange)
                     ReDim Preserve matTradingChevron(matTradingChevron.Length + 1 - 1)
                     SetTypeInfo(matTradingChevron.Length - 1, tFulcrum.fLowerTradingLevel, 0, 0, 0, desc, True, _
                                 enuChevronTypes.enuChevron, nLowerFillColor, nLowerTextColor, True, False, -1, True, tFulcrum.nID, False, False, tFulcrum.nPeriodicity, tFulcrum.nCompression, tStateInfo.sTPExchange)
-                Case IFulcrum.enuFulcrumTradeCondition.enuTradeIfCross
+                Case IFulcrum.enuFulcrumTradeCondition.enuLong
                     SetTypeInfo(matTradingChevron.Length - 1, tFulcrum.fUpperTradingLevel, 0, 0, 0, desc, True, _
                                 enuChevronTypes.enuChevron, nUpperFillColor, nUpperTextColor, True, False, -1, True, tFulcrum.nID, False, False, tFulcrum.nPeriodicity, tFulcrum.nCompression, tStateInfo.sTPExchange)
-                Case IFulcrum.enuFulcrumTradeCondition.enuTradeIfTouch
+                Case IFulcrum.enuFulcrumTradeCondition.enuShort
                     SetTypeInfo(matTradingChevron.Length - 1, tFulcrum.fLowerTradingLevel, 0, 0, 0, desc, True, _
                                 enuChevronTypes.enuChevron, nLowerFillColor, nLowerTextColor, True, False, -1, True, tFulcrum.nID, False, False, tFulcrum.nPeriodicity, tFulcrum.nCompression, tStateInfo.sTPExchange)
             End Select
@@ -2108,7 +2108,7 @@ CheckNextOrd:
             ' Each tag gets its own buffer on first use. The buffer is cleared and enabled so the
             ' text below is drawn into it.
             If matTradingChevron(anNonPrice(j)).nBuffer = 0 Then
-                matTradingChevron(anNonPrice(j)).nBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZAddtlPlots, "TradingChevron: " & matTradingChevron(anNonPrice(j)).sLabel)
+                matTradingChevron(anNonPrice(j)).nBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, "TradingChevron: " & matTradingChevron(anNonPrice(j)).sLabel)
             End If
             moPicture.ClearBuffer(matTradingChevron(anNonPrice(j)).nBuffer)
             moPicture.EnableBuffer(matTradingChevron(anNonPrice(j)).nBuffer, True, 0)
@@ -2167,7 +2167,7 @@ CheckNextOrd:
         ' The buffer is created on first use and kept until DestroyBuffers; it is cleared and
         ' enabled so the drawing below goes into it.
         If matTradingChevron(nChevron).nBuffer = 0 Then
-            matTradingChevron(nChevron).nBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZAddtlPlots, "TradingChevron: " & matTradingChevron(nChevron).sLabel)
+            matTradingChevron(nChevron).nBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, "TradingChevron: " & matTradingChevron(nChevron).sLabel)
         End If
         moPicture.ClearBuffer(matTradingChevron(nChevron).nBuffer)
         moPicture.EnableBuffer(matTradingChevron(nChevron).nBuffer, True, 0)
@@ -2332,7 +2332,7 @@ CheckNextOrd:
         fHeight = moPicture.TextHeightEx(sSymbol, moTemplate.ChevronFont)
         moPicture.EnableBuffer(matTradingChevron(nType).nBuffer, True, 0)
         moPicture.Line(38, matTradingChevron(nType).afX(1) - s, matTradingChevron(nType).afY(3) - fHeight * mfOnePixelSizeY, matTradingChevron(nType).afX(1) - s + fDisplayWidth, matTradingChevron(nType).afY(3), CType(IIf((mnColorBackground And 16777215) = &HFFFFFFF, &HD0D0D0 Or &HFF000000, &HFFFFFF Or &HFF000000), Integer))
-        moPicture.Text(sSymbol, matTradingChevron(nType).afX(1) - s, matTradingChevron(nType).afY(3) - fHeight * mfOnePixelSizeY, fDisplayWidth, fHeight, nCtrlColor, moTemplate.ChevronFont, enuTextFormat.enuTextHigh)
+        moPicture.Text(sSymbol, matTradingChevron(nType).afX(1) - s, matTradingChevron(nType).afY(3) - fHeight * mfOnePixelSizeY, fDisplayWidth, fHeight, nCtrlColor, moTemplate.ChevronFont, enuTextFormat.enuTextFormatTop)
 
     End Sub
 
@@ -2707,7 +2707,7 @@ CheckNextOrd:
         If moDP Is Nothing Then Exit Sub
         If CType(moDP, CNSDPBase).NumRec <= 0 Then Exit Sub
         If mnStopsBuffer = 0 Then
-            mnStopsBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZAddtlPlots, "TradePlanStops")
+            mnStopsBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, "TradePlanStops")
         End If
         moPicture.ClearBuffer(mnStopsBuffer)
         moPicture.EnableBuffer(mnStopsBuffer, True, 0)
@@ -2715,10 +2715,10 @@ CheckNextOrd:
         ' The system plot is created once, with this object passed in, and then reused; later
         ' passes call Terminate(True) on it instead.
         If moPlot Is Nothing Then
-            moPlot = CType(moGraphManager.CreateSystemPlot(moDP, CType(moDP, CNSDPBase).Periodicity, CType(moDP, CNSDPBase).Compression, "", "CTradePlanPlotManager", enuPlotType.enuPlotOTPlotClass, "CTradePlanPlotManager", Me), CSystemPlotExBase)
+            moPlot = CType(moGraphManager.CreateSystemPlot(moDP, CType(moDP, CNSDPBase).Periodicity, CType(moDP, CNSDPBase).Compression, "", "CTradePlanPlotManager", enuPlotType.enuPlotTypeTradePlans, "CTradePlanPlotManager", Me), CSystemPlotExBase)
             moPlot.Terminate(False)
             moPlot.ProgID = "CTradePlanPlotManager"
-            moPlot.Initialize(Me, moDP, CType(moDP, CNSDPBase).Periodicity, CType(moDP, CNSDPBase).Compression, "", enuPlotType.enuPlotOTPlotClass, enuPCDChartZone.enuPCDChartZoneNone)
+            moPlot.Initialize(Me, moDP, CType(moDP, CNSDPBase).Periodicity, CType(moDP, CNSDPBase).Compression, "", enuPlotType.enuPlotTypeTradePlans, enuPCDChartZone.enuChartZoneNone)
             moPlot.Name = "CTradePlanPlotManager"
         Else
             moPlot.Terminate(True)
@@ -2733,7 +2733,7 @@ CheckNextOrd:
         aoPositions = moTradePlanManager.GetPositionInfo(tPlan, CType(moDP, CNSDPBase))
         nTPUnderlyerLegID = tPlan.UnderlyerLegID
 
-        tDispSet = moTemplate.GetDisplaySettings
+        tDispSet = moTemplate.GetDisplaySettings()
         If tPlan.Completed Then
             nNullifyingTPRec = COrderUtils.FindRecordByDate(CType(moDP, CNSDPBase), tPlan.CompletedDate)
         End If
@@ -2762,9 +2762,9 @@ CheckNextOrd:
                 End If
 
                 For Each tCondition In tStep.Conditions
-                    If tCondition.ConditionType = ITradeCondition.enuConditionType.enuConditionTypeVirtualStop OrElse tCondition.ConditionType = ITradeCondition.enuConditionType.enuConditionTypeSignal Then
+                    If tCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual OrElse tCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
 
-                        Dim tSignal As New VTUtility70.CSignals
+                        Dim tSignal As New VTVotingEngine70.CSignals
                         ' Stops are plotted from the later of the condition's modification date
                         ' and the step's start date, and only if that bar is found and is not
                         ' after the end of the range.
@@ -2785,12 +2785,12 @@ CheckNextOrd:
                             ' The opening signal depends on the plan's side; the closing signal
                             ' marks the end of the range.
                             If tPlan.LongSide Then
-                                lSignal = enuSignals.enuSignalEHTradeOpen
+                                lSignal = enuSignals.enuSignalsLong
                             Else
-                                lSignal = enuSignals.enuSignalEHTradeClose
+                                lSignal = enuSignals.enuSignalsShort
                             End If
                             tSignal.AddSignal(lSignal, fOrderLevel, nRec, aoPositions)
-                            tSignal.AddSignal(enuSignals.enuSignalEHTradeClosed, nStartIndex)
+                            tSignal.AddSignal(enuSignals.enuSignalsExit, nStartIndex)
                             tCondition.Plot(CType(moDP, CNSDPBase), tSignal, moOTUtility.IndicatorLib, moPlot, tDispSet, Nothing, Nothing)
                         End If
                         tSignal.Reset()
@@ -2802,7 +2802,7 @@ CheckNextOrd:
 
         If tPlan.Completed Then
             If nNullifyingTPRec >= 0 Then
-                CType(moPlot, CSystemPlotBase).PlotPriceVerticalMarker(nNullifyingTPRec, CType(moDP, CNSDPBase).High(nNullifyingTPRec), CType(moDP, CNSDPBase).Low(nNullifyingTPRec), System.Drawing.ColorTranslator.ToOle(Drawing.Color.FromArgb(nColor)), enuLineStyle.enuTransparent, 1)
+                CType(moPlot, CSystemPlotBase).PlotPriceVerticalMarker(nNullifyingTPRec, CType(moDP, CNSDPBase).High(nNullifyingTPRec), CType(moDP, CNSDPBase).Low(nNullifyingTPRec), System.Drawing.ColorTranslator.ToOle(Drawing.Color.FromArgb(nColor)), enuLineStyle.enuLineStyleTransparent, 1)
             End If
 
         End If
@@ -2855,7 +2855,7 @@ CheckNextOrd:
 
             If afCurves(n) > 0 AndAlso fTBOLast <> afTBOs(n) Then
                 bValid = False
-                If CType(oDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodicityDaily AndAlso CType(oDP, CNSDPBase).Compression <> 1 Then
+                If CType(oDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodDaily AndAlso CType(oDP, CNSDPBase).Compression <> 1 Then
 
                     fTBO = afTBOs(n)
                     bValid = True
@@ -2865,7 +2865,7 @@ CheckNextOrd:
                     Else
                         i = afTBOs(n)
                     End If
-                    dEnd = oDailyDP.ConvertTBOToDate(i, CType(enuPeriodicity.enuPeriodicityDaily, enuPeriodicity), 1)
+                    dEnd = oDailyDP.ConvertTBOToDate(i, CType(enuPeriodicity.enuPeriodDaily, enuPeriodicity), 1)
                     If oDP.TradePeriodPC.IsValidDate(dEnd) Then
                         fTBO = oDP.ConvertDateToTBO(dEnd, CType(oDP, CNSDPBase).Periodicity, CType(oDP, CNSDPBase).Compression)
                         bValid = True
@@ -2902,26 +2902,26 @@ CheckNextOrd:
         Dim fYForMargin As Single
         Dim nCurveColor As Integer
         Dim nDSCTextColor As Long
-        Dim oCalc As CCalculationsBase 'Contains ALL Curves
+        Dim oCalc As VTIndi70.CCalc_OptionP_LCurves 'Contains ALL Curves
         Dim oDailyDP As COTDPBase
         Dim dFont As stdole.Font = moFont
         If moTemplate Is Nothing Then Exit Sub
 
         If Not modTradePlanEngine.goSecurity.AuthorizedOptionsModule() Then Exit Sub
         If Not CType(moDP, CNSDPBase).SupportsOptions() Then Exit Sub
-        If Not (goGlobals.Mode = enuMode.enuEditor _
-        OrElse goGlobals.Mode = enuMode.enuEditWithTraderLive _
-        OrElse goGlobals.Mode = enuMode.enuEditWithTraderCache) Then Exit Sub
+        If Not (goGlobals.Mode = enuMode.LAB_MODE _
+        OrElse goGlobals.Mode = enuMode.REAL_MODE _
+        OrElse goGlobals.Mode = enuMode.REPLAY_MODE) Then Exit Sub
         'enum colors into local vars
         nDSCTextColor = CUtility.ReverseColor(moTemplate.ColorText)
         If mnOptionCurvesBuffer = 0 Then
-            mnOptionCurvesBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZAddtlPlots, "OptionCurves")
+            mnOptionCurvesBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, "OptionCurves")
         End If
         moPicture.ClearBuffer(mnOptionCurvesBuffer)
 
         moPicture.EnableBuffer(mnOptionCurvesBuffer, True, 0)
 
-        oDailyDP = CType(CType(moDP, CNSDPBase).GetDP(enuDPConfirmation.enuConfirmed, enuPeriodicity.enuPeriodicityDaily, 1), COTDPBase)
+        oDailyDP = CType(CType(moDP, CNSDPBase).GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1), COTDPBase)
 
         If Not CreateOptionCurves(tStateInfo.aoPositions, oDailyDP, moDP, tStateInfo, oCalc) Then Exit Sub
 
@@ -2978,7 +2978,7 @@ CheckNextOrd:
                     If afY(0) < fYForMargin Then moPicture.Text(sText, afX(0) + 0.1, afY(0), 0, 0, nDSCTextColor, dFont, 0)
                     If oCalc.BooleanValue(n) Then moPicture.LineWidth = 2
                     ' Monthly charts draw each segment flat, at the level of its starting point.
-                    If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodicityMonthly Then
+                    If CType(moDP, CNSDPBase).Periodicity = enuPeriodicity.enuPeriodMonthly Then
                         For i = 0 To afX.Length - 2
 
                             moPicture.Line(0, afX(i), afY(i), afX(i + 1), afY(i), nCurveColor)
@@ -3004,13 +3004,13 @@ CheckNextOrd:
     ''' </summary>
     Private Function CreateOptionCurves(ByVal aoPositions() As CPositionInfo, ByVal oDailyDP As COTDPBase, _
                                         ByVal oDP As COTDPBase, ByVal tStateInfo As ITradePlan.TypeTradePlanState, _
-                                        ByRef oCalc As CCalculationsBase) As Boolean
+                                        ByRef oCalc As VTIndi70.CCalc_OptionP_LCurves) As Boolean
         Dim i As Integer
         Dim bContinue As Boolean
         If aoPositions Is Nothing Then Exit Function
         If tStateInfo.anStepRecs Is Nothing Then Exit Function
         Dim nDPIndex As Integer
-        If goGlobals.Mode = enuMode.enuEditWithTraderLive Or goGlobals.Mode = enuMode.enuEditWithTraderCache Then
+        If goGlobals.Mode = enuMode.REAL_MODE Or goGlobals.Mode = enuMode.REPLAY_MODE Then
             nDPIndex = CType(oDP, CNSDPBase).FindRecordByDate(goGlobals.OT_Now)
             If nDPIndex < 0 Then Exit Function
         Else
@@ -3038,7 +3038,7 @@ CheckNextOrd:
         Next
         If Not bContinue Then Exit Function
         Dim afStockPrices() As Single = Nothing
-        oCalc = oDailyDP.GetDPCalculation(enuDPCalculationType.enuDPCompositeOption, enuTerm.enuTermNone, afStockPrices)
+        oCalc = oDailyDP.GetDPCalculation(enuDPCalculationType.enuDPCalculationOptionPLCurve, enuTerm.enuTermNone, afStockPrices)
 
 
         oCalc.OptionCurveSettings = oOptionCurvesInfo
@@ -3056,7 +3056,7 @@ CheckNextOrd:
     Public Sub RecalculateCurves(ByVal tSettings As TypeOptionCurvesInfo, ByVal bDirty As Boolean, ByVal oDp As COTDPBase)
         Dim e As String = String.Empty
         Try
-            Dim oCalc As CCalculationsBase = oDp.GetCalculation("Option Profile/Loss Curves")
+            Dim oCalc As VTIndi70.CCalc_OptionP_LCurves = oDp.GetCalculation("Option Profile/Loss Curves")
             If oCalc Is Nothing Then Exit Sub
             oCalc.OptionCurveSettings = tSettings
             If bDirty Then
@@ -3093,6 +3093,22 @@ CheckNextOrd:
             End If
         End If
     End Sub
+
+    ''' <summary>
+    ''' Turns a point of a picture's scale (from UserScales) from its user units into the device's
+    ''' pixels, or back, as the chart itself does.
+    ''' </summary>
+    Private NotInheritable Class CScaling
+        Friend Shared Sub ConvertCoordinates(ByVal tScale As TypeUserScale, ByVal bUserToDev As Boolean, ByVal fX As Single, ByVal fY As Single, ByRef fXOut As Single, ByRef fYOut As Single)
+            With tScale
+                If bUserToDev Then
+                    CUtility.ScaleCoordinates(.tUserScale, .bLogScale, .tDevScale, False, fX, fY, fXOut, fYOut)
+                Else
+                    CUtility.ScaleCoordinates(.tDevScale, False, .tUserScale, .bLogScale, fX, fY, fXOut, fYOut)
+                End If
+            End With
+        End Sub
+    End Class
 
     ''' <summary>
     ''' True from the first drag move of a tag until its release.

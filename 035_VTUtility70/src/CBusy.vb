@@ -19,6 +19,12 @@ Imports VTBase70
     Private moBusyForm As Form
 
     ''' <summary>
+    ''' True while something is dragged with the mouse on a chart (a trade plan's chevron); the one
+    ''' that drags clears it on the drop.
+    ''' </summary>
+    Public Property Dragging() As Boolean
+
+    ''' <summary>
     ''' Shows the wait cursor over the active form, and over the program while it works.
     ''' </summary>
     Public Sub Busy()
