@@ -14,6 +14,19 @@ Imports VTUtility70
 Public Class CEquity
 
     Private Const DEFAULT_STARTING_BALANCE As Double = 100000.0#
+    Private Const EQUITY_RESULTS_SECTION As String = "EquityResults"
+
+    Private ReadOnly mcolSimulationMethods As New List(Of CSimulationMethodBase)(New CSimulationMethodBase() {New CPercentOfEquityMethod, New CFixedAmountMethod, New CFixedTradeSizeMethod})
+
+    ''' <summary>
+    ''' The ways of sizing trades that the equity runs simulate, in the order LoadEquityResults
+    ''' gives their results.
+    ''' </summary>
+    Public ReadOnly Property SimulationMethods() As List(Of CSimulationMethodBase)
+        Get
+            Return mcolSimulationMethods
+        End Get
+    End Property
 
     ''' <summary>
     ''' Reads the run settings from sSection of oIni; a missing starting balance is 100,000.
@@ -77,6 +90,77 @@ Public Class CEquity
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
         Return tResult
+
+    End Function
+
+    ''' <summary>
+    ''' Reads the last equity run of each method of colMethods from the "EquityResults" section of
+    ''' the settings of profile sProfile: items "&lt;method&gt;.dCurrentEquity", ".dMaxDrawdown",
+    ''' ".dMargin" and ".afOptimizedParams" (values separated by ";"). atResults gets one entry
+    ''' per method, in order (an empty one for a method without a run), or Nothing when the profile
+    ''' keeps no run. oDP is not read.
+    ''' </summary>
+    Public Sub LoadEquityResults(ByVal sProfile As String, ByVal colMethods As List(Of CSimulationMethodBase), ByRef atResults() As CEquityRunDetails, ByVal oDP As CNSDPBase)
+
+        Dim sNativeInfo As String = String.Empty
+
+        Try
+            atResults = Nothing
+            Dim sPath As String = modAppUtils.AppPath & "\Profiles\" & sProfile & ".otp"
+            If Not IO.File.Exists(sPath) Then Exit Sub
+
+            Dim atLoaded(colMethods.Count - 1) As CEquityRunDetails
+            Dim bAny As Boolean
+            Using oIni As New CIni(sPath, "INI")
+                For j As Integer = 0 To colMethods.Count - 1
+                    Dim sName As String = colMethods(j).Name
+                    atLoaded(j) = New CEquityRunDetails
+                    If oIni.LoadData(Of String)(EQUITY_RESULTS_SECTION, sName & ".dCurrentEquity", Nothing) Is Nothing Then Continue For
+                    bAny = True
+                    With atLoaded(j)
+                        .dCurrentEquity = oIni.LoadData(EQUITY_RESULTS_SECTION, sName & ".dCurrentEquity", 0.0#)
+                        .dMaxDrawdown = oIni.LoadData(EQUITY_RESULTS_SECTION, sName & ".dMaxDrawdown", 0.0#)
+                        .dMargin = oIni.LoadData(EQUITY_RESULTS_SECTION, sName & ".dMargin", 0.0#)
+                        Dim sValues As String = oIni.LoadData(EQUITY_RESULTS_SECTION, sName & ".afOptimizedParams", String.Empty)
+                        If sValues.Length > 0 Then
+                            .tOptimizedParams.afValues = sValues.Split(";"c).Select(Function(sValue) Single.Parse(sValue, Globalization.CultureInfo.InvariantCulture)).ToArray
+                        End If
+                    End With
+                Next
+            End Using
+            If bAny Then atResults = atLoaded
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+
+    End Sub
+
+    ''' <summary>
+    ''' The amount oMethod puts in a trade of aoOrders (oOrder where there are none) out of
+    ''' tRun.dCurrentEquity, at the leverage of tRun.dMargin (the part of a trade the account pays
+    ''' itself: 0.25 is a leverage of 4; 0 counts as 1). One unit of the trade ties up what
+    ''' CTradeStats.Margin gives for it. tRun.bConstraintsMet tells whether the account can take the
+    ''' trade: the amount is positive, and what it ties up (the amount over the leverage) added to
+    ''' tRun.dABSInvested stays within the equity. For example 10% of 20,000 at a margin of 0.5 is
+    ''' 4,000, which ties up 2,000. tParams, oDP and oDetails are not read.
+    ''' </summary>
+    Public Function PerformInvestmentMethod(ByVal oMethod As CSimulationMethodBase, ByVal oDP As CNSDPBase, ByVal tParams As CEquityParameters, ByVal tRun As CEquityRunDetails, ByVal oOrder As CEquityOrder, ByVal aoOrders() As CEquityOrder, ByVal oDetails As Object) As Double
+
+        Dim sNativeInfo As String = String.Empty
+        Dim dAmount As Double
+
+        Try
+            Dim dLeverage As Double = 1.0#
+            If tRun.dMargin > 0 Then dLeverage = 1.0# / tRun.dMargin
+            If aoOrders Is Nothing OrElse aoOrders.Length = 0 Then aoOrders = New CEquityOrder() {oOrder}
+            Dim dUnitValue As Double = CTradeStats.Margin(aoOrders, 1.0F)
+
+            dAmount = oMethod.TradeAmount(tRun.dCurrentEquity, dLeverage, dUnitValue)
+            tRun.bConstraintsMet = dAmount > 0 AndAlso tRun.dABSInvested + dAmount / dLeverage <= tRun.dCurrentEquity
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+        Return dAmount
 
     End Function
 

@@ -348,7 +348,7 @@ Friend Class CTradeSize
         mfAllocatedPercent = CSng((mdAllocated / mdEquity)) * 100
 
         ' Get the current number of units to enter as 1% of the beginning of the trade.
-        If moEquityOrder.nSymbolType = enuSymbolType.Stock Then
+        If moEquityOrder.nSymbolType = enuSymbolType.enuSymbolTypeStock Then
             ' Stocks start at 100 units, all other symbol types at 1.
             mfCurrentQuantity = 100
         Else
@@ -517,7 +517,7 @@ Friend Class CTradeSize
     ''' </summary>
     Private Function CreateEquityOrder(ByVal oLegInfo As IOrderClassInfo, ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal dEntryPrice As Double) As CEquityOrder
 
-        If (oLegInfo.OrderClass = IOrder.enuOrderClass.Call_ OrElse oLegInfo.OrderClass = IOrder.enuOrderClass.Put) AndAlso Not oLegInfo.OptionContract Is Nothing Then
+        If (oLegInfo.OrderClass = IOrder.enuOrderClass.enuCall OrElse oLegInfo.OrderClass = IOrder.enuOrderClass.enuPut) AndAlso Not oLegInfo.OptionContract Is Nothing Then
             CreateEquityOrder = New CEquityOrder
 
             With CreateEquityOrder
@@ -525,7 +525,7 @@ Friend Class CTradeSize
                 .sSymbol = oLegInfo.OptionContract.Symbol
                 .sExchange = "CTradeSize.CreateEquityOrder: Unknown exchange"
                 .sCountry = oDP.Country
-                .nSymbolType = enuSymbolType.Option
+                .nSymbolType = enuSymbolType.enuSymbolTypeOption
                 .fCurrentPrice = CSng(dEntryPrice)
                 .fUnderlyerPrice = oDP.Close(nRec)
                 .fQuantity = 1.0F * (oLegInfo.QuantityPercent / 100.0F)
