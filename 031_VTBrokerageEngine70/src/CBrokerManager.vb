@@ -160,32 +160,100 @@ Public Class CBrokerManager
     End Sub
 
     ''' <summary>
-    ''' The broker clients draw their orders and positions on a chart; without clients there is
-    ''' nothing to draw.
+    ''' The broker clients' trade plans draw on a chart (chevrons beside its price scale, stops,
+    ''' option curves) and take its mouse on them; each client with a trade plan manager is asked
+    ''' in turn, and without clients there is nothing to draw.
     ''' </summary>
+    Private Function TradePlanManagers() As Generic.List(Of ITradePlanManager)
+        Dim colManagers As New Generic.List(Of ITradePlanManager)
+
+        For Each oClient As IBrokerClient In moClients.Clients
+            If Not oClient Is Nothing AndAlso Not oClient.TradePlanManager Is Nothing Then colManagers.Add(oClient.TradePlanManager)
+        Next
+        Return colManagers
+    End Function
+
     Public Sub DrawBuffers(ByVal sChartID As String) Implements IBrokerManager.DrawBuffers
+        Dim sNativeInfo As String = String.Empty
+        Try
+            For Each oManager As ITradePlanManager In TradePlanManagers()
+                oManager.DrawBuffers(sChartID)
+            Next
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
     End Sub
 
     Public Sub DrawIntoBuffers(ByVal oDP As CNSDPBase, ByVal oPlot As CSystemPlotBase, ByVal sChartID As String) Implements IBrokerManager.DrawIntoBuffers
+        Dim sNativeInfo As String = String.Empty
+        Try
+            For Each oManager As ITradePlanManager In TradePlanManagers()
+                oManager.DrawIntoBuffers(oDP, oPlot, sChartID)
+            Next
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
     End Sub
 
     Public Sub DestroyPlot(ByVal sChartID As String) Implements IBrokerManager.DestroyPlot
+        Dim sNativeInfo As String = String.Empty
+        Try
+            For Each oManager As ITradePlanManager In TradePlanManagers()
+                oManager.DestroyPlot(sChartID)
+            Next
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
     End Sub
 
+    ''' <summary>
+    ''' The mouse goes to the chart's trade plan plot (ITradePlanManager.GraphObject) of each
+    ''' manager until one takes it.
+    ''' </summary>
     Public Function MouseMove(ByVal nButton As enuMouseButtons, ByVal Shift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal sChartID As String) As Boolean Implements IBrokerManager.MouseMove
+        For Each oPlot As CGraphBase In TradePlanPlots(sChartID)
+            If oPlot.MouseMove(nButton, Shift, fX, fY, fOri_X, fOri_Y, fWidth, fHeight) Then Return True
+        Next
         Return False
     End Function
 
     Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal Shift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal sChartID As String) As Boolean Implements IBrokerManager.MouseDown
+        For Each oPlot As CGraphBase In TradePlanPlots(sChartID)
+            If oPlot.MouseDown(nButton, Shift, fX, fY, fOri_X, fOri_Y, fWidth, fHeight) Then Return True
+        Next
         Return False
     End Function
 
     Public Function MouseUp(ByVal Button As enuMouseButtons, ByVal Shift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single, ByVal fOri_X As Single, ByVal fOri_Y As Single, ByVal fWidth As Single, ByVal fHeight As Single, ByVal sChartID As String) As Boolean Implements IBrokerManager.MouseUp
+        For Each oPlot As CGraphBase In TradePlanPlots(sChartID)
+            If oPlot.MouseUp(Button, Shift, fX, fY, fOri_X, fOri_Y, fWidth, fHeight) Then Return True
+        Next
         Return False
     End Function
 
+    Private Function TradePlanPlots(ByVal sChartID As String) As Generic.List(Of CGraphBase)
+        Dim colPlots As New Generic.List(Of CGraphBase)
+
+        For Each oManager As ITradePlanManager In TradePlanManagers()
+            If Not oManager.GraphObject(sChartID) Is Nothing Then colPlots.Add(oManager.GraphObject(sChartID))
+        Next
+        Return colPlots
+    End Function
+
+    ''' <summary>
+    ''' The widest strip the managers' chevrons need on the chart.
+    ''' </summary>
     Public Function ChevronAreaWidth(ByVal sChartID As String, ByVal oPicture As IOTPicture, ByVal oDP As CNSDPBase) As Integer Implements IBrokerManager.ChevronAreaWidth
-        Return 0
+        Dim sNativeInfo As String = String.Empty
+        Dim nWidth As Integer
+        Try
+            For Each oManager As ITradePlanManager In TradePlanManagers()
+                nWidth = Math.Max(nWidth, oManager.ChevronAreaWidth(sChartID, oPicture, oDP))
+            Next
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+        Return nWidth
     End Function
 
 #End Region

@@ -41,6 +41,7 @@ Partial Public Class CChart
         enuChartAreaBidAsk = 54
         enuChartAreaLockGroup = 55
         enuChartAreaFullPlot = 56
+        enuChartAreaChevrons = enuUserScales.enuDataPlusTitleVolma
         enuChartAreaZMin = 62
         enuNumChartAreas = 64
     End Enum
@@ -113,6 +114,12 @@ Partial Public Class CChart
     Private mfOnePixelSizeX As Single = 1
     Private mfOnePixelSizeY As Single = 1
     Private mfLeftMargin As Single = 2
+    ''' <summary>
+    ''' Width of the strip between the data areas and their scales where the trade plans' chevrons
+    ''' go (0 without chevrons).
+    ''' </summary>
+    Private mfChevronWidth As Single
+    Private moTradePlanPlot As IOTSystemPlotEx
 
     Private mnPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodDaily
     Private mnCompression As Short = 1
@@ -502,8 +509,10 @@ Partial Public Class CChart
     ''' prices, volumes and plotted values of those bars.
     ''' </summary>
     Private Sub MakeScales()
+        mfChevronWidth = ChevronAreaWidth()
         Dim fLeft As Single = mfOriginX + mfLeftMargin
-        Dim fWidth As Single = Math.Max(1, mfWidth - mfLeftMargin - SCALE_WIDTH)
+        Dim fWidth As Single = Math.Max(1, mfWidth - mfLeftMargin - SCALE_WIDTH - mfChevronWidth)
+        Dim fScaleLeft As Single = fLeft + fWidth + mfChevronWidth
         Dim fTop As Single = mfOriginY + STRIP_HEIGHT
         Dim fBodyHeight As Single = Math.Max(1, mfHeight - 2 * STRIP_HEIGHT)
         Dim fShares As Single = VOLUME_PERCENT
@@ -517,18 +526,21 @@ Partial Public Class CChart
             End If
         Next n
         SetArea(enuChartArea.enuChartAreaAll, mfOriginX, mfOriginY, mfWidth, mfHeight)
+        ' Drawing in the whole chart's scale (DrawScale 0) is in the device's pixels.
+        matScales(enuChartArea.enuChartAreaAll).tUserScale = matScales(enuChartArea.enuChartAreaAll).tDevScale
         fHeight = fBodyHeight * Math.Max(0.2F, 1 - fShares)
         SetArea(enuChartArea.enuChartAreaPrice, fLeft, fTop, fWidth, fHeight)
-        SetArea(enuChartArea.enuChartAreaPriceScale, fLeft + fWidth, fTop, SCALE_WIDTH, fHeight)
+        SetArea(enuChartArea.enuChartAreaChevrons, fLeft + fWidth, fTop, mfChevronWidth, fHeight)
+        SetArea(enuChartArea.enuChartAreaPriceScale, fScaleLeft, fTop, SCALE_WIDTH, fHeight)
         fTop += fHeight
         fHeight = fBodyHeight * VOLUME_PERCENT
         SetArea(enuChartArea.enuChartAreaVolume, fLeft, fTop, fWidth, fHeight)
-        SetArea(enuChartArea.enuChartAreaVolumeScale, fLeft + fWidth, fTop, SCALE_WIDTH, fHeight)
+        SetArea(enuChartArea.enuChartAreaVolumeScale, fScaleLeft, fTop, SCALE_WIDTH, fHeight)
         fTop += fHeight
         For n As Integer = enuPCDChartZone.enuChartZonePlot1 To enuPCDChartZone.enuChartZonePlot16
             fHeight = If(matPlotInfo(n).bVisible, fBodyHeight * matPlotInfo(n).fHeightPercent, 0)
             SetArea(n, fLeft, fTop, fWidth, fHeight)
-            SetArea(n + enuPCDChartZone.enuNumPlotAreas, fLeft + fWidth, fTop, SCALE_WIDTH, fHeight)
+            SetArea(n + enuPCDChartZone.enuNumPlotAreas, fScaleLeft, fTop, SCALE_WIDTH, fHeight)
             fTop += fHeight
         Next n
         SetArea(enuChartArea.enuChartAreaDates, fLeft, fTop, fWidth, STRIP_HEIGHT)
@@ -555,6 +567,8 @@ Partial Public Class CChart
         Next j
         If Not mbLockAutoScale Then SetUserScale(enuChartArea.enuChartAreaPrice, fLow, fHigh)
         matScales(enuChartArea.enuChartAreaPrice).bLogScale = mbLogScale
+        matScales(enuChartArea.enuChartAreaChevrons).tUserScale = matScales(enuChartArea.enuChartAreaPrice).tUserScale
+        matScales(enuChartArea.enuChartAreaChevrons).bLogScale = mbLogScale
         SetUserScale(enuChartArea.enuChartAreaVolume, 0, fVolume)
         SetUserScale(enuChartArea.enuChartAreaDates, 0, 1)
         CollectPlotRanges()
@@ -757,8 +771,56 @@ Partial Public Class CChart
             oGraph.Draw(tArea.fOriginX, tArea.fOriginY, tArea.fWidth, tArea.fHeight, mnFirstRec, mnLastRec)
         Next
         mlDrawScale = enuChartArea.enuChartAreaPrice
+        DrawTradePlanBuffers()
+        mlDrawScale = enuChartArea.enuChartAreaPrice
         mbDirtyGraphs = False
     End Sub
+
+#Region " Trade plans "
+
+    ''' <summary>
+    ''' The width the broker manager's trade plans need for their chevrons on this chart; 0 without
+    ''' a broker manager or data.
+    ''' </summary>
+    Private Function ChevronAreaWidth() As Single
+        If goBrokerManager Is Nothing OrElse moPicture Is Nothing OrElse moDP Is Nothing OrElse moDP.NumRec = 0 Then Return 0
+        Return goBrokerManager.ChevronAreaWidth(msChartID, Me, moDP)
+    End Function
+
+    ''' <summary>
+    ''' The broker manager draws the trade plans of the chart's symbol (chevrons, stops, option
+    ''' curves) into its buffers, through the chart's trade plan plot; IOTPicture_Refresh shows them
+    ''' after the graphs.
+    ''' </summary>
+    Private Sub DrawTradePlanBuffers()
+        If goBrokerManager Is Nothing OrElse moDP Is Nothing OrElse moDP.NumRec = 0 Then Exit Sub
+        If moTradePlanPlot Is Nothing Then moTradePlanPlot = SetupSystemPlot(Nothing, "", "", enuPlotType.enuPlotTypeTradePlans, "DrawTradePlan", enuPCDChartZone.enuChartZonePricePlot)
+        goBrokerManager.DrawIntoBuffers(moDP, CType(moTradePlanPlot, CSystemPlotBase), msChartID)
+    End Sub
+
+    ''' <summary>
+    ''' Hands a mouse event to the broker manager's trade plans first (drags and clicks on the
+    ''' chevrons); True when they took it, and the chart is drawn again to show it.
+    ''' </summary>
+    Private Function TradePlanMouse(ByVal nEvent As Integer, ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean
+        Dim bTaken As Boolean
+
+        If goBrokerManager Is Nothing OrElse moDP Is Nothing Then Return False
+        Dim tArea As tScale = matScales(enuChartArea.enuChartAreaPrice).tDevScale
+        MakeScreenScale(tArea)
+        Select Case nEvent
+            Case 0
+                bTaken = goBrokerManager.MouseDown(nButton, nShift, fX, fY, tArea.fOriginX, tArea.fOriginY, tArea.fWidth, tArea.fHeight, msChartID)
+            Case 1
+                bTaken = goBrokerManager.MouseMove(nButton, nShift, fX, fY, tArea.fOriginX, tArea.fOriginY, tArea.fWidth, tArea.fHeight, msChartID)
+            Case Else
+                bTaken = goBrokerManager.MouseUp(nButton, nShift, fX, fY, tArea.fOriginX, tArea.fOriginY, tArea.fWidth, tArea.fHeight, msChartID)
+        End Select
+        If bTaken Then RefreshIfShown("TradePlanMouse")
+        Return bTaken
+    End Function
+
+#End Region
 
     Private Sub GraphChanged(ByVal oGraph As IOTGraph)
         mbDirtyGraphs = True
@@ -785,6 +847,8 @@ Partial Public Class CChart
     Private Sub RenderChart()
         Dim sNativeInfo As String = String.Empty
         Try
+            ' A trade plan made or closed since the last layout changes the chevrons' strip.
+            If ChevronAreaWidth() <> mfChevronWidth Then MakeScales()
             Dim tArea As tScale = matScales(enuChartArea.enuChartAreaAll).tDevScale
             MakeScreenScale(tArea)
             moPicture.ClearBuffer(mlChartBuffer)
@@ -866,6 +930,7 @@ Partial Public Class CChart
         Dim fTextHeight As Single = moPicture.TextHeight("0")
 
         GetAreaCoordinates(nArea, fX1, fY1, fX2, fY2)
+        Dim fScaleX As Single = matScales(nScaleArea).tDevScale.fOriginX
         moPicture.Line(22, fX1, fY1, fX2, fY2, mlColorFrame)
         If Not String.IsNullOrEmpty(matPlotInfo(nArea).sCaption) Then moPicture.Text(matPlotInfo(nArea).sCaption, fX1 + 4, fY1 + 2, 0, 0, mlColorText, moFont, enuTextFormat.enuTextFormatNoPrefix)
         With matScales(nArea).tUserScale
@@ -880,8 +945,8 @@ Partial Public Class CChart
             End If
             For fValue As Double = Math.Ceiling(.fOriginY / fStep) * fStep To .fOriginY + .fHeight Step fStep
                 ConvertCoordinates(nArea, True, .fOriginX, CSng(fValue), fX, fY)
-                moPicture.Line(0, fX2, fY, fX2 + 3, fY, mlColorFrame)
-                moPicture.Text(If(nArea = enuChartArea.enuChartAreaVolume, FormatVolume(CSng(fValue)), If(nArea = enuChartArea.enuChartAreaPrice, FormatPrice(CSng(fValue)), FormatNumberEx(CSng(fValue)))), fX2 + 5, fY - fTextHeight / 2, SCALE_WIDTH - 5, fTextHeight, mlColorText, moFont, enuTextFormat.enuTextFormatNoPrefix)
+                moPicture.Line(0, fScaleX, fY, fScaleX + 3, fY, mlColorFrame)
+                moPicture.Text(If(nArea = enuChartArea.enuChartAreaVolume, FormatVolume(CSng(fValue)), If(nArea = enuChartArea.enuChartAreaPrice, FormatPrice(CSng(fValue)), FormatNumberEx(CSng(fValue)))), fScaleX + 5, fY - fTextHeight / 2, SCALE_WIDTH - 5, fTextHeight, mlColorText, moFont, enuTextFormat.enuTextFormatNoPrefix)
             Next fValue
         End With
         If nArea = enuChartArea.enuChartAreaPrice AndAlso Not moDP Is Nothing Then moPicture.Text(moDP.Symbol, fX1 + 4, fY1 + 2, 0, 0, mlColorText, moFont, enuTextFormat.enuTextFormatNoPrefix)
@@ -1814,6 +1879,7 @@ Partial Public Class CChart
     Public Function MouseDown(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseDown
         Dim tArea As tScale
 
+        If TradePlanMouse(0, nButton, nShift, fX, fY) Then Return True
         For j As Integer = mcolGraphs.Count - 1 To 0 Step -1
             tArea = GraphArea(mcolGraphs(j))
             If mcolGraphs(j).MouseDown(nButton, nShift, fX, fY, tArea.fOriginX, tArea.fOriginY, tArea.fWidth, tArea.fHeight) Then
@@ -1833,6 +1899,7 @@ Partial Public Class CChart
 
         mfCrosshairsX = fX
         mfCrosshairsY = fY
+        If TradePlanMouse(1, nButton, nShift, fX, fY) Then Return True
         If moSelectedGraph Is Nothing Then Return False
         tArea = GraphArea(moSelectedGraph)
         Return moSelectedGraph.MouseMove(nButton, nShift, fX, fY, tArea.fOriginX, tArea.fOriginY, tArea.fWidth, tArea.fHeight)
@@ -1841,6 +1908,7 @@ Partial Public Class CChart
     Public Function MouseUp(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal fX As Single, ByVal fY As Single) As Boolean Implements IOTGraphManager.MouseUp
         Dim tArea As tScale
 
+        If TradePlanMouse(2, nButton, nShift, fX, fY) Then Return True
         If moSelectedGraph Is Nothing Then Return False
         tArea = GraphArea(moSelectedGraph)
         Return moSelectedGraph.MouseUp(nButton, nShift, fX, fY, tArea.fOriginX, tArea.fOriginY, tArea.fWidth, tArea.fHeight)
@@ -1943,6 +2011,7 @@ Partial Public Class CChart
     ''' Lets go of the plots, the graphs and the device's buffers.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        If Not goBrokerManager Is Nothing Then goBrokerManager.DestroyPlot(msChartID)
         For Each oPlot As IOTSystemPlotEx In mcolPlots
             oPlot.Terminate(False)
         Next

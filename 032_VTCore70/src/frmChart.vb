@@ -42,6 +42,9 @@ Public Class frmChart
         moRTData.LoadData(String.Empty, 0)
         moChart.SetData(moRTData.DP(nPeriodicity, nCompression), moRTData)
         AddHandler pnlChart.Resize, AddressOf pnlChart_Resize
+        AddHandler pnlChart.MouseDown, AddressOf pnlChart_MouseDown
+        AddHandler pnlChart.MouseMove, AddressOf pnlChart_MouseMove
+        AddHandler pnlChart.MouseUp, AddressOf pnlChart_MouseUp
     End Sub
 
     ''' <summary>
@@ -96,6 +99,40 @@ Public Class frmChart
     Private Sub pnlChart_Resize(ByVal sender As Object, ByVal e As EventArgs)
         If pnlChart.ClientSize.Width > 0 AndAlso pnlChart.ClientSize.Height > 0 Then Redraw()
     End Sub
+
+    ''' <summary>
+    ''' The mouse on the panel goes to the chart (its graphs and the trade plans' chevrons), in the
+    ''' panel's pixels.
+    ''' </summary>
+    Private Sub pnlChart_MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
+        moChart.MouseDown(ChartButtons(e), ChartKeys(), e.X, e.Y)
+    End Sub
+
+    Private Sub pnlChart_MouseMove(ByVal sender As Object, ByVal e As MouseEventArgs)
+        moChart.MouseMove(ChartButtons(e), ChartKeys(), e.X, e.Y)
+    End Sub
+
+    Private Sub pnlChart_MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
+        moChart.MouseUp(ChartButtons(e), ChartKeys(), e.X, e.Y)
+    End Sub
+
+    Private Shared Function ChartButtons(ByVal e As MouseEventArgs) As enuMouseButtons
+        Dim nButtons As enuMouseButtons
+
+        If (e.Button And System.Windows.Forms.MouseButtons.Left) <> 0 Then nButtons = nButtons Or enuMouseButtons.enuLeftButton
+        If (e.Button And System.Windows.Forms.MouseButtons.Right) <> 0 Then nButtons = nButtons Or enuMouseButtons.enuRightButton
+        If (e.Button And System.Windows.Forms.MouseButtons.Middle) <> 0 Then nButtons = nButtons Or enuMouseButtons.enuMiddleButton
+        Return nButtons
+    End Function
+
+    Private Shared Function ChartKeys() As enuKeyMasks
+        Dim nKeys As enuKeyMasks
+
+        If (ModifierKeys And Keys.Shift) <> 0 Then nKeys = nKeys Or enuKeyMasks.enuShiftMask
+        If (ModifierKeys And Keys.Control) <> 0 Then nKeys = nKeys Or enuKeyMasks.enuCtrlMask
+        If (ModifierKeys And Keys.Alt) <> 0 Then nKeys = nKeys Or enuKeyMasks.enuAltMask
+        Return nKeys
+    End Function
 
     Protected Overrides Sub OnShown(ByVal e As EventArgs)
         MyBase.OnShown(e)
