@@ -504,8 +504,11 @@ Public Class CTradePlanPlotManager
                 ' Works on a clone so the tags can use a 6 point font without changing the chart's
                 ' graph font. TextHeight and TextWidth measure with this clone, so it must be set
                 ' before any layout.
-                CType(moPicture.GetGraphFont, stdole.IFont).Clone(moFont)
-                moFont.Size = 6
+                ' A picture without a graph font of its own draws the tags in its default font.
+                If TypeOf moPicture.GetGraphFont Is stdole.IFont Then
+                    CType(moPicture.GetGraphFont, stdole.IFont).Clone(moFont)
+                    moFont.Size = 6
+                End If
                 ' Queried with the current fOrderLevel so that a chevron being dragged is
                 ' reflected in the returned state.
                 Dim tStateInfo As ITradePlan.TypeTradePlanState = moTradePlanManager.TradePlanState(CType(moDP, CNSDPBase), mtState.fOrderLevel)
@@ -797,8 +800,10 @@ Public Class CTradePlanPlotManager
         If moTradePlanManager Is Nothing Then Exit Function
 
         If moOTUtility.Mode <> MIN_CHEVRON_HEIGHT Then
-            CType(moPicture.GetGraphFont, stdole.IFont).Clone(moFont)
-            moFont.Size = FONT_SIZE
+            If TypeOf moPicture.GetGraphFont Is stdole.IFont Then
+                CType(moPicture.GetGraphFont, stdole.IFont).Clone(moFont)
+                moFont.Size = FONT_SIZE
+            End If
             ' Tag height is the text height plus two pixels.
             mnHeight = TextHeight("AB") + 2 * mfOnePixelSizeY
 
@@ -2108,7 +2113,7 @@ CheckNextOrd:
             ' Each tag gets its own buffer on first use. The buffer is cleared and enabled so the
             ' text below is drawn into it.
             If matTradingChevron(anNonPrice(j)).nBuffer = 0 Then
-                matTradingChevron(anNonPrice(j)).nBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, "TradingChevron: " & matTradingChevron(anNonPrice(j)).sLabel)
+                matTradingChevron(anNonPrice(j)).nBuffer = moPicture.CreateBuffer(Nothing, enuZOrder.enuZOrderMiddle, "TradingChevron: " & matTradingChevron(anNonPrice(j)).sLabel)
             End If
             moPicture.ClearBuffer(matTradingChevron(anNonPrice(j)).nBuffer)
             moPicture.EnableBuffer(matTradingChevron(anNonPrice(j)).nBuffer, True, 0)
@@ -2167,7 +2172,7 @@ CheckNextOrd:
         ' The buffer is created on first use and kept until DestroyBuffers; it is cleared and
         ' enabled so the drawing below goes into it.
         If matTradingChevron(nChevron).nBuffer = 0 Then
-            matTradingChevron(nChevron).nBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, "TradingChevron: " & matTradingChevron(nChevron).sLabel)
+            matTradingChevron(nChevron).nBuffer = moPicture.CreateBuffer(Nothing, enuZOrder.enuZOrderMiddle, "TradingChevron: " & matTradingChevron(nChevron).sLabel)
         End If
         moPicture.ClearBuffer(matTradingChevron(nChevron).nBuffer)
         moPicture.EnableBuffer(matTradingChevron(nChevron).nBuffer, True, 0)
@@ -2707,7 +2712,7 @@ CheckNextOrd:
         If moDP Is Nothing Then Exit Sub
         If CType(moDP, CNSDPBase).NumRec <= 0 Then Exit Sub
         If mnStopsBuffer = 0 Then
-            mnStopsBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, "TradePlanStops")
+            mnStopsBuffer = moPicture.CreateBuffer(Nothing, enuZOrder.enuZOrderMiddle, "TradePlanStops")
         End If
         moPicture.ClearBuffer(mnStopsBuffer)
         moPicture.EnableBuffer(mnStopsBuffer, True, 0)
@@ -2915,7 +2920,7 @@ CheckNextOrd:
         'enum colors into local vars
         nDSCTextColor = CUtility.ReverseColor(moTemplate.ColorText)
         If mnOptionCurvesBuffer = 0 Then
-            mnOptionCurvesBuffer = moPicture.CreateBuffer(Me, enuZOrder.enuZOrderMiddle, "OptionCurves")
+            mnOptionCurvesBuffer = moPicture.CreateBuffer(Nothing, enuZOrder.enuZOrderMiddle, "OptionCurves")
         End If
         moPicture.ClearBuffer(mnOptionCurvesBuffer)
 
