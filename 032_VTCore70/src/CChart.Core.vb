@@ -770,7 +770,6 @@ Partial Public Class CChart
             MakeScreenScale(tArea)
             oGraph.Draw(tArea.fOriginX, tArea.fOriginY, tArea.fWidth, tArea.fHeight, mnFirstRec, mnLastRec)
         Next
-        mlDrawScale = enuChartArea.enuChartAreaPrice
         DrawTradePlanBuffers()
         mlDrawScale = enuChartArea.enuChartAreaPrice
         mbDirtyGraphs = False
