@@ -18,6 +18,7 @@ Public Interface IAccount
         enuTaxable = 1
         enuTaxDeferred = 2
         enuPaper = 3
+        enuTaxExempt = 4
     End Enum
 
     <Guid("EC1E3317-A846-4F60-923D-0515B9801D6A")> _

@@ -327,7 +327,7 @@ Public Interface IOrder
     <Guid("5B524E75-BF1F-46F6-A78E-59207B85FCF8")>
     Enum enuOrderType
         ''' <summary>
-        ''' enuNoOrder = 0 is what an unset OrderType holds. The list runs to enuBarOpen = 33,
+        ''' enuNoOrder = 0 is what an unset OrderType holds. The list runs to enuRelative = 34,
         ''' and inserting a member shifts every value after it.
         ''' </summary>
         enuNoOrder
@@ -364,6 +364,7 @@ Public Interface IOrder
         enuTTOOrder
         enuLimitStop
         enuBarOpen
+        enuRelative             ' Priced relative to the market (pegged to the bid or ask)
     End Enum
 
     ' Time in force definitions

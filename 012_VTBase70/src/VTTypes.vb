@@ -656,6 +656,7 @@ Public Enum enuMode 'Mode when the Research Mode is in
     RTAS_MODE
     TRADING_BLOTTER_MODE
     OT_EXPERT_MODE
+    MARKET_NEUTRAL_MODE
 End Enum
 
 ''' <summary>

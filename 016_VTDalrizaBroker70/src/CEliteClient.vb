@@ -55,6 +55,45 @@ Public Class CEliteClient
 
 #End Region
 
+#Region " Initialization "
+
+    ''' <summary>
+    ''' The broker manager makes the client by name (CreateObject) and then hands it the program's
+    ''' services through Initialize; the notification manager is there from the start, since Connect
+    ''' and the Advise calls use it before anything else.
+    ''' </summary>
+    Public Sub New()
+        moNotifyManager = New CNotificationManager
+    End Sub
+
+    ''' <summary>
+    ''' Sets up what Connect reads: the program's utility, data and analysis managers, the window
+    ''' that brings the server's callbacks onto this thread, the Elite Broker and trade servers and
+    ''' the brokerage database the trade plans keep.
+    ''' </summary>
+    Public Sub Initialize(ByVal oOTUtility As VTBase70.IOTUtility, ByVal oDataManager As VTBase70.IDataManager, ByVal oAnalyzeManager As VTBase70.IAnalyzeManager)
+        Dim sNativeError As String = String.Empty
+
+        Try
+            moOTUtility = oOTUtility
+            moDataManager = oDataManager
+            moAnalyzeManager = oAnalyzeManager
+
+            moThreadSynch = New VTUtility70.frmThreadSynch
+            ' Reading the handle makes the window, which BeginInvoke needs.
+            Dim hWnd As IntPtr = moThreadSynch.Handle
+
+            moEliteBroker = New CSWLiveEliteBrokerAPI(Me, moOTUtility, moDataManager)
+            moSWLiveTradeServer = New CSWLiveTradeServerAPI
+            moBrokerageDB = New dao.DBEngine().OpenDatabase(CDBUtils.BrokerageDBPath)
+
+        Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
+            LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, False)
+        End Try
+    End Sub
+
+#End Region
+
 #Region " IBrokerClient Methods "
 
     ''' <summary>
@@ -262,11 +301,11 @@ Public Class CEliteClient
         oOrderSupport = COrderUtils.GetBaseOrderSupport
 
         ' REL orders are withdrawn for every listed symbol type.
-        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.stIndex, IOrder.enuOrderType.REL)
-        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.stFutureOptions, IOrder.enuOrderType.REL)
-        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.stForex, IOrder.enuOrderType.REL)
-        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.stEquityOptions, IOrder.enuOrderType.REL)
-        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.stEquity, IOrder.enuOrderType.REL)
+        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.enuSymbolTypeIndex, IOrder.enuOrderType.enuRelative)
+        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.enuSymbolTypeOption, IOrder.enuOrderType.enuRelative)
+        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.enuSymbolTypeForex, IOrder.enuOrderType.enuRelative)
+        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.enuSymbolTypeOption, IOrder.enuOrderType.enuRelative)
+        oOrderSupport.RemoveOrderTypeSupport(enuSymbolType.enuSymbolTypeStock, IOrder.enuOrderType.enuRelative)
 
         If Not mcolAccounts Is Nothing Then
             For Each oAccount In mcolAccounts.Accounts
@@ -329,9 +368,9 @@ Public Class CEliteClient
         bReturn = True
 
         For Each oOrder In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
-            ' Events at or below oeModifying count as still working. This depends on the order of
+            ' Events at or below enuOrderLive count as still working. This depends on the order of
             ' enuOrderEvent, so reordering that enum changes which orders get cancelled.
-            If oOrder.OrderEvent <= VTBase70.IOrder.enuOrderEvent.oeModifying Then
+            If oOrder.OrderEvent <= VTBase70.IOrder.enuOrderEvent.enuOrderLive Then
                 bReturn = bReturn And CancelOrder(oOrder.OrderNumber, sError)
 
                 ' Stops at the first failed cancel, and sError holds that failure. Orders
@@ -357,7 +396,7 @@ Public Class CEliteClient
         For Each oOrder In mcolOpenOrders.OrdersBySymbol(sAccountName, sSymbol, sCountry)
             ' Same working-state rule and early stop as the overload with exchange and symbol
             ' type.
-            If oOrder.OrderEvent <= VTBase70.IOrder.enuOrderEvent.oeModifying Then
+            If oOrder.OrderEvent <= VTBase70.IOrder.enuOrderEvent.enuOrderLive Then
                 bReturn = bReturn And CancelOrder(oOrder.OrderNumber, sError)
 
                 If Not bReturn Then Return False
@@ -381,7 +420,7 @@ Public Class CEliteClient
         For Each oOrder In mcolOpenOrders.OrdersByUnderlyer(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
             ' Orders are matched by underlyer, so ClosePosition clears every working order on that
             ' underlyer this way.
-            If oOrder.OrderEvent <= VTBase70.IOrder.enuOrderEvent.oeModifying Then
+            If oOrder.OrderEvent <= VTBase70.IOrder.enuOrderEvent.enuOrderLive Then
                 bReturn = bReturn And CancelOrder(oOrder.OrderNumber, sError)
 
                 If Not bReturn Then Return False
@@ -467,13 +506,13 @@ Public Class CEliteClient
                     ' The sign of CloseableQuantity picks the side: 300 gives Sell 300, and -200
                     ' gives Buy 200.
                     If oOpenPosition.CloseableQuantity > 0 Then
-                        .nOrderAction = VTBase70.IOrder.enuOrderAction.Sell
+                        .nOrderAction = VTBase70.IOrder.enuOrderAction.enuSell
                     Else
-                        .nOrderAction = VTBase70.IOrder.enuOrderAction.Buy
+                        .nOrderAction = VTBase70.IOrder.enuOrderAction.enuBuy
                     End If
 
-                    .nOrderType = VTBase70.IOrder.enuOrderType.MKT
-                    .nOrderTIF = VTBase70.IOrder.enuTimeInForce.DAY
+                    .nOrderType = VTBase70.IOrder.enuOrderType.enuMarket
+                    .nOrderTIF = VTBase70.IOrder.enuTimeInForce.enuDay
                     .sOrderRoute = COrderUtils.DefaultRoute
                     .fQuantity = Math.Abs(oOpenPosition.CloseableQuantity)
                 End With
@@ -637,7 +676,7 @@ ProcExit:
             ' The server ID replaces the account number the caller gave. Later server calls
             ' convert it back with CLng.
             oAccount.AccountNumber = oAccountES.ID.ToString
-            oAccount.TaxType = VTBase70.IAccount.enuTaxType.Exempt
+            oAccount.TaxType = VTBase70.IAccount.enuTaxType.enuTaxExempt
             oAccount.CurrentEquity = oAccountES.CurrentEquity
             oAccount.CurrentBP = oAccountES.CurrentBP
 
@@ -693,7 +732,7 @@ ProcExit:
         Return bReturn
     End Function
 
-    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean
+    Public Function DeleteAllAccounts(ByRef sError As String) As Boolean Implements VTBase70.IBrokerClient.DeleteAllAccounts
         Dim sNativeError As String = String.Empty
         Try
 
@@ -751,8 +790,8 @@ ProcExit:
 
         ' Symbols are looked up with the fixed Country "US".
         If moOTUtility.GetSymbolInfo(tOrderDetails.sSymbol, Country, oSymbol) Then
-            If oSymbol.SymbolType <> enuSymbolType.stEquity AndAlso
-               oSymbol.SymbolType <> enuSymbolType.stForex Then
+            If oSymbol.SymbolType <> enuSymbolType.enuSymbolTypeStock AndAlso
+               oSymbol.SymbolType <> enuSymbolType.enuSymbolTypeForex Then
                 sOrderToken = TL("Symbol type is not supported with Elite Broker!")
                 Return False
             End If
@@ -851,7 +890,7 @@ ProcExit:
 
     Private Function IBrokerClient_SupportedMode(ByVal nMode As VTBase70.enuMode) As Boolean Implements VTBase70.IBrokerClient.SupportedMode
         ' Only these three modes are reported as supported.
-        Return nMode = enuMode.LiveTrading Or nMode = enuMode.PaperTrading Or nMode = enuMode.MarketNeutralTrading
+        Return nMode = enuMode.REAL_MODE Or nMode = enuMode.SIMULATION_MODE Or nMode = enuMode.MARKET_NEUTRAL_MODE
     End Function
 
     Private Sub IBrokerClient_AddOpenNotification(ByVal oNotification As VTBase70.IOrderNotification) Implements VTBase70.IBrokerClient.AddOpenNotification
@@ -861,7 +900,7 @@ ProcExit:
     End Sub
 
     Private Function IBrokerClient_ValidateTradePlan(ByVal oTradePlan As VTBase70.ITradePlan, ByRef sError As String) As Boolean Implements VTBase70.IBrokerClient.ValidateTradePlan
-        If oTradePlan.TemplateTarget = VTBase70.ITradePlanTemplate.enuTemplateTarget.ttOptions Then
+        If oTradePlan.TemplateTarget = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuOptions Then
             sError = TL("Option based Trade Plans are not supported with '%1'.", Broker)
             Return False
         End If
@@ -872,7 +911,7 @@ ProcExit:
     Private Sub IBrokerClient_ProcessSymbolPortfolio(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As VTBase70.enuSymbolType, ByVal nPeriodicity As VTBase70.enuPeriodicity, ByVal nCompression As Short) Implements VTBase70.IBrokerClient.ProcessSymbolPortfolio
     End Sub
 
-    Public Sub ProcessEntirePortfolio(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+    Public Sub ProcessEntirePortfolio(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements VTBase70.IBrokerClient.ProcessEntirePortfolio
         Dim sNativeError As String = String.Empty
 
         Try
@@ -1261,8 +1300,8 @@ ProcExit:
             Exit Sub
         End If
 
-        ' Only oeModifying adds or updates the open entry; oeAccepted changes nothing here.
-        If oOrder.OrderEvent = VTBase70.IOrder.enuOrderEvent.oeModifying Then
+        ' Only enuOrderLive adds or updates the open entry; enuOrderAcknowleged changes nothing here.
+        If oOrder.OrderEvent = VTBase70.IOrder.enuOrderEvent.enuOrderLive Then
             If Not mcolOpenOrders.ContainsOrder(oOrder.OrderNumber) Then
                 Call mcolOpenOrders.AddOrder(oOrder.OrderNumber, oOrder)
 
@@ -1279,8 +1318,8 @@ ProcExit:
         ' Every other event is treated as final. The order leaves the open collection, which ends
         ' WaitForOrderCancellation, and is appended to history. A final event for an order that
         ' was never open still goes to history.
-        If oOrder.OrderEvent <> VTBase70.IOrder.enuOrderEvent.oeAccepted AndAlso
-            oOrder.OrderEvent <> VTBase70.IOrder.enuOrderEvent.oeModifying Then
+        If oOrder.OrderEvent <> VTBase70.IOrder.enuOrderEvent.enuOrderAcknowleged AndAlso
+            oOrder.OrderEvent <> VTBase70.IOrder.enuOrderEvent.enuOrderLive Then
             If mcolOpenOrders.ContainsOrder(oOrder.OrderNumber) Then
                 Call mcolOpenOrders.RemoveOrder(oOrder.OrderNumber)
                 Call moNotifyManager.NotifyOrderEvent(Broker, CNotificationManager.enuOrderEvent.oeDelete, oOrder)
@@ -1682,7 +1721,7 @@ ProcExit:
         ' call.
         oAccount.AccountNumber = oEliteAccount.ID.ToString
         ' Tax type is always Exempt for these accounts.
-        oAccount.TaxType = VTBase70.IAccount.enuTaxType.Exempt
+        oAccount.TaxType = VTBase70.IAccount.enuTaxType.enuTaxExempt
         oAccount.Margin = oEliteAccount.Margin
         oAccount.CurrentBP = oEliteAccount.CurrentBP
         oAccount.CurrentCash = oEliteAccount.CurrentCash
@@ -1840,8 +1879,8 @@ ProcExit:
         oOrder.Compression = tOrderDetails.nCompression
         oOrder.OrderLimitPrice = tOrderDetails.dLimitPrice
         oOrder.OrderAction = tOrderDetails.nOrderAction
-        ' Every new order starts as oePendingNew.
-        oOrder.OrderEvent = SWLiveBase.IOrder.enuOrderEvent.oePendingNew
+        ' Every new order starts as enuOrderNotSubmitted.
+        oOrder.OrderEvent = VTBase70.IOrder.enuOrderEvent.enuOrderNotSubmitted
         oOrder.OrderType = tOrderDetails.nOrderType
         oOrder.OrderQuantity = tOrderDetails.fQuantity
         oOrder.OrderStopPrice = tOrderDetails.dStopPrice

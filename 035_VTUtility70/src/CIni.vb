@@ -141,6 +141,25 @@ Public Class CIni
         Return rs
     End Function
 
+    ''' <summary>
+    ''' The value of sItem in the [sSection] of the INI text file sPath (names in any case);
+    ''' sDefault when the file, the section or the item is missing.
+    ''' </summary>
+    Public Shared Function LoadStringFromIni(ByVal sPath As String, ByVal sSection As String, ByVal sItem As String, ByVal sDefault As String) As String
+        Dim bInSection As Boolean
+
+        If Not File.Exists(sPath) Then Return sDefault
+        For Each sLine As String In File.ReadAllLines(sPath)
+            sLine = sLine.Trim
+            If sLine.StartsWith("[") AndAlso sLine.EndsWith("]") Then
+                bInSection = String.Equals(sLine.Substring(1, sLine.Length - 2).Trim, sSection, StringComparison.OrdinalIgnoreCase)
+            ElseIf bInSection AndAlso sLine.Contains("=") AndAlso String.Equals(sLine.Substring(0, sLine.IndexOf("=")).Trim, sItem, StringComparison.OrdinalIgnoreCase) Then
+                Return sLine.Substring(sLine.IndexOf("=") + 1).Trim
+            End If
+        Next sLine
+        Return sDefault
+    End Function
+
     Private Shared Function ToText(ByVal oValue As Object) As String
         If oValue Is Nothing Then
             Return String.Empty
