@@ -11,17 +11,22 @@ Imports VTBrokerageUI70
 ''' The broker manager: the broker clients, the brokerage settings (the brokerage database), the
 ''' data the brokerage reads (the data manager over the program's signal watch) and the broker
 ''' window with its accounts/orders and positions lists. The core makes it at start
-''' (goGlobals.goBrokerManager); the Elite client and the trade plans come with their issue, and
-''' their members log that they are not joined yet.
+''' (goGlobals.goBrokerManager). It holds the Elite Broker client (016 CEliteClient, made by name,
+''' since that part builds on the trade plans, which build on the core); the members not joined yet
+''' log so.
 ''' </summary>
 Public Class CBrokerManager
     Implements IBrokerManager
+
+    Private Const ELITE_BROKER As String = "Elite Broker"
+    Private Const ELITE_CLIENT_PROGID As String = "VTDalrizaBroker70.CEliteClient"
 
     Private ReadOnly mcolNotJoined As New Generic.HashSet(Of String)
     Private ReadOnly moClients As New CBrokerClientCollection
     Private moSettings As CBrokerSettings
     Private moDataManager As CDataManager
     Private mfrmBrokerManager As frmBrokerManager
+    Private moOTUtility As IOTUtility
 
     Friend Sub New()
     End Sub
@@ -43,13 +48,19 @@ Public Class CBrokerManager
 #Region " Joined "
 
     ''' <summary>
-    ''' Opens the brokerage settings and makes the data manager over the program's signal watch.
+    ''' Opens the brokerage settings, makes the data manager over the program's signal watch and
+    ''' the Elite Broker client over them and the program's utility (the OT notify objects are it).
     ''' </summary>
     Public Sub Initialize(ByVal oSignalWatch As IOTSignalWatch, ByVal oDPManager As IOTDPMgr, ByVal oOTAlertNotify As IAlertNotify, ByVal oOTFulcrumNotify As IFulcrumNotify, ByVal oOTOrderNotify As IOrderEventsNotify, ByVal oOTPositionNotify As IPositionEventsNotify, ByVal oOTOrderNotificationNotify As IOrderNotificationEventsNotify, ByVal oOTBrokerNotify As IBrokerEventsNotify, ByVal nCustNum As Integer) Implements IBrokerManager.Initialize
         Dim sNativeInfo As String = String.Empty
         Try
             moSettings = New CBrokerSettings
             moDataManager = New CDataManager(oSignalWatch, oDPManager)
+            moOTUtility = TryCast(oOTBrokerNotify, IOTUtility)
+
+            Dim oEliteClient As Object = CreateObject(ELITE_CLIENT_PROGID)
+            oEliteClient.Initialize(moOTUtility, moDataManager, Nothing)
+            moClients.AddClient(ELITE_BROKER, oEliteClient)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
@@ -88,12 +99,39 @@ Public Class CBrokerManager
         End Get
     End Property
 
-    ''' <summary>
-    ''' No Elite client is connected until it comes in with its issue.
-    ''' </summary>
     Public ReadOnly Property EliteConnected() As Boolean Implements IBrokerManager.EliteConnected
         Get
-            Return False
+            Return moClients.ContainsClient(ELITE_BROKER) AndAlso moClients(ELITE_BROKER).Connected
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Connects the Elite Broker client with its settings (its Brokers row, when there is one);
+    ''' whether it is connected. Why it could not connect goes to the log.
+    ''' </summary>
+    Public Function ConnectToElite() As Boolean Implements IBrokerManager.ConnectToElite
+        Dim sNativeInfo As String = String.Empty
+        Try
+            If Not moClients.ContainsClient(ELITE_BROKER) Then Return False
+            If EliteConnected Then Return True
+
+            Dim sUserID As String = String.Empty, sPassword As String = String.Empty, sHost As String = String.Empty
+            Dim sForexSpotCode As String = String.Empty, sForexContributor As String = String.Empty, sError As String = String.Empty
+            Dim nPort, nClientID, nTimeout As Integer
+            Dim fMaxLeverage As Single = 1
+
+            moSettings.GetBrokerInfo(ELITE_BROKER, sUserID, sPassword, sHost, nPort, nClientID, nTimeout, fMaxLeverage, sForexSpotCode, sForexContributor)
+            If moClients(ELITE_BROKER).Connect(sUserID, sPassword, ELITE_BROKER, sHost, nPort, nClientID, nTimeout, fMaxLeverage, sForexSpotCode, sForexContributor, sError) Then Return True
+            modOTError.Log("{0}: {1}", ELITE_BROKER, sError)
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+        Return False
+    End Function
+
+    Public ReadOnly Property OTUtility() As IOTUtility Implements IBrokerManager.OTUtility
+        Get
+            Return moOTUtility
         End Get
     End Property
 
@@ -122,12 +160,20 @@ Public Class CBrokerManager
     End Sub
 
     ''' <summary>
-    ''' Shows the broker window, made at the first use with the default broker's accounts, on its
-    ''' positions tab or its accounts and orders tab.
+    ''' Shows the broker window on its positions tab or its accounts and orders tab: that of the
+    ''' default broker when it is connected, else that of the Elite client (connected first); with
+    ''' neither, the window of no broker, made at the first use.
     ''' </summary>
     Private Sub ShowWindow(ByVal bPositions As Boolean)
         Dim sNativeInfo As String = String.Empty
         Try
+            Dim oClient As IBrokerClient = DefaultBroker
+            If oClient Is Nothing OrElse Not oClient.Connected Then oClient = If(ConnectToElite(), moClients(ELITE_BROKER), Nothing)
+            If Not oClient Is Nothing Then
+                If bPositions Then oClient.ShowPositionInfo() Else oClient.ShowAccountInfo()
+                Exit Sub
+            End If
+
             If mfrmBrokerManager Is Nothing OrElse mfrmBrokerManager.IsDisposed Then
                 mfrmBrokerManager = New frmBrokerManager
                 Dim oBroker As IBrokerClient = DefaultBroker
@@ -140,20 +186,30 @@ Public Class CBrokerManager
     End Sub
 
     ''' <summary>
-    ''' Whether the broker window is open.
+    ''' Whether a broker window (this one's or a client's) is open.
     ''' </summary>
     Public ReadOnly Property WindowVisible() As Boolean
         Get
-            Return Not mfrmBrokerManager Is Nothing AndAlso Not mfrmBrokerManager.IsDisposed AndAlso mfrmBrokerManager.Visible
+            Return System.Windows.Forms.Application.OpenForms.OfType(Of frmBrokerManager).Any(Function(f) f.Visible)
         End Get
     End Property
 
     Public Sub HideWindow()
-        If WindowVisible Then mfrmBrokerManager.Hide()
+        If Not mfrmBrokerManager Is Nothing AndAlso Not mfrmBrokerManager.IsDisposed Then mfrmBrokerManager.Hide()
+        For Each oClient As IBrokerClient In moClients.Clients
+            oClient.CloseManagers()
+        Next oClient
     End Sub
 
+    ''' <summary>
+    ''' Closes the broker window and disconnects and ends the broker clients.
+    ''' </summary>
     Public Sub Shutdown() Implements IBrokerManager.Shutdown, IDisposable.Dispose
         If Not mfrmBrokerManager Is Nothing AndAlso Not mfrmBrokerManager.IsDisposed Then mfrmBrokerManager.Shutdown()
+        For Each oClient As IBrokerClient In moClients.Clients
+            oClient.Disconnect()
+            oClient.Dispose()
+        Next oClient
         moClients.ClearClients()
         If Not moSettings Is Nothing Then moSettings.Dispose()
         moSettings = Nothing
@@ -231,11 +287,6 @@ Public Class CBrokerManager
         Return Nothing
     End Function
 
-    Public Function ConnectToElite() As Boolean Implements IBrokerManager.ConnectToElite
-        NotJoined("ConnectToElite")
-        Return Nothing
-    End Function
-
     Public ReadOnly Property GlobalTradePlanManager() As ITradePlanManager Implements IBrokerManager.GlobalTradePlanManager
         Get
             NotJoined("GlobalTradePlanManager")
@@ -281,13 +332,6 @@ Public Class CBrokerManager
     Public ReadOnly Property LabControl() As ILabControl Implements IBrokerManager.LabControl
         Get
             NotJoined("LabControl")
-            Return Nothing
-        End Get
-    End Property
-
-    Public ReadOnly Property OTUtility() As IOTUtility Implements IBrokerManager.OTUtility
-        Get
-            NotJoined("OTUtility")
             Return Nothing
         End Get
     End Property

@@ -14,11 +14,12 @@ Partial Public Class CCoreLib
     Private Const ALERT_TEST_TIMEOUT As Integer = 10
 
     ''' <summary>
-    ''' Makes the broker manager over this core's signal watch and the data of the analysis.
+    ''' Makes the broker manager over this core's signal watch, the data of the analysis and this
+    ''' core's host services (IOTUtility), which take the brokerage's notices.
     ''' </summary>
     Private Sub InitializeBrokerage()
         Dim oBrokerManager As VTBrokerageEngine70.CBrokerManager = VTBrokerageEngine70.CBrokerManager.Create()
-        oBrokerManager.Initialize(Me, New VTProcess70.CDPMgr, Nothing, Nothing, Nothing, Nothing, Nothing, Nothing, 0)
+        oBrokerManager.Initialize(Me, New VTProcess70.CDPMgr, Me, Me, Me, Me, Me, Me, 0)
         modUtilityMain.goBrokerManager = oBrokerManager
     End Sub
 

@@ -7,7 +7,8 @@ Imports VTUtility70
 
 ''' <summary>
 ''' The core's host services for the plug-ins (IOTUtility): it makes the exit stops from their
-''' ProgID and hands out the indicator library and the program's mode.
+''' ProgID, hands out the indicator library and the program's mode, finds symbols in the price-data
+''' store and gives the main window.
 ''' </summary>
 Partial Public Class CCoreLib
     Implements IOTUtility
@@ -63,13 +64,25 @@ Partial Public Class CCoreLib
         NotJoined("IOTUtility.SetFLPositionValue")
     End Sub
 
+    ''' <summary>
+    ''' The program's main window.
+    ''' </summary>
     Private Sub IOTUtility_MainWindowDetails(ByRef oWindow As IWindowInfo) Implements IOTUtility.MainWindowDetails
-        NotJoined("IOTUtility.MainWindowDetails")
+        oWindow = goMainWindow
     End Sub
 
+    ''' <summary>
+    ''' The symbol of the country as the price-data store holds it (with its exchange); False, and
+    ''' oSymbol Nothing, when the store has no bars of it.
+    ''' </summary>
     Private Function IOTUtility_GetSymbolInfo(ByVal sSymbol As String, ByVal sCountry As String, ByRef oSymbol As INSSymbol) As Boolean Implements IOTUtility.GetSymbolInfo
-        NotJoined("IOTUtility.GetSymbolInfo")
-        Return Nothing
+        Dim tInfo As TypeSymbolInfo = Nothing
+
+        oSymbol = Nothing
+        If goGlobals.goLoadSave Is Nothing OrElse Not goGlobals.goLoadSave.GetSymbolInfo(String.Empty, sSymbol, tInfo) Then Return False
+        If Not String.Equals(tInfo.sCountry, sCountry, StringComparison.OrdinalIgnoreCase) Then Return False
+        oSymbol = New VTProcess70.CSymbol().GetSymbol(sSymbol, tInfo.sCountry, tInfo.sExchange, enuSymbolType.enuSymbolTypeStock)
+        Return True
     End Function
 
     Private Sub IOTUtility_GetCurrentPC(ByRef nPeriodicity As enuPeriodicity, ByRef nCompression As Short) Implements IOTUtility.GetCurrentPC
