@@ -1,0 +1,83 @@
+Imports VTBase70
+Imports VTBrokerageUI70
+Imports VTUtility70
+Imports Xunit
+
+Public Class EliteBrokerTests
+
+    Private Const SYMBOL As String = "ELTX"
+    Private Const BARS As Integer = 30
+
+    ''' <summary>
+    ''' The broker window (the broker manager's ShowAccountInfo, as View > Brokerage calls it)
+    ''' connects the Elite Broker client to the in-process server at the address of the settings.
+    ''' Through the client an account is added, a market order fills at the store's last close and a
+    ''' limit order below the market works: the window lists the account, the working order and the
+    ''' position, which holds the fill.
+    ''' </summary>
+    <Fact>
+    Public Sub OrdersThroughTheEliteClientReachTheBrokerWindowsLists()
+        Dim sLog As String = CoreTests.RunThroughCore(
+            Sub(oCore)
+                Dim sError As String = String.Empty
+
+                SaveBars()
+                Using oIni As New CIni(VTBrokerageUtility70.CDBUtils.OTDBPath, VTBrokerageUtility70.CDBUtils.INITableName)
+                    oIni.SaveData("EliteBrokerServer", "Debug", "elite.test")
+                    oIni.SaveData("Registration", "UserID", "trader")
+                    oIni.SaveData("Registration", "Password", "s3cret")
+                End Using
+                modUtilityMain.goMainWindow = New VisualTrader70.mdiMain
+
+                modUtilityMain.goBrokerManager.ShowAccountInfo()
+                Dim oClient As IBrokerClient = modUtilityMain.goBrokerManager.BrokerClients("Elite Broker")
+                Assert.True(oClient.Connected)
+                Assert.True(oClient.AddAccount("Trading", String.Empty, 100000, Nothing, 0.5, True, sError), sError)
+                Assert.True(oClient.PlaceOrder(Order(IOrder.enuOrderType.enuMarket, 0), sError), sError)
+                Assert.True(oClient.PlaceOrder(Order(IOrder.enuOrderType.enuLimit, 50), sError), sError)
+                For n As Integer = 1 To 20
+                    Application.DoEvents()
+                Next n
+
+                Dim frmWindow As frmBrokerManager = Application.OpenForms.OfType(Of frmBrokerManager).Single
+                Dim oPosition As IPosition = oClient.OpenPositionCollection.SubPositions.Single
+                Assert.Equal({"Trading"}, frmWindow.cboAccounts.Items.Cast(Of String).ToArray)
+                Assert.Equal(1, CType(frmWindow.ctlOrders.tdbOpenOrders.DataSource, DataView).Count)
+                Assert.Equal(1, CType(frmWindow.ctlPositions.tdbOpenPositions.DataSource, DataView).Count)
+                Assert.Equal(100.0F, oPosition.CloseableQuantity)
+                Assert.Equal(90.0 + BARS - 1, oPosition.EntryPrice)
+                Assert.Equal(100000 - 100 * (90.0 + BARS - 1), oClient.DefaultAccount.CurrentCash)
+                modUtilityMain.goBrokerManager.Shutdown()
+            End Sub)
+
+        Assert.DoesNotContain("Error", sLog)
+    End Sub
+
+    Private Shared Function Order(ByVal nOrderType As IOrder.enuOrderType, ByVal dLimitPrice As Double) As IBrokerClient.TypePlaceOrderDetails
+        Dim tOrder As IBrokerClient.TypePlaceOrderDetails
+        tOrder.sAccountName = "Trading"
+        tOrder.sSymbol = SYMBOL
+        tOrder.nOrderAction = IOrder.enuOrderAction.enuBuy
+        tOrder.nOrderType = nOrderType
+        tOrder.nOrderTIF = IOrder.enuTimeInForce.enuDay
+        tOrder.fQuantity = 100
+        tOrder.dLimitPrice = dLimitPrice
+        Return tOrder
+    End Function
+
+    ''' <summary>
+    ''' Saves BARS daily bars of SYMBOL to the core's store, up to yesterday, closing at 90, 91, ...
+    ''' </summary>
+    Private Shared Sub SaveBars()
+        Dim adDate(BARS - 1) As Date, afPrice(BARS - 1) As Single, afVolume(BARS - 1) As Single, afOpenInt(BARS - 1) As Single
+
+        For i As Integer = 0 To BARS - 1
+            adDate(i) = Today.AddDays(i - BARS)
+            afPrice(i) = 90 + i
+            afVolume(i) = 1000
+        Next i
+        goGlobals.goLoadSave.SaveData(SYMBOL, "US", "NYSE", enuSymbolType.enuSymbolTypeStock, SYMBOL, String.Empty, enuProfileMode.enuRT, enuPeriodicity.enuPeriodDaily, 1,
+                                      False, BARS, adDate, afPrice, afPrice, afPrice, afPrice, afVolume, afOpenInt, 0)
+    End Sub
+
+End Class
