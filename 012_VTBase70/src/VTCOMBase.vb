@@ -327,7 +327,7 @@ Public Interface IOrder
     <Guid("5B524E75-BF1F-46F6-A78E-59207B85FCF8")>
     Enum enuOrderType
         ''' <summary>
-        ''' enuNoOrder = 0 is what an unset OrderType holds. The list runs to enuBarOpen = 33,
+        ''' enuNoOrder = 0 is what an unset OrderType holds. The list runs to enuRelative = 34,
         ''' and inserting a member shifts every value after it.
         ''' </summary>
         enuNoOrder
@@ -368,6 +368,7 @@ Public Interface IOrder
         ''' An entry order sent with its protective stop (at the order's stop level) as one bracket.
         ''' </summary>
         enuBracketEntry
+        enuRelative             ' Priced relative to the market (pegged to the bid or ask)
     End Enum
 
     ' Time in force definitions

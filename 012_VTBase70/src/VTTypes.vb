@@ -668,6 +668,7 @@ Public Enum enuMode 'Mode when the Research Mode is in
     ''' Serves option data and trade plans to others, with no chart symbol of its own.
     ''' </summary>
     OPTION_SERVER_MODE
+    MARKET_NEUTRAL_MODE
 End Enum
 
 ''' <summary>
