@@ -86,7 +86,9 @@ Partial Public Class CCoreLib
     End Function
 
     Private Sub IOTUtility_GetCurrentPC(ByRef nPeriodicity As enuPeriodicity, ByRef nCompression As Short) Implements IOTUtility.GetCurrentPC
-        NotJoined("IOTUtility.GetCurrentPC")
+        If mfrmChart Is Nothing Then Exit Sub
+        nPeriodicity = mfrmChart.Periodicity
+        nCompression = mfrmChart.Compression
     End Sub
 
     ''' <summary>
@@ -99,11 +101,15 @@ Partial Public Class CCoreLib
     End Function
 
     Private Sub IOTUtility_RefreshChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IOTUtility.RefreshChart
-        NotJoined("IOTUtility.RefreshChart")
+        For Each frm As frmChart In Application.OpenForms.OfType(Of frmChart).Where(Function(f) String.Equals(f.RTData.Symbol, sSymbol, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(f.RTData.Country, sCountry, StringComparison.OrdinalIgnoreCase)).ToList
+            frm.Redraw()
+        Next
     End Sub
 
     Private Sub IOTUtility_RefreshCharts() Implements IOTUtility.RefreshCharts
-        NotJoined("IOTUtility.RefreshCharts")
+        For Each frm As frmChart In Application.OpenForms.OfType(Of frmChart).ToList
+            frm.Redraw()
+        Next
     End Sub
 
     Private Function IOTUtility_GetDataReference(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal oDataNotify As IOTDataNotify) As IOTRTData Implements IOTUtility.GetDataReference
@@ -142,8 +148,13 @@ Partial Public Class CCoreLib
     End Function
 
     Private Function IOTUtility_DeleteGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal oGraph As IOTGraph) As Boolean Implements IOTUtility.DeleteGraph
-        NotJoined("IOTUtility.DeleteGraph")
-        Return Nothing
+        Dim frm As frmChart = FindChart(sSymbol, sCountry, nSymbolType, nPeriodicity, nCompression)
+        Dim oDeleted As Object = oGraph
+
+        If frm Is Nothing Then Return False
+        CType(frm.Chart, IOTGraphManager).DeleteGraph(oDeleted)
+        frm.Redraw()
+        Return True
     End Function
 
     Private Function IOTUtility_GetGraph(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal nGraphType As enuGraphType, ByVal nTag As Integer) As IOTGraph Implements IOTUtility.GetGraph
@@ -200,7 +211,7 @@ Partial Public Class CCoreLib
     End Function
 
     Private Sub IOTUtility_ReplaceChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTUtility.ReplaceChart
-        NotJoined("IOTUtility.ReplaceChart")
+        ReplaceChart(sSymbol, False, False)
     End Sub
 
     Private Sub IOTUtility_PeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTUtility.PeriodicityCompression
@@ -252,8 +263,7 @@ Partial Public Class CCoreLib
 
     Private ReadOnly Property IOTUtility_ActiveChartHandle() As Integer Implements IOTUtility.ActiveChartHandle
         Get
-            NotJoined("IOTUtility.ActiveChartHandle")
-            Return Nothing
+            Return If(mfrmChart Is Nothing, 0, mfrmChart.Handle.ToInt32)
         End Get
     End Property
 
@@ -273,8 +283,7 @@ Partial Public Class CCoreLib
 
     Private ReadOnly Property IOTUtility_ProfileName() As String Implements IOTUtility.ProfileName
         Get
-            NotJoined("IOTUtility.ProfileName")
-            Return Nothing
+            Return OpenProfileName()
         End Get
     End Property
 
