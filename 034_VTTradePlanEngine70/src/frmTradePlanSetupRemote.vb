@@ -146,7 +146,7 @@ Friend Class frmTradePlanSetupRemote
 
     Friend Function SymbolMatch(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As Boolean
         'NOTE: This method is only required for Futures Options Template
-        If nSymbolType <> enuSymbolType.StockOption AndAlso nSymbolType <> enuSymbolType.Currency AndAlso moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.PairProduct Then
+        If nSymbolType <> enuSymbolType.enuSymbolTypeOption AndAlso nSymbolType <> enuSymbolType.enuSymbolTypeForex AndAlso moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuSpreads Then
             ' For pair plans, each field is matched against either leg on its own, so the four
             ' tests need not all hit the same leg.
             SymbolMatch = (CInt((moDP.PairDP1.Symbol.CompareTo(sSymbol) = 0) Or (moDP.PairDP2.Symbol.CompareTo(sSymbol) = 0)))
@@ -188,7 +188,7 @@ Friend Class frmTradePlanSetupRemote
 
         ' moTradePlan and moDP must be set before Submit. Only options plans are checked for lot
         ' size.
-        If moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Options Then
+        If moTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
             If moDP.SupportsOptions = False Then
                 'We can't "trade" options...
                 epValidator.SetError(txtQuantity, TL("This options based trade plan cannot be placed on this symbol as it does not support options."))
