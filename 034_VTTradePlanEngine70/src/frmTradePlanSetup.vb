@@ -29,6 +29,7 @@ Friend Class frmTradePlanSetup
     Private mbRequireBrokerStop As Boolean
     Private mbLoading As Boolean
     Private mbShutdown As Boolean
+    Private mbClosing As Boolean
     Private mdEntryPrice As Double
 #End Region
 
@@ -60,6 +61,10 @@ Friend Class frmTradePlanSetup
         Catch exError As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNFE)
             LogError(exError, Err.Number, Err.Description, exError.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNFE, True)
         End Try
+    End Sub
+
+    Private Sub frmTradePlanSetup_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        mbClosing = True
     End Sub
 
     Private Sub frmTradePlanSetup_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
@@ -342,7 +347,7 @@ Friend Class frmTradePlanSetup
         Dim oIni As New VTUtility70.CIni(VTBrokerageUtility70.CDBUtils.BrokerageDBPath, VTBrokerageUtility70.CDBUtils.INITableName)
         ctlPlanEditor.Terminate(oIni)
         oIni.Dispose()
-        If Not Me.IsDisposed Then Me.Close()
+        If Not mbClosing AndAlso Not Me.IsDisposed Then Me.Close()
     End Sub
 
     ''' <summary>
