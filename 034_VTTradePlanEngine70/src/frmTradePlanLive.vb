@@ -154,6 +154,7 @@ Friend Class frmTradePlanLive
         End Try
 
         ctlPlanEditor.Initialize(oOrderSupport, mcolStops, oDP.Close(oDP.NumRec - 1), Nothing)
+        ctlPlanEditor.DP = oDP
         SetupTradePlan(oTradePlan, bCopyLongPlan)
     End Sub
 

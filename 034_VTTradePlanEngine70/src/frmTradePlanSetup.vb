@@ -224,6 +224,7 @@ Friend Class frmTradePlanSetup
         End Try
 
         ctlPlanEditor.Initialize(oOrderSupport, mcolStops, mdEntryPrice, Nothing)
+        ctlPlanEditor.DP = oDP
         SetupTradePlan(oTradePlan, False, bCopyLongPlan, bDirectionLocked)
         epValidator.SetIconAlignment(txtQuantity, ErrorIconAlignment.MiddleRight)
         epValidator.SetIconAlignment(txtEntryPrice, ErrorIconAlignment.MiddleRight)
