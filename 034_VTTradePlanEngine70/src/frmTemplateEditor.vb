@@ -270,7 +270,8 @@ Friend Class frmTemplateEditor
     ''' Saves the editor control's grid settings and closes the window.
     ''' </summary>
     Friend Sub Shutdown()
-        If mbShutdown Then Exit Sub
+        ' A window the user closed after Show is gone already, with its grids.
+        If mbShutdown OrElse Me.IsDisposed Then Exit Sub
         mbShutdown = True
 
         Dim oIni As New VTUtility70.CIni(VTBrokerageUtility70.CDBUtils.BrokerageDBPath, VTBrokerageUtility70.CDBUtils.INITableName)
