@@ -178,7 +178,7 @@ Friend Class frmTemplateEditor
 
         mbLoading = True
         Try
-            If cmbTemplates.Items.Contains(oTemplate.TemplateName) Then
+            If cmbTemplates.Items.Contains(If(oTemplate.TemplateName, String.Empty)) Then
                 cmbTemplates.SelectedItem = oTemplate.TemplateName
             Else
                 cmbTemplates.SelectedIndex = -1

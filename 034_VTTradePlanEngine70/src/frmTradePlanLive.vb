@@ -143,6 +143,8 @@ Friend Class frmTradePlanLive
         msProfile = sProfile
         mnActiveChartHandle = nActiveChartHandle
         mcolStops = oOTUtility.GetSDKCollection(VTBase70.IOTUtility.enuSDKCollectionType.enuStops)
+        ' Without a list from the program the plan's virtuals offer only OmniScript.
+        If mcolStops Is Nothing Then mcolStops = New SortedList
 
         mbLoading = True
         Try
@@ -172,7 +174,7 @@ Friend Class frmTradePlanLive
 
         mbLoading = True
         Try
-            If cmbTemplates.Items.Contains(oTradePlan.TradePlanBase) Then cmbTemplates.SelectedItem = oTradePlan.TradePlanBase
+            If cmbTemplates.Items.Contains(If(oTradePlan.TradePlanBase, String.Empty)) Then cmbTemplates.SelectedItem = oTradePlan.TradePlanBase
         Finally
             mbLoading = False
         End Try

@@ -207,6 +207,8 @@ Friend Class frmTradePlanSetup
         mnActiveChartHandle = nActiveChartHandle
         mdEntryPrice = oDP.Close(oDP.NumRec - 1)
         mcolStops = oOTUtility.GetSDKCollection(VTBase70.IOTUtility.enuSDKCollectionType.enuStops)
+        ' Without a list from the program the plan's virtuals offer only OmniScript.
+        If mcolStops Is Nothing Then mcolStops = New SortedList
 
         mbLoading = True
         Try
@@ -244,8 +246,8 @@ Friend Class frmTradePlanSetup
 
         mbLoading = True
         Try
-            If cmbTemplates.Items.Contains(oTradePlan.TradePlanBase) Then cmbTemplates.SelectedItem = oTradePlan.TradePlanBase
-            If cmbAccounts.Items.Contains(oTradePlan.AccountName) Then
+            If cmbTemplates.Items.Contains(If(oTradePlan.TradePlanBase, String.Empty)) Then cmbTemplates.SelectedItem = oTradePlan.TradePlanBase
+            If cmbAccounts.Items.Contains(If(oTradePlan.AccountName, String.Empty)) Then
                 cmbAccounts.SelectedItem = oTradePlan.AccountName
             ElseIf cmbAccounts.SelectedIndex < 0 AndAlso cmbAccounts.Items.Count > 0 Then
                 cmbAccounts.SelectedIndex = 0
