@@ -22,7 +22,7 @@ Friend Class frmTemplateEditor
     Private meEntryType As VTBase70.ITradePlan.enuEntryType
     Private msStrategyName As String
     Private mnParentHandle As Integer
-    Private mbReadOnly As Boolean
+    Private mbStrategyEdit As Boolean
     Private mbLockEditing As Boolean
     Private mbNewTemplate As Boolean
     Private mbIsDialog As Boolean
@@ -90,20 +90,31 @@ Friend Class frmTemplateEditor
     End Sub
 
     ''' <summary>
-    ''' A new template without a name is saved through Save As, which asks for one.
+    ''' A strategy's template goes back to the caller; a new template without a name is saved
+    ''' through Save As, which asks for one.
     ''' </summary>
     Private Sub cmdSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdSave.Click
         Dim sNFE As String = String.Empty
         Dim oTemplate As VTBase70.ITradePlanTemplate = Nothing
         Try
-            If Not mbNewTemplate Then
+            If mbStrategyEdit Then
+                ' The caller reads it through GetValues once the dialog returns OK.
+            ElseIf Not mbNewTemplate Then
                 RaiseEvent OnUpdateTemplate()
             ElseIf String.IsNullOrEmpty(moTemplate.TemplateName) Then
                 RaiseEvent OnSaveAsTemplate()
+                ' The owner hands a saved template back through AddTemplate; without a name it
+                ' stays new and the window stays open.
+                If mbNewTemplate Then Exit Sub
             Else
                 GetValues(oTemplate, meEntryType)
                 RaiseEvent OnSaveTemplate(oTemplate)
                 mbNewTemplate = False
+            End If
+
+            If mbIsDialog Then
+                Me.DialogResult = DialogResult.OK
+                Me.Close()
             End If
         Catch exError As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNFE)
             LogError(exError, Err.Number, Err.Description, exError.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNFE, True)
@@ -143,14 +154,14 @@ Friend Class frmTemplateEditor
 
     ''' <summary>
     ''' Prepares the editor control (stops, and delAddParam for the strategy's parameters) and the
-    ''' template list. bReadOnly shows templates without letting them be saved or changed;
-    ''' sStrategyName, when given, names the strategy in the caption. bFulcrum templates are
-    ''' edited like the others.
+    ''' template list. With bStrategyEdit the template belongs to the strategy sStrategyName (named
+    ''' in the caption): Save hands it back to the caller instead of storing it. bFulcrum templates
+    ''' are edited like the others.
     ''' </summary>
     Friend Sub Initialize(ByVal oOrderSupport As VTBase70.IOrderSupport, ByVal colStops As SortedList, ByVal colTemplates As List(Of String),
-                          ByVal bFulcrum As Boolean, ByVal bReadOnly As Boolean, ByVal sStrategyName As String, ByVal nParentHandle As Integer,
+                          ByVal bStrategyEdit As Boolean, ByVal bFulcrum As Boolean, ByVal sStrategyName As String, ByVal nParentHandle As Integer,
                           ByVal delAddParam As VTBase70.CStrategyBlockBase.DelegateAddStrategyFinderParameter)
-        mbReadOnly = bReadOnly
+        mbStrategyEdit = bStrategyEdit
         msStrategyName = sStrategyName
         mnParentHandle = nParentHandle
 
@@ -159,13 +170,14 @@ Friend Class frmTemplateEditor
         cmbTarget.Items.Add(TL("Options"))
         cmbTarget.Items.Add(TL("Spreads"))
         UpdateTemplateList(colTemplates)
-        cmdSave.Enabled = Not bReadOnly
-        cmdSaveAs.Enabled = Not bReadOnly
+        cmdManage.Enabled = Not bStrategyEdit
+        cmdSaveAs.Enabled = Not bStrategyEdit
     End Sub
 
     ''' <summary>
     ''' Shows a template. eEntryType says which sides are edited (enuLongs, enuShorts or both);
-    ''' bIsDialog and bNewTemplate are handed back through IsDialog and NewTemplate.
+    ''' bLockEditing shows it read-only. As a dialog (bIsDialog) the window closes with OK once
+    ''' the template is saved.
     ''' </summary>
     Friend Sub EditTemplate(ByVal oTemplate As VTBase70.ITradePlanTemplate, ByVal nSelectedStep As Integer, ByVal nSelectedCondition As Integer,
                             ByVal bNewTemplate As Boolean, ByVal eEntryType As VTBase70.ITradePlan.enuEntryType, ByVal bIsDialog As Boolean,
@@ -174,7 +186,7 @@ Friend Class frmTemplateEditor
         mbNewTemplate = bNewTemplate
         meEntryType = eEntryType
         mbIsDialog = bIsDialog
-        mbLockEditing = bLockEditing Or mbReadOnly
+        mbLockEditing = bLockEditing
 
         mbLoading = True
         Try
@@ -184,7 +196,7 @@ Friend Class frmTemplateEditor
                 cmbTemplates.SelectedIndex = -1
             End If
             cmbTarget.SelectedIndex = CInt(oTemplate.Target)
-            cmbTarget.Enabled = bNewTemplate AndAlso Not mbReadOnly
+            cmbTarget.Enabled = bNewTemplate AndAlso Not bLockEditing
             chkCopyLong.Checked = oTemplate.CopyLong
             chkCopyLong.Enabled = eEntryType = VTBase70.ITradePlan.enuEntryType.enuBoth AndAlso Not mbLockEditing
             optLong.Checked = (eEntryType And VTBase70.ITradePlan.enuEntryType.enuLongs) <> 0
@@ -192,6 +204,7 @@ Friend Class frmTemplateEditor
         Finally
             mbLoading = False
         End Try
+        cmdSave.Enabled = Not bLockEditing
         EnableSides()
         ctlPlanEditor.EditTradePlan(CurrentPlan, nSelectedStep, nSelectedCondition, False, mbLockEditing)
     End Sub

@@ -19,6 +19,7 @@ Partial Class frmTradePlanLive
 	Friend WithEvents lblTemplate As System.Windows.Forms.Label
 	Friend WithEvents cmbTemplates As System.Windows.Forms.ComboBox
 	Friend WithEvents ctlPlanEditor As ctlTradePlanEditor
+	Friend WithEvents cmdEditPlan As System.Windows.Forms.Button
 	Friend WithEvents cmdCancel As System.Windows.Forms.Button
 	Friend WithEvents cmdSubmit As System.Windows.Forms.Button
 	'NOTE: The following procedure is required by the Windows Form Designer
@@ -29,6 +30,7 @@ Partial Class frmTradePlanLive
         Me.lblTemplate = New System.Windows.Forms.Label()
         Me.cmbTemplates = New System.Windows.Forms.ComboBox()
         Me.ctlPlanEditor = New ctlTradePlanEditor()
+        Me.cmdEditPlan = New System.Windows.Forms.Button()
         Me.cmdCancel = New System.Windows.Forms.Button()
         Me.cmdSubmit = New System.Windows.Forms.Button()
         Me.SuspendLayout()
@@ -59,6 +61,15 @@ Partial Class frmTradePlanLive
         Me.ctlPlanEditor.Size = New System.Drawing.Size(512, 384)
         Me.ctlPlanEditor.TabIndex = 2
         '
+        'cmdEditPlan
+        '
+        Me.cmdEditPlan.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.cmdEditPlan.Location = New System.Drawing.Point(4, 430)
+        Me.cmdEditPlan.Name = "cmdEditPlan"
+        Me.cmdEditPlan.Size = New System.Drawing.Size(90, 24)
+        Me.cmdEditPlan.TabIndex = 5
+        Me.cmdEditPlan.Text = "Edit Plan..."
+        '
         'cmdCancel
         '
         Me.cmdCancel.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -84,6 +95,7 @@ Partial Class frmTradePlanLive
         Me.Controls.Add(Me.lblTemplate)
         Me.Controls.Add(Me.cmbTemplates)
         Me.Controls.Add(Me.ctlPlanEditor)
+        Me.Controls.Add(Me.cmdEditPlan)
         Me.Controls.Add(Me.cmdCancel)
         Me.Controls.Add(Me.cmdSubmit)
         Me.MinimumSize = New System.Drawing.Size(536, 400)

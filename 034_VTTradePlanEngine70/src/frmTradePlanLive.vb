@@ -21,7 +21,7 @@ Friend Class frmTradePlanLive
     Private moTradePlan As VTBase70.ITradePlan
     Private moDP As CNSDPBase
     Private mcolStops As SortedList
-    Private msProfile As String
+    Private moTradePlanEditor As frmTradePlanEditor
     Private mnActiveChartHandle As Integer
     Private mbCopyLongPlan As Boolean
     Private mbRequireBrokerStop As Boolean
@@ -34,6 +34,7 @@ Friend Class frmTradePlanLive
     Protected Overrides Sub TranslateForm()
         Me.Text = TL("Edit Trade Plan") & " - " & moDP.Symbol
         Me.lblTemplate.Text = TL("Plan:")
+        Me.cmdEditPlan.Text = TL("&Edit Plan...")
         Me.cmdSubmit.Text = TL("&Submit")
         Me.cmdCancel.Text = TL("&Cancel")
     End Sub
@@ -70,13 +71,14 @@ Friend Class frmTradePlanLive
 #Region "Control Events"
 
     ''' <summary>
-    ''' Another template replaces the plan, on the plan's side, at the last close.
+    ''' Another template replaces the plan, on the plan's side, at the last close (no profile: the
+    ''' template is taken as it is).
     ''' </summary>
     Private Sub cmbTemplates_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbTemplates.SelectedIndexChanged
         Dim sNFE As String = String.Empty
         Try
             If Not mbLoading AndAlso cmbTemplates.SelectedIndex >= 0 Then
-                RaiseEvent OnLoadTemplate(cmbTemplates.Text, msProfile, moTradePlan.LongSide, moDP.Close(moDP.NumRec - 1), mbCopyLongPlan)
+                RaiseEvent OnLoadTemplate(cmbTemplates.Text, String.Empty, moTradePlan.LongSide, moDP.Close(moDP.NumRec - 1), mbCopyLongPlan)
             End If
         Catch exError As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNFE)
             LogError(exError, Err.Number, Err.Description, exError.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNFE, True)
@@ -87,6 +89,19 @@ Friend Class frmTradePlanLive
         Dim sNFE As String = String.Empty
         Try
             oStop = moOTUtility.CreateStop(CStr(mcolStops(sName)))
+        Catch exError As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNFE)
+            LogError(exError, Err.Number, Err.Description, exError.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNFE, True)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The owner's plan editor window edits a copy of the plan from its current step on; its
+    ''' changes come back through SetupTradePlan.
+    ''' </summary>
+    Private Sub cmdEditPlan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEditPlan.Click
+        Dim sNFE As String = String.Empty
+        Try
+            moTradePlanEditor.EditTradePlan(moTradePlan, moDP, True, False)
         Catch exError As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNFE)
             LogError(exError, Err.Number, Err.Description, exError.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNFE, True)
         End Try
@@ -131,16 +146,18 @@ Friend Class frmTradePlanLive
 #Region "Methods / Properties"
 
     ''' <summary>
-    ''' Fills the window for the running plan of the chart's symbol; the editor control's stops
-    ''' are the program's scan stops.
+    ''' Fills the window for the running plan of the chart's symbol. The plan is edited in the
+    ''' window's editor control, whose stops are the program's scan stops, or in oTradePlanEditor,
+    ''' the owner's plan editor window (Edit Plan). Another template can take the plan's place only
+    ''' when colTemplateNames lists the templates.
     ''' </summary>
-    Friend Sub Initialize(ByVal colTemplateNames As List(Of String), ByVal oOrderSupport As VTBase70.IOrderSupport, ByVal oOTUtility As VTBase70.IOTUtility,
+    Friend Sub Initialize(ByVal oOrderSupport As VTBase70.IOrderSupport, ByVal oOTUtility As VTBase70.IOTUtility, ByVal oTradePlanEditor As frmTradePlanEditor,
                           ByVal oTradePlan As VTBase70.ITradePlan, ByVal oDP As CNSDPBase, ByVal nActiveChartHandle As Integer,
-                          ByVal bCopyLongPlan As Boolean, ByVal sProfile As String)
+                          Optional ByVal colTemplateNames As List(Of String) = Nothing)
         moOrderSupport = oOrderSupport
         moOTUtility = oOTUtility
+        moTradePlanEditor = oTradePlanEditor
         moDP = oDP
-        msProfile = sProfile
         mnActiveChartHandle = nActiveChartHandle
         mcolStops = oOTUtility.GetSDKCollection(VTBase70.IOTUtility.enuSDKCollectionType.enuStops)
         ' Without a list from the program the plan's virtuals offer only OmniScript.
@@ -148,16 +165,20 @@ Friend Class frmTradePlanLive
 
         mbLoading = True
         Try
-            For Each sTemplate As String In colTemplateNames
-                cmbTemplates.Items.Add(sTemplate)
-            Next
+            If colTemplateNames IsNot Nothing Then
+                For Each sTemplate As String In colTemplateNames
+                    cmbTemplates.Items.Add(sTemplate)
+                Next
+            End If
+            cmbTemplates.Enabled = cmbTemplates.Items.Count > 0
+            cmdEditPlan.Enabled = oTradePlanEditor IsNot Nothing
         Finally
             mbLoading = False
         End Try
 
         ctlPlanEditor.Initialize(oOrderSupport, mcolStops, oDP.Close(oDP.NumRec - 1), Nothing)
         ctlPlanEditor.DP = oDP
-        SetupTradePlan(oTradePlan, bCopyLongPlan)
+        SetupTradePlan(oTradePlan, False)
     End Sub
 
     ''' <summary>

@@ -30,6 +30,7 @@ Partial Class frmTradePlanSetup
 	Friend WithEvents txtEntryPrice As System.Windows.Forms.TextBox
 	Friend WithEvents ctlPlanEditor As ctlTradePlanEditor
 	Friend WithEvents cmdOptionFinder As System.Windows.Forms.Button
+	Friend WithEvents cmdEditPlan As System.Windows.Forms.Button
 	Friend WithEvents cmdCancel As System.Windows.Forms.Button
 	Friend WithEvents cmdSubmit As System.Windows.Forms.Button
 	Friend WithEvents epValidator As System.Windows.Forms.ErrorProvider
@@ -53,6 +54,7 @@ Partial Class frmTradePlanSetup
         Me.txtEntryPrice = New System.Windows.Forms.TextBox()
         Me.ctlPlanEditor = New ctlTradePlanEditor()
         Me.cmdOptionFinder = New System.Windows.Forms.Button()
+        Me.cmdEditPlan = New System.Windows.Forms.Button()
         Me.cmdCancel = New System.Windows.Forms.Button()
         Me.cmdSubmit = New System.Windows.Forms.Button()
         Me.epValidator = New System.Windows.Forms.ErrorProvider(Me.components)
@@ -188,6 +190,15 @@ Partial Class frmTradePlanSetup
         Me.cmdOptionFinder.TabIndex = 2
         Me.cmdOptionFinder.Text = "Option Finder..."
         '
+        'cmdEditPlan
+        '
+        Me.cmdEditPlan.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Left), System.Windows.Forms.AnchorStyles)
+        Me.cmdEditPlan.Location = New System.Drawing.Point(120, 430)
+        Me.cmdEditPlan.Name = "cmdEditPlan"
+        Me.cmdEditPlan.Size = New System.Drawing.Size(90, 24)
+        Me.cmdEditPlan.TabIndex = 5
+        Me.cmdEditPlan.Text = "Edit Plan..."
+        '
         'cmdCancel
         '
         Me.cmdCancel.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
@@ -217,6 +228,7 @@ Partial Class frmTradePlanSetup
         Me.Controls.Add(Me.fraOrderSetup)
         Me.Controls.Add(Me.ctlPlanEditor)
         Me.Controls.Add(Me.cmdOptionFinder)
+        Me.Controls.Add(Me.cmdEditPlan)
         Me.Controls.Add(Me.cmdCancel)
         Me.Controls.Add(Me.cmdSubmit)
         Me.MinimumSize = New System.Drawing.Size(536, 400)

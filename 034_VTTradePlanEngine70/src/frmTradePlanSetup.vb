@@ -23,6 +23,7 @@ Friend Class frmTradePlanSetup
     Private moTradePlan As VTBase70.ITradePlan
     Private moDP As CNSDPBase
     Private mcolStops As SortedList
+    Private moTradePlanEditor As frmTradePlanEditor
     Private msProfile As String
     Private mnActiveChartHandle As Integer
     Private mbCopyLongPlan As Boolean
@@ -45,6 +46,7 @@ Friend Class frmTradePlanSetup
         Me.lblEntryPrice.Text = TL("Entry Price:")
         Me.chkApplyToPosition.Text = TL("Apply to open position")
         Me.cmdOptionFinder.Text = TL("&Option Finder...")
+        Me.cmdEditPlan.Text = TL("&Edit Plan...")
         Me.cmdSubmit.Text = TL("&Submit")
         Me.cmdCancel.Text = TL("&Cancel")
     End Sub
@@ -133,6 +135,19 @@ Friend Class frmTradePlanSetup
         End Try
     End Sub
 
+    ''' <summary>
+    ''' The owner's plan editor window edits a copy of the plan; its changes come back through
+    ''' SetupTradePlan.
+    ''' </summary>
+    Private Sub cmdEditPlan_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEditPlan.Click
+        Dim sNFE As String = String.Empty
+        Try
+            moTradePlanEditor.EditTradePlan(moTradePlan, moDP, False, False)
+        Catch exError As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNFE)
+            LogError(exError, Err.Number, Err.Description, exError.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sNFE, True)
+        End Try
+    End Sub
+
     Private Sub cmdCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCancel.Click
         Dim sNFE As String = String.Empty
         Try
@@ -188,9 +203,9 @@ Friend Class frmTradePlanSetup
 #Region "Methods / Properties"
 
     ''' <summary>
-    ''' Fills the window for the chart's symbol. oTradePlanEditor is the owner's plan editor
-    ''' window for this session; this window edits the plan in its own editor control, whose
-    ''' stops are the program's scan stops.
+    ''' Fills the window for the chart's symbol. The plan is edited in the window's editor control,
+    ''' whose stops are the program's scan stops, or in oTradePlanEditor, the owner's plan editor
+    ''' window (Edit Plan).
     ''' </summary>
     Friend Sub Initialize(ByVal colTemplateNames As List(Of String), ByVal oOrderSupport As VTBase70.IOrderSupport, ByVal oOTUtility As VTBase70.IOTUtility,
                           ByVal sBroker As String, ByVal oTradePlanEditor As frmTradePlanEditor, ByVal oTradePlan As VTBase70.ITradePlan,
@@ -202,6 +217,7 @@ Friend Class frmTradePlanSetup
 
         moOrderSupport = oOrderSupport
         moOTUtility = oOTUtility
+        moTradePlanEditor = oTradePlanEditor
         moDP = oDP
         msProfile = sProfile
         mnActiveChartHandle = nActiveChartHandle
@@ -221,6 +237,7 @@ Friend Class frmTradePlanSetup
             txtQuantity.Text = nQuantity.ToString
             txtEntryPrice.Text = mdEntryPrice.ToString
             chkApplyToPosition.Enabled = oPosition IsNot Nothing AndAlso oPosition.NumActive > 0
+            cmdEditPlan.Enabled = oTradePlanEditor IsNot Nothing
         Finally
             mbLoading = False
         End Try
