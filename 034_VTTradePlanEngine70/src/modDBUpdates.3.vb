@@ -24,29 +24,29 @@ Partial Friend Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionTypeNone Then
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2007PR3A(oTradeCondition, oWriter)
             End If
         Next
     End Sub
     Private Sub TradeConditionFromBinary2007PR3A(oReader As BinaryReader, oOTUtility As IOTUtility, ByRef oTradeCondition As ITradeCondition)
-        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopTypes)
+        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         oTradeCondition.ConditionType = oReader.ReadInt16
         oTradeCondition.VirtualType = oReader.ReadInt16
         Dim dSingle As Single, nLen As Integer, nNumParameters As Integer, nParameter As Integer, sStopName As String, sParameterName As String
         ' Only these two condition types carry an order record, and it is always stored as the
         ' condition's first order.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.PricePlaceOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             Call OrderDetailsFromBinary2007PR3A(oReader, oTradeCondition.Orders(0))
         End If
         ' Same stop rule as the PR3E reader. The stop block exists only for a plotted-price stop
         ' or an unvirtualised conditions-met order, and unknown stops still have their bytes
         ' skipped.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.PricePlotStop Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.VirtualTypeNone) Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
             nLen = oReader.ReadByte
             sStopName = oReader.ReadChars(nLen)
             nNumParameters = oReader.ReadInt32
@@ -68,10 +68,10 @@ Partial Friend Module modDBUpdates
                 oTradeCondition.Stop.Unit = oReader.ReadInt16
             Else
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionTypeNone
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
                 For nParameter = 0 To nNumParameters - 1
                     nLen = oReader.ReadByte
@@ -89,6 +89,76 @@ Partial Friend Module modDBUpdates
         oTradeCondition.Satisfied = oReader.ReadBoolean
         oTradeCondition.NextStep = oReader.ReadInt32
         oTradeCondition.VBARule = oReader.ReadString
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3E reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2007PR3A(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(False)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary2007PR3A(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3E reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2007PR3A(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
     ''' <summary>
     ''' This reads the same order record as the PR3E version, but it leaves the limit offset
@@ -131,7 +201,7 @@ Partial Friend Module modDBUpdates
         ' The PR3D data is written straight out in the PR3E layout, so the recorded version jumps
         ' to PR3E.
         sVersion = "2007 PR3E"
-        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopTypes)
+        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         ' There is no filter, so only the first row is read and rewritten. Any further rows keep
         ' their old layout.
         sSQL = "Select [TradePlanData] From [TemplateData]" 'This is just the one Template we're after...
@@ -318,37 +388,39 @@ Partial Friend Module modDBUpdates
         Next
     End Sub
     Private Sub TradeStepToBinary2007PR3E(oTradeStep As ITradeStep, oWriter As BinaryWriter)
-        ' The order of fields here must mirror TradeStepFromBinary2007PR3E field for field.
+        ' The order of fields here must mirror TradeStepFromBinary2007PR3I, the reader of the next
+        ' upgrade step, field for field.
         oWriter.Write(CSng(0)) 'was Proportion
         oWriter.Write(False) 'was IsRunning
         oWriter.Write(oTradeStep.Started)
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(CDbl(0)) ' version placeholder, which the next step reader skips
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions
-            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.ConditionTypeNone Then
+            If oTradeCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                 TradeConditionToBinary2007PR3E(oTradeCondition, oWriter)
             End If
         Next
     End Sub
     Private Sub TradeConditionFromBinary2007PR3E(oReader As BinaryReader, oOTUtility As IOTUtility, ByRef oTradeCondition As ITradeCondition)
-        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopTypes)
+        Dim oSortedList As SortedList = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         oTradeCondition.ConditionType = oReader.ReadInt16
         oTradeCondition.VirtualType = oReader.ReadInt16
         ' This Boolean follows VirtualType in the PR3E layout only. The PR3A reader has no such
         ' field.
         Call oReader.ReadBoolean() 'Was Reversing Condition
         Dim dSingle As Single, nLen As Integer, nNumParameters As Integer, nParameter As Integer, sStopName As String, sParameterName As String
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.PricePlaceOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             Call OrderDetailsFromBinary2007PR3E(oReader, oTradeCondition.Orders(0))
         End If
         ' The stop block is present only for a plotted-price stop, or for a conditions-met order
         ' with no virtual type. Any other combination has no stop bytes, so this test must match
         ' the writer exactly or every later field is misread.
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.PricePlotStop Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.VirtualTypeNone) Then
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
             nLen = oReader.ReadByte
             sStopName = oReader.ReadChars(nLen)
             nNumParameters = oReader.ReadInt32
@@ -378,10 +450,10 @@ Partial Friend Module modDBUpdates
                 ' stop, while a plotted-price stop becomes ConditionTypeNone, and the writer skips
                 ' such conditions.
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder Then
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionsMetPlaceOrder
+                If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.ConditionTypeNone
+                    oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuUndefined
                 End If
                 ' These reads only advance the stream past the unusable parameters and the
                 ' UseClosePrice and Unit values.
@@ -401,6 +473,86 @@ Partial Friend Module modDBUpdates
         oTradeCondition.Satisfied = oReader.ReadBoolean
         oTradeCondition.NextStep = oReader.ReadInt32
         oTradeCondition.VBARule = oReader.ReadString
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3I reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2007PR3E(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(False)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary2007PR3E(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+        oWriter.Write(oTradeCondition.StopAlwaysActive)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3I reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2007PR3E(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.ATRPeriods))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetUnit))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
     Public Sub OrderDetailsFromBinary2007PR3E(oBin As BinaryReader, ByRef oTradePlanOrder As ITradePlanOrder)
         oTradePlanOrder.OrderSubmitted = oBin.ReadBoolean

@@ -171,11 +171,12 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(CDbl(0)) ' version placeholder, which the next step reader skips
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         For Each oTradeCond In oTradeStep.Conditions
             ' Conditions the reader downgraded to None, from an unresolvable indicator stop, are
             ' not written.
-            If oTradeCond.ConditionType = enuConditionType.None Then Continue For
+            If oTradeCond.ConditionType = enuConditionType.enuUndefined Then Continue For
 
             Call TradeConditionToBinary2007PR3I(oTradeCond, oWriter)
         Next
@@ -199,7 +200,7 @@ Partial Module modDBUpdates
 
         Dim oSDKPrefToken As SortedList
 
-        oSDKPrefToken = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopToPrefix)
+        oSDKPrefToken = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         ' Enum values are stored as Int16 and widened before the cast.
         oTradeCondition.ConditionType = DirectCast(CInt(oReader.ReadInt16), enuConditionType)
@@ -207,17 +208,17 @@ Partial Module modDBUpdates
         Call oReader.ReadBoolean() 'expirationRequired
 
         ' A broker stop carries both order details and a stop block, in that order.
-        If oTradeCondition.ConditionType = enuConditionType.BrokerOrder Or _
-            oTradeCondition.ConditionType = enuConditionType.BrokerStop Then
+        If oTradeCondition.ConditionType = enuConditionType.enuOrder Or _
+            oTradeCondition.ConditionType = enuConditionType.enuBoth Then
 
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             Call OrderDetailsFromBinary2007PR3I(oReader, oTradeCondition.Orders(0))
         End If
 
         ' Virtual stops have no stop block in the stream.
-        If (oTradeCondition.ConditionType = enuConditionType.IndicatorStop Or _
-            oTradeCondition.ConditionType = enuConditionType.BrokerStop) AndAlso _
-            oTradeCondition.VirtualType = enuVirtualType.None Then
+        If (oTradeCondition.ConditionType = enuConditionType.enuVirtual Or _
+            oTradeCondition.ConditionType = enuConditionType.enuBoth) AndAlso _
+            oTradeCondition.VirtualType = enuVirtualType.enuStop Then
 
             ' The token length is a single byte, so at most 255 characters.
             nStringLen = oReader.ReadByte
@@ -252,10 +253,10 @@ Partial Module modDBUpdates
                 ' The stop is unusable here. A broker stop keeps its order as a plain broker
                 ' order, and an indicator stop becomes None so the step writer drops it.
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = enuConditionType.BrokerStop Then
-                    oTradeCondition.ConditionType = enuConditionType.BrokerOrder
+                If oTradeCondition.ConditionType = enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = enuConditionType.None
+                    oTradeCondition.ConditionType = enuConditionType.enuUndefined
                 End If
                 ' The stop block is still consumed in full so the common tail that follows is read
                 ' from the right offset.
@@ -279,6 +280,87 @@ Partial Module modDBUpdates
         oTradeCondition.VBARule = oReader.ReadString
         oTradeCondition.StopAlwaysActive = oReader.ReadBoolean
 
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2007PR3K reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2007PR3I(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(False)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary2007PR3I(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(CInt(tStopInfo.nEntryCalcOption))
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+        oWriter.Write(oTradeCondition.StopAlwaysActive)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3K reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2007PR3I(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.ATRPeriods))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(0.0)
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetUnit))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
 
     ''' <summary>
@@ -374,8 +456,8 @@ Partial Module modDBUpdates
                 oTradePlanTemplate.LongPlan = New CTradePlan
                 oTradePlanTemplate.ShortPlan = New CTradePlan
                 oTradePlanTemplate.TemplateName = oBin.ReadString
-                Call TradePlanFromBinary2007PR3K("", "", "", "", -1, enuPeriodicity.UndefinedPeriodicity, 0, oOTUtility, oBin, oTradePlanTemplate.LongPlan)
-                Call TradePlanFromBinary2007PR3K("", "", "", "", -1, enuPeriodicity.UndefinedPeriodicity, 0, oOTUtility, oBin, oTradePlanTemplate.ShortPlan)
+                Call TradePlanFromBinary2007PR3K("", "", "", "", -1, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oBin, oTradePlanTemplate.LongPlan)
+                Call TradePlanFromBinary2007PR3K("", "", "", "", -1, enuPeriodicity.enuPeriodInvalid, 0, oOTUtility, oBin, oTradePlanTemplate.ShortPlan)
                 ' The reader is closed once both plans are in memory, before the field is
                 ' rewritten.
                 oBin.Close()
@@ -534,9 +616,9 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeStep.Completed)
         oWriter.Write(oTradeStep.StartDate.ToOADate)
         oWriter.Write(oTradeStep.CompletedDate.ToOADate)
-        oWriter.Write(oTradeStep.NumConditions)
+        oWriter.Write(WrittenConditionCount(oTradeStep))
         For Each oTradeCond In oTradeStep.Conditions
-            If oTradeCond.ConditionType = enuConditionType.None Then Continue For
+            If oTradeCond.ConditionType = enuConditionType.enuUndefined Then Continue For
 
             Call TradeConditionToBinary2007PR3K(oTradeCond, oWriter)
         Next
@@ -560,22 +642,22 @@ Partial Module modDBUpdates
 
         Dim oSDKPrefToken As SortedList
 
-        oSDKPrefToken = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.StopToPrefix)
+        oSDKPrefToken = oOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
 
         oTradeCondition.ConditionType = DirectCast(CInt(oReader.ReadInt16), enuConditionType)
         oTradeCondition.VirtualType = DirectCast(CInt(oReader.ReadInt16), enuVirtualType)
         Call oReader.ReadBoolean() 'expirationRequired
 
-        If oTradeCondition.ConditionType = enuConditionType.BrokerOrder Or _
-            oTradeCondition.ConditionType = enuConditionType.BrokerStop Then
+        If oTradeCondition.ConditionType = enuConditionType.enuOrder Or _
+            oTradeCondition.ConditionType = enuConditionType.enuBoth Then
 
             oTradeCondition.Orders.Add(New CTradePlanOrder)
             Call OrderDetailsFromBinary2007PR3K(oReader, oTradeCondition.Orders(0))
         End If
 
-        If (oTradeCondition.ConditionType = enuConditionType.IndicatorStop Or _
-            oTradeCondition.ConditionType = enuConditionType.BrokerStop) AndAlso _
-            oTradeCondition.VirtualType = enuVirtualType.None Then
+        If (oTradeCondition.ConditionType = enuConditionType.enuVirtual Or _
+            oTradeCondition.ConditionType = enuConditionType.enuBoth) AndAlso _
+            oTradeCondition.VirtualType = enuVirtualType.enuStop Then
 
             nStringLen = oReader.ReadByte
             sTokenn = New String(oReader.ReadChars(nStringLen))
@@ -601,10 +683,10 @@ Partial Module modDBUpdates
                 oTradeCondition.Stop.Unit = DirectCast(CInt(oReader.ReadInt16), enuPriceUnit) ' PriceUnit
             Else
                 oTradeCondition.Stop = Nothing
-                If oTradeCondition.ConditionType = enuConditionType.BrokerStop Then
-                    oTradeCondition.ConditionType = enuConditionType.BrokerOrder
+                If oTradeCondition.ConditionType = enuConditionType.enuBoth Then
+                    oTradeCondition.ConditionType = enuConditionType.enuOrder
                 Else
-                    oTradeCondition.ConditionType = enuConditionType.None
+                    oTradeCondition.ConditionType = enuConditionType.enuUndefined
                 End If
                 For nIndex = 0 To nParamCount - 1
                     nStringLen = oReader.ReadByte
@@ -628,6 +710,89 @@ Partial Module modDBUpdates
         oTradeCondition.VBARule = oReader.ReadString
         oTradeCondition.StopAlwaysActive = oReader.ReadBoolean
 
+    End Sub
+
+    ''' <summary>
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3G reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub TradeConditionToBinary2007PR3K(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
+        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
+        Dim i As Integer
+
+        oWriter.Write(CShort(oTradeCondition.ConditionType))
+        oWriter.Write(CShort(oTradeCondition.VirtualType))
+        oWriter.Write(False)
+
+        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
+            ' This layout holds one order.
+            OrderDetailsToBinary2007PR3K(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+        End If
+
+        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
+            oWriter.Write(CByte(Len(tStopInfo.sName)))
+            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.nNumParams)
+            For i = 0 To tStopInfo.nNumParams - 1
+                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+                oWriter.Write(tStopInfo.afParamValues(i))
+            Next
+            oWriter.Write(CInt(tStopInfo.nEntryCalcOption))
+            oWriter.Write(tStopInfo.bUseClosePrice)
+            oWriter.Write(CShort(tStopInfo.nUnit))
+        End If
+
+        oWriter.Write(oTradeCondition.CurrentLevel)
+        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
+        oWriter.Write(oTradeCondition.DateModified.ToOADate)
+        oWriter.Write(oTradeCondition.ConditionMet)
+        oWriter.Write(oTradeCondition.Satisfied)
+        oWriter.Write(oTradeCondition.NextStep)
+        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
+        oWriter.Write(oTradeCondition.StopAlwaysActive)
+        oWriter.Write(oTradeCondition.SimBasedTesting)
+    End Sub
+
+    ''' <summary>
+    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3G reads, the reader of the next upgrade step.
+    ''' </summary>
+    Private Sub OrderDetailsToBinary2007PR3K(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
+        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
+        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
+        oWriter.Write(CBool(oTradePlanOrder.OrderError))
+        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
+        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
+        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
+        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
+        oWriter.Write(CShort(oTradePlanOrder.OrderType))
+        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
+        oWriter.Write(CInt(oTradePlanOrder.ATRPeriods))
+        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
+        oWriter.Write(CSng(oTradePlanOrder.Quantity))
+        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
+        oWriter.Write(0)
+        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
+        oWriter.Write(0.0)
+        oWriter.Write(oTradePlanOrder.TriggerTime.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedStopPrice))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetDirection))
+        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetUnit))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CBool(oTradePlanOrder.TriggerAtTime))
+        oWriter.Write(CBool(oTradePlanOrder.AllorNone))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(CShort(0))
+        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
+        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
+        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
+        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
 
     ''' <summary>
