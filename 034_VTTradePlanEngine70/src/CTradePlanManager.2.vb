@@ -82,7 +82,7 @@ Partial Public Class CTradePlanManager
     ''' Updates all Trade Plan with the latest stop collection from the SDK.
     ''' </summary>
     ''' <remarks></remarks>
-    Private Sub IfcUpdateSDKCollections() Implements ITradePlanManager.UpdateSDKCollections
+    Private Sub UpdateSDKCollections() Implements ITradePlanManager.UpdateSDKCollections
 
         Dim colStops As SortedList
         Dim nIndex As Int32
@@ -339,7 +339,7 @@ Partial Public Class CTradePlanManager
     ''' </summary>
     ''' <remarks>This method should be called on client change, when the Business object is removed from its parent
     ''' form and when another client is added to the same business object.</remarks>
-    Private Sub IfcCacheTemplates() Implements ITradePlanManager.CacheTemplates
+    Private Sub CacheTemplates() Implements ITradePlanManager.CacheTemplates
 
         Dim colTemplates As List(Of ITradePlanTemplate)
         Dim oTemplate As ITradePlanTemplate
@@ -359,7 +359,7 @@ Partial Public Class CTradePlanManager
 
     End Sub
 
-    Private Sub IfcUpdateTemplateInCache(ByVal sTemplateName As String, _
+    Private Sub UpdateTemplateInCache(ByVal sTemplateName As String, _
             ByVal oTemplate As ITradePlanTemplate) _
             Implements ITradePlanManager.UpdateTemplateInCache
 
@@ -374,7 +374,7 @@ Partial Public Class CTradePlanManager
 
     End Sub
 
-    Private Function IfcTemplateNames() As System.Collections.Generic.List(Of String) _
+    Private Function TemplateNames() As System.Collections.Generic.List(Of String) _
             Implements ITradePlanManager.TemplateNames
 
         Dim colNames As New List(Of String)
@@ -388,7 +388,7 @@ Partial Public Class CTradePlanManager
 
     End Function
 
-    Private Function IfcTemplateNames(ByVal nTarget As ITradePlanTemplate.enuTemplateTarget) _
+    Private Function TemplateNames(ByVal nTarget As ITradePlanTemplate.enuTemplateTarget) _
             As System.Collections.Generic.List(Of String) Implements ITradePlanManager.TemplateNames
 
         Dim colNames As New List(Of String)
@@ -403,7 +403,7 @@ Partial Public Class CTradePlanManager
 
     End Function
 
-    Private Function IfcTemplates() As System.Collections.Generic.List(Of ITradePlanTemplate) _
+    Private Function Templates() As System.Collections.Generic.List(Of ITradePlanTemplate) _
             Implements ITradePlanManager.Templates
 
         Dim colTemplate As New List(Of ITradePlanTemplate)
@@ -418,7 +418,7 @@ Partial Public Class CTradePlanManager
 
     End Function
 
-    Private Function IfcTemplates(ByVal nTarget As ITradePlanTemplate.enuTemplateTarget) _
+    Private Function Templates(ByVal nTarget As ITradePlanTemplate.enuTemplateTarget) _
         As System.Collections.Generic.List(Of ITradePlanTemplate) _
         Implements ITradePlanManager.Templates
 
@@ -434,7 +434,7 @@ Partial Public Class CTradePlanManager
 
     End Function
 
-    Private Function IfcTradePlanTemplate(ByVal sTemplateName As String) _
+    Private Function TradePlanTemplate(ByVal sTemplateName As String) _
             As ITradePlanTemplate _
                 Implements ITradePlanManager.TradePlanTemplate
 
@@ -546,7 +546,7 @@ Partial Public Class CTradePlanManager
     ''' is checked, and if having an order with the same token, that fact is documented. If the order is not in
     ''' either collection, then the trade plan is removed since the order has been removed from the broker.
     ''' </remarks>
-    Private Sub IfcSynchTradePlans() Implements ITradePlanManager.SynchTradePlans
+    Private Sub SynchTradePlans() Implements ITradePlanManager.SynchTradePlans
 
         Dim bHasHeldOrder As Boolean
         Dim bHasPosition As Boolean, bQtyMatches As Boolean, bMissingSecurity As Boolean

@@ -405,7 +405,7 @@ Partial Public Class CTradePlanManager
         End Get
     End Property
 
-    Private ReadOnly Property ChartPlot(sChartID As String) As VTBase70.CGraphBase Implements VTBase70.ITradePlanManager.Item
+    Private ReadOnly Property GraphObject(sChartID As String) As VTBase70.CGraphBase Implements VTBase70.ITradePlanManager.GraphObject
         Get
             ' An unknown chart ID returns Nothing instead of throwing.
             If mcolTradePlanPlots.Contains(sChartID) = True Then
@@ -415,6 +415,52 @@ Partial Public Class CTradePlanManager
             End If
         End Get
     End Property
+
+    ''' <summary>
+    ''' The chart's chevron plot, made on the chart's first call and given the chart's picture and
+    ''' data each time; one plot a chart ID.
+    ''' </summary>
+    Private Function ChartPlot(ByVal sChartID As String, ByVal oPicture As VTBase70.IOTPicture, ByVal oDP As VTBase70.CNSDPBase) As CTradePlanPlotManager
+        Dim oPlot As CTradePlanPlotManager
+
+        If mcolTradePlanPlots.Contains(sChartID) Then
+            oPlot = mcolTradePlanPlots.Item(sChartID)
+        Else
+            oPlot = New CTradePlanPlotManager(Me, moDataManager, moOTUtility)
+            mcolTradePlanPlots.Add(sChartID, oPlot)
+        End If
+        oPlot.Initialize(oPicture, Nothing, oDP)
+        Return oPlot
+    End Function
+
+    Private Function ChevronAreaWidth(sChartID As String, oPicture As VTBase70.IOTPicture, oDP As VTBase70.CNSDPBase) As Integer Implements VTBase70.ITradePlanManager.ChevronAreaWidth
+        If mbDisposing OrElse oDP Is Nothing Then Return 0
+        Return ChartPlot(sChartID, oPicture, oDP).ChevronAreaWidth()
+    End Function
+
+    ''' <summary>
+    ''' Fills the chart's chevron buffers over all its bars; DrawBuffers shows them.
+    ''' </summary>
+    Private Sub DrawIntoBuffers(oDP As VTBase70.CNSDPBase, oPlot As VTBase70.CSystemPlotBase, sChartID As String) Implements VTBase70.ITradePlanManager.DrawIntoBuffers
+        If mbDisposing OrElse oDP Is Nothing OrElse oPlot Is Nothing Then Exit Sub
+        ChartPlot(sChartID, oPlot.Picture, oDP).Draw(0, 0, 0, 0, 0, oDP.NumRec - 1)
+    End Sub
+
+    Private Sub DrawBuffers(sChartID As String) Implements VTBase70.ITradePlanManager.DrawBuffers
+        If mcolTradePlanPlots IsNot Nothing AndAlso mcolTradePlanPlots.Contains(sChartID) Then
+            CType(mcolTradePlanPlots.Item(sChartID), CTradePlanPlotManager).DrawBuffers()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Called when the chart closes: its plot releases its buffers and is forgotten.
+    ''' </summary>
+    Private Sub DestroyPlot(sChartID As String) Implements VTBase70.ITradePlanManager.DestroyPlot
+        If mcolTradePlanPlots IsNot Nothing AndAlso mcolTradePlanPlots.Contains(sChartID) Then
+            CType(mcolTradePlanPlots.Item(sChartID), VTBase70.CGraphBase).Terminate()
+            mcolTradePlanPlots.Remove(sChartID)
+        End If
+    End Sub
 
     Private ReadOnly Property FulcrumManager() As VTBase70.IFulcrumManager Implements VTBase70.ITradePlanManager.FulcrumManager
         Get

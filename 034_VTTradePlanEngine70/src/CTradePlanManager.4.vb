@@ -205,6 +205,7 @@ Partial Public Class CTradePlanManager
             ' Setting a WithEvents field to Nothing also detaches every Handles moTradePlanSetup
             ' handler, so this dialog raises no further events here.
             moTradePlanSetup = Nothing
+            mbFinderLevels = False
             'The forms will do this in almost all cases
             If Not moTradePlanEditor Is Nothing Then
                 moTradePlanEditor.Shutdown()
@@ -221,6 +222,91 @@ Partial Public Class CTradePlanManager
 
 
 #End Region '   Event Handlers For moTradePlanSetup
+
+#Region "   Event Handlers For moOptionFinder   "
+
+    ''' <summary>
+    ''' Underlying price levels of the profit and loss curves of a plan taken from the option
+    ''' finder into the setup window; the chart shows them while that window edits the plan.
+    ''' </summary>
+    Private mbFinderLevels As Boolean
+    Private mfFinderProfitLevel As Single
+    Private mfFinderLossLevel As Single
+
+    '''<summary>Takes the plan chosen in the option finder into the setup window it was opened from,
+    '''or into a new one opened as for a chart, with the finder's profit and loss levels.</summary>
+    Private Sub moOptionFinder_OnTrade(ByVal oTradePlan As VTBase70.ITradePlan, _
+                                       ByVal oDP As VTBase70.CNSDPBase, _
+                                       ByVal bCopyLong As Boolean, _
+                                       ByVal fProfitLevel As Single, _
+                                       ByVal fLossLevel As Single) _
+                                       Handles moOptionFinder.OnTrade
+        Const FUNCTION_NAME As String = "moOptionFinder_OnTrade"
+        Dim sInnerExceptionData As String = String.Empty
+
+        Try
+            Dim nLastRec As Integer
+            Dim dLastDate As Date
+            Dim dLastClose As Double
+            Dim sError As String = String.Empty
+            Dim nOrderAction As VTBase70.IOrder.enuOrderAction
+
+            goMouse.Busy()
+            moDataManager.GetLastBarInfo(oDP, nLastRec, dLastDate, dLastClose)
+            If moTradePlanSetup Is Nothing Then
+                If oTradePlan.LongSide Then
+                    nOrderAction = VTBase70.IOrder.enuOrderAction.enuBuy
+                Else
+                    nOrderAction = VTBase70.IOrder.enuOrderAction.enuSell
+                End If
+                If Not CreateTradePlanRealMode(moClient.OrderSupport, oDP, nLastRec, dLastClose, nOrderAction, moOTUtility.ProfileName, False, sError) Then
+                    goMouse.Done()
+                    If Len(sError) > 0 Then MsgBox(sError, MsgBoxStyle.Information, TL("Could not create or edit Trade Plan!"))
+                    Exit Sub
+                End If
+            End If
+            CreateSpreadPlan(oTradePlan, False)
+            TranslatePlan(oTradePlan)
+            EnsureActualPriceUnit(oTradePlan, dLastClose)
+            mbFinderLevels = True
+            mfFinderProfitLevel = fProfitLevel
+            mfFinderLossLevel = fLossLevel
+            moTradePlanSetup.SetupTradePlan(oTradePlan, False, bCopyLong, False)
+            moOTUtility.RefreshChart(oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType)
+            goMouse.Done()
+
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
+            LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
+        End Try
+    End Sub
+
+    '''<summary>Releases a finder the user closed and refreshes its chart so the finder's plan
+    '''leaves it. Skipped while ShowOptionFinder swaps the finder's graph.</summary>
+    Private Sub moOptionFinder_OnSessionClosed() Handles moOptionFinder.OnSessionClosed
+        Const FUNCTION_NAME As String = "moOptionFinder_OnSessionClosed"
+        Dim sInnerExceptionData As String = String.Empty
+
+        Try
+            If moOptionFinder Is Nothing OrElse moOptionFinder.UpdatingGraph Then Exit Sub
+            Dim nPeriodicity As VTBase70.enuPeriodicity
+            Dim nCompression As Short
+            Dim sSymbol As String
+            Dim sCountry As String
+            Dim sExchange As String
+            Dim nSymbolType As VTBase70.enuSymbolType
+            moOptionFinder.GetSymbolPC(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
+
+            moOptionFinder = Nothing
+
+            'Remove link
+            moOTUtility.RefreshChart(sSymbol, sCountry, sExchange, nSymbolType)
+
+        Catch e As Exception When FilterNativeException(Marshal.GetExceptionPointers, sInnerExceptionData)
+            LogError(e, Err.Number, Err.Description, e.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sInnerExceptionData, True)
+        End Try
+    End Sub
+
+#End Region '   Event Handlers For moOptionFinder
 
 #Region "   Event Handlers For moTradePlanLive   "
 

@@ -57,6 +57,24 @@ Partial Public Class CTradePlanManager
     Private mcolSWLiveTrades As Dictionary(Of String, Long)
 
     ''' <summary>
+    ''' Made by the broker client once it has connected. The trade server and the thread-synch
+    ''' window are kept before Initialize runs, because loading the plans already reaches them.
+    ''' </summary>
+    Public Sub New(ByVal oClient As IBrokerClient, _
+                   ByVal oDataManager As IDataManager, _
+                   ByVal oAnalyzeManager As IAnalyzeManager, _
+                   ByVal oOTUtility As IOTUtility, _
+                   ByVal oSWLiveTradeServer As CSWLiveTradeServerAPI, _
+                   ByVal oThreadSynch As frmThreadSynch, _
+                   ByVal oBrokerageDB As Database)
+        moSWLiveTradeServer = oSWLiveTradeServer
+        moThreadSych = oThreadSynch
+        moOTWeb = New COTWeb
+        moVendorUtils = New CVendorUtils
+        Initialize(oClient, oDataManager, oAnalyzeManager, oOTUtility, oBrokerageDB)
+    End Sub
+
+    ''' <summary>
     ''' Flushes pending plan updates, terminates plots, closes the plan and template windows, drops
     ''' event subscriptions and then releases the held references.
     ''' </summary>
@@ -206,9 +224,8 @@ Partial Public Class CTradePlanManager
         If File.Exists(CTradePlanUtils.TemplatePath & msDefaultTemplate & CTradePlanUtils.TemplateExtension) = False Then
             'The default template does not exist...set it to the First Template
             colTemplateNames = TemplateNames()
-            ' Falls back to the first cached template name; if the templates folder holds none,
-            ' indexing at 0 throws.
-            msDefaultTemplate = colTemplateNames(0)
+            ' Falls back to the first cached template name, when the templates folder holds one.
+            If colTemplateNames.Count > 0 Then msDefaultTemplate = colTemplateNames(0)
         End If
         mbOverrideStopRequirement = oIni.LoadData(INI_SECTION_OPTIONS, "OmniPilotOverrideRequirements", False)
 
