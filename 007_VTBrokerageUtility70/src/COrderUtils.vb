@@ -261,6 +261,45 @@ Public NotInheritable Class COrderUtils
     End Function
 
     ''' <summary>
+    ''' The prices of the broker order for a trade-plan order at bar nRec: a stop or limit level in
+    ''' the unit None is the price itself, one in another unit an offset (GetPriceFromOffset) with
+    ''' dRecentOrderLevel as the prior fill; a trailing order trails by the distance of its stop
+    ''' from dCurrentClose, which is also the order's last price.
+    ''' </summary>
+    Public Shared Sub GetOrderLevels(ByVal oTPOrder As ITradePlanOrder, ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal dRecentOrderLevel As Double,
+                                     ByVal dCurrentClose As Double, ByRef tOrder As IBrokerClient.TypePlaceOrderDetails)
+        tOrder.dLastPrice = dCurrentClose
+        If IsStopOrder(oTPOrder.OrderType) Then
+            tOrder.dStopPrice = OrderLevel(oTPOrder, oDP, nRec, oTPOrder.StopOffset, oTPOrder.StopOffsetDirection, oTPOrder.StopOffsetUnit, dRecentOrderLevel)
+            If IsTrailingOrder(oTPOrder.OrderType) Then tOrder.dTrailOffset = Math.Abs(dCurrentClose - tOrder.dStopPrice)
+        End If
+        If IsLimitOrder(oTPOrder.OrderType) Then
+            tOrder.dLimitPrice = OrderLevel(oTPOrder, oDP, nRec, oTPOrder.LimitOffset, oTPOrder.LimitOffsetDirection, oTPOrder.LimitOffsetUnit, dRecentOrderLevel)
+        End If
+    End Sub
+
+    Private Shared Function OrderLevel(ByVal oTPOrder As ITradePlanOrder, ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal dOffset As Double,
+                                       ByVal nDirection As IOrder.enuOffsetDirection, ByVal nUnit As IOrder.enuOffsetUnit, ByVal dRecentOrderLevel As Double) As Double
+        If nUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone Then Return RoundPrice(dOffset, oDP.TickSize)
+        Return GetPriceFromOffset(oDP, nRec, If(oTPOrder.ATRPeriods > 0, oTPOrder.ATRPeriods, DefaultATRPeriods), dOffset, nDirection, nUnit, dRecentOrderLevel, True)
+    End Function
+
+    ''' <summary>
+    ''' True when the working order's prices (as UpdateSubmittedPrice records them: a stop-limit's
+    ''' stop in SubmittedStopPrice) differ from tOrder's by half a tick or more, so the order has to
+    ''' be replaced. An order with neither price is never replaced.
+    ''' </summary>
+    Public Shared Function ReplaceOrder(ByVal oTPOrder As ITradePlanOrder, ByVal tOrder As IBrokerClient.TypePlaceOrderDetails, ByVal dTickSize As Double, ByVal dCurrentClose As Double) As Boolean
+        Dim bStop As Boolean = IsStopOrder(oTPOrder.OrderType)
+        Dim bLimit As Boolean = IsLimitOrder(oTPOrder.OrderType)
+        Dim dSubmittedStop As Double = If(bStop AndAlso bLimit, oTPOrder.SubmittedStopPrice, oTPOrder.SubmittedPrice)
+        Dim dTolerance As Double = If(dTickSize > 0, dTickSize / 2, 0.0000001)
+
+        Return (bStop AndAlso Math.Abs(tOrder.dStopPrice - dSubmittedStop) >= dTolerance) OrElse
+               (bLimit AndAlso Math.Abs(tOrder.dLimitPrice - oTPOrder.SubmittedPrice) >= dTolerance)
+    End Function
+
+    ''' <summary>
     ''' The mean true range of the nPeriods bars up to nRec (fewer at the start of the series).
     ''' </summary>
     Private Shared Function AverageTrueRange(ByVal oDP As CNSDPBase, ByVal nRec As Integer, ByVal nPeriods As Integer) As Double

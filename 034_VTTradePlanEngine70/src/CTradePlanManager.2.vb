@@ -90,7 +90,7 @@ Partial Public Class CTradePlanManager
         Dim oTP As ITradePlan
 
         goProcess.ProcessMajor = TL("Updating stops in trade plans.")
-        colStops = moOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.eScanStops)
+        colStops = moOTUtility.GetSDKCollection(IOTUtility.enuSDKCollectionType.enuStops)
         ' The list is rebuilt from scratch so stops dropped from the SDK, or no longer compiled,
         ' stop being offered to plans.
         mcolAllStops.Clear()
@@ -300,13 +300,13 @@ Partial Public Class CTradePlanManager
             moOrderSupport = COrderUtils.GetBaseOrderSupport
             'Initialize the Trade Plan object.
             oTP.InitialQuantity = 100
-            oCond.ConditionType = ITradeCondition.enuConditionType.PositionOpen
+            oCond.ConditionType = ITradeCondition.enuConditionType.enuOrder
             oCond.NextStep = 1
-            oOrder.OrderType = IOrder.enuOrderType.eSellToClose
-            oOrder.OrderTIF = IOrder.enuTimeInForce.DAY
+            oOrder.OrderType = IOrder.enuOrderType.enuMarket
+            oOrder.OrderTIF = IOrder.enuTimeInForce.enuDay
             oOrder.OrderRoute = moOrderSupport.DefaultRoute
             oOrder.QuantityPercent = COrderUtils.DefaultQuantity
-            oOrder.OrderAction = IOrder.enuOrderAction.Other
+            oOrder.OrderAction = IOrder.enuOrderAction.enuNoAction
             oCond.Orders.Add(oOrder)
             oStep.AddCondition(oCond)
             oTP.AddTradeStep(oStep)
@@ -322,7 +322,7 @@ Partial Public Class CTradePlanManager
             moTemplateEditor.StartPosition = FormStartPosition.CenterScreen
             moTemplateEditor.Initialize(moOrderSupport, mcolAllStops, _
                 colTemplates, False, False, "", moWinInfo.Handle, Nothing)
-            moTemplateEditor.EditTemplate(oTemplate, 0, 0, True, ITradePlan.enuEntryType.AutomaticFromTrading, True, False)
+            moTemplateEditor.EditTemplate(oTemplate, 0, 0, True, ITradePlan.enuEntryType.enuBoth, True, False)
             moTemplateEditor.ShowDialog()
             ' The editor field is declared WithEvents. Setting it to Nothing after disposal also
             ' detaches its event handlers.
@@ -458,7 +458,7 @@ Partial Public Class CTradePlanManager
         Dim oTemplate As ITradePlanTemplate
 
         oTemplate = New CTradePlanTemplate
-        oTemplate.FromBinary("", "", "", "", enuSymbolType.eStock, CType(-100, enuPeriodicity), 0, "", mcolAllStops, moOTUtility, oBin)
+        oTemplate.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, CType(-100, enuPeriodicity), 0, "", mcolAllStops, moOTUtility, oBin)
         Return oTemplate
 
     End Function
@@ -470,7 +470,7 @@ Partial Public Class CTradePlanManager
         Dim oTP As ITradePlan
 
         oTP = New CTradePlan
-        oTP.FromBinary("", "", "", "", enuSymbolType.eStock, CType(-100, enuPeriodicity), 0, "", mcolAllStops, moOTUtility, oBin)
+        oTP.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, CType(-100, enuPeriodicity), 0, "", mcolAllStops, moOTUtility, oBin)
         Return oTP
 
     End Function
@@ -529,7 +529,7 @@ Partial Public Class CTradePlanManager
         Return oTemplate.Clone(mcolAllStops, moOTUtility)
     End Function
 
-    Private Function IfcCloneTradePlan(ByVal oTradePlan As ITradePlan) As ITradePlan Implements ITradePlanManager.CloneTradePlan
+    Private Function CloneTradePlan(ByVal oTradePlan As ITradePlan) As ITradePlan Implements ITradePlanManager.CloneTradePlan
         ' The same guards apply as for templates. A missing utility or plan yields Nothing.
         If (moOTUtility Is Nothing) Then Return Nothing
         If (oTradePlan Is Nothing) Then Return Nothing
@@ -572,8 +572,7 @@ Partial Public Class CTradePlanManager
                     For Each oPlanOrder In oCondition.Orders
                         'Check if each submitted order still exists in client collections.
                         If oPlanOrder.OrderFilled = False AndAlso oPlanOrder.OrderSubmitted = True AndAlso _
-                                        oPlanOrder.OrderEvent <> IOrder.enuOrderEvent.eOrderError AndAlso _
-                                        oPlanOrder.OrderType <> IOrder.enuOrderType.eBracket Then
+                                        oPlanOrder.OrderEvent <> IOrder.enuOrderEvent.enuOrderRejected Then
                             If moClient.PaperBased = True Then
                                 ' For paper-based clients an order held in the open confirmation
                                 ' collection counts as still existing, even if the open order
@@ -592,7 +591,7 @@ Partial Public Class CTradePlanManager
                                 CLogUtils.LogIt(String.Format("{0}, {1}: Trade Plan removed because its open order could " & _
                                     "not be found (Order Number: {2}, Order Token: {3}).", _
                                     oTP.Symbol, oTP.Exchange, oPlanOrder.OrderNumber, oPlanOrder.OrderToken), _
-                                    CLogUtils.enuLogFrequency.eAlways)
+                                    CLogUtils.enuLogFrequency.EveryTime)
                                 sMsg = TL("Trade Plan for symbol '%1' has an order that does not exist anymore.", _
                                     oTP.Symbol) & vbNewLine
                                 sMsg &= TL("Please re-apply a Trade Plan.")
@@ -621,7 +620,7 @@ Partial Public Class CTradePlanManager
                             CLogUtils.LogIt(String.Format("{0}, {1}: Trade Plan removed because its current " & _
                                 "quantity does not match broker's position quantity (Position Quantity: {2}, " & _
                                 "Trade Plan Quantity: {3}).", oTP.Symbol, oTP.Exchange, nTPQty, nActualQty), _
-                                CLogUtils.enuLogFrequency.eAlways)
+                                CLogUtils.enuLogFrequency.EveryTime)
                             sMsg = TL("Trade Plan for symbol '%1' does not match the quantity with broker's position.", _
                                 oTP.Symbol) & vbNewLine
                             sMsg &= TL("Please re-apply a Trade Plan.")
@@ -631,7 +630,7 @@ Partial Public Class CTradePlanManager
                         ElseIf Not bHasPosition Then
                             CLogUtils.LogIt(String.Format("{0}, {1}: Trade Plan removed because position " & _
                                 "no longer exists.", oTP.Symbol, oTP.Exchange, nTPQty, nActualQty), _
-                                CLogUtils.enuLogFrequency.eAlways)
+                                CLogUtils.enuLogFrequency.EveryTime)
                             sMsg = TL("Trade Plan for symbol '%1' has been removed since position no longer " & _
                                 "exists or could not be found.", oTP.Symbol)
                             oAlert = New frmAlert
@@ -640,7 +639,7 @@ Partial Public Class CTradePlanManager
                         ElseIf bMissingSecurity Then
                             CLogUtils.LogIt(String.Format("{0}, {1}: Trade Plan removed because " & _
                                 "symbol information could not be found.", oTP.Symbol, oTP.Exchange, nTPQty, nActualQty), _
-                                CLogUtils.enuLogFrequency.eAlways)
+                                CLogUtils.enuLogFrequency.EveryTime)
                             sMsg = TL("Trade Plan for symbol '%1' has been removed since symbol information " & _
                                 "could not be found.", oTP.Symbol)
                             oAlert = New frmAlert

@@ -31,7 +31,7 @@ Partial Public Class CTradePlanManager
         Dim oValidatePlan As VTBase70.ITradePlan
 
         ' Starts as success; every failing path below sets its own code before returning False.
-        nError = VTBase70.ITradePlan.enuValidationError.Validation_Success
+        nError = VTBase70.ITradePlan.enuValidationError.enuNoError
 
         ' Symbol validation is skipped for paper-based clients.
         If moClient.PaperBased = False Then
@@ -43,7 +43,7 @@ Partial Public Class CTradePlanManager
         If Not oTradePlan.Validate(oOrderSupport, False, bRequireBrokerStop, nError, sError) Then Return False
 
         If Not moClient.ValidateTradePlan(oTradePlan, sError) Then
-            nError = VTBase70.ITradePlan.enuValidationError.Validation_BrokerError
+            nError = VTBase70.ITradePlan.enuValidationError.enuTradePlanError
             Return False
         End If
 
@@ -67,12 +67,12 @@ Partial Public Class CTradePlanManager
                 If Not oValidatePlan.ValidateForExecution(oOrderSupport, oDP, moOTUtility.IndicatorLib(), moOTUtility.Mode, bValidateQuantity, nError, sError) Then
                     ' Overwrites whatever code ValidateForExecution set, while keeping the sError
                     ' text it produced.
-                    nError = VTBase70.ITradePlan.enuValidationError.Validation_BackTestFailure
+                    nError = VTBase70.ITradePlan.enuValidationError.enuTradePlanError
                     Return False
                 End If
             Else
                 'This should never happen, but just in case it does.
-                nError = VTBase70.ITradePlan.enuValidationError.Validation_NoData
+                nError = VTBase70.ITradePlan.enuValidationError.enuTradePlanError
                 ' %1 is replaced with the plan's symbol.
                 sError = TL("Could not obtain data for validation!  Please ensure you have data for symbol '%1'.", oTradePlan.Symbol)
                 Return False
@@ -93,8 +93,8 @@ Partial Public Class CTradePlanManager
         For Each oStep As VTBase70.ITradeStep In oTradePlan.Steps
             For Each oCondition As VTBase70.ITradeCondition In oStep.Conditions
                 ' Only entry and exit conditions carry orders that are adapted here.
-                If oCondition.ConditionType = VTBase70.ITradeCondition.enuConditionType.Entry_Condition _
-                        Or oCondition.ConditionType = VTBase70.ITradeCondition.enuConditionType.Exit_Condition Then
+                If oCondition.ConditionType = VTBase70.ITradeCondition.enuConditionType.enuOrder _
+                        Or oCondition.ConditionType = VTBase70.ITradeCondition.enuConditionType.enuVirtual Then
                     For Each oOrder As VTBase70.ITradePlanOrder In oCondition.Orders()
                         Dim bFractionalResult As Boolean
                         Dim sUnitsOnOTB() As String
@@ -104,11 +104,11 @@ Partial Public Class CTradePlanManager
 
                         ' Standard orders and spread templates use the plan's own symbol type for
                         ' support lookups; every other order class is looked up as an option.
-                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Standard_Order OrElse
-                                oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Spread_Template Then
+                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuStockFuture OrElse
+                                oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpread Then
                             nOrderClass = oTradePlan.SymbolType
                         Else
-                            nOrderClass = VTBase70.enuSymbolType.Option
+                            nOrderClass = VTBase70.enuSymbolType.enuSymbolTypeOption
                         End If
 
                         ' Only a supported order type with an unsupported TIF is changed. An
@@ -154,7 +154,7 @@ Partial Public Class CTradePlanManager
                 Return Nothing
             End If
 
-            If oTradePlan.TemplateTarget = VTBase70.ITradePlanTemplate.enuTemplateTarget.Option_Strategy Then
+            If oTradePlan.TemplateTarget = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuOptions Then
                 ' Option strategies size positions at no less than 100 and everything else at no
                 ' less than 1. For example, InitialQuantity 0 gives 100 or 1, while 250 stays 250.
                 nNewQuantity = System.Math.Max(oTradePlan.InitialQuantity, 100.0!)
@@ -329,7 +329,7 @@ Partial Public Class CTradePlanManager
 
         ' Only spread strategy plans are changed; every other target returns with the plan
         ' untouched.
-        If oTradePlan.TemplateTarget <> VTBase70.ITradePlanTemplate.enuTemplateTarget.Spread_Strategy Then Return
+        If oTradePlan.TemplateTarget <> VTBase70.ITradePlanTemplate.enuTemplateTarget.enuSpreads Then Return
 
         If bTemplateStyle Then
             For Each oStep As VTBase70.ITradeStep In oTradePlan.Steps
@@ -341,9 +341,9 @@ Partial Public Class CTradePlanManager
                         ' every order in that condition with a single Spread_Template clone. Exit
                         ' For stops after it, so later entry orders in the same condition are
                         ' dropped.
-                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Entry_Spread_Order Then
+                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpreadA Then
                             oEntryOrder = oOrder.Clone
-                            oEntryOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Spread_Template
+                            oEntryOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpread
                             oCondition.Orders.Clear()
                             oCondition.Orders.Add(oEntryOrder)
                             Exit For
@@ -358,24 +358,24 @@ Partial Public Class CTradePlanManager
                         ' Execution style: each Spread_Template is replaced by two clones. The
                         ' entry keeps the template's action and the exit gets the opposite one,
                         ' e.g. Buy_To_Open becomes entry Buy_To_Open plus exit Sell_To_Close.
-                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Spread_Template Then
+                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpread Then
                             oClonedEntryOrder = oOrder.Clone 'This gets added as a one time order
                             oSpreadOrder = oOrder.Clone 'This gets transformed into the exit order
                             'Identify both orders as mirrors of each other
-                            oClonedEntryOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Entry_Spread_Order
-                            oSpreadOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Exit_Spread_Order
+                            oClonedEntryOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpreadA
+                            oSpreadOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpreadB
 
                             ' Any action not listed leaves the exit clone with the template's own
                             ' action.
                             Select Case oClonedEntryOrder.OrderAction
-                                Case VTBase70.IOrder.enuOrderAction.Buy_To_Open
-                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.Sell_To_Close
-                                Case VTBase70.IOrder.enuOrderAction.Buy_To_Close
-                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.Sell_To_Open
-                                Case VTBase70.IOrder.enuOrderAction.Sell_To_Open
-                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.Buy_To_Close
-                                Case VTBase70.IOrder.enuOrderAction.Sell_To_Close
-                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.Buy_To_Open
+                                Case VTBase70.IOrder.enuOrderAction.enuBuy
+                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.enuSell
+                                Case VTBase70.IOrder.enuOrderAction.enuCover
+                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.enuSellShort
+                                Case VTBase70.IOrder.enuOrderAction.enuSellShort
+                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.enuCover
+                                Case VTBase70.IOrder.enuOrderAction.enuSell
+                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.enuBuy
                             End Select
                             oCondition.Orders.Remove(oOrder)
                             oCondition.Orders.Add(oClonedEntryOrder)
@@ -457,7 +457,7 @@ Partial Public Class CTradePlanManager
     ''' </summary>
     Private Sub DestroyPlot(sChartID As String) Implements VTBase70.ITradePlanManager.DestroyPlot
         If mcolTradePlanPlots IsNot Nothing AndAlso mcolTradePlanPlots.Contains(sChartID) Then
-            CType(mcolTradePlanPlots.Item(sChartID), VTBase70.CGraphBase).Terminate()
+            CType(mcolTradePlanPlots.Item(sChartID), CTradePlanPlotManager).Terminate()
             mcolTradePlanPlots.Remove(sChartID)
         End If
     End Sub
@@ -517,15 +517,15 @@ Partial Public Class CTradePlanManager
                 ' The short plan always takes the same symbol type as the long plan.
                 oTemplate.ShortPlan.SymbolType = oTemplate.LongPlan.SymbolType
             Else
-                If oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.Regular_Execution Then
-                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.Instrument
-                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.Instrument
-                ElseIf oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.Option_Strategy Then
-                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.Option
-                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.Option
+                If oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuStocksFutures Then
+                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeStock
+                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeStock
+                ElseIf oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuOptions Then
+                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeOption
+                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeOption
                 Else
-                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.Spread
-                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.Spread
+                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeStockSpread
+                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeStockSpread
                 End If
             End If
 

@@ -547,7 +547,7 @@ Partial Public Class CTradePlanManager
                 ' can waive the broker stop, and the fourth argument is False here. Only a
                 ' Complete result starts the plan.
                 moTradePlanEditor_OnValidateTradePlan(oPlan, moClient.OrderSupport, bRequireBrokerStop, nError, sError)
-                If nError = VTBase70.ITradePlan.enuValidationError.Complete Then
+                If nError = VTBase70.ITradePlan.enuValidationError.enuNoError Then
                     StartTradePlan(oPlan, False)
                 Else
                     MsgBox(sError, MsgBoxStyle.Information, TL("Invalid Trade Plan"))

@@ -51,9 +51,7 @@ Partial Public Class CTradePlanManager
             ' A submitted order is revisited only if it is virtual-dependent, has adjustable
             ' levels, or is a time-triggered market order. Any other submitted order is left as it
             ' is.
-            If Not (COrderUtils.IsVirtualDependent(oTPOrder) OrElse COrderUtils.IsAdjustable(oTPOrder.OrderType) OrElse oTPOrder.OrderType = IOrder.enuOrderType.enuOTTriggerTimeMarket) Then Exit Function
-            ' Partially filled orders are not re-priced, apart from time-triggered market orders.
-            If oTPOrder.OrderEvent = IOrder.enuOrderEvent.enuOEPartialFill AndAlso oTPOrder.OrderType <> IOrder.enuOrderType.enuOTTriggerTimeMarket Then Exit Function
+            If Not (COrderUtils.IsVirtualDependent(oTPOrder) OrElse COrderUtils.IsAdjustable(oTPOrder.OrderType) OrElse oTPOrder.OrderType = IOrder.enuOrderType.enuMarketTTO) Then Exit Function
         End If
 
         '-----------verify that the processing record, analysis record and last record
@@ -63,13 +61,13 @@ Partial Public Class CTradePlanManager
         ' On the first pass a time-triggered market order is only marked submitted and stamped
         ' with the current bar's date; no broker order is placed. The conversion to a real market
         ' order happens on a later bar, further down.
-        If (oTPOrder.OrderType = IOrder.enuOrderType.enuOTTriggerTimeMarket) AndAlso Not oTPOrder.OrderSubmitted Then
+        If (oTPOrder.OrderType = IOrder.enuOrderType.enuMarketTTO) AndAlso Not oTPOrder.OrderSubmitted Then
             oTPOrder.OrderSubmitted = True
             oTPOrder.DateSubmitted = oDP.Date(nCurrentRec)
             Return True
         End If
 
-        If oTPOrder.OrderClass = IOrder.enuOrderClass.enuOROptionsLongLeg OrElse oTPOrder.OrderClass = IOrder.enuOrderClass.enuOROptionsShortLeg Then
+        If oTPOrder.OrderClass = IOrder.enuOrderClass.enuCall OrElse oTPOrder.OrderClass = IOrder.enuOrderClass.enuPut Then
             If oTPOrder.OptionContract Is Nothing Then
                 oOption = oTPOrder.GetOptionContract(oDP, nCurrentRec)
                 If Not oOption Is Nothing Then
@@ -84,19 +82,19 @@ Partial Public Class CTradePlanManager
 
         Select Case oTPOrder.OrderClass
 
-            Case IOrder.enuOrderClass.enuORCapplied
+            Case IOrder.enuOrderClass.enuStockFuture
 
                 sSymbol = oDP.Symbol
                 eSymbolType = oDP.SymbolType
                 oPosMgr = moClient.OpenPositionCollection.Position(sAccountName, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
 
-            Case IOrder.enuOrderClass.enuORpairsLeg1
+            Case IOrder.enuOrderClass.enuSpreadA
 
                 sSymbol = oDP.PairDP1.Symbol
                 eSymbolType = oDP.PairDP1.SymbolType
                 oPosMgr = moClient.OpenPositionCollection.Position(sAccountName, oDP.PairDP1.Symbol, oDP.PairDP1.Country, oDP.PairDP1.Exchange, oDP.PairDP1.SymbolType)
 
-            Case IOrder.enuOrderClass.enuORpairsLeg2
+            Case IOrder.enuOrderClass.enuSpreadB
 
                 sSymbol = oDP.PairDP2.Symbol
                 eSymbolType = oDP.PairDP2.SymbolType
@@ -106,14 +104,14 @@ Partial Public Class CTradePlanManager
 
                 ' This branch uses oOption, which is set only by the option-leg block above.
                 sSymbol = oOption.Symbol
-                eSymbolType = enuSymbolType.enuOption
+                eSymbolType = enuSymbolType.enuSymbolTypeOption
                 oPosMgr = moClient.OpenPositionCollection.Position(sAccountName, oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
 
         End Select
 
         ' For option legs the order carries the underlying symbol, and the contract travels in
         ' OptionContract.
-        bSymbolOverride = (oTPOrder.OrderClass = IOrder.enuOrderClass.enuOROptionsLongLeg OrElse oTPOrder.OrderClass = IOrder.enuOrderClass.enuOROptionsShortLeg)
+        bSymbolOverride = (oTPOrder.OrderClass = IOrder.enuOrderClass.enuCall OrElse oTPOrder.OrderClass = IOrder.enuOrderClass.enuPut)
 
         If bSymbolOverride Then
             order.sSymbol = oDP.Symbol
@@ -139,15 +137,15 @@ Partial Public Class CTradePlanManager
         If oTPOrder.OrderSubmitted Then
             ' A submitted order that is no longer among the broker's open orders returns False. No
             ' new order is placed for it here.
-            If (oTPOrder.OrderType = IOrder.enuOrderType.enuOTTriggerTimeMarket OrElse moClient.OpenOrderCollection.ContainsOrder(oTPOrder.OrderNumber)) Then
+            If (oTPOrder.OrderType = IOrder.enuOrderType.enuMarketTTO OrElse moClient.OpenOrderCollection.ContainsOrder(oTPOrder.OrderNumber)) Then
                 If COrderUtils.ReplaceOrder(oTPOrder, order, oDP.TickSize, dCurrentClose) Then
-                    If oTPOrder.OrderEvent = IOrder.enuOrderEvent.enuOEReplaced Then
+                    If oTPOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderReplacePlaced Then
                         ProcessOrder = True
                         Exit Function
                     Else
                         'save previous event for restoring if replacement fails....
                         nPriorOrderEvent = oTPOrder.OrderEvent
-                        oTPOrder.OrderEvent = IOrder.enuOrderEvent.enuOEReplaced
+                        oTPOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderReplacePlaced
                         'if replace fails after submission reset to previous state
                         If Not moClient.ReplaceOrder(oTPOrder.OrderNumber, order, Nothing) Then
                             oTPOrder.OrderEvent = nPriorOrderEvent
@@ -156,7 +154,7 @@ Partial Public Class CTradePlanManager
                         Exit Function
                     End If
                 Else
-                    If (oTPOrder.OrderType = IOrder.enuOrderType.enuOTTriggerTimeMarket) Then
+                    If (oTPOrder.OrderType = IOrder.enuOrderType.enuMarketTTO) Then
                         ' A time-triggered order becomes a plain market order only once a newer
                         ' bar than DateSubmitted exists. OrderSubmitted is reset to False so
                         ' execution falls through to the placement code below, which sends a new
@@ -164,11 +162,11 @@ Partial Public Class CTradePlanManager
                         If oDP.Date(nCurrentRec) > oTPOrder.DateSubmitted Then
                             ' The supported TIF array for market orders must hold at least one
                             ' entry, because element 0 is taken as the TIF without a check.
-                            Call moClient.OrderSupport.GetOrderTypeSupport(oDP.SymbolType, IOrder.enuOrderType.enuOTMarket, eOrderAction, sOrderRoute, eOrderTIF, False)
-                            oTPOrder.OrderType = IOrder.enuOrderType.enuOTMarket
+                            Call moClient.OrderSupport.GetOrderTypeSupport(oDP.SymbolType, IOrder.enuOrderType.enuMarket, eOrderAction, sOrderRoute, eOrderTIF, False)
+                            oTPOrder.OrderType = IOrder.enuOrderType.enuMarket
                             oTPOrder.OrderTIF = eOrderTIF(0)
                             oTPOrder.OrderSubmitted = False
-                            order.nOrderType = IOrder.enuOrderType.enuOTMarket
+                            order.nOrderType = IOrder.enuOrderType.enuMarket
                             order.nOrderTIF = oTPOrder.OrderTIF
                             order.dStopPrice = oDP.Open(nCurrentRec)
                         Else
@@ -208,11 +206,11 @@ Partial Public Class CTradePlanManager
         If Not COrderUtils.IsVirtualDependent(oTPOrder) Then
 
             If COrderUtils.IsStopOrder(oTPOrder.OrderType) Then
-                oTPOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOUprice
+                oTPOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone
                 oTPOrder.StopOffset = order.dStopPrice
             End If
             If COrderUtils.IsLimitOrder(oTPOrder.OrderType) Then
-                oTPOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOUprice
+                oTPOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone
                 oTPOrder.LimitOffset = order.dLimitPrice
             End If
 
@@ -345,9 +343,9 @@ Partial Public Class CTradePlanManager
         If bStopMarkConvert Then
             If oTradePlan.Steps(0).NumConditions = 1 Then
                 oCondition = oTradePlan.Steps(0).Conditions(0)
-                If oCondition.ConditionType = ITradeCondition.enuConditionType.enuCTStopLoss AndAlso oCondition.Orders.Count = 1 Then
+                If oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual AndAlso oCondition.Orders.Count = 1 Then
                     oOrder = oCondition.Orders(0)
-                    oOrder.OrderType = IOrder.enuOrderType.enuOTStopMarket
+                    oOrder.OrderType = IOrder.enuOrderType.enuStopMarket
                 End If
             End If
         End If
@@ -366,24 +364,24 @@ Partial Public Class CTradePlanManager
                 If dEntryPrice > dLastClose Then
                     'Go long (or Sell to Close/ Cover).....
                     If COrderUtils.IsStopOrder(oOrder.OrderType) Then
-                        nOrderAction = IOrder.enuOrderAction.enuOABuy
+                        nOrderAction = IOrder.enuOrderAction.enuBuy
                         oOrder.StopOffset = dEntryPrice
-                        oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOUprice
+                        oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone
                     ElseIf COrderUtils.IsLimitOrder(oOrder.OrderType) Then
-                        nOrderAction = IOrder.enuOrderAction.enuOAsell
+                        nOrderAction = IOrder.enuOrderAction.enuSell
                         oOrder.LimitOffset = dEntryPrice
-                        oOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOUprice
+                        oOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone
                     End If
                 ElseIf dEntryPrice < dLastClose Then
                     If COrderUtils.IsStopOrder(oOrder.OrderType) Then
                         'Go short (or Sell to Open/Buy to Open).....
-                        nOrderAction = IOrder.enuOrderAction.enuOAsell
+                        nOrderAction = IOrder.enuOrderAction.enuSell
                         oOrder.StopOffset = dEntryPrice
-                        oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOUprice
+                        oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone
                     ElseIf COrderUtils.IsLimitOrder(oOrder.OrderType) Then
-                        nOrderAction = IOrder.enuOrderAction.enuOABuy
+                        nOrderAction = IOrder.enuOrderAction.enuBuy
                         oOrder.LimitOffset = dEntryPrice
-                        oOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOUprice
+                        oOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone
                     End If
                 End If
             End If
@@ -460,12 +458,9 @@ Partial Public Class CTradePlanManager
         moActiveCache.Add(sCacheSymbol, sCacheCountry, sCacheExchange, eCacheSymbolType, oTradePlan)
         nTemplateTarget = oTradePlan.TemplateTarget
 
-        ' Templates are not tied to a trade. When no trade ID exists (negative), the update is
-        ' sent with the new-trade flag set.
-        If nTemplateTarget <> ITradePlanTemplate.enuTemplateTarget.enuTPTemplate Then
-            nLongTradeID = GetTradeID(oTradePlan.AccountName, oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType)
-            TransmitTradeUpdate(oTradePlan.AccountName, oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType, Nothing, Nothing, (nLongTradeID < 0))
-        End If
+        ' When no trade ID exists (negative), the update is sent with the new-trade flag set.
+        nLongTradeID = GetTradeID(oTradePlan.AccountName, oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType)
+        TransmitTradeUpdate(oTradePlan.AccountName, oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType, Nothing, Nothing, (nLongTradeID < 0))
 
         ' A script compile error is only reported, and the plan still starts.
         If Not CVBAUtils.CompilePlan(moOTUtility.Mode, oTradePlan, sError) Then MsgBox(TL("A compiler error was encountered with your VBA Script: '%1'", sError), MsgBoxStyle.Information, TL("VBA Compiler Error"))
@@ -523,8 +518,8 @@ Partial Public Class CTradePlanManager
         For Each oStep In oTradePlan.Steps
             For Each oCondition In oStep.Conditions
                 For Each oOrder In oCondition.Orders
-                    If COrderUtils.IsStopOrder(oOrder.OrderType) AndAlso oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOUprice AndAlso oOrder.StopOffset <= 0 Then oOrder.StopOffset = dLastClose
-                    If COrderUtils.IsLimitOrder(oOrder.OrderType) AndAlso oOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOUprice AndAlso oOrder.LimitOffset <= 0 Then oOrder.LimitOffset = dLastClose
+                    If COrderUtils.IsStopOrder(oOrder.OrderType) AndAlso oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone AndAlso oOrder.StopOffset <= 0 Then oOrder.StopOffset = dLastClose
+                    If COrderUtils.IsLimitOrder(oOrder.OrderType) AndAlso oOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone AndAlso oOrder.LimitOffset <= 0 Then oOrder.LimitOffset = dLastClose
                 Next
             Next
         Next
@@ -574,7 +569,7 @@ Partial Public Class CTradePlanManager
                 For Each oPos In oPosMgr.Positions
                     fQty = Math.Abs(oPos.AggregateQuantity)
                     If fQty = 0 Then Continue For
-                    If oPos.SymbolType = enuSymbolType.enuOption Then fQty *= oPos.OptionContract.Unit
+                    If oPos.SymbolType = enuSymbolType.enuSymbolTypeOption Then fQty *= oPos.OptionContract.Unit
                     If fQty > fMaxQty Then
                         fMaxQty = fQty
                     End If
@@ -625,22 +620,22 @@ Partial Public Class CTradePlanManager
 
                         oErrorOrder = New CTradePlanOrder
 
-                        If oPos.SymbolType = enuSymbolType.enuOption Then
-                            oErrorOrder.OrderClass = TIIf(oPos.OptionContract.Call, IOrder.enuOrderClass.enuOROptionsLongLeg, IOrder.enuOrderClass.enuOROptionsShortLeg)
+                        If oPos.SymbolType = enuSymbolType.enuSymbolTypeOption Then
+                            oErrorOrder.OrderClass = TIIf(oPos.OptionContract.Call, IOrder.enuOrderClass.enuCall, IOrder.enuOrderClass.enuPut)
                             oErrorOrder.OptionContract = oPos.OptionContract
                         Else
-                            oErrorOrder.OrderClass = IOrder.enuOrderClass.enuORCapplied
+                            oErrorOrder.OrderClass = IOrder.enuOrderClass.enuStockFuture
                         End If
 
                         ' A short position is recorded as a sell entry. It is a buy only when both
                         ' the aggregate and the closeable quantity are zero or above.
                         If oPos.AggregateQuantity < 0 Or oPos.CloseableQuantity < 0 Then
-                            oErrorOrder.OrderAction = IOrder.enuOrderAction.enuOAsell
+                            oErrorOrder.OrderAction = IOrder.enuOrderAction.enuSell
                         Else
-                            oErrorOrder.OrderAction = IOrder.enuOrderAction.enuOABuy
+                            oErrorOrder.OrderAction = IOrder.enuOrderAction.enuBuy
                         End If
 
-                        If oPos.SymbolType = enuSymbolType.enuOption Then
+                        If oPos.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                             ' The percentage is relative to fMaxQty in shares. Example: 200 shares
                             ' of 300 give 66.67%, and 3 contracts × 100 / 300 give 100%.
                             ' ProcessOrder turns this back into 300 × 100% / 100 = 3 contracts.
@@ -649,8 +644,8 @@ Partial Public Class CTradePlanManager
                             oErrorOrder.QuantityPercent = Math.Abs(fQty / fMaxQty * 100)
                         End If
                         oErrorOrder.Quantity = Math.Abs(fQty)
-                        oErrorOrder.OrderType = IOrder.enuOrderType.enuOTMarket
-                        oErrorOrder.OrderEvent = IOrder.enuOrderEvent.enuOEFilled
+                        oErrorOrder.OrderType = IOrder.enuOrderType.enuMarket
+                        oErrorOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted
                         oErrorOrder.OrderRoute = COrderUtils.DefaultRoute
                         oErrorOrder.OrderSubmitted = True
                         oErrorOrder.DateSubmitted = dtTradeStartDate
@@ -693,7 +688,7 @@ Partial Public Class CTradePlanManager
 
             br = CDBUtils.ReadBinaryData(oRS.Fields("TradePlanData"))
 
-            oT.FromBinary("", "", "", "", enuSymbolType.enuStock, enuPeriodicity.enuOneDay, 0, "", mcolAllStops, moOTUtility, br)
+            oT.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodDaily, 0, "", mcolAllStops, moOTUtility, br)
 
             oRS.Edit()
             TemplateToBinary(oT, oRS.Fields("TradePlanData"))
@@ -702,6 +697,244 @@ Partial Public Class CTradePlanManager
             br.Close()
             br = Nothing
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Advances a started plan at the last bar. The current step's conditions are tested in order:
+    ''' an order condition places its orders at once and is met when one of them fills; a virtual
+    ''' condition is met when its stop is hit at dLastClose (or its VBA rule holds) and then places
+    ''' its orders (orders riding the stop's level are placed at once), and when it has orders it is
+    ''' met once one of them fills. The first met condition completes the step, the step's other
+    ''' working orders are cancelled and the condition's NextStep starts and is processed at once;
+    ''' a NextStep outside the plan completes the plan.
+    ''' </summary>
+    Private Sub ProcessPlan(ByVal oTradePlan As ITradePlan, ByVal oDP As CNSDPBase, ByVal dLastClose As Double)
+
+        Dim nCurrentRec As Integer
+        Dim dLastDate As Date
+        Dim dBarClose As Double
+        Dim nStepStartRec As Integer
+        Dim dRecentOrderLevel As Double
+        Dim aoPositions() As CPositionInfo
+        Dim oStep As ITradeStep
+        Dim oCondition As ITradeCondition
+        Dim oMetCondition As ITradeCondition
+        Dim oTPOrder As ITradePlanOrder
+        Dim nCondition As Integer
+        Dim bVirtual As Boolean
+        Dim bHit As Boolean
+        Dim nExitRec As Integer
+        Dim dCurrentLevel As Double
+        Dim dNextLevel As Double
+        Dim fThreshold As Single
+        Dim bActive As Boolean
+        Dim nActiveBar As Integer
+        Dim sError As String = String.Empty
+
+        If mbDisposing OrElse moClient Is Nothing Then Exit Sub
+        If oTradePlan Is Nothing OrElse Not oTradePlan.Started OrElse oTradePlan.Completed OrElse oTradePlan.NumSteps <= 0 Then Exit Sub
+        If oDP Is Nothing OrElse oDP.NumRec <= 0 Then Exit Sub
+
+        moDataManager.GetLastBarInfo(oDP, nCurrentRec, dLastDate, dBarClose)
+        If nCurrentRec < 0 Then Exit Sub
+        If dLastClose <= 0 Then dLastClose = dBarClose
+
+        Do
+            oStep = oTradePlan.Steps(oTradePlan.CurrentStep)
+            If Not oStep.Started Then
+                oStep.Started = True
+                oStep.StartDate = DetermineStepStartDate(oDP.TradePeriod(oDP.Periodicity, oDP.Compression), dLastDate)
+            End If
+            nStepStartRec = COrderUtils.FindRecordByDate(oDP, oStep.StartDate)
+            If nStepStartRec < 0 Then nStepStartRec = nCurrentRec
+            dRecentOrderLevel = oTradePlan.GetRecentOrderLevel(oTradePlan.UnderlyerLegID, oDP, nCurrentRec)
+            aoPositions = GetPositionInfo(oTradePlan, oDP)
+            oMetCondition = Nothing
+
+            For nCondition = 0 To oStep.NumConditions - 1
+                oCondition = oStep.Conditions(nCondition)
+                bVirtual = (oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual OrElse
+                            oCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth)
+
+                If bVirtual AndAlso Not oCondition.ConditionMet Then
+                    bHit = False
+                    If oCondition.Stop IsNot Nothing Then
+                        bHit = oCondition.TestTickStop(oDP, moOTUtility.IndicatorLib, oTradePlan.LongSide, nStepStartRec, dRecentOrderLevel,
+                                                       dLastClose, Nothing, Nothing, aoPositions, nExitRec, dCurrentLevel, dNextLevel,
+                                                       fThreshold, bActive, nActiveBar)
+                        oCondition.CurrentLevel = dCurrentLevel
+                        oCondition.NextLevel = dNextLevel
+                    ElseIf Len(oCondition.VBARule) > 0 Then
+                        bHit = oCondition.TestVBA(oDP, moOTUtility.IndicatorLib, moOTUtility.Mode, oTradePlan.CurrentStep, nCondition,
+                                                  nStepStartRec, Nothing, Nothing, nExitRec)
+                    End If
+                    oCondition.ConditionMet = bHit
+                End If
+
+                ' Orders go out once their condition allows it; ProcessOrder leaves filled and
+                ' fixed submitted orders as they are and re-prices the others.
+                For Each oTPOrder In oCondition.Orders
+                    ' Orders riding the stop take its current level as their price.
+                    If oCondition.CurrentLevel > 0 Then
+                        If oTPOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetVirtualLevel Then oTPOrder.StopOffset = oCondition.CurrentLevel
+                        If oTPOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetVirtualLevel Then oTPOrder.LimitOffset = oCondition.CurrentLevel
+                    End If
+                    If Not bVirtual OrElse oCondition.ConditionMet OrElse COrderUtils.IsVirtualDependent(oTPOrder) Then
+                        If Not oTPOrder.OrderError Then
+                            ProcessOrder(oTradePlan.AccountName, oTradePlan.InitialQuantity, nStepStartRec, dRecentOrderLevel, dLastClose,
+                                         nCurrentRec, bVirtual, False, oTradePlan.CurrentStep, oTPOrder, oDP)
+                        End If
+                    End If
+                Next
+
+                If (bVirtual AndAlso oCondition.ConditionMet AndAlso oCondition.Orders.Count = 0) OrElse
+                   oCondition.ExecutedOrders.Count > 0 Then
+                    oMetCondition = oCondition
+                    Exit For
+                End If
+            Next
+
+            If oMetCondition Is Nothing Then Exit Do
+
+            oMetCondition.Satisfied = True
+            oMetCondition.DateSatisfied = dLastDate
+            oStep.Completed = True
+            oStep.CompletedDate = dLastDate
+            ' The step's other conditions lose their working orders.
+            For Each oCondition In oStep.Conditions
+                If oCondition IsNot oMetCondition Then
+                    For Each oTPOrder In oCondition.Orders
+                        If oTPOrder.OrderSubmitted AndAlso Not oTPOrder.OrderFilled AndAlso Len(oTPOrder.OrderNumber) > 0 Then
+                            moClient.CancelOrder(oTPOrder.OrderNumber, sError)
+                        End If
+                    Next
+                End If
+            Next
+            CLogUtils.LogIt(String.Format("{0}, {1}: Trade Plan step {2} completed, next step {3}", oTradePlan.Symbol, oTradePlan.Exchange,
+                                          oTradePlan.CurrentStep, oMetCondition.NextStep), CLogUtils.enuLogFrequency.EveryTime)
+
+            oTradePlan.PreviousStep = oTradePlan.CurrentStep
+            If oMetCondition.NextStep < 0 OrElse oMetCondition.NextStep >= oTradePlan.NumSteps OrElse
+               oMetCondition.NextStep = oTradePlan.CurrentStep Then
+                CompleteTradePlan(oTradePlan, Nothing, dLastDate, False)
+                Exit Sub
+            End If
+            oTradePlan.CurrentStep = oMetCondition.NextStep
+        Loop
+
+        oTradePlan.ProcessedDate = dLastDate
+        UpdateTradePlan(moClient.Name, oTradePlan)
+
+    End Sub
+
+    ''' <summary>
+    ''' A new bar of the periodicity and compression: each running plan on that bar setting is
+    ''' advanced at the bar's close.
+    ''' </summary>
+    Private Sub ProcessTradePlans(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements ITradePlanManager.ProcessTradePlans
+        Dim oTradePlan As ITradePlan
+
+        If mbDisposing OrElse moActiveCache Is Nothing Then Exit Sub
+        For Each oTradePlan In moActiveCache.CachedPlans
+            If oTradePlan.Periodicity = nPeriodicity AndAlso oTradePlan.Compression = nCompression Then
+                ProcessSymbolPlan(oTradePlan, 0)
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Advances the plan on its own data at fPrice, or at its last close when fPrice is 0.
+    ''' </summary>
+    Private Sub ProcessSymbolPlan(ByVal oTradePlan As ITradePlan, ByVal fPrice As Double)
+        Dim oDP As CNSDPBase
+
+        If Not oTradePlan.Started OrElse oTradePlan.Completed Then Exit Sub
+        oDP = moDataManager.GetDP(oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType, oTradePlan.Periodicity, oTradePlan.Compression)
+        ProcessPlan(oTradePlan, oDP, fPrice)
+    End Sub
+
+    ''' <summary>
+    ''' Trades of a symbol: its running plan is advanced at the last traded price.
+    ''' </summary>
+    Private Sub NotifyTrades(ByVal oRTData As IOTRTData, ByRef afTicks() As Single, ByRef adTimes() As Date) Implements IOTDataNotifyTicks.NotifyTrades
+        Dim oTradePlan As ITradePlan
+
+        If mbDisposing OrElse moActiveCache Is Nothing OrElse oRTData Is Nothing Then Exit Sub
+        If afTicks Is Nothing OrElse afTicks.Length = 0 Then Exit Sub
+        oTradePlan = moActiveCache.GetPlan(oRTData.Symbol, oRTData.Country, oRTData.Exchange, oRTData.SymbolType)
+        If oTradePlan IsNot Nothing Then ProcessSymbolPlan(oTradePlan, afTicks(afTicks.Length - 1))
+    End Sub
+
+    ''' <summary>
+    ''' A new vote for a symbol's bar setting: its running plan on that setting is advanced, so
+    ''' conditions reading signals see the vote.
+    ''' </summary>
+    Private Sub NotifyVote(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType,
+                           ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String, ByVal sStrategy As String,
+                           ByVal nCurrentSignal As Int32, ByVal nCurrentAdv As Short, ByVal nPreviousSignal As Int32, ByVal nPreviousAdv As Short,
+                           ByVal nCurrentSignalOP As Int32, ByVal nPreviousSignalOP As Int32) Implements INSAnalyzeNotify.NotifyVote
+        Dim oTradePlan As ITradePlan
+
+        If mbDisposing OrElse moActiveCache Is Nothing Then Exit Sub
+        oTradePlan = moActiveCache.GetPlan(sSymbol, sCountry, sExchange, nSymbolType)
+        If oTradePlan IsNot Nothing AndAlso oTradePlan.Periodicity = nPeriodicity AndAlso oTradePlan.Compression = nCompression Then
+            ProcessSymbolPlan(oTradePlan, 0)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' No plan condition reads candle patterns, so pattern notices change no plan.
+    ''' </summary>
+    Private Sub NotifyPattern(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType,
+                              ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByVal sProfile As String,
+                              ByRef tPatternInfo() As TypePatternInfo) Implements INSAnalyzeNotify.NotifyPattern
+    End Sub
+
+    Private ReadOnly Property Name() As String Implements IOrderEventsNotify.Name, IPositionEventsNotify.Name, IOTDataNotifyTicks.Name, INSAnalyzeNotify.Name
+        Get
+            Return "Trade Plan Manager"
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Every change of a working order reaches the plan that placed it (UpdateTradePlanFromOrder
+    ''' finds it by token or number); a fill advances the plan.
+    ''' </summary>
+    Private Sub OrderChanged(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderSubmitted, IOrderEventsNotify.OrderAcknowledged,
+                                                                 IOrderEventsNotify.OrderExecuted, IOrderEventsNotify.OrderExecuting,
+                                                                 IOrderEventsNotify.OrderReplacePlaced, IOrderEventsNotify.OrderReplaceRejected,
+                                                                 IOrderEventsNotify.OrderRemoved
+        If moActiveCache Is Nothing Then Exit Sub
+        UpdateTradePlanFromOrder(oOrder)
+    End Sub
+
+    Private Sub OrderSubmissionError(ByVal oOrder As IOrder, ByVal sError As String) Implements IOrderEventsNotify.OrderSubmissionError
+        If moActiveCache Is Nothing Then Exit Sub
+        UpdateTradePlanFromOrder(oOrder)
+    End Sub
+
+    ''' <summary>
+    ''' Orders moved to the history no longer work, so they change no plan.
+    ''' </summary>
+    Private Sub OrderHistoryChanged(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderHistoryAdded, IOrderEventsNotify.OrderHistoryRemoved
+    End Sub
+
+    Private Sub PositionChanged(ByVal oPosition As IPosition) Implements IPositionEventsNotify.PositionAdded, IPositionEventsNotify.PositionUpdated
+        If moActiveCache Is Nothing Then Exit Sub
+        UpdateTradePlanFromPosition(oPosition, False)
+    End Sub
+
+    Private Sub PositionRemoved(ByVal oPosition As IPosition) Implements IPositionEventsNotify.PositionRemoved
+        If moActiveCache Is Nothing Then Exit Sub
+        UpdateTradePlanFromPosition(oPosition, True)
+    End Sub
+
+    ''' <summary>
+    ''' Closed positions in the history belong to finished plans; they change no plan.
+    ''' </summary>
+    Private Sub PositionHistoryChanged(ByVal oPosition As IPosition) Implements IPositionEventsNotify.PositionHistoryAdded,
+                                                                             IPositionEventsNotify.PositionHistoryRemoved,
+                                                                             IPositionEventsNotify.PositionHistoryUpdated
     End Sub
 
 End Class

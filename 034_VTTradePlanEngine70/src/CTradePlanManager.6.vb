@@ -131,8 +131,8 @@ Partial Public Class CTradePlanManager
         If moSWLiveTradeServer IsNot Nothing Then
             If moSWLiveTradeServer.Connected Then
                 ' Option and calendar-spread symbols are never sent to the trade server.
-                If nSymbolType <> enuSymbolType.Option Then
-                    If nSymbolType <> enuSymbolType.CalendarSpread Then
+                If nSymbolType <> enuSymbolType.enuSymbolTypeOption Then
+                    If nSymbolType <> enuSymbolType.enuSymbolTypeFutureSpread Then
 
                         ' An update needs a trade ID recorded earlier by an add. Without one,
                         ' GetTradeID returns -1 and nothing is sent.
@@ -154,7 +154,7 @@ Partial Public Class CTradePlanManager
                                     nPeriodicity = oPlan.Periodicity
                                     nCompression = oPlan.Compression
                                 Else
-                                    nPeriodicity = enuPeriodicity.Daily
+                                    nPeriodicity = enuPeriodicity.enuPeriodDaily
                                     nCompression = 1
                                 End If
 
@@ -251,8 +251,8 @@ Partial Public Class CTradePlanManager
     Private Sub TransmitTradeRecall(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As VTBase70.enuSymbolType)
         Dim lTradeID As Long
 
-        If nSymbolType <> enuSymbolType.Option Then
-            If nSymbolType <> enuSymbolType.CalendarSpread Then
+        If nSymbolType <> enuSymbolType.enuSymbolTypeOption Then
+            If nSymbolType <> enuSymbolType.enuSymbolTypeFutureSpread Then
                 If moSWLiveTradeServer IsNot Nothing Then
                     If moSWLiveTradeServer.Connected Then
                         If Not CanRecallTrade(sAccountName, sSymbol, sCountry, sExchange, nSymbolType) Then
@@ -423,7 +423,7 @@ Partial Public Class CTradePlanManager
     End Function
 
     ''' <summary>
-    ''' Example: account "A1", symbol "IBM", country "US", exchange "NYSE" and enuSymbolType.Stock
+    ''' Example: account "A1", symbol "IBM", country "US", exchange "NYSE" and enuSymbolType.enuSymbolTypeStock
     ''' give "A1;IBM;US;NYSE;Stock", since the enum's ToString yields its member name.
     ''' </summary>
     Private Function TradeKey(ByVal sAccountName As String, ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As VTBase70.enuSymbolType) As String
@@ -543,15 +543,15 @@ Partial Public Class CTradePlanManager
             ' Options-module and pair-trader templates are kept only when authorized. Any target
             ' other than those and tgtTradePlanSetup is dropped.
             If oTemplate IsNot Nothing Then
-                If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.tgtOptionsModule Then
+                If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
                     If Not goSecurity.AuthorizedOptionsModule Then
                         Continue For
                     End If
-                ElseIf oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.tgtPairTrader Then
+                ElseIf oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuSpreads Then
                     If Not goSecurity.AuthorizedPairTrader Then
                         Continue For
                     End If
-                ElseIf oTemplate.Target <> ITradePlanTemplate.enuTemplateTarget.tgtTradePlanSetup Then
+                ElseIf oTemplate.Target <> ITradePlanTemplate.enuTemplateTarget.enuStocksFutures Then
                     'Unknown target, skip it...
                     Continue For
                 End If
@@ -599,7 +599,7 @@ Partial Public Class CTradePlanManager
             oTemplate = New CTradePlanTemplate
             ' A template is not tied to a symbol, so blank symbol fields, Stock and no periodicity
             ' are passed.
-            oTemplate.FromBinary("", "", "", "", enuSymbolType.Stock, enuPeriodicity.None, 0, "", mcolAllStops, moOTUtility, BR)
+            oTemplate.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodInvalid, 0, "", mcolAllStops, moOTUtility, BR)
             BR.Close()
             ' Plan and template names are taken from the file name, overriding any name stored in
             ' the data.
@@ -640,10 +640,10 @@ Partial Public Class CTradePlanManager
         If mbDisposing Then Exit Sub
 
         CLogUtils.LogIt(String.Format("{0}, {1}: TradePlanManager update from order event (Country: {2}, SymbolType {3}, Order Event: {4}, Order Type: {5}, Order Action: {6}, Order TIF: {7}, Quantity: {8}).",
-            oOrder.Symbol, oOrder.Exchange, oOrder.Country, oOrder.SymbolType, COrderUtils.OrderEventToString(oOrder.OrderEvent), COrderUtils.OrderTypeToString(oOrder.OrderType), COrderUtils.OrderActionToString(oOrder.OrderAction), COrderUtils.OrderTIFToString(oOrder.TimeInForce), oOrder.Quantity), CLogUtils.enuLogFrequency.All)
+            oOrder.Symbol, oOrder.Exchange, oOrder.Country, oOrder.SymbolType, COrderUtils.OrderEventToString(oOrder.OrderEvent), COrderUtils.OrderTypeToString(oOrder.OrderType), COrderUtils.OrderActionToString(oOrder.OrderAction), COrderUtils.OrderTIFToString(oOrder.TimeInForce), oOrder.Quantity), CLogUtils.enuLogFrequency.EveryTime)
 
         ' Execution time is reported to the web service only for live accounts, not paper ones.
-        If Not moClient.PaperBased And oOrder.OrderEvent = IOrder.enuOrderEvent.OrderExecution Then
+        If Not moClient.PaperBased And oOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted Then
             moOTWeb.SetOrderExecution(Now, moOTUtility.CustNum, moClient.Broker, oOrder.AccountName)
         End If
 
@@ -690,8 +690,8 @@ Partial Public Class CTradePlanManager
 
                     oExistingOrder.Quantity = oOrder.Quantity
 
-                    If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderExecution Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderInserted Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderRQUncfirmed Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderArrived Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.NASDReject Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.NASDOrderAlreadyFilled Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderModified Then
-                        If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderExecution And Not oExistingOrder.OrderFilled Then
+                    If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderEnter Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderAcknowleged Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderLive Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderCancelRejected Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderReplaceRejected Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderPriceUpdate Then
+                        If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted And Not oExistingOrder.OrderFilled Then
                             ' Paper fills carry the bar date of execution; live fills use the
                             ' broker's execution date.
                             If moClient.PaperBased Then
@@ -717,15 +717,15 @@ Partial Public Class CTradePlanManager
                         oExistingOrder.AdjustedOffset = 0
                         oExistingOrder.Adjusting = False
 
-                        If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.NASDOrderAlreadyFilled Then
+                        If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderReplaceRejected Then
                             oExistingOrder.DateSubmitted = oOrder.BarSubmittedDate
                         End If
-                    ElseIf oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderRejected Then
+                    ElseIf oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderRejected Then
                         ' A rejected order is reset only once the plan is past step 0.
                         If oPlan.CurrentStep > 0 Then
                             ResetOrder(oExistingOrder)
                         End If
-                    ElseIf oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderCanceled Then
+                    ElseIf oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderCanceled Then
                         ' A cancel that comes from an adjustment puts the order back to unsent,
                         ' with 1/1/1970 marking no submit date.
                         If oExistingOrder.Adjusting Then
@@ -735,12 +735,12 @@ Partial Public Class CTradePlanManager
                     End If
 
                     CLogUtils.LogIt(String.Format("{0}, {1}: Trade Plan updated via order event (Trade Plan: {2}, Step: {3}, Order Event: {4}, Order Type: {5}, Order Action: {6}, Order TIF: {7}, Quantity: {8}, Order Level: {9}).",
-                                        sSymbol, sExchange, oPlan.TradePlanBase, oPlan.CurrentStep, COrderUtils.OrderEventToString(oOrder.OrderEvent), COrderUtils.OrderTypeToString(oOrder.OrderType), COrderUtils.OrderActionToString(oOrder.OrderAction), COrderUtils.OrderTIFToString(oOrder.TimeInForce), oOrder.Quantity, dSubmittedPrice), CLogUtils.enuLogFrequency.All)
+                                        sSymbol, sExchange, oPlan.TradePlanBase, oPlan.CurrentStep, COrderUtils.OrderEventToString(oOrder.OrderEvent), COrderUtils.OrderTypeToString(oOrder.OrderType), COrderUtils.OrderActionToString(oOrder.OrderAction), COrderUtils.OrderTIFToString(oOrder.TimeInForce), oOrder.Quantity, dSubmittedPrice), CLogUtils.enuLogFrequency.EveryTime)
 
                     ' The plan is saved before ProcessPlan or CompleteTradePlan act on it.
                     UpdateTradePlan(moClient.Name, oPlan)
 
-                    If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderExecution Then
+                    If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderExecuted Then
                         If oExistingOrder.OptionContract IsNot Nothing Then
                             ' The option contract is recorded for the leg before the plan
                             ' advances.
@@ -749,7 +749,7 @@ Partial Public Class CTradePlanManager
                         End If
 
                         ProcessPlan(oPlan, DP, dLastClose)
-                    ElseIf oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderCanceled Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderRejected Then
+                    ElseIf oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderCanceled Or oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderRejected Then
                         ' On cancel or reject, the plan is completed unless the position still has
                         ' active or pending entries.
                         If Not moClient.OpenPositionCollection.ContainsPosition(sSymbolAccountName, sSymbol, sCountry, sExchange, nSymbolType) Then
@@ -762,7 +762,7 @@ Partial Public Class CTradePlanManager
                             End If
                         End If
 
-                        If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.OrderRejected Then
+                        If oExistingOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderRejected Then
                             oExistingOrder.OrderError = True
 
                             If moClient.PaperBased Then

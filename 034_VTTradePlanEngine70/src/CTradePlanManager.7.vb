@@ -68,7 +68,7 @@ Partial Public Class CTradePlanManager
             If moTradePlanSetup Is Nothing Then
                 Dim oNSSymbol As INSSymbol = Nothing
                 ' Cash symbols are rejected before the symbol lookup is even tried.
-                If oDP.SymbolType = enuSymbolType.CashSymbol OrElse Not moOTUtility.GetSymbolInfo(oDP.Symbol, oDP.Country, oNSSymbol) Then
+                If oDP.SymbolType = enuSymbolType.enuSymbolTypeCash OrElse Not moOTUtility.GetSymbolInfo(oDP.Symbol, oDP.Country, oNSSymbol) Then
                     sError = TL("Could not obtain symbol information for the symbol. " & vbCrLf &
                         "Ensure this is not a composite chart or custom symbol of some kind.")
                     Return False
@@ -94,7 +94,7 @@ Partial Public Class CTradePlanManager
                         ' The long plan is used only for a Buy whose entry is at or above the
                         ' tick-rounded close. Example: close 10.00 with a Buy at 10.05 gives
                         ' LongPlan. A Buy at 9.95, or any Sell, gives ShortPlan.
-                        If nOrderAction = IOrder.enuOrderAction.Buy AndAlso CompareDoubles(dEntryPrice, VTBrokerageUtility70.COrderUtils.RoundPrice(oDP.Close(nEntryRec), oDP.TickSize), 0.00001) >= 0 Then
+                        If nOrderAction = IOrder.enuOrderAction.enuBuy AndAlso dEntryPrice >= VTBrokerageUtility70.COrderUtils.RoundPrice(oDP.Close(nEntryRec), oDP.TickSize) - 0.00001 Then
                             oTradePlan = oTemplate.LongPlan
                         Else
                             oTradePlan = oTemplate.ShortPlan
@@ -192,7 +192,7 @@ Partial Public Class CTradePlanManager
             If dEntryPrice <= 0 Then dEntryPrice = oDP.Close(nEntryRec)
             ' Same side rule as the chart mode, but the close is not rounded to the tick size
             ' first.
-            If nOrderAction = IOrder.enuOrderAction.Buy AndAlso CompareDoubleToSingle(dEntryPrice, oDP.Close(nEntryRec), 0.00001) >= 0 Then
+            If nOrderAction = IOrder.enuOrderAction.enuBuy AndAlso dEntryPrice >= oDP.Close(nEntryRec) - 0.00001 Then
                 oTradePlan = oTemplate.LongPlan
             Else
                 oTradePlan = oTemplate.ShortPlan
@@ -287,13 +287,13 @@ Partial Public Class CTradePlanManager
         ' For Now, use the directly requested default template except for
         ' two cases where we automatically override and simply take the first
         ' template we can find of the appropriate symbol type.
-        If oDP.SymbolType = enuSymbolType.Futures OrElse
-            oDP.SymbolType = enuSymbolType.CommoditiesCash Then
+        If oDP.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse
+            oDP.SymbolType = enuSymbolType.enuSymbolTypeCommodity Then
             ' Futures and cash commodities are switched to the first non-optionable template when
             ' the default targets something else. If the default itself failed to load, this block
             ' is skipped and Nothing is returned at 284.
-            If oTemplate IsNot Nothing AndAlso oTemplate.Target <> ITradePlanTemplate.enuTemplateTarget.NonOptionableSymbols Then
-                colTemplates = TemplateNames(ITradePlanTemplate.enuTemplateTarget.NonOptionableSymbols)
+            If oTemplate IsNot Nothing AndAlso oTemplate.Target <> ITradePlanTemplate.enuTemplateTarget.enuStocksFutures Then
+                colTemplates = TemplateNames(ITradePlanTemplate.enuTemplateTarget.enuStocksFutures)
                 If colTemplates.Count > 0 Then
                     oTemplate = TradePlanTemplate(colTemplates.Item(0))
                 End If
@@ -304,19 +304,9 @@ Partial Public Class CTradePlanManager
 
         ' An options-only template on a symbol without options falls back to the first template
         ' that targets all symbols. If no such template exists, the options-only template is kept.
-        If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.OnlyOptions Then
+        If oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.enuOptions Then
             If Not oDP.SupportsOptions Then        '10/20/09
-                colTemplates = TemplateNames(ITradePlanTemplate.enuTemplateTarget.All)
-                If colTemplates.Count > 0 Then
-                    oTemplate = TradePlanTemplate(colTemplates.Item(0))
-                End If
-            End If
-        ElseIf oTemplate.Target = ITradePlanTemplate.enuTemplateTarget.NonOptionableSymbols Then
-            ' A non-optionable template is valid only for futures and cash commodities. Any other
-            ' symbol type falls back to the first all-symbols template.
-            If oDP.SymbolType <> enuSymbolType.CommoditiesCash AndAlso
-                oDP.SymbolType <> enuSymbolType.Futures Then
-                colTemplates = TemplateNames(ITradePlanTemplate.enuTemplateTarget.All)
+                colTemplates = TemplateNames(ITradePlanTemplate.enuTemplateTarget.enuStocksFutures)
                 If colTemplates.Count > 0 Then
                     oTemplate = TradePlanTemplate(colTemplates.Item(0))
                 End If
@@ -373,7 +363,7 @@ Partial Public Class CTradePlanManager
                     "' AND       [Type] = " & CInt(nSymbolType)
                 oRS = oDB1.OpenRecordset(sSQL, RecordsetTypeEnum.dbOpenForwardOnly, RecordsetOptionEnum.dbReadOnly)
                 If Not oRS.EOF Then
-                    sStrategy = CStr(ScreenForNull(oRS.Fields(sTPField).Value, ""))
+                    sStrategy = CStr(If(IsDBNull(oRS.Fields(sTPField).Value), "", oRS.Fields(sTPField).Value))
                 End If
                 oRS.Close()
             End If
@@ -414,7 +404,7 @@ Partial Public Class CTradePlanManager
                     End If
                     If oBinary IsNot Nothing Then
                         oTemplate = New CTradePlanTemplate
-                        oTemplate.FromBinary("", "", "", "", enuSymbolType.Undefined, enuPeriodicity.Undefined, 0,
+                        oTemplate.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, 0,
                             "", mcolAllStops, moOTUtility, oBinary)
                         oBinary.Close()
                         ' A template loaded from a strategy is saved only when its name is not
@@ -463,7 +453,7 @@ Partial Public Class CTradePlanManager
 
         LogIt(String.Format("{0}, {1}: TradePlanManager update from position event (Country: {2}, SymbolType: {3}, Closeable Quantity: {4}, Pending Buy Quantity {5}, Pending Sell Quantity {6}).",
             oPosition.Symbol, oPosition.Exchange, oPosition.Country, oPosition.SymbolType,
-            oPosition.CloseableQuantity, oPosition.PendingBuyQuantity, oPosition.PendingSellQuantity), enuLogFrequency.Normal)
+            oPosition.CloseableQuantity, oPosition.PendingBuyQuantity, oPosition.PendingSellQuantity), enuLogFrequency.EveryTime)
         sAccount = oPosition.AccountName
         ' Underlyer fields are used so that an option position finds the plan of its underlying
         ' symbol.
@@ -486,14 +476,14 @@ Partial Public Class CTradePlanManager
                     bComplete = oStep.HasSubmittedOrder()
                 ElseIf Not oTradePlan.Completed And oTradePlan.CurrentStep > 0 Then
                     For Each oCondition In oStep.Conditions
-                        If oCondition.ConditionType = ITradeCondition.enuConditionType.PercentTrailingStop OrElse
-                            oCondition.ConditionType = ITradeCondition.enuConditionType.BreakoutReversal Then
+                        If oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual OrElse
+                            oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
                             For Each oPlanOrder In oCondition.Orders()
                                 ' AndAlso binds tighter than OrElse, so an order keeps the plan
                                 ' open when it is either submitted and accepted, or filled. For
                                 ' example, a submitted order still waiting for acceptance does not
                                 ' hold the plan open.
-                                If oPlanOrder.OrderSubmitted AndAlso oPlanOrder.OrderEvent = IOrder.enuOrderEvent.Accepted OrElse oPlanOrder.OrderFilled Then
+                                If oPlanOrder.OrderSubmitted AndAlso oPlanOrder.OrderEvent = IOrder.enuOrderEvent.enuOrderLive OrElse oPlanOrder.OrderFilled Then
                                     bComplete = False
                                     Exit For
                                 End If
@@ -559,8 +549,8 @@ Partial Public Class CTradePlanManager
         ' ByRef outputs are not assigned.
         For Each oStep In oTradePlan.Steps
             For Each oCondition In oStep.Conditions
-                If oCondition.ConditionType = ITradeCondition.enuConditionType.PercentTrailingStop Or
-                    oCondition.ConditionType = ITradeCondition.enuConditionType.BreakoutReversal Then
+                If oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or
+                    oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
                     For Each oPlanOrder In oCondition.Orders()
                         If (bToken AndAlso StrComp(oPlanOrder.OrderToken, sSearchString, CompareMethod.Text) = 0) Or
                             (Not bToken AndAlso StrComp(oPlanOrder.OrderNumber, sSearchString, CompareMethod.Text) = 0) Then
@@ -640,7 +630,7 @@ Partial Public Class CTradePlanManager
                     TL("Cancelling orders when closing plan for '%1' failed with reason: '%2'.", .Symbol, sError),
                     60)
                 LogIt(String.Format("{0}, {1}: Cancelling orders during plan completion failed (Trade Plan: {2}, Cancelled: {3}, Date: {4})",
-                    .Symbol, .Exchange, oTradePlan.TradePlanBase, bCancelled, dCompletedDate), enuLogFrequency.Normal)
+                    .Symbol, .Exchange, oTradePlan.TradePlanBase, bCancelled, dCompletedDate), enuLogFrequency.EveryTime)
                 Return
             End If
             ' Deleting from the database and the cache is reserved for cancelled plans. A
@@ -673,7 +663,7 @@ Partial Public Class CTradePlanManager
             End If
 
             LogIt(String.Format("{0}, {1}: Trade Plan removed (Trade Plan: {2}, Cancelled: {3}, Date: {4})",
-                .Symbol, .Exchange, oTradePlan.TradePlanBase, bCancelled, dCompletedDate), enuLogFrequency.Normal)
+                .Symbol, .Exchange, oTradePlan.TradePlanBase, bCancelled, dCompletedDate), enuLogFrequency.EveryTime)
             moOTUtility.RefreshChart(.Symbol, .Country, .Exchange, .SymbolType)
         End With
     End Sub
@@ -736,7 +726,7 @@ Partial Public Class CTradePlanManager
         Dim oPlan As ITradePlan
 
         ' In remote mode, only the remote setup window is consulted before the cache.
-        If moOTUtility.Mode <> enuMode.Remote Then
+        If moOTUtility.Mode <> enuMode.REMOTE_MODE Then
             If moOptionFinder IsNot Nothing Then
                 If moOptionFinder.SymbolMatch(sSymbol, sCountry, sExchange, nSymbolType) Then
                     oTradePlan = moOptionFinder.GetPlan(False)
@@ -774,12 +764,12 @@ Partial Public Class CTradePlanManager
             End If
             ' Only for symbols that are not futures or cash commodities, a cached non-optionable
             ' plan can match through either leg of its daily paired data set.
-            If oTradePlan Is Nothing AndAlso nSymbolType <> enuSymbolType.CommoditiesCash AndAlso nSymbolType <> enuSymbolType.Futures Then
-                colPlans = moActiveCache.PlansByTemplateTarget(ITradePlanTemplate.enuTemplateTarget.NonOptionableSymbols)
+            If oTradePlan Is Nothing AndAlso nSymbolType <> enuSymbolType.enuSymbolTypeCommodity AndAlso nSymbolType <> enuSymbolType.enuSymbolTypeFuture Then
+                colPlans = moActiveCache.PlansByTemplateTarget(ITradePlanTemplate.enuTemplateTarget.enuSpreads)
                 For Each oPlan In colPlans
                     ' Paired data is always looked up at daily periodicity, compression 1,
                     ' whatever the plan's own periodicity is.
-                    oDP = moDataManager.GetDP(oPlan.Symbol, oPlan.Country, oPlan.Exchange, oPlan.SymbolType, enuPeriodicity.Daily, 1)
+                    oDP = moDataManager.GetDP(oPlan.Symbol, oPlan.Country, oPlan.Exchange, oPlan.SymbolType, enuPeriodicity.enuPeriodDaily, 1)
                     If oDP IsNot Nothing Then
                         ' Each field may match either pair leg on its own. A symbol matching leg 1
                         ' and a country matching leg 2 still count as a match, so legs with the
@@ -798,6 +788,557 @@ Partial Public Class CTradePlanManager
         End If
 
         Return oTradePlan
+    End Function
+#End Region
+
+#Region "Plan Lookups"
+    ''' =========================================================================
+    ''' <summary>
+    ''' A plan is active from the moment it is cached until it completes; a
+    ''' completed plan stays cached until ClearCompletedPlan removes it.
+    ''' </summary>
+    ''' =========================================================================
+    Private Function HasActiveTradePlan(sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType) As Boolean Implements ITradePlanManager.HasActiveTradePlan
+        Dim oTradePlan As ITradePlan = Nothing
+
+        If moActiveCache IsNot Nothing Then oTradePlan = moActiveCache.GetPlan(sSymbol, sCountry, sExchange, nSymbolType)
+        Return oTradePlan IsNot Nothing AndAlso Not oTradePlan.Completed
+    End Function
+
+    ''' <summary>
+    ''' The cached plans of the account (name compared without regard to case), either the
+    ''' running ones or the completed ones.
+    ''' </summary>
+    Private Function AccountPlans(sAccountName As String, bCompleted As Boolean) As List(Of ITradePlan)
+        If moActiveCache Is Nothing Then Return New List(Of ITradePlan)
+        Return moActiveCache.CachedPlans.FindAll(Function(oTradePlan As ITradePlan) oTradePlan.Completed = bCompleted AndAlso
+                                                     StrComp(oTradePlan.AccountName, sAccountName, CompareMethod.Text) = 0)
+    End Function
+
+    Private Function NumActiveTradeplans(sAccountName As String) As Integer Implements ITradePlanManager.NumActiveTradeplans
+        Return AccountPlans(sAccountName, False).Count
+    End Function
+
+    Private Function ActiveTradeplanSymbols(sAccountName As String, ByRef asSymbols As String(), ByRef asCountries As String(), ByRef asExchanges As String(), ByRef anSymbolTypes As enuSymbolType()) As Integer Implements ITradePlanManager.ActiveTradeplanSymbols
+        Dim colPlans As List(Of ITradePlan) = AccountPlans(sAccountName, False)
+        Dim nIndex As Integer
+
+        ReDim asSymbols(colPlans.Count - 1), asCountries(colPlans.Count - 1), asExchanges(colPlans.Count - 1), anSymbolTypes(colPlans.Count - 1)
+        For nIndex = 0 To colPlans.Count - 1
+            asSymbols(nIndex) = colPlans(nIndex).Symbol
+            asCountries(nIndex) = colPlans(nIndex).Country
+            asExchanges(nIndex) = colPlans(nIndex).Exchange
+            anSymbolTypes(nIndex) = colPlans(nIndex).SymbolType
+        Next
+        Return colPlans.Count
+    End Function
+
+    Private Function ActiveTradePlan(sAccountName As String, sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType) As ITradePlan Implements ITradePlanManager.ActiveTradePlan
+        Dim oTradePlan As ITradePlan
+
+        If Not HasActiveTradePlan(sSymbol, sCountry, sExchange, nSymbolType) Then Return Nothing
+        oTradePlan = moActiveCache.GetPlan(sSymbol, sCountry, sExchange, nSymbolType)
+        If StrComp(oTradePlan.AccountName, sAccountName, CompareMethod.Text) <> 0 Then Return Nothing
+        Return oTradePlan
+    End Function
+
+    Private Function ActiveTradePlanClone(sAccountName As String, sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType) As ITradePlan Implements ITradePlanManager.ActiveTradePlanClone
+        Return CloneTradePlan(ActiveTradePlan(sAccountName, sSymbol, sCountry, sExchange, nSymbolType))
+    End Function
+
+    ''' <summary>
+    ''' The plan the chart shows: one being edited in a window first, else the cached one.
+    ''' </summary>
+    Private Function TradePlan(sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType) As ITradePlan Implements ITradePlanManager.TradePlan
+        Dim bEditing As Boolean, bOptionFinder As Boolean, nStep As Integer, nCondition As Integer
+
+        If moActiveCache Is Nothing Then Return Nothing
+        Return GetActiveTradePlan(sSymbol, sCountry, sExchange, nSymbolType, bEditing, bOptionFinder, nStep, nCondition)
+    End Function
+
+    Private Function CompletedPlans(sAccountName As String, ByRef aoTradePlans As ITradePlan()) As Integer Implements ITradePlanManager.CompletedPlans
+        Dim colPlans As List(Of ITradePlan) = AccountPlans(sAccountName, True)
+
+        aoTradePlans = colPlans.ToArray()
+        Return colPlans.Count
+    End Function
+
+    ''' =========================================================================
+    ''' <summary>
+    ''' The state the chart draws for the data's symbol: the plan's levels at the
+    ''' last bar, the option finder's curves for a plan shown by the finder or
+    ''' taken from it into the setup window, and the symbol's fulcrums.
+    ''' </summary>
+    ''' =========================================================================
+    Private Function TradePlanState(oDP As CNSDPBase, fAdjuster As Single) As ITradePlan.TypeTradePlanState Implements ITradePlanManager.TradePlanState
+        Dim tState As ITradePlan.TypeTradePlanState
+        Dim oTradePlan As ITradePlan
+        Dim bEditing As Boolean, bOptionFinder As Boolean
+        Dim nStep As Integer, nCondition As Integer
+        Dim nEndRec As Integer, dEndDate As Date, dLastClose As Double
+
+        If mbDisposing OrElse moActiveCache Is Nothing OrElse oDP Is Nothing OrElse oDP.NumRec <= 0 Then Return tState
+
+        oTradePlan = GetActiveTradePlan(oDP, bEditing, bOptionFinder, nStep, nCondition)
+        If bOptionFinder Then Return GetOptionFinderState(oTradePlan)
+        If oTradePlan IsNot Nothing Then
+            If Not bEditing Then
+                nStep = oTradePlan.CurrentStep
+                nCondition = -1
+            End If
+            moDataManager.GetLastBarInfo(oDP, nEndRec, dEndDate, dLastClose)
+            tState = oTradePlan.GetStateInfo(oDP, moOTUtility.IndicatorLib, GetPositionInfo(oTradePlan, oDP), bEditing, fAdjuster,
+                                             nStep, nCondition, nEndRec, dEndDate, dLastClose)
+            If bEditing AndAlso mbFinderLevels AndAlso moTradePlanSetup IsNot Nothing Then
+                tState.bProfitCurve = True
+                tState.bLossCurve = True
+                tState.fProfitCurve = mfFinderProfitLevel
+                tState.fLossCurve = mfFinderLossLevel
+                tState.fCurveCommissions = mfCurveCommissions
+            End If
+        End If
+        If moFulcrumManager IsNot Nothing Then moFulcrumManager.FulcrumState(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType, tState)
+        Return tState
+    End Function
+#End Region
+
+#Region "Plan Creation"
+    ''' =========================================================================
+    ''' <summary>
+    ''' From a chart: opens the setup window (the order window in remote mode)
+    ''' on the default template for the data's symbol.
+    ''' </summary>
+    ''' =========================================================================
+    Private Function CreateTradePlan(oDP As CNSDPBase, nEntryRec As Integer, dEntryPrice As Double, nOrderAction As IOrder.enuOrderAction, sProfile As String, bDragging As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTradePlan
+        If mbDisposing OrElse moClient Is Nothing Then Return False
+        If moOTUtility.Mode = enuMode.REMOTE_MODE Then
+            Return CreateTradePlanRemoteMode(moClient.OrderSupport, oDP, nEntryRec, dEntryPrice, nOrderAction, sProfile, bDragging, sError)
+        End If
+        Return CreateTradePlanRealMode(moClient.OrderSupport, oDP, nEntryRec, dEntryPrice, nOrderAction, sProfile, bDragging, sError)
+    End Function
+
+    ''' =========================================================================
+    ''' <summary>
+    ''' Without a window: the template's long plan for a buy, its short plan
+    ''' otherwise, set up for the data's symbol at the entry price, validated and
+    ''' started. An empty template name takes the default template, an empty
+    ''' account the client's default one, a quantity of 0 the setting's.
+    ''' </summary>
+    ''' =========================================================================
+    Private Function CreateTradePlanAuto(oDP As CNSDPBase, nEntryRec As Integer, dEntryPrice As Double, sProfile As String, sTemplate As String, sAccountName As String, nOrderAction As IOrder.enuOrderAction, fQuantity As Single, bApplyToPosition As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTradePlanAuto
+        Dim oTemplate As ITradePlanTemplate
+        Dim oTradePlan As ITradePlan
+        Dim nCurrentRec As Integer
+        Dim bApplied As Boolean
+        Dim nError As ITradePlan.enuValidationError
+
+        If mbDisposing OrElse moClient Is Nothing Then Return False
+        If oDP Is Nothing OrElse oDP.NumRec <= 0 Then
+            sError = TL("No data is available for the symbol.")
+            Return False
+        End If
+        If moActiveCache.Contains(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType) Then
+            sError = TL("A trade plan is already active for '%1'.", oDP.Symbol)
+            Return False
+        End If
+        If Len(sTemplate) > 0 Then
+            oTemplate = TradePlanTemplate(sTemplate)
+        Else
+            oTemplate = DetermineTemplate(msDefaultTemplate, sProfile, oDP)
+        End If
+        If oTemplate Is Nothing Then
+            sError = TL("Could not load trade plan template '%1'.", sTemplate)
+            Return False
+        End If
+
+        If dEntryPrice <= 0 Then dEntryPrice = oDP.Close(nEntryRec)
+        If nOrderAction = IOrder.enuOrderAction.enuBuy Then
+            oTradePlan = oTemplate.LongPlan
+        Else
+            oTradePlan = oTemplate.ShortPlan
+        End If
+        SetupTradePlan(oTradePlan, oDP, False, dEntryPrice, nOrderAction, nCurrentRec)
+        If Len(sAccountName) > 0 Then oTradePlan.AccountName = sAccountName
+        If fQuantity > 0 Then oTradePlan.InitialQuantity = fQuantity
+        If bApplyToPosition Then ApplyTradePlanToPosition(oDP, oTradePlan, bApplied)
+
+        If Not ValidateTradePlan(oTradePlan, moClient.OrderSupport, False, True, nError, sError) Then Return False
+        StartTradePlan(oTradePlan, False)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' bEdit opens the setup window on the plan instead of starting it.
+    ''' </summary>
+    Private Function CreateTradePlanFromFulcrum(oDP As CNSDPBase, nEntryRec As Integer, dEntryPrice As Double, sProfile As String, sTemplate As String, sAccountName As String, nOrderAction As IOrder.enuOrderAction, fQuantity As Single, bEdit As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTradePlanFromFulcrum
+        If bEdit Then Return CreateTradePlan(oDP, nEntryRec, dEntryPrice, nOrderAction, sProfile, False, sError)
+        Return CreateTradePlanAuto(oDP, nEntryRec, dEntryPrice, sProfile, sTemplate, sAccountName, nOrderAction, fQuantity, False, sError)
+    End Function
+
+    ''' <summary>
+    ''' As CreateTradePlanAuto for a symbol named by text, on its daily data at the last close.
+    ''' </summary>
+    Private Function CreateTradePlanAutoEx(sProfile As String, sTemplate As String, sSymbol As String, sCountry As String, sAccountName As String, nOrderAction As IOrder.enuOrderAction, fQuantity As Single, ByRef sError As String) As Boolean Implements ITradePlanManager.CreateTradePlanAutoEx
+        Dim oSymbol As INSSymbol = Nothing
+        Dim oDP As CNSDPBase
+        Dim nEndRec As Integer, dEndDate As Date, dLastClose As Double
+
+        If Not moOTUtility.GetSymbolInfo(sSymbol, sCountry, oSymbol) OrElse oSymbol Is Nothing Then
+            sError = TL("Could not obtain symbol information for '%1'.", sSymbol)
+            Return False
+        End If
+        oDP = moDataManager.GetDP(oSymbol.Symbol, oSymbol.Country, oSymbol.Exchange, oSymbol.SymbolType, enuPeriodicity.enuPeriodDaily, 1)
+        If oDP Is Nothing OrElse oDP.NumRec <= 0 Then
+            sError = TL("Could not obtain data for symbol '%1'.", sSymbol)
+            Return False
+        End If
+        moDataManager.GetLastBarInfo(oDP, nEndRec, dEndDate, dLastClose)
+        If nEndRec < 0 Then nEndRec = oDP.NumRec - 1
+        Return CreateTradePlanAuto(oDP, nEndRec, dLastClose, sProfile, sTemplate, sAccountName, nOrderAction, fQuantity, False, sError)
+    End Function
+
+    ''' =========================================================================
+    ''' <summary>
+    ''' Opens the live window on a copy of the symbol's running plan; the copy
+    ''' replaces the plan when submitted (StartTradePlan with bLiveEdit).
+    ''' </summary>
+    ''' =========================================================================
+    Private Function EditTradePlan(oDP As CNSDPBase, dCurrentPrice As Double, ByRef sError As String) As Boolean Implements ITradePlanManager.EditTradePlan
+        Dim oTradePlan As ITradePlan
+
+        If mbDisposing OrElse oDP Is Nothing Then Return False
+        If moTradePlanLive IsNot Nothing Then
+            moTradePlanLive.WindowState = FormWindowState.Normal
+            moTradePlanLive.BringToFront()
+            Return False
+        End If
+        If Not HasActiveTradePlan(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType) Then
+            sError = TL("There is no active trade plan for '%1'.", oDP.Symbol)
+            Return False
+        End If
+        oTradePlan = CloneTradePlan(moActiveCache.GetPlan(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType))
+
+        goMouse.Busy()
+        Try
+            moTradePlanEditor = New frmTradePlanEditor()
+            moTradePlanLive = New frmTradePlanLive()
+            moTradePlanEditor.Initialize(moClient.OrderSupport, moOTUtility, mcolAllStops, dCurrentPrice, True, moOTUtility.ActiveChartHandle)
+            moTradePlanLive.Initialize(moClient.OrderSupport, moOTUtility, moTradePlanEditor, oTradePlan, oDP, moOTUtility.ActiveChartHandle)
+            moTradePlanLive.Show()
+        Finally
+            goMouse.Done()
+        End Try
+        Return True
+    End Function
+#End Region
+
+#Region "Plan Closing"
+    ''' =========================================================================
+    ''' <summary>
+    ''' Removes the symbol's completed plan from the cache, with the orders it
+    ''' left working, and stops its ticks.
+    ''' </summary>
+    ''' =========================================================================
+    Private Sub ClearCompletedPlan(sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType) Implements ITradePlanManager.ClearCompletedPlan
+        Dim oTradePlan As ITradePlan
+        Dim sError As String = String.Empty
+
+        If moActiveCache Is Nothing Then Exit Sub
+        oTradePlan = moActiveCache.GetPlan(sSymbol, sCountry, sExchange, nSymbolType)
+        If oTradePlan Is Nothing OrElse Not oTradePlan.Completed Then Exit Sub
+
+        moClient.CancelOrdersByUnderlyer(oTradePlan.AccountName, sSymbol, sCountry, sExchange, nSymbolType, sError)
+        moActiveCache.Remove(sSymbol, sCountry, sExchange, nSymbolType)
+        moDataManager.UnNotifyTicks(sSymbol, sCountry, sExchange, nSymbolType, Me)
+        moOTUtility.RefreshChart(sSymbol, sCountry, sExchange, nSymbolType)
+    End Sub
+
+    ''' <summary>
+    ''' Closes the windows editing a plan of the symbol, as their own close would.
+    ''' </summary>
+    Private Sub CloseEditSession(sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType) Implements ITradePlanManager.CloseEditSession
+        If moTradePlanSetup IsNot Nothing AndAlso moTradePlanSetup.SymbolMatch(sSymbol, sCountry, sExchange, nSymbolType) Then moTradePlanSetup_SessionClosed()
+        If moTradePlanLive IsNot Nothing AndAlso moTradePlanLive.SymbolMatch(sSymbol, sCountry, sExchange, nSymbolType) Then moTradePlanLive_SessionClosed()
+        If moTradePlanRemote IsNot Nothing AndAlso moTradePlanRemote.SymbolMatch(sSymbol, sCountry, sExchange, nSymbolType) Then
+            moTradePlanRemote.Close()
+            moTradePlanRemote = Nothing
+        End If
+        CloseOptionFinder(sSymbol, sCountry, sExchange, nSymbolType)
+    End Sub
+
+    Private Sub CloseAnyEditSession() Implements ITradePlanManager.CloseAnyEditSession
+        If moTradePlanSetup IsNot Nothing Then moTradePlanSetup_SessionClosed()
+        If moTradePlanLive IsNot Nothing Then moTradePlanLive_SessionClosed()
+        If moTradePlanRemote IsNot Nothing Then
+            moTradePlanRemote.Close()
+            moTradePlanRemote = Nothing
+        End If
+        If moOptionFinder IsNot Nothing Then moOptionFinder.Close()
+    End Sub
+
+    ''' =========================================================================
+    ''' <summary>
+    ''' Takes the plan off the symbol and leaves its position open: the plan's
+    ''' working orders are cancelled and the plan is deleted.
+    ''' </summary>
+    ''' =========================================================================
+    Private Function UnapplyTradePlan(sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType, ByRef sError As String) As Boolean Implements ITradePlanManager.UnapplyTradePlan
+        Dim oTradePlan As ITradePlan
+
+        If moActiveCache Is Nothing Then Return False
+        oTradePlan = moActiveCache.GetPlan(sSymbol, sCountry, sExchange, nSymbolType)
+        If oTradePlan Is Nothing Then
+            sError = TL("There is no trade plan applied to '%1'.", sSymbol)
+            Return False
+        End If
+        If Not moClient.CancelOrdersByUnderlyer(oTradePlan.AccountName, sSymbol, sCountry, sExchange, nSymbolType, sError) Then Return False
+
+        DeleteTradePlan(oTradePlan, moClient.Name)
+        moActiveCache.Remove(sSymbol, sCountry, sExchange, nSymbolType)
+        TransmitTradeRecall(oTradePlan.AccountName, sSymbol, sCountry, sExchange, nSymbolType)
+        moOTUtility.RefreshChart(sSymbol, sCountry, sExchange, nSymbolType)
+        Return True
+    End Function
+
+    ''' <summary>
+    ''' Closes the plan's positions (or the symbol's, without a plan) and cancels their orders.
+    ''' </summary>
+    Private Function CloseTradePlan(sSymbol As String, sCountry As String, sExchange As String, nSymbolType As enuSymbolType, ByRef sError As String) As Boolean Implements ITradePlanManager.CloseTradePlan
+        Dim oTradePlan As ITradePlan = Nothing
+        Dim bClosed As Boolean
+
+        If moClient Is Nothing Then Return False
+        If moActiveCache IsNot Nothing Then oTradePlan = moActiveCache.GetPlan(sSymbol, sCountry, sExchange, nSymbolType)
+        If oTradePlan IsNot Nothing Then
+            bClosed = CloseAllPlanPositions(oTradePlan, sError)
+        Else
+            bClosed = CloseSymbolPositions(sSymbol, sCountry, sExchange, nSymbolType, sError)
+        End If
+        moOTUtility.RefreshChart(sSymbol, sCountry, sExchange, nSymbolType)
+        Return bClosed
+    End Function
+
+    Private Function CloseAllTradePlans(ByRef sError As String) As Boolean Implements ITradePlanManager.CloseAllTradePlans
+        Dim bClosed As Boolean = True
+
+        If moActiveCache Is Nothing Then Return True
+        ' And, not AndAlso, so every plan is closed after one fails; sError keeps the last reason.
+        For Each oTradePlan As ITradePlan In moActiveCache.CachedPlans
+            If Not oTradePlan.Completed Then bClosed = bClosed And CloseTradePlan(oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType, sError)
+        Next
+        Return bClosed
+    End Function
+
+    Private Function CloseAllTradePlansInAccount(sAccount As String, ByRef sError As String) As Boolean Implements ITradePlanManager.CloseAllTradePlansInAccount
+        Dim bClosed As Boolean = True
+
+        For Each oTradePlan As ITradePlan In AccountPlans(sAccount, False)
+            bClosed = bClosed And CloseTradePlan(oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType, sError)
+        Next
+        Return bClosed
+    End Function
+#End Region
+
+#Region "Template Editing"
+    Private Function EditTemplate(sTemplate As String, bFulcrum As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.EditTemplate
+        Dim oTemplate As ITradePlanTemplate = TradePlanTemplate(sTemplate)
+
+        If oTemplate Is Nothing Then
+            sError = TL("Could not load trade plan template '%1'.", sTemplate)
+            Return False
+        End If
+        If Not EditTemplate(oTemplate, bFulcrum) Then Return False
+        UpdateTemplate(oTemplate)
+        Return True
+    End Function
+
+    Private Function EditTemplate(ByRef oTemplate As ITradePlanTemplate, bFulcrum As Boolean) As Boolean Implements ITradePlanManager.EditTemplate
+        Return EditTemplate(oTemplate, ITradePlan.enuEntryType.enuBoth, "", bFulcrum, Nothing, False)
+    End Function
+
+    ''' =========================================================================
+    ''' <summary>
+    ''' The template editor as a dialog on oTemplate; on OK the edited template
+    ''' and entry type come back through the ByRef arguments.
+    ''' </summary>
+    ''' =========================================================================
+    Private Function EditTemplate(ByRef oTemplate As ITradePlanTemplate, ByRef nEntryType As ITradePlan.enuEntryType, sStrategyName As String, bFulcrum As Boolean, delAddParam As CStrategyBlockBase.DelegateAddStrategyFinderParameter, bBlockReadOnly As Boolean) As Boolean Implements ITradePlanManager.EditTemplate
+        Dim oWinInfo As IWindowInfo = Nothing
+        Dim bSaved As Boolean
+
+        If mbDisposing OrElse oTemplate Is Nothing Then Return False
+        moOTUtility.MainWindowDetails(oWinInfo)
+        moTemplateEditor = New frmTemplateEditor
+        moTemplateEditor.StartPosition = FormStartPosition.CenterScreen
+        moTemplateEditor.Initialize(GetBaseOrderSupport, mcolAllStops, TemplateNames(), Len(sStrategyName) > 0, bFulcrum, sStrategyName, oWinInfo.Handle, delAddParam)
+        moTemplateEditor.EditTemplate(oTemplate, 0, 0, False, nEntryType, True, bBlockReadOnly)
+        bSaved = (moTemplateEditor.ShowDialog() = DialogResult.OK)
+        If bSaved Then moTemplateEditor.GetValues(oTemplate, nEntryType)
+        moTemplateEditor.Dispose()
+        moTemplateEditor = Nothing
+        Return bSaved
+    End Function
+#End Region
+
+#Region "Chevron Adjustments"
+    ''' =========================================================================
+    ''' <summary>
+    ''' The order a chevron stands for, in the plan the chart shows; Nothing when
+    ''' the indexes are out of the plan.
+    ''' </summary>
+    ''' =========================================================================
+    Private Function ChevronOrder(oTradePlan As ITradePlan, nStep As Integer, nCondition As Integer, nOrder As Integer) As ITradePlanOrder
+        If oTradePlan Is Nothing OrElse nStep < 0 OrElse nStep >= oTradePlan.NumSteps Then Return Nothing
+        If nCondition < 0 OrElse nCondition >= oTradePlan.Steps(nStep).NumConditions Then Return Nothing
+        With oTradePlan.Steps(nStep).Conditions(nCondition)
+            If nOrder < 0 OrElse nOrder >= .Orders.Count Then Return Nothing
+            Return .Orders(nOrder)
+        End With
+    End Function
+
+    ''' =========================================================================
+    ''' <summary>
+    ''' While a chevron is dragged the order's level follows it as a price; the
+    ''' level it had first is kept in AdjustedOffset for RevertAdjustedLevels.
+    ''' bStopPrice moves the stop price of an order with both prices.
+    ''' </summary>
+    ''' =========================================================================
+    Private Sub AdjustOrder(oDP As CNSDPBase, nStep As Integer, nCondition As Integer, nOrder As Integer, dLevel As Double, bStopPrice As Boolean) Implements ITradePlanManager.AdjustOrder
+        Dim bEditing As Boolean, bOptionFinder As Boolean, nIndex As Integer
+        Dim oOrder As ITradePlanOrder
+        Dim bLimit As Boolean
+
+        oOrder = ChevronOrder(GetActiveTradePlan(oDP, bEditing, bOptionFinder, nIndex, nIndex), nStep, nCondition, nOrder)
+        If oOrder Is Nothing Then Exit Sub
+        bLimit = IsLimitOrder(oOrder.OrderType) AndAlso Not (bStopPrice AndAlso IsStopOrder(oOrder.OrderType))
+        If Not oOrder.Adjusting Then
+            oOrder.AdjustedOffset = If(bLimit, oOrder.LimitOffset, oOrder.StopOffset)
+            oOrder.Adjusting = True
+        End If
+        If bLimit Then
+            oOrder.LimitOffset = dLevel
+            oOrder.LimitOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone
+        Else
+            oOrder.StopOffset = dLevel
+            oOrder.StopOffsetUnit = IOrder.enuOffsetUnit.enuOffsetUnitNone
+        End If
+        moOTUtility.RefreshChart(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+    End Sub
+
+    ''' =========================================================================
+    ''' <summary>
+    ''' Drops the chevron: a submitted order of a running plan is replaced at the
+    ''' broker at the new level (put back as it was when that fails); a plan in
+    ''' the setup or live window gets the level into the window.
+    ''' </summary>
+    ''' =========================================================================
+    Private Function ReplaceOrder(oDP As CNSDPBase, nStep As Integer, nCondition As Integer, nOrder As Integer, dLevel As Double, bStopPrice As Boolean, ByRef sError As String) As Boolean Implements ITradePlanManager.ReplaceOrder
+        Dim bEditing As Boolean, bOptionFinder As Boolean, nIndex As Integer
+        Dim oTradePlan As ITradePlan
+        Dim oOrder As ITradePlanOrder
+        Dim nEndRec As Integer, dEndDate As Date, dLastClose As Double
+
+        oTradePlan = GetActiveTradePlan(oDP, bEditing, bOptionFinder, nIndex, nIndex)
+        oOrder = ChevronOrder(oTradePlan, nStep, nCondition, nOrder)
+        If oOrder Is Nothing Then Return False
+        AdjustOrder(oDP, nStep, nCondition, nOrder, dLevel, bStopPrice)
+
+        If bEditing Then
+            oOrder.Adjusting = False
+            If moTradePlanSetup IsNot Nothing Then
+                moTradePlanSetup.SetupTradePlan(oTradePlan, True, moTradePlanSetup.CopyLongPlan, moTradePlanSetup.DirectionLocked)
+            ElseIf moTradePlanLive IsNot Nothing Then
+                moTradePlanLive.SetupTradePlan(oTradePlan, moTradePlanLive.CopyLongPlan)
+            End If
+            Return True
+        End If
+
+        If oOrder.OrderSubmitted AndAlso Not oOrder.OrderFilled Then
+            moDataManager.GetLastBarInfo(oDP, nEndRec, dEndDate, dLastClose)
+            If Not ProcessOrder(oTradePlan.AccountName, oTradePlan.InitialQuantity, nEndRec, oTradePlan.GetRecentOrderLevel(oOrder.LegID, oDP, nEndRec),
+                                dLastClose, nEndRec, False, False, oTradePlan.CurrentStep, oOrder, oDP) Then
+                RevertAdjustedLevels(oOrder, bStopPrice)
+                oOrder.Adjusting = False
+                sError = TL("The order could not be replaced at the broker.")
+                moOTUtility.RefreshChart(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+                Return False
+            End If
+        Else
+            oOrder.Adjusting = False
+        End If
+        UpdateTradePlan(moClient.Name, oTradePlan)
+        Return True
+    End Function
+
+    ''' =========================================================================
+    ''' <summary>
+    ''' While a virtual stop's chevron is dragged, its level follows it (the level
+    ''' it had first is kept in AdjustedOffset); for the option finder's plan the
+    ''' finder's loss level moves instead.
+    ''' </summary>
+    ''' =========================================================================
+    Private Sub AdjustStop(oDP As CNSDPBase, nStep As Integer, nCondition As Integer, bThreshold As Boolean, ByRef fThreshold As Single, ByRef fStopLevel As Single) Implements ITradePlanManager.AdjustStop
+        Dim bEditing As Boolean, bOptionFinder As Boolean, nIndex As Integer
+        Dim oTradePlan As ITradePlan
+
+        oTradePlan = GetActiveTradePlan(oDP, bEditing, bOptionFinder, nIndex, nIndex)
+        If bOptionFinder Then
+            moOptionFinder.UpdatingLossLevel = True
+            moOptionFinder.AdjustLossLevel(fStopLevel)
+            moOptionFinder.UpdatingLossLevel = False
+        ElseIf oTradePlan IsNot Nothing AndAlso nStep >= 0 AndAlso nStep < oTradePlan.NumSteps AndAlso
+               nCondition >= 0 AndAlso nCondition < oTradePlan.Steps(nStep).NumConditions Then
+            With oTradePlan.Steps(nStep).Conditions(nCondition)
+                If Not .Adjusting Then
+                    .AdjustedOffset = .CurrentLevel
+                    .Adjusting = True
+                End If
+                If bThreshold Then fThreshold = fStopLevel
+                .CurrentLevel = fStopLevel
+                .NextLevel = fStopLevel
+            End With
+        End If
+        moOTUtility.RefreshChart(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+    End Sub
+
+    ''' =========================================================================
+    ''' <summary>
+    ''' Drops a virtual stop's chevron. A stop has to stay on the loss side of
+    ''' the last close (below it for a long plan, above it for a short one);
+    ''' otherwise its level is put back. A running plan is saved and processed
+    ''' so orders riding the stop follow it.
+    ''' </summary>
+    ''' =========================================================================
+    Private Function ReplaceStop(oDP As CNSDPBase, nStep As Integer, nCondition As Integer, bThreshold As Boolean, ByRef fThreshold As Single, ByRef fStopLevel As Single, ByRef sError As String) As Boolean Implements ITradePlanManager.ReplaceStop
+        Dim bEditing As Boolean, bOptionFinder As Boolean, nIndex As Integer
+        Dim oTradePlan As ITradePlan
+        Dim nEndRec As Integer, dEndDate As Date, dLastClose As Double
+
+        AdjustStop(oDP, nStep, nCondition, bThreshold, fThreshold, fStopLevel)
+        oTradePlan = GetActiveTradePlan(oDP, bEditing, bOptionFinder, nIndex, nIndex)
+        If bOptionFinder Then Return True
+        If oTradePlan Is Nothing OrElse nStep < 0 OrElse nStep >= oTradePlan.NumSteps OrElse
+           nCondition < 0 OrElse nCondition >= oTradePlan.Steps(nStep).NumConditions Then Return False
+
+        moDataManager.GetLastBarInfo(oDP, nEndRec, dEndDate, dLastClose)
+        With oTradePlan.Steps(nStep).Conditions(nCondition)
+            If (oTradePlan.LongSide AndAlso fStopLevel >= dLastClose) OrElse (Not oTradePlan.LongSide AndAlso fStopLevel <= dLastClose) Then
+                .CurrentLevel = .AdjustedOffset
+                .NextLevel = .AdjustedOffset
+                .Adjusting = False
+                sError = TL("The stop must stay below the last price for a long plan and above it for a short plan.")
+                moOTUtility.RefreshChart(oDP.Symbol, oDP.Country, oDP.Exchange, oDP.SymbolType)
+                Return False
+            End If
+            .Adjusting = False
+            .PriorDateModified = .DateModified
+            .DateModified = dEndDate
+        End With
+        If Not bEditing Then
+            UpdateTradePlan(moClient.Name, oTradePlan)
+            ProcessPlan(oTradePlan, oDP, dLastClose)
+        End If
+        Return True
     End Function
 #End Region
 

@@ -70,13 +70,13 @@ Partial Public Class CTradePlanManager
 
         Dim sBaseSymbol As String = Nothing, sQuoteSymbol As String = Nothing, sContributor As String = Nothing, sRateCode As String = Nothing
 
-        nError = ITradePlan.enuValidationError.Unknown
+        nError = ITradePlan.enuValidationError.enuNoError
         sError = ""
 
-        If oTradePlan.SymbolType <> enuSymbolType.Forex Then Return True
+        If oTradePlan.SymbolType <> enuSymbolType.enuSymbolTypeForex Then Return True
 
         If Not moVendorUtils.ParseForexSymbol(oTradePlan.Symbol, sBaseSymbol, sQuoteSymbol, sContributor, sRateCode) Then
-            nError = ITradePlan.enuValidationError.SymbolNotApplicable
+            nError = ITradePlan.enuValidationError.enuTradePlanError
             sError = TL("Invalid Forex symbol.")
             Return False
         End If
@@ -89,13 +89,13 @@ Partial Public Class CTradePlanManager
 
         ' Make sure we have the right rate code and contributor
         If String.Compare(sRateCode, oClient.ForexSpotCode, True) <> 0 Then
-            nError = ITradePlan.enuValidationError.SymbolNotApplicable
+            nError = ITradePlan.enuValidationError.enuTradePlanError
             sError = TL("You can't trade this Spot/Forward rate code. Please use the Spot/Forward rate code that is specified in the broker settings (%1)", oClient.ForexSpotCode)
             Return False
         End If
         ' The comparison ignores case, so "default" matches a broker setting of "Default".
         If String.Compare(sContributor, oClient.ForexContributor, True) <> 0 Then
-            nError = ITradePlan.enuValidationError.SymbolNotApplicable
+            nError = ITradePlan.enuValidationError.enuTradePlanError
             sError = TL("You can't trade this Forex contributor. Please use the Forex contributor that is specified in the broker settings (%1)", oClient.ForexContributor)
             Return False
         End If
@@ -118,7 +118,7 @@ Partial Public Class CTradePlanManager
 
         ' Only daily-or-longer bars wait for the close. If MakeCloseDate gives 16:00, a check at
         ' 16:10 keeps dDataEndDate and a check at 16:20 moves to NextTradeDate.
-        If oTradePeriod.Periodicity >= enuPeriodicity.oneDay Then
+        If oTradePeriod.Periodicity >= enuPeriodicity.enuPeriodDaily Then
             If dNow >= oTradePeriod.MakeCloseDate(dDataEndDate).AddMinutes(15) Then
                 dValidStartDate = oTradePeriod.NextTradeDate(dDataEndDate)
             Else
@@ -142,7 +142,7 @@ Partial Public Class CTradePlanManager
         Dim oPositionInfo As CPositionInfo, oDPTick As CNSDPBase
         Dim oOptionContract As IOptionContract
 
-        If oLegInfo.OrderClass = IOrder.enuOrderClass.StockOption OrElse oLegInfo.OrderClass = IOrder.enuOrderClass.FutureOption Then
+        If oLegInfo.OrderClass = IOrder.enuOrderClass.enuCall OrElse oLegInfo.OrderClass = IOrder.enuOrderClass.enuPut Then
 
             If oLegInfo.OptionContract IsNot Nothing Then
 
@@ -152,8 +152,8 @@ Partial Public Class CTradePlanManager
                 If oOptionContract IsNot Nothing Then
                     ' Option positions are built on a daily, compression 1 tick data source. oDP
                     ' is reused only when it already has that shape.
-                    If oDP.Periodicity <> enuPeriodicity.oneDay OrElse oDP.Compression <> 1 Then
-                        oDPTick = oDP.GetDP(enuDPConfirmation.Ticks, enuPeriodicity.oneDay, 1)
+                    If oDP.Periodicity <> enuPeriodicity.enuPeriodDaily OrElse oDP.Compression <> 1 Then
+                        oDPTick = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
                     Else
                         oDPTick = oDP
                     End If
@@ -165,7 +165,7 @@ Partial Public Class CTradePlanManager
                     oPositionInfo.Symbol = oLegInfo.OptionContract.Symbol
                     oPositionInfo.Country = oDP.Country
                     oPositionInfo.Exchange = "CTradeplanManager.CreatePositionInfo: Unknown exchange"
-                    oPositionInfo.SymbolType = enuSymbolType.Option
+                    oPositionInfo.SymbolType = enuSymbolType.enuSymbolTypeOption
                     oPositionInfo.EntryPrice = dEntryPrice
                     oPositionInfo.Bid = oOptionContract.Bid
                     oPositionInfo.Ask = oOptionContract.Ask
@@ -319,9 +319,9 @@ Partial Public Class CTradePlanManager
                ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As Boolean
         If goSecurity.AuthorizedOptionsModule Then
             Try
-                Return goOptionsDataManager.UpdateOptionable(sSymbol, sCountry, sExchange, nSymbolType, True, True)
+                Return goGlobals.goOptionsDataManager.UpdateOptionable(sSymbol, sCountry, sExchange, nSymbolType, True, True)
             Catch ex As Exception
-                LogException(ex, False)
+                modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace, False)
                 Return False
             End Try
         Else
@@ -341,24 +341,24 @@ Partial Public Class CTradePlanManager
     Private Function GetProperTemplateNames(ByVal oDP As CNSDPBase, ByVal oPositionMgr As IPositionManager) As List(Of String)
 
         If (oPositionMgr Is Nothing) OrElse (oPositionMgr.NumPositions = 0) Then
-            If (oDP.SymbolType = enuSymbolType.Spread) OrElse oDP.SymbolType = enuSymbolType.Synthetic Then
-                Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.Pairs)
+            If (oDP.SymbolType = enuSymbolType.enuSymbolTypeStockSpread) OrElse oDP.SymbolType = enuSymbolType.enuSymbolTypePairTrader Then
+                Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.enuSpreads)
             ElseIf oDP.SupportsOptions Then
-                Dim slTarget As List(Of String) = TemplateNames(ITradePlanTemplate.enuTemplateTarget.Options)
-                slTarget.AddRange(TemplateNames(ITradePlanTemplate.enuTemplateTarget.Stock))
+                Dim slTarget As List(Of String) = TemplateNames(ITradePlanTemplate.enuTemplateTarget.enuOptions)
+                slTarget.AddRange(TemplateNames(ITradePlanTemplate.enuTemplateTarget.enuStocksFutures))
                 slTarget.Sort()
                 Return slTarget
             Else
-                Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.Stock)
+                Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.enuStocksFutures)
             End If
         Else
-            If oPositionMgr.NumPositionsByType(enuSymbolType.Option) > 0 Then
-                Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.Options)
+            If oPositionMgr.NumPositionsByType(enuSymbolType.enuSymbolTypeOption) > 0 Then
+                Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.enuOptions)
             Else
-                If (oDP.SymbolType = enuSymbolType.Spread) OrElse (oDP.SymbolType = enuSymbolType.Synthetic) Then
-                    Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.Pairs)
+                If (oDP.SymbolType = enuSymbolType.enuSymbolTypeStockSpread) OrElse (oDP.SymbolType = enuSymbolType.enuSymbolTypePairTrader) Then
+                    Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.enuSpreads)
                 Else
-                    Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.Stock)
+                    Return TemplateNames(ITradePlanTemplate.enuTemplateTarget.enuStocksFutures)
                 End If
             End If
         End If
@@ -372,7 +372,7 @@ Partial Public Class CTradePlanManager
     Private Function CloseAllPlanPositions(ByVal oTradePlan As ITradePlan, _
                                             ByRef sError As String) As Boolean
 
-        If oTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Pairs Then
+        If oTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuSpreads Then
             ' We are dealing with a Pairs trade plan
             Dim oSpreadDP As CNSDPBase, oPositionMgrPair1 As IPositionManager = Nothing, oPositionMgrPair2 As IPositionManager = Nothing
             ' A pairs plan works on its two legs, PairDP1 and PairDP2, taken from the spread data
@@ -516,14 +516,14 @@ Partial Public Class CTradePlanManager
                                             ByRef sError As String) As Boolean
         Dim bSuccess As Boolean = True
 
-        If nSymbolType = enuSymbolType.Spread OrElse nSymbolType = enuSymbolType.Synthetic Then
+        If nSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse nSymbolType = enuSymbolType.enuSymbolTypePairTrader Then
             ' We are dealing with a pairs trade plan.
             Dim oSpreadDP As CNSDPBase
             oSpreadDP = moDataManager.GetDP(sSymbol, _
                                            sCountry, _
                                            sExchange, _
                                            nSymbolType, _
-                                           enuPeriodicity.oneDay, 1)
+                                           enuPeriodicity.enuPeriodDaily, 1)
             If oSpreadDP Is Nothing Then
                 sError = "Data could not be obtained."
                 Return False
@@ -569,8 +569,8 @@ Partial Public Class CTradePlanManager
         Dim bIsPosition As Boolean
         Dim oPositionMgr As IPositionManager
 
-        If nSymbolType = enuSymbolType.Spread OrElse nSymbolType = enuSymbolType.Synthetic Then
-            Dim slPairSymbols As List(Of String) = CSymbolUtils.GetSpreadSymbols(sSymbol, nSymbolType)
+        If nSymbolType = enuSymbolType.enuSymbolTypeStockSpread OrElse nSymbolType = enuSymbolType.enuSymbolTypePairTrader Then
+            Dim slPairSymbols As List(Of String) = SpreadSymbols(sSymbol, sCountry, sExchange, nSymbolType)
             Dim oLongInfo As INSSymbol = Nothing, oShortInfo As INSSymbol = Nothing
 
             ' Get long Symbol to trade (SymbolInfo(0))
@@ -629,9 +629,9 @@ Partial Public Class CTradePlanManager
         bPositionExists = True
         bQuantityMatches = True
 
-        If oTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.Pairs Then
+        If oTradePlan.TemplateTarget = ITradePlanTemplate.enuTemplateTarget.enuSpreads Then
             ' Get the long and short symbols for this Pairs trade plan.
-            Dim slPairSymbols As List(Of String) = CSymbolUtils.GetSpreadSymbols(oTradePlan.Symbol, oTradePlan.SymbolType)
+            Dim slPairSymbols As List(Of String) = SpreadSymbols(oTradePlan.Symbol, oTradePlan.Country, oTradePlan.Exchange, oTradePlan.SymbolType)
             Dim oLongInfo As INSSymbol = Nothing, oShortInfo As INSSymbol = Nothing
 
             ' Get long Symbol to trade (SymbolInfo(0))
@@ -654,7 +654,7 @@ Partial Public Class CTradePlanManager
             oExpectedLegs = oTradePlan.GetExpectedLegs(oTradePlan.CurrentStep, Nothing, -1)
             For Each oLegInfo In oExpectedLegs.Values
 
-                If oLegInfo.OrderClass = IOrder.enuOrderClass.ShortStock Then
+                If oLegInfo.OrderClass = IOrder.enuOrderClass.enuSpreadA Then
                     oPosMgr = moClient.OpenPositionCollection.Position(oTradePlan.AccountName, oLongInfo.Symbol, oLongInfo.Country, oLongInfo.Exchange, oLongInfo.SymbolType)
                     If oPosMgr IsNot Nothing Then oPos = oPosMgr.Position(oLongInfo.Symbol, oLongInfo.SymbolType)
                 Else
@@ -673,7 +673,7 @@ Partial Public Class CTradePlanManager
                     fExpectedQuantity = Math.Abs(Fix(oTradePlan.InitialQuantity * (oTradePlan.GetExpectedLegQuantity(oLegInfo.LegID, oTradePlan.CurrentStep) / 100)))
 
                     ' Translate expected quantity into contracts if we're checking an option position
-                    If oPos.SymbolType = enuSymbolType.Option Then
+                    If oPos.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                         ' Expected quantity is in shares; dividing by the contract unit gives
                         ' contracts. For example, 1000 * 50 / 100 = 500 shares, and with a unit of
                         ' 100 that is 5 contracts. Fix truncates first, so 333.3 becomes 333.
@@ -709,7 +709,7 @@ Partial Public Class CTradePlanManager
                     If oLegInfo.OptionContract Is Nothing Then
                         oPos = oPosMgr.Position(oTradePlan.Symbol, oTradePlan.SymbolType)
                     Else
-                        oPos = oPosMgr.Position(oLegInfo.OptionContract.Symbol, enuSymbolType.Option)
+                        oPos = oPosMgr.Position(oLegInfo.OptionContract.Symbol, enuSymbolType.enuSymbolTypeOption)
                     End If
 
                     ' Obtain the quantity of open position; This value is expected to be an equity value
@@ -721,7 +721,7 @@ Partial Public Class CTradePlanManager
                         fExpectedQuantity = Math.Abs(Fix(oTradePlan.InitialQuantity * (oTradePlan.GetExpectedLegQuantity(oLegInfo.LegID, oTradePlan.CurrentStep) / 100)))
 
                         ' Translate expected quantity into contracts if we're checking an option position
-                        If oPos.SymbolType = enuSymbolType.Option Then
+                        If oPos.SymbolType = enuSymbolType.enuSymbolTypeOption Then
                             fExpectedQuantity = fExpectedQuantity / oPos.OptionContract.Unit
                         End If
 
@@ -743,6 +743,42 @@ Partial Public Class CTradePlanManager
     End Function
 
 #End Region
+#Region "Data Utils"
+    ''' <summary>
+    ''' The DAO engine opening and creating the template, profile and strategy databases.
+    ''' </summary>
+    Private Shared Function goDBEngine() As dao.DBEngine
+        Return New dao.DBEngine
+    End Function
+
+    ''' <summary>
+    ''' True when the table of oDB has the field: a query of the field alone runs.
+    ''' </summary>
+    Private Shared Function DAOFieldExists(ByVal oDB As dao.Database, ByVal sTable As String, ByVal sField As String) As Boolean
+        Try
+            oDB.OpenRecordset("Select [" & sField & "] From [" & sTable & "] Where False", dao.RecordsetTypeEnum.dbOpenForwardOnly, dao.RecordsetOptionEnum.dbReadOnly).Close()
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
+    End Function
+
+    ''' <summary>
+    ''' The two leg symbols of a spread or pair symbol, read off its daily data (first PairDP1,
+    ''' then PairDP2); empty when the symbol has no data.
+    ''' </summary>
+    Private Function SpreadSymbols(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) As List(Of String)
+        Dim colSymbols As New List(Of String)
+        Dim oSpreadDP As CNSDPBase = moDataManager.GetDP(sSymbol, sCountry, sExchange, nSymbolType, enuPeriodicity.enuPeriodDaily, 1)
+
+        If oSpreadDP IsNot Nothing AndAlso oSpreadDP.PairDP1 IsNot Nothing AndAlso oSpreadDP.PairDP2 IsNot Nothing Then
+            colSymbols.Add(oSpreadDP.PairDP1.Symbol)
+            colSymbols.Add(oSpreadDP.PairDP2.Symbol)
+        End If
+        Return colSymbols
+    End Function
+#End Region
+
     ''' <summary>
     ''' Delegate with no parameters, used to queue EnsurePlansAreUpdated through BeginInvoke.
     ''' </summary>

@@ -317,7 +317,7 @@ Partial Public Class CTradePlanManager
                     ' reported but does not keep the plan out of the cache.
                     moActiveCache.Add(sSymbol, sCountry, sExchange, lSymbolType, oTradePlan)
                     'Otherwise we will pick up Tik throggh the Quote feed 
-                    If lSymbolType <> enuSymbolType.Forex AndAlso lSymbolType <> enuSymbolType.Nanex Then
+                    If lSymbolType <> enuSymbolType.enuSymbolTypeForex Then
                         moDataManager.NotifyTicks(sSymbol, sCountry, sExchange, lSymbolType, Me)
                     End If
 
