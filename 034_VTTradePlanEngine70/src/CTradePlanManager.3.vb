@@ -92,9 +92,8 @@ Partial Public Class CTradePlanManager
 
         For Each oStep As VTBase70.ITradeStep In oTradePlan.Steps
             For Each oCondition As VTBase70.ITradeCondition In oStep.Conditions
-                ' Only entry and exit conditions carry orders that are adapted here.
-                If oCondition.ConditionType = VTBase70.ITradeCondition.enuConditionType.enuOrder _
-                        Or oCondition.ConditionType = VTBase70.ITradeCondition.enuConditionType.enuVirtual Then
+                ' Only conditions of a defined kind carry orders that are adapted here.
+                If oCondition.ConditionType <> VTBase70.ITradeCondition.enuConditionType.enuUndefined Then
                     For Each oOrder As VTBase70.ITradePlanOrder In oCondition.Orders()
                         Dim bFractionalResult As Boolean
                         Dim sUnitsOnOTB() As String

@@ -730,6 +730,7 @@ Partial Public Class CTradePlanManager
         Dim bActive As Boolean
         Dim nActiveBar As Integer
         Dim sError As String = String.Empty
+        Dim nPass As Integer
 
         If mbDisposing OrElse moClient Is Nothing Then Exit Sub
         If oTradePlan Is Nothing OrElse Not oTradePlan.Started OrElse oTradePlan.Completed OrElse oTradePlan.NumSteps <= 0 Then Exit Sub
@@ -739,7 +740,9 @@ Partial Public Class CTradePlanManager
         If nCurrentRec < 0 Then Exit Sub
         If dLastClose <= 0 Then dLastClose = dBarClose
 
-        Do
+        ' Each pass completes a step at most, so a plan looping back to a step met on the same price
+        ' stops after as many passes as it has steps.
+        For nPass = 1 To oTradePlan.NumSteps
             oStep = oTradePlan.Steps(oTradePlan.CurrentStep)
             If Not oStep.Started Then
                 oStep.Started = True
@@ -782,7 +785,7 @@ Partial Public Class CTradePlanManager
                     If Not bVirtual OrElse oCondition.ConditionMet OrElse COrderUtils.IsVirtualDependent(oTPOrder) Then
                         If Not oTPOrder.OrderError Then
                             ProcessOrder(oTradePlan.AccountName, oTradePlan.InitialQuantity, nStepStartRec, dRecentOrderLevel, dLastClose,
-                                         nCurrentRec, bVirtual, False, oTradePlan.CurrentStep, oTPOrder, oDP)
+                                         nCurrentRec, bVirtual, False, oCondition.NextStep, oTPOrder, oDP)
                         End If
                     End If
                 Next
@@ -794,7 +797,7 @@ Partial Public Class CTradePlanManager
                 End If
             Next
 
-            If oMetCondition Is Nothing Then Exit Do
+            If oMetCondition Is Nothing Then Exit For
 
             oMetCondition.Satisfied = True
             oMetCondition.DateSatisfied = dLastDate
@@ -820,7 +823,20 @@ Partial Public Class CTradePlanManager
                 Exit Sub
             End If
             oTradePlan.CurrentStep = oMetCondition.NextStep
-        Loop
+            ' A step the plan comes back to starts afresh, with its orders to be placed again.
+            oStep = oTradePlan.Steps(oTradePlan.CurrentStep)
+            If oStep.Started Then
+                oStep.Started = False
+                oStep.Completed = False
+                For Each oCondition In oStep.Conditions
+                    oCondition.ConditionMet = False
+                    oCondition.Satisfied = False
+                    For Each oTPOrder In oCondition.Orders
+                        ResetOrder(oTPOrder)
+                    Next
+                Next
+            End If
+        Next
 
         oTradePlan.ProcessedDate = dLastDate
         UpdateTradePlan(moClient.Name, oTradePlan)

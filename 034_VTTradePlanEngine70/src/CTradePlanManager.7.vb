@@ -476,8 +476,7 @@ Partial Public Class CTradePlanManager
                     bComplete = oStep.HasSubmittedOrder()
                 ElseIf Not oTradePlan.Completed And oTradePlan.CurrentStep > 0 Then
                     For Each oCondition In oStep.Conditions
-                        If oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual OrElse
-                            oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
+                        If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                             For Each oPlanOrder In oCondition.Orders()
                                 ' AndAlso binds tighter than OrElse, so an order keeps the plan
                                 ' open when it is either submitted and accepted, or filled. For
@@ -544,13 +543,12 @@ Partial Public Class CTradePlanManager
         Dim oCondition As ITradeCondition
         Dim oPlanOrder As ITradePlanOrder
 
-        ' Only trailing stop and breakout reversal orders are searched. The first case-insensitive
-        ' match on token or order number wins. When nothing matches, the result is False and the
+        ' The orders of every virtual, order or combined condition are searched. The first
+        ' case-insensitive match on token or order number wins. When nothing matches, the result is False and the
         ' ByRef outputs are not assigned.
         For Each oStep In oTradePlan.Steps
             For Each oCondition In oStep.Conditions
-                If oCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or
-                    oCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Then
+                If oCondition.ConditionType <> ITradeCondition.enuConditionType.enuUndefined Then
                     For Each oPlanOrder In oCondition.Orders()
                         If (bToken AndAlso StrComp(oPlanOrder.OrderToken, sSearchString, CompareMethod.Text) = 0) Or
                             (Not bToken AndAlso StrComp(oPlanOrder.OrderNumber, sSearchString, CompareMethod.Text) = 0) Then
@@ -633,6 +631,9 @@ Partial Public Class CTradePlanManager
                     .Symbol, .Exchange, oTradePlan.TradePlanBase, bCancelled, dCompletedDate), enuLogFrequency.EveryTime)
                 Return
             End If
+            ' The plan is marked completed first, so the saved plan reads as completed (inactive).
+            .Completed = True
+            .CompletedDate = dCompletedDate
             ' Deleting from the database and the cache is reserved for cancelled plans. A
             ' completed plan is kept and saved instead.
             If bCancelled Then
@@ -647,8 +648,6 @@ Partial Public Class CTradePlanManager
                 ' refresah the chart) ...
                 UpdateTradePlan(moClient.Name, oTradePlan)
             End If
-            .Completed = True
-            .CompletedDate = dCompletedDate
             If bCancelled Then
                 ' A cancelled trade is recalled when possible. Otherwise a normal update is sent,
                 ' as for completed plans.
@@ -884,7 +883,7 @@ Partial Public Class CTradePlanManager
         If oTradePlan IsNot Nothing Then
             If Not bEditing Then
                 nStep = oTradePlan.CurrentStep
-                nCondition = -1
+                nCondition = 0
             End If
             moDataManager.GetLastBarInfo(oDP, nEndRec, dEndDate, dLastClose)
             tState = oTradePlan.GetStateInfo(oDP, moOTUtility.IndicatorLib, GetPositionInfo(oTradePlan, oDP), bEditing, fAdjuster,
@@ -1256,7 +1255,7 @@ Partial Public Class CTradePlanManager
         If oOrder.OrderSubmitted AndAlso Not oOrder.OrderFilled Then
             moDataManager.GetLastBarInfo(oDP, nEndRec, dEndDate, dLastClose)
             If Not ProcessOrder(oTradePlan.AccountName, oTradePlan.InitialQuantity, nEndRec, oTradePlan.GetRecentOrderLevel(oOrder.LegID, oDP, nEndRec),
-                                dLastClose, nEndRec, False, False, oTradePlan.CurrentStep, oOrder, oDP) Then
+                                dLastClose, nEndRec, False, False, oTradePlan.Steps(nStep).Conditions(nCondition).NextStep, oOrder, oDP) Then
                 RevertAdjustedLevels(oOrder, bStopPrice)
                 oOrder.Adjusting = False
                 sError = TL("The order could not be replaced at the broker.")
