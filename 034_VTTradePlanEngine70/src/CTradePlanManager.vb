@@ -238,6 +238,13 @@ Partial Public Class CTradePlanManager
             moActiveCache = New CTradePlanCache()
             mcolSWLiveTrades = New Dictionary(Of String, Long)
 
+            ' The plans' table is made in the brokerage database at first use.
+            If Not DAOFieldExists(moBrokerageDB, TRADE_PLAN_TABLE, "Active") Then
+                moBrokerageDB.Execute("CREATE TABLE [" & TRADE_PLAN_TABLE & "] ([Brokerage] TEXT(255), [AccountName] TEXT(255), " & _
+                                      "[Symbol] TEXT(255), [Country] TEXT(255), [Exchange] TEXT(255), [SymbolType] LONG, " & _
+                                      "[Periodicity] LONG, [Compression] LONG, [TPExchange] TEXT(255), [TradePlanData] IMAGE, [Active] BIT)")
+            End If
+
             ' These handles are the ones Dispose later passes to the Unadvise calls.
             moClient.AdviseOrderEvents(Me, msOrderHandle)
             moClient.AdvisePositionEvents(Me, msPositionHandle)
