@@ -870,7 +870,8 @@ Partial Public Class CTradePlanManager
     End Sub
 
     ''' <summary>
-    ''' Trades of a symbol: its running plan is advanced at the last traded price.
+    ''' Trades of a symbol: its running plan is advanced at the last traded price, on the thread of
+    ''' moThreadSych when the trades come on another.
     ''' </summary>
     Private Sub NotifyTrades(ByVal oRTData As IOTRTData, ByRef afTicks() As Single, ByRef adTimes() As Date) Implements IOTDataNotifyTicks.NotifyTrades
         Dim oTradePlan As ITradePlan
@@ -878,7 +879,12 @@ Partial Public Class CTradePlanManager
         If mbDisposing OrElse moActiveCache Is Nothing OrElse oRTData Is Nothing Then Exit Sub
         If afTicks Is Nothing OrElse afTicks.Length = 0 Then Exit Sub
         oTradePlan = moActiveCache.GetPlan(oRTData.Symbol, oRTData.Country, oRTData.Exchange, oRTData.SymbolType)
-        If oTradePlan IsNot Nothing Then ProcessSymbolPlan(oTradePlan, afTicks(afTicks.Length - 1))
+        If oTradePlan Is Nothing Then Exit Sub
+        If moThreadSych IsNot Nothing AndAlso moThreadSych.InvokeRequired Then
+            moThreadSych.BeginInvoke(New Action(Of ITradePlan, Double)(AddressOf ProcessSymbolPlan), oTradePlan, CDbl(afTicks(afTicks.Length - 1)))
+        Else
+            ProcessSymbolPlan(oTradePlan, afTicks(afTicks.Length - 1))
+        End If
     End Sub
 
     ''' <summary>

@@ -79,7 +79,7 @@ Partial Public Class CTradePlanManager
     ''' event subscriptions and then releases the held references.
     ''' </summary>
     Private Sub Dispose() Implements IDisposable.Dispose
-        Dim oGraph As IOTGraph
+        Dim oGraph As CTradePlanPlotManager
 
         mbDisposing = True
 
