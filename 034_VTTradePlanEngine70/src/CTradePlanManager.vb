@@ -301,7 +301,7 @@ Partial Public Class CTradePlanManager
             lSymbolType = rsTradePlans.Fields("SymbolType").Value
             lPeriodicity = rsTradePlans.Fields("Periodicity").Value
             iCompression = rsTradePlans.Fields("Compression").Value
-            sTPExchange = rsTradePlans.Fields("TPExchange").Value
+            sTPExchange = CStr(If(IsDBNull(rsTradePlans.Fields("TPExchange").Value), "", rsTradePlans.Fields("TPExchange").Value))
 
             If IsPlanViable(sAccountName, sSymbol, sCountry, sExchange, lSymbolType) = True Then
                 br = CDBUtils.ReadBinaryData(rsTradePlans.Fields("TradePlanData"))

@@ -69,8 +69,8 @@ Public Class TradePlanManagerTests
     ''' </summary>
     Private Function NewManager() As CTradePlanManager
         Dim oAccount As IAccount = CService.Make(Of IAccount)("AccountName", "Test")
-        Dim oOrders As IOrderCollection = CService.Make(Of IOrderCollection)("ContainsOrder", True)
-        Dim oPositions As IPositionCollection = CService.Make(Of IPositionCollection)()
+        Dim oOrders As IOrderCollection = CService.Make(Of IOrderCollection)("ContainsOrder", True, "Orders", New List(Of IOrder))
+        Dim oPositions As IPositionCollection = CService.Make(Of IPositionCollection)("Positions", New List(Of IPositionManager))
         Dim oClient As IBrokerClient
         Dim oDataManager As IDataManager
         Dim oUtility As IOTUtility
@@ -140,6 +140,7 @@ Public Class TradePlanManagerTests
         oPlan.Symbol = moDP.Symbol
         oPlan.Country = moDP.Country
         oPlan.Exchange = moDP.Exchange
+        oPlan.TPExchange = moDP.Exchange
         oPlan.SymbolType = moDP.SymbolType
         oPlan.Periodicity = moDP.Periodicity
         oPlan.Compression = moDP.Compression
