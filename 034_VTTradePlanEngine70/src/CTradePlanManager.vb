@@ -191,6 +191,8 @@ Partial Public Class CTradePlanManager
 
         mcolAllStops = New SortedList
         mcolTradePlanPlots = New SortedList
+        ' The part's licence check, asked when templates of the licensed modules are cached.
+        If goSecurity Is Nothing Then goSecurity = New CSecurity
 
         'Set our member variables to the passed in objects
         moClient = oClient
