@@ -545,7 +545,7 @@ Partial Public Class CTradePlanManager
                 oPlan.InitialQuantity = fEntry
                 ' This goes through the editor's validation handler, so mbOverrideStopRequirement
                 ' can waive the broker stop, and the fourth argument is False here. Only a
-                ' Complete result starts the plan.
+                ' result without a validation error starts the plan.
                 moTradePlanEditor_OnValidateTradePlan(oPlan, moClient.OrderSupport, bRequireBrokerStop, nError, sError)
                 If nError = VTBase70.ITradePlan.enuValidationError.enuNoError Then
                     StartTradePlan(oPlan, False)

@@ -289,7 +289,7 @@ Partial Public Class CTradePlanManager
         ' template we can find of the appropriate symbol type.
         If oDP.SymbolType = enuSymbolType.enuSymbolTypeFuture OrElse
             oDP.SymbolType = enuSymbolType.enuSymbolTypeCommodity Then
-            ' Futures and cash commodities are switched to the first non-optionable template when
+            ' Futures and cash commodities are switched to the first stocks-and-futures template when
             ' the default targets something else. If the default itself failed to load, this block
             ' is skipped and Nothing is returned at 284.
             If oTemplate IsNot Nothing AndAlso oTemplate.Target <> ITradePlanTemplate.enuTemplateTarget.enuStocksFutures Then
@@ -761,7 +761,7 @@ Partial Public Class CTradePlanManager
             If moActiveCache.Contains(sSymbol, sCountry, sExchange, nSymbolType) Then
                 oTradePlan = moActiveCache.GetPlan(sSymbol, sCountry, sExchange, nSymbolType)
             End If
-            ' Only for symbols that are not futures or cash commodities, a cached non-optionable
+            ' Only for symbols that are not futures or cash commodities, a cached spread
             ' plan can match through either leg of its daily paired data set.
             If oTradePlan Is Nothing AndAlso nSymbolType <> enuSymbolType.enuSymbolTypeCommodity AndAlso nSymbolType <> enuSymbolType.enuSymbolTypeFuture Then
                 colPlans = moActiveCache.PlansByTemplateTarget(ITradePlanTemplate.enuTemplateTarget.enuSpreads)

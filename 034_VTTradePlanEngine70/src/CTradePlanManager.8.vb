@@ -61,7 +61,7 @@ Partial Public Class CTradePlanManager
 #Region "Validations"
     ''' <summary>
     ''' Only Forex symbols are checked; every other symbol type passes. The symbol's rate code and
-    ''' contributor must match the broker settings. On success nError stays Unknown and sError stays
+    ''' contributor must match the broker settings. On success nError stays enuNoError and sError stays
     ''' empty.
     ''' </summary>
     Private Function ValidateSymbol(ByVal oTradePlan As ITradePlan, ByVal oClient As IBrokerClient, _
