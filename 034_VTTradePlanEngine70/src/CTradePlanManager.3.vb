@@ -31,7 +31,7 @@ Partial Public Class CTradePlanManager
         Dim oValidatePlan As VTBase70.ITradePlan
 
         ' Starts as success; every failing path below sets its own code before returning False.
-        nError = VTBase70.ITradePlan.enuValidationError.Validation_Success
+        nError = VTBase70.ITradePlan.enuValidationError.enuNoError
 
         ' Symbol validation is skipped for paper-based clients.
         If moClient.PaperBased = False Then
@@ -43,7 +43,7 @@ Partial Public Class CTradePlanManager
         If Not oTradePlan.Validate(oOrderSupport, False, bRequireBrokerStop, nError, sError) Then Return False
 
         If Not moClient.ValidateTradePlan(oTradePlan, sError) Then
-            nError = VTBase70.ITradePlan.enuValidationError.Validation_BrokerError
+            nError = VTBase70.ITradePlan.enuValidationError.enuTradePlanError
             Return False
         End If
 
@@ -67,12 +67,12 @@ Partial Public Class CTradePlanManager
                 If Not oValidatePlan.ValidateForExecution(oOrderSupport, oDP, moOTUtility.IndicatorLib(), moOTUtility.Mode, bValidateQuantity, nError, sError) Then
                     ' Overwrites whatever code ValidateForExecution set, while keeping the sError
                     ' text it produced.
-                    nError = VTBase70.ITradePlan.enuValidationError.Validation_BackTestFailure
+                    nError = VTBase70.ITradePlan.enuValidationError.enuTradePlanError
                     Return False
                 End If
             Else
                 'This should never happen, but just in case it does.
-                nError = VTBase70.ITradePlan.enuValidationError.Validation_NoData
+                nError = VTBase70.ITradePlan.enuValidationError.enuTradePlanError
                 ' %1 is replaced with the plan's symbol.
                 sError = TL("Could not obtain data for validation!  Please ensure you have data for symbol '%1'.", oTradePlan.Symbol)
                 Return False
@@ -92,9 +92,8 @@ Partial Public Class CTradePlanManager
 
         For Each oStep As VTBase70.ITradeStep In oTradePlan.Steps
             For Each oCondition As VTBase70.ITradeCondition In oStep.Conditions
-                ' Only entry and exit conditions carry orders that are adapted here.
-                If oCondition.ConditionType = VTBase70.ITradeCondition.enuConditionType.Entry_Condition _
-                        Or oCondition.ConditionType = VTBase70.ITradeCondition.enuConditionType.Exit_Condition Then
+                ' Only conditions of a defined kind carry orders that are adapted here.
+                If oCondition.ConditionType <> VTBase70.ITradeCondition.enuConditionType.enuUndefined Then
                     For Each oOrder As VTBase70.ITradePlanOrder In oCondition.Orders()
                         Dim bFractionalResult As Boolean
                         Dim sUnitsOnOTB() As String
@@ -104,11 +103,11 @@ Partial Public Class CTradePlanManager
 
                         ' Standard orders and spread templates use the plan's own symbol type for
                         ' support lookups; every other order class is looked up as an option.
-                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Standard_Order OrElse
-                                oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Spread_Template Then
+                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuStockFuture OrElse
+                                oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpread Then
                             nOrderClass = oTradePlan.SymbolType
                         Else
-                            nOrderClass = VTBase70.enuSymbolType.Option
+                            nOrderClass = VTBase70.enuSymbolType.enuSymbolTypeOption
                         End If
 
                         ' Only a supported order type with an unsupported TIF is changed. An
@@ -154,7 +153,7 @@ Partial Public Class CTradePlanManager
                 Return Nothing
             End If
 
-            If oTradePlan.TemplateTarget = VTBase70.ITradePlanTemplate.enuTemplateTarget.Option_Strategy Then
+            If oTradePlan.TemplateTarget = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuOptions Then
                 ' Option strategies size positions at no less than 100 and everything else at no
                 ' less than 1. For example, InitialQuantity 0 gives 100 or 1, while 250 stays 250.
                 nNewQuantity = System.Math.Max(oTradePlan.InitialQuantity, 100.0!)
@@ -329,7 +328,7 @@ Partial Public Class CTradePlanManager
 
         ' Only spread strategy plans are changed; every other target returns with the plan
         ' untouched.
-        If oTradePlan.TemplateTarget <> VTBase70.ITradePlanTemplate.enuTemplateTarget.Spread_Strategy Then Return
+        If oTradePlan.TemplateTarget <> VTBase70.ITradePlanTemplate.enuTemplateTarget.enuSpreads Then Return
 
         If bTemplateStyle Then
             For Each oStep As VTBase70.ITradeStep In oTradePlan.Steps
@@ -341,9 +340,9 @@ Partial Public Class CTradePlanManager
                         ' every order in that condition with a single Spread_Template clone. Exit
                         ' For stops after it, so later entry orders in the same condition are
                         ' dropped.
-                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Entry_Spread_Order Then
+                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpreadA Then
                             oEntryOrder = oOrder.Clone
-                            oEntryOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Spread_Template
+                            oEntryOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpread
                             oCondition.Orders.Clear()
                             oCondition.Orders.Add(oEntryOrder)
                             Exit For
@@ -358,24 +357,24 @@ Partial Public Class CTradePlanManager
                         ' Execution style: each Spread_Template is replaced by two clones. The
                         ' entry keeps the template's action and the exit gets the opposite one,
                         ' e.g. Buy_To_Open becomes entry Buy_To_Open plus exit Sell_To_Close.
-                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Spread_Template Then
+                        If oOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpread Then
                             oClonedEntryOrder = oOrder.Clone 'This gets added as a one time order
                             oSpreadOrder = oOrder.Clone 'This gets transformed into the exit order
                             'Identify both orders as mirrors of each other
-                            oClonedEntryOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Entry_Spread_Order
-                            oSpreadOrder.OrderClass = VTBase70.IOrder.enuOrderClass.Exit_Spread_Order
+                            oClonedEntryOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpreadA
+                            oSpreadOrder.OrderClass = VTBase70.IOrder.enuOrderClass.enuSpreadB
 
                             ' Any action not listed leaves the exit clone with the template's own
                             ' action.
                             Select Case oClonedEntryOrder.OrderAction
-                                Case VTBase70.IOrder.enuOrderAction.Buy_To_Open
-                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.Sell_To_Close
-                                Case VTBase70.IOrder.enuOrderAction.Buy_To_Close
-                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.Sell_To_Open
-                                Case VTBase70.IOrder.enuOrderAction.Sell_To_Open
-                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.Buy_To_Close
-                                Case VTBase70.IOrder.enuOrderAction.Sell_To_Close
-                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.Buy_To_Open
+                                Case VTBase70.IOrder.enuOrderAction.enuBuy
+                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.enuSell
+                                Case VTBase70.IOrder.enuOrderAction.enuCover
+                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.enuSellShort
+                                Case VTBase70.IOrder.enuOrderAction.enuSellShort
+                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.enuCover
+                                Case VTBase70.IOrder.enuOrderAction.enuSell
+                                    oSpreadOrder.OrderAction = VTBase70.IOrder.enuOrderAction.enuBuy
                             End Select
                             oCondition.Orders.Remove(oOrder)
                             oCondition.Orders.Add(oClonedEntryOrder)
@@ -405,7 +404,7 @@ Partial Public Class CTradePlanManager
         End Get
     End Property
 
-    Private ReadOnly Property ChartPlot(sChartID As String) As VTBase70.CGraphBase Implements VTBase70.ITradePlanManager.Item
+    Private ReadOnly Property GraphObject(sChartID As String) As VTBase70.CGraphBase Implements VTBase70.ITradePlanManager.GraphObject
         Get
             ' An unknown chart ID returns Nothing instead of throwing.
             If mcolTradePlanPlots.Contains(sChartID) = True Then
@@ -415,6 +414,52 @@ Partial Public Class CTradePlanManager
             End If
         End Get
     End Property
+
+    ''' <summary>
+    ''' The chart's chevron plot, made on the chart's first call and given the chart's picture and
+    ''' data each time; one plot a chart ID.
+    ''' </summary>
+    Private Function ChartPlot(ByVal sChartID As String, ByVal oPicture As VTBase70.IOTPicture, ByVal oDP As VTBase70.CNSDPBase) As CTradePlanPlotManager
+        Dim oPlot As CTradePlanPlotManager
+
+        If mcolTradePlanPlots.Contains(sChartID) Then
+            oPlot = mcolTradePlanPlots.Item(sChartID)
+        Else
+            oPlot = New CTradePlanPlotManager(Me, moDataManager, moOTUtility)
+            mcolTradePlanPlots.Add(sChartID, oPlot)
+        End If
+        oPlot.Initialize(oPicture, Nothing, oDP)
+        Return oPlot
+    End Function
+
+    Private Function ChevronAreaWidth(sChartID As String, oPicture As VTBase70.IOTPicture, oDP As VTBase70.CNSDPBase) As Integer Implements VTBase70.ITradePlanManager.ChevronAreaWidth
+        If mbDisposing OrElse oDP Is Nothing Then Return 0
+        Return ChartPlot(sChartID, oPicture, oDP).ChevronAreaWidth()
+    End Function
+
+    ''' <summary>
+    ''' Fills the chart's chevron buffers over all its bars; DrawBuffers shows them.
+    ''' </summary>
+    Private Sub DrawIntoBuffers(oDP As VTBase70.CNSDPBase, oPlot As VTBase70.CSystemPlotBase, sChartID As String) Implements VTBase70.ITradePlanManager.DrawIntoBuffers
+        If mbDisposing OrElse oDP Is Nothing OrElse oPlot Is Nothing Then Exit Sub
+        ChartPlot(sChartID, oPlot.Picture, oDP).Draw(0, 0, 0, 0, 0, oDP.NumRec - 1)
+    End Sub
+
+    Private Sub DrawBuffers(sChartID As String) Implements VTBase70.ITradePlanManager.DrawBuffers
+        If mcolTradePlanPlots IsNot Nothing AndAlso mcolTradePlanPlots.Contains(sChartID) Then
+            CType(mcolTradePlanPlots.Item(sChartID), CTradePlanPlotManager).DrawBuffers()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Called when the chart closes: its plot releases its buffers and is forgotten.
+    ''' </summary>
+    Private Sub DestroyPlot(sChartID As String) Implements VTBase70.ITradePlanManager.DestroyPlot
+        If mcolTradePlanPlots IsNot Nothing AndAlso mcolTradePlanPlots.Contains(sChartID) Then
+            CType(mcolTradePlanPlots.Item(sChartID), CTradePlanPlotManager).Terminate()
+            mcolTradePlanPlots.Remove(sChartID)
+        End If
+    End Sub
 
     Private ReadOnly Property FulcrumManager() As VTBase70.IFulcrumManager Implements VTBase70.ITradePlanManager.FulcrumManager
         Get
@@ -471,15 +516,15 @@ Partial Public Class CTradePlanManager
                 ' The short plan always takes the same symbol type as the long plan.
                 oTemplate.ShortPlan.SymbolType = oTemplate.LongPlan.SymbolType
             Else
-                If oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.Regular_Execution Then
-                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.Instrument
-                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.Instrument
-                ElseIf oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.Option_Strategy Then
-                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.Option
-                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.Option
+                If oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuStocksFutures Then
+                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeStock
+                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeStock
+                ElseIf oTemplate.Target = VTBase70.ITradePlanTemplate.enuTemplateTarget.enuOptions Then
+                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeOption
+                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeOption
                 Else
-                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.Spread
-                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.Spread
+                    oTemplate.LongPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeStockSpread
+                    oTemplate.ShortPlan.SymbolType = VTBase70.enuSymbolType.enuSymbolTypeStockSpread
                 End If
             End If
 

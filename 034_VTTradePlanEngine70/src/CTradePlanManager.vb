@@ -57,11 +57,29 @@ Partial Public Class CTradePlanManager
     Private mcolSWLiveTrades As Dictionary(Of String, Long)
 
     ''' <summary>
+    ''' Made by the broker client once it has connected. The trade server and the thread-synch
+    ''' window are kept before Initialize runs, because loading the plans already reaches them.
+    ''' </summary>
+    Public Sub New(ByVal oClient As IBrokerClient, _
+                   ByVal oDataManager As IDataManager, _
+                   ByVal oAnalyzeManager As IAnalyzeManager, _
+                   ByVal oOTUtility As IOTUtility, _
+                   ByVal oSWLiveTradeServer As CSWLiveTradeServerAPI, _
+                   ByVal oThreadSynch As frmThreadSynch, _
+                   ByVal oBrokerageDB As Database)
+        moSWLiveTradeServer = oSWLiveTradeServer
+        moThreadSych = oThreadSynch
+        moOTWeb = New COTWeb
+        moVendorUtils = New CVendorUtils
+        Initialize(oClient, oDataManager, oAnalyzeManager, oOTUtility, oBrokerageDB)
+    End Sub
+
+    ''' <summary>
     ''' Flushes pending plan updates, terminates plots, closes the plan and template windows, drops
     ''' event subscriptions and then releases the held references.
     ''' </summary>
     Private Sub Dispose() Implements IDisposable.Dispose
-        Dim oGraph As IOTGraph
+        Dim oGraph As CTradePlanPlotManager
 
         mbDisposing = True
 
@@ -173,6 +191,8 @@ Partial Public Class CTradePlanManager
 
         mcolAllStops = New SortedList
         mcolTradePlanPlots = New SortedList
+        ' The part's licence check, asked when templates of the licensed modules are cached.
+        If goSecurity Is Nothing Then goSecurity = New CSecurity
 
         'Set our member variables to the passed in objects
         moClient = oClient
@@ -206,9 +226,8 @@ Partial Public Class CTradePlanManager
         If File.Exists(CTradePlanUtils.TemplatePath & msDefaultTemplate & CTradePlanUtils.TemplateExtension) = False Then
             'The default template does not exist...set it to the First Template
             colTemplateNames = TemplateNames()
-            ' Falls back to the first cached template name; if the templates folder holds none,
-            ' indexing at 0 throws.
-            msDefaultTemplate = colTemplateNames(0)
+            ' Falls back to the first cached template name, when the templates folder holds one.
+            If colTemplateNames.Count > 0 Then msDefaultTemplate = colTemplateNames(0)
         End If
         mbOverrideStopRequirement = oIni.LoadData(INI_SECTION_OPTIONS, "OmniPilotOverrideRequirements", False)
 
@@ -220,6 +239,13 @@ Partial Public Class CTradePlanManager
         If moClient IsNot Nothing Then
             moActiveCache = New CTradePlanCache()
             mcolSWLiveTrades = New Dictionary(Of String, Long)
+
+            ' The plans' table is made in the brokerage database at first use.
+            If Not DAOFieldExists(moBrokerageDB, TRADE_PLAN_TABLE, "Active") Then
+                moBrokerageDB.Execute("CREATE TABLE [" & TRADE_PLAN_TABLE & "] ([Brokerage] TEXT(255), [AccountName] TEXT(255), " & _
+                                      "[Symbol] TEXT(255), [Country] TEXT(255), [Exchange] TEXT(255), [SymbolType] LONG, " & _
+                                      "[Periodicity] LONG, [Compression] LONG, [TPExchange] TEXT(255), [TradePlanData] IMAGE, [Active] BIT)")
+            End If
 
             ' These handles are the ones Dispose later passes to the Unadvise calls.
             moClient.AdviseOrderEvents(Me, msOrderHandle)
@@ -277,7 +303,7 @@ Partial Public Class CTradePlanManager
             lSymbolType = rsTradePlans.Fields("SymbolType").Value
             lPeriodicity = rsTradePlans.Fields("Periodicity").Value
             iCompression = rsTradePlans.Fields("Compression").Value
-            sTPExchange = rsTradePlans.Fields("TPExchange").Value
+            sTPExchange = CStr(If(IsDBNull(rsTradePlans.Fields("TPExchange").Value), "", rsTradePlans.Fields("TPExchange").Value))
 
             If IsPlanViable(sAccountName, sSymbol, sCountry, sExchange, lSymbolType) = True Then
                 br = CDBUtils.ReadBinaryData(rsTradePlans.Fields("TradePlanData"))
@@ -300,7 +326,7 @@ Partial Public Class CTradePlanManager
                     ' reported but does not keep the plan out of the cache.
                     moActiveCache.Add(sSymbol, sCountry, sExchange, lSymbolType, oTradePlan)
                     'Otherwise we will pick up Tik throggh the Quote feed 
-                    If lSymbolType <> enuSymbolType.Forex AndAlso lSymbolType <> enuSymbolType.Nanex Then
+                    If lSymbolType <> enuSymbolType.enuSymbolTypeForex Then
                         moDataManager.NotifyTicks(sSymbol, sCountry, sExchange, lSymbolType, Me)
                     End If
 
