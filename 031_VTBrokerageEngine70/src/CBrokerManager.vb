@@ -25,6 +25,7 @@ Public Class CBrokerManager
     Private ReadOnly moClients As New CBrokerClientCollection
     Private moSettings As CBrokerSettings
     Private moDataManager As CDataManager
+    Private moAnalyzeManager As CAnalyzeManager
     Private mfrmBrokerManager As frmBrokerManager
     Private moOTUtility As IOTUtility
 
@@ -48,7 +49,7 @@ Public Class CBrokerManager
 #Region " Joined "
 
     ''' <summary>
-    ''' Opens the brokerage settings, makes the data manager over the program's signal watch and
+    ''' Opens the brokerage settings, makes the data and analysis managers over the program's signal watch and
     ''' the Elite Broker client over them and the program's utility (the OT notify objects are it).
     ''' </summary>
     Public Sub Initialize(ByVal oSignalWatch As IOTSignalWatch, ByVal oDPManager As IOTDPMgr, ByVal oOTAlertNotify As IAlertNotify, ByVal oOTFulcrumNotify As IFulcrumNotify, ByVal oOTOrderNotify As IOrderEventsNotify, ByVal oOTPositionNotify As IPositionEventsNotify, ByVal oOTOrderNotificationNotify As IOrderNotificationEventsNotify, ByVal oOTBrokerNotify As IBrokerEventsNotify, ByVal nCustNum As Integer) Implements IBrokerManager.Initialize
@@ -56,10 +57,11 @@ Public Class CBrokerManager
         Try
             moSettings = New CBrokerSettings
             moDataManager = New CDataManager(oSignalWatch, oDPManager)
+            moAnalyzeManager = New CAnalyzeManager(oSignalWatch)
             moOTUtility = TryCast(oOTBrokerNotify, IOTUtility)
 
             Dim oEliteClient As Object = CreateObject(ELITE_CLIENT_PROGID)
-            oEliteClient.Initialize(moOTUtility, moDataManager, Nothing)
+            oEliteClient.Initialize(moOTUtility, moDataManager, moAnalyzeManager)
             moClients.AddClient(ELITE_BROKER, oEliteClient)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -213,6 +215,7 @@ Public Class CBrokerManager
         moClients.ClearClients()
         If Not moSettings Is Nothing Then moSettings.Dispose()
         moSettings = Nothing
+        If Not moAnalyzeManager Is Nothing Then moAnalyzeManager.Dispose()
     End Sub
 
     ''' <summary>
@@ -312,6 +315,12 @@ Public Class CBrokerManager
         Return nWidth
     End Function
 
+    Public ReadOnly Property AnalyzeManager() As IAnalyzeManager Implements IBrokerManager.AnalyzeManager
+        Get
+            Return moAnalyzeManager
+        End Get
+    End Property
+
 #End Region
 
 #Region " Not joined yet "
@@ -379,13 +388,6 @@ Public Class CBrokerManager
     Public ReadOnly Property AlertManager() As IAlertManager Implements IBrokerManager.AlertManager
         Get
             NotJoined("AlertManager")
-            Return Nothing
-        End Get
-    End Property
-
-    Public ReadOnly Property AnalyzeManager() As IAnalyzeManager Implements IBrokerManager.AnalyzeManager
-        Get
-            NotJoined("AnalyzeManager")
             Return Nothing
         End Get
     End Property
