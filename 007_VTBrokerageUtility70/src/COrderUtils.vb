@@ -173,8 +173,8 @@ Public NotInheritable Class COrderUtils
 
     ''' <summary>
     ''' The order support of a paper account: market, limit, stop and stop-limit orders, every
-    ''' action, the default route, day and good-till-cancelled, for stocks, futures, options and
-    ''' forex.
+    ''' action, the default route, day and good-till-cancelled, for stocks (optionable or not),
+    ''' futures, options and forex.
     ''' </summary>
     Public Shared Function GetBaseOrderSupport() As IOrderSupport
         Dim sNativeInfo As String = String.Empty
@@ -184,7 +184,7 @@ Public NotInheritable Class COrderUtils
             oSupport.DefaultRoute = DefaultRoute
             Dim anActions() As IOrder.enuOrderAction = {IOrder.enuOrderAction.enuBuy, IOrder.enuOrderAction.enuSell, IOrder.enuOrderAction.enuSellShort, IOrder.enuOrderAction.enuCover}
             Dim anTIFs() As IOrder.enuTimeInForce = {IOrder.enuTimeInForce.enuDay, IOrder.enuTimeInForce.enuGTC}
-            For Each nSymbolType As enuSymbolType In New enuSymbolType() {enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeOption, enuSymbolType.enuSymbolTypeForex}
+            For Each nSymbolType As enuSymbolType In New enuSymbolType() {enuSymbolType.enuSymbolTypeStock, enuSymbolType.enuSymbolTypeOptionableEquity, enuSymbolType.enuSymbolTypeFuture, enuSymbolType.enuSymbolTypeOption, enuSymbolType.enuSymbolTypeForex}
                 For Each nOrderType As IOrder.enuOrderType In New IOrder.enuOrderType() {IOrder.enuOrderType.enuMarket, IOrder.enuOrderType.enuLimit, IOrder.enuOrderType.enuStopMarket, IOrder.enuOrderType.enuStopLimit}
                     oSupport.AddOrderTypeSupport(nSymbolType, nOrderType, anActions, New String() {DefaultRoute}, anTIFs, False)
                 Next

@@ -428,7 +428,7 @@ Partial Public Class CTradePlanManager
             oPlot = New CTradePlanPlotManager(Me, moDataManager, moOTUtility)
             mcolTradePlanPlots.Add(sChartID, oPlot)
         End If
-        oPlot.Initialize(oPicture, Nothing, oDP)
+        oPlot.Initialize(oPicture, TryCast(oPicture, VTBase70.IOTGraphManager), oDP)
         Return oPlot
     End Function
 

@@ -706,7 +706,7 @@ Partial Public Class CTradePlanManager
     ''' its orders (orders riding the stop's level are placed at once), and when it has orders it is
     ''' met once one of them fills. The first met condition completes the step, the step's other
     ''' working orders are cancelled and the condition's NextStep starts and is processed at once;
-    ''' a NextStep outside the plan completes the plan.
+    ''' a NextStep of 0 (the only earlier step a condition may name) or outside the plan completes it.
     ''' </summary>
     Private Sub ProcessPlan(ByVal oTradePlan As ITradePlan, ByVal oDP As CNSDPBase, ByVal dLastClose As Double)
 
@@ -817,7 +817,7 @@ Partial Public Class CTradePlanManager
                                           oTradePlan.CurrentStep, oMetCondition.NextStep), CLogUtils.enuLogFrequency.EveryTime)
 
             oTradePlan.PreviousStep = oTradePlan.CurrentStep
-            If oMetCondition.NextStep < 0 OrElse oMetCondition.NextStep >= oTradePlan.NumSteps OrElse
+            If oMetCondition.NextStep <= 0 OrElse oMetCondition.NextStep >= oTradePlan.NumSteps OrElse
                oMetCondition.NextStep = oTradePlan.CurrentStep Then
                 CompleteTradePlan(oTradePlan, Nothing, dLastDate, False)
                 Exit Sub

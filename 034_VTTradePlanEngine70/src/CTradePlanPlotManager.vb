@@ -1805,8 +1805,9 @@ CheckNextOrd:
             End If
         Next
 
+        ' Counted non-price conditions may all be initial tags, which leave anPos2 empty.
         If mnNonPriceConditions > 0 Then
-            DrawNonPriceStops(anPos2)
+            DrawNonPriceStops(If(anPos2, New Integer() {}))
         End If
 
     End Sub

@@ -260,6 +260,16 @@ Friend Class frmTradePlanSetup
         If oClone IsNot Nothing Then oTradePlan = oClone
         moTradePlan = oTradePlan
         mbCopyLongPlan = bCopyLongPlan
+        ' A template's plan comes without a symbol; it is set up for the window's.
+        If String.IsNullOrEmpty(moTradePlan.Symbol) AndAlso moDP IsNot Nothing Then
+            moTradePlan.Symbol = moDP.Symbol
+            moTradePlan.Country = moDP.Country
+            moTradePlan.Exchange = moDP.Exchange
+            moTradePlan.TPExchange = moDP.Exchange
+            moTradePlan.SymbolType = moDP.SymbolType
+            moTradePlan.Periodicity = moDP.Periodicity
+            moTradePlan.Compression = moDP.Compression
+        End If
 
         mbLoading = True
         Try
