@@ -263,14 +263,15 @@ Public Class CSWLiveEliteBrokerAPI
             oNew.SymbolObject = New CSWLiveSymbol With {.Symbol = oSymbol.Symbol, .Country = oSymbol.Country, .SymbolType = oSymbol.SymbolType}
             oNew.OrderEvent = IOrder.enuOrderEvent.enuOrderAcknowleged
             TellOrder(oNew)
+            ' Every order works before it fills, so the client sees it among its open orders first.
+            oNew.OrderEvent = IOrder.enuOrderEvent.enuOrderLive
+            mcolOpenOrders.Add(oNew.ID, oNew)
+            TellOrder(oNew)
 
             If dPrice > 0 AndAlso Reached(oNew, dPrice) Then
                 Fill(oNew, dPrice)
-            Else
-                oNew.OrderEvent = IOrder.enuOrderEvent.enuOrderLive
-                mcolOpenOrders.Add(oNew.ID, oNew)
-                TellOrder(oNew)
-                If Not moDataManager Is Nothing Then moDataManager.NotifyTicks(oSymbol.Symbol, oSymbol.Country, oSymbol.Exchange, oSymbol.SymbolType, moTickWatch)
+            ElseIf Not moDataManager Is Nothing Then
+                moDataManager.NotifyTicks(oSymbol.Symbol, oSymbol.Country, oSymbol.Exchange, oSymbol.SymbolType, moTickWatch)
             End If
         End SyncLock
         Return True
