@@ -21,4 +21,15 @@ Public Class CReportingEngineLib
         End Try
 
     End Sub
+
+    ''' <summary>
+    ''' Shows a report in the report window (frmReport), whose sort list offers colSortFields.
+    ''' </summary>
+    Public Sub ShowReport(ByVal nReportType As enuReportTypes, ByVal oReport As CrystalDecisions.CrystalReports.Engine.ReportDocument, ByVal sReportTitle As String, ByVal colSortFields As SortedList)
+        Dim frm As New frmReport
+
+        frm.Initialize(nReportType, oReport, sReportTitle, colSortFields)
+        frm.Show()
+    End Sub
+
 End Class

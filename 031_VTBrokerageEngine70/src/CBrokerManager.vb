@@ -321,14 +321,74 @@ Public Class CBrokerManager
         End Get
     End Property
 
+    ''' <summary>
+    ''' The brokerage reports of the default broker client, else the connected Elite client, through
+    ''' the reporting engine: its
+    ''' accounts (enuPortfolioAccountSummary), or an account's positions closed between the two
+    ''' dates (enuPortfolioClosedPositions), shown in the report window. Other report types, or no
+    ''' connected client, give False. The program has no printer, so bPrint shows the report too.
+    ''' </summary>
+    Public Function GenerateReport(ByVal oDPMgr As IOTDPMgr, ByVal nReportType As enuReportTypes, ByVal sAccountName As String, ByVal dBeginDate As Date, ByVal dEndDate As Date, ByVal bShortTerm As Boolean, ByVal bPrint As Boolean) As Boolean Implements IBrokerManager.GenerateReport
+        Dim sNativeInfo As String = String.Empty
+        Dim oBroker As IBrokerClient = DefaultBroker
+        Dim oReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
+        Dim dtRows As New DataTable("Report")
+        Dim colSortFields As New SortedList
+        Dim sTitle As String
+
+        Try
+            If (oBroker Is Nothing OrElse Not oBroker.Connected) AndAlso EliteConnected Then oBroker = moClients(ELITE_BROKER)
+            If oBroker Is Nothing OrElse Not oBroker.Connected Then Return False
+            Select Case nReportType
+                Case enuReportTypes.enuPortfolioAccountSummary
+                    sTitle = TL("Accounts of %1", oBroker.Broker)
+                    oReport = New VTReportingEngine70.CReportBrokerageAccounts
+                    For Each sColumn As String In {"AccountName", "CurrentCash", "CurrentEquity", "CurrentBP", "Margin"}
+                        dtRows.Columns.Add(sColumn, If(sColumn = "AccountName", GetType(String), GetType(Double)))
+                    Next
+                    For Each oAccount As IAccount In oBroker.AccountCollection.Accounts
+                        dtRows.Rows.Add(oAccount.AccountName, oAccount.CurrentCash, oAccount.CurrentEquity, oAccount.CurrentBP, oAccount.Margin)
+                    Next
+                    colSortFields.Add(0, "AccountName")
+                Case enuReportTypes.enuPortfolioClosedPositions
+                    sTitle = TL("Closed positions of %1", sAccountName)
+                    oReport = New VTReportingEngine70.CReportBrokerageClosedPositions
+                    dtRows.Columns.Add("Symbol", GetType(String))
+                    dtRows.Columns.Add("EntryDate", GetType(Date))
+                    dtRows.Columns.Add("ExitDate", GetType(Date))
+                    dtRows.Columns.Add("EntryPrice", GetType(Double))
+                    dtRows.Columns.Add("ExitPrice", GetType(Double))
+                    dtRows.Columns.Add("RealizedPL", GetType(Double))
+                    For Each oManager As IPositionManager In oBroker.HistPositionCollection.PositionsByAccount(sAccountName)
+                        For Each oPosition As IPosition In oManager.Positions
+                            If oPosition.ExitDate.Date >= dBeginDate.Date AndAlso oPosition.ExitDate.Date <= dEndDate.Date Then
+                                dtRows.Rows.Add(oPosition.Symbol, oPosition.EntryDate, oPosition.ExitDate, oPosition.EntryPrice, oPosition.ExitPrice, oPosition.RealizedPL)
+                            End If
+                        Next
+                    Next
+                    oReport.SetParameterValue("Account_Name", sAccountName)
+                    oReport.SetParameterValue("Begin_Date", dBeginDate)
+                    oReport.SetParameterValue("End_Date", dEndDate)
+                    colSortFields.Add(0, "ExitDate")
+                    colSortFields.Add(1, "Symbol")
+                Case Else
+                    Return False
+            End Select
+            oReport.SetDataSource(dtRows)
+            oReport.SetParameterValue("REPORT_TITLE", sTitle)
+            oReport.SetParameterValue("Broker", oBroker.Broker)
+            oReport.Refresh()
+            Call New VTReportingEngine70.CReportingEngineLib().ShowReport(nReportType, oReport, sTitle, colSortFields)
+            Return True
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
+        Return False
+    End Function
+
 #End Region
 
 #Region " Not joined yet "
-
-    Public Function GenerateReport(ByVal oDPMgr As IOTDPMgr, ByVal nReportType As enuReportTypes, ByVal sAccountName As String, ByVal dBeginDate As Date, ByVal dEndDate As Date, ByVal bShortTerm As Boolean, ByVal bPrint As Boolean) As Boolean Implements IBrokerManager.GenerateReport
-        NotJoined("GenerateReport")
-        Return Nothing
-    End Function
 
     Public Sub EditEliteTraderSettings() Implements IBrokerManager.EditEliteTraderSettings
         NotJoined("EditEliteTraderSettings")

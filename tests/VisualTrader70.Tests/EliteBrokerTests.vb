@@ -13,7 +13,8 @@ Public Class EliteBrokerTests
     ''' connects the Elite Broker client to the in-process server at the address of the settings.
     ''' Through the client an account is added, a market order fills at the store's last close and a
     ''' limit order below the market works: the window lists the account, the working order and the
-    ''' position, which holds the fill.
+    ''' position, which holds the fill. Sold again, the position is the one row of the report of the
+    ''' account's positions closed today.
     ''' </summary>
     <Fact>
     Public Sub OrdersThroughTheEliteClientReachTheBrokerWindowsLists()
@@ -47,6 +48,17 @@ Public Class EliteBrokerTests
                 Assert.Equal(100.0F, oPosition.CloseableQuantity)
                 Assert.Equal(90.0 + BARS - 1, oPosition.EntryPrice)
                 Assert.Equal(100000 - 100 * (90.0 + BARS - 1), oClient.DefaultAccount.CurrentCash)
+
+                Dim tSell As IBrokerClient.TypePlaceOrderDetails = Order(IOrder.enuOrderType.enuMarket, 0)
+                tSell.nOrderAction = IOrder.enuOrderAction.enuSell
+                Assert.True(oClient.PlaceOrder(tSell, sError), sError)
+                For n As Integer = 1 To 20
+                    Application.DoEvents()
+                Next n
+                Assert.True(modUtilityMain.goBrokerManager.GenerateReport(Nothing, enuReportTypes.enuPortfolioClosedPositions, "Trading", Today, Today, False, False))
+                Dim oReport As CrystalDecisions.CrystalReports.Engine.ReportDocument = CType(Application.OpenForms.OfType(Of VTReportingEngine70.frmReport).Single.crvReport.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
+                Assert.Equal(SYMBOL, CStr(oReport.Rows(0)("Symbol")))
+                Assert.Equal(1, oReport.Rows.Count)
                 modUtilityMain.goBrokerManager.Shutdown()
             End Sub)
 
