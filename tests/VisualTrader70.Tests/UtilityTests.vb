@@ -62,4 +62,52 @@ Public Class UtilityTests
         Assert.Equal(600.0#, CTradeStats.Margin({Position("IBM   250117C00055000", enuSymbolType.enuSymbolTypeOption, -100, 1, 50)}, 2), 3)
     End Sub
 
+    <Fact>
+    Public Sub CurvePlotTakesTheLabelsPlaceAndSpansItsPlotWithTheCurve()
+        Dim oForm As New Form
+        Dim fraResults As New GroupBox
+        Dim lblPlot As New Label
+        Dim oPlot As New ctlCurvePlot
+        Dim oBitmap As Bitmap
+        Dim x, y As Integer
+        Dim nLeft As Integer = Integer.MaxValue, nRight As Integer = -1, nTop As Integer = Integer.MaxValue, nBottom As Integer = -1
+        Dim nYAtLeft As Integer = -1, nYAtRight As Integer = -1
+
+        fraResults.Size = New Size(460, 240)
+        lblPlot.Location = New Point(7, 16)
+        lblPlot.Size = New Size(436, 212)
+        lblPlot.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+        lblPlot.Visible = False
+        fraResults.Controls.Add(lblPlot)
+        oForm.Controls.Add(fraResults)
+
+        oPlot.SetControlSize(lblPlot)
+        Assert.Same(fraResults, oPlot.Parent)
+        Assert.Equal(lblPlot.Bounds, oPlot.Bounds)
+        Assert.Equal(lblPlot.Anchor, oPlot.Anchor)
+
+        ' Long fitness 0 to 4 over iterations 0 to 4, nothing else.
+        oPlot.Initialize("APR", "Rules Found", "Iterations", 0, False, 4, Nothing, Nothing, New Single() {0, 1, 2, 3, 4}, 0, Nothing, Nothing, False)
+        oBitmap = New Bitmap(oPlot.Width, oPlot.Height)
+        oPlot.DrawToBitmap(oBitmap, New Rectangle(0, 0, oPlot.Width, oPlot.Height))
+
+        ' The plot's frame is the only gray; the curve is the only blue inside it.
+        For x = 0 To oBitmap.Width - 1
+            For y = 0 To oBitmap.Height - 1
+                If oBitmap.GetPixel(x, y).ToArgb = Color.Gray.ToArgb Then
+                    nLeft = Math.Min(nLeft, x) : nRight = Math.Max(nRight, x)
+                    nTop = Math.Min(nTop, y) : nBottom = Math.Max(nBottom, y)
+                End If
+            Next y
+        Next x
+        For y = nTop To nBottom
+            If oBitmap.GetPixel(nLeft, y).ToArgb = Color.Blue.ToArgb Then nYAtLeft = y
+            If oBitmap.GetPixel(nRight, y).ToArgb = Color.Blue.ToArgb AndAlso nYAtRight < 0 Then nYAtRight = y
+        Next y
+        ' Iteration 0 (fitness 0) at the bottom left corner, iteration 4 (fitness 4) at the top right.
+        Assert.InRange(nYAtLeft, nBottom - 1, nBottom)
+        Assert.InRange(nYAtRight, nTop, nTop + 1)
+        oForm.Dispose()
+    End Sub
+
 End Class
