@@ -39,6 +39,7 @@ Public Class frmGARun
     Dim manNumRulesLong() As Integer
 
     Protected Overrides Sub InitializeNSComponents()
+        ctlCurvePlot1 = New VTUtility70.ctlCurvePlot
         ctlCurvePlot1.SetControlSize(lblctlCurvePlot1)
     End Sub
     Protected Overrides Sub TranslateForm()
@@ -212,7 +213,7 @@ Public Class frmGARun
     End Sub
 
 
-    Private Sub frmGARun_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs)
+    Private Sub frmGARun_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
         Dim sASCIIExceptionInfo As String = String.Empty
 
         Try
@@ -222,7 +223,7 @@ Public Class frmGARun
         End Try
     End Sub
 
-    Private Sub frmGARun_Closing(ByVal eventSender As System.Object, ByVal eventArgs As System.ComponentModel.CancelEventArgs)
+    Private Sub frmGARun_Closing(ByVal eventSender As System.Object, ByVal eventArgs As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         Dim sASCIIExceptionInfo As String = String.Empty
 
         Try
@@ -514,7 +515,7 @@ Public Class frmGARun
                 ' Records the step reached and whether the algorithm object was missing before the
                 ' error is passed up.
                 Log("frmGARun.Run Label: {0}; {1}", nLabel, moGeneticAlg Is Nothing)
-                Throw New CException(Err.Number, Err.Description, oEx)
+                Throw New CException(Err.Description, oEx)
             Finally
                 goProcess.PauseQueue(False)
             End Try
