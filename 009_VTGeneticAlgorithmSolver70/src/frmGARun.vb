@@ -380,6 +380,8 @@ Public Class frmGARun
                 goProcess.DoEvents(True)
 
                 moGeneticAlg = oGeneticAlg
+                ' Loads the form (its Load shows the stored results) now that the algorithm is set.
+                Me.Show()
 
                 ' Now set the labels according to the new values of the settings
                 DisplaySettings()
