@@ -14,13 +14,6 @@ Public Class ReportingEngineTests
         Dim oTable As New DataTable
         Dim oReport As New CReportBrokerageAccounts
         Dim colSortFields As New SortedList
-        Dim sBitmaps As String = Path.Combine(modAppUtils.AppPath(), "Bitmaps")
-
-        ' The viewer's window icon, which the program's folder holds.
-        Directory.CreateDirectory(sBitmaps)
-        Using oStream As New FileStream(Path.Combine(sBitmaps, "VisualTrader.ico"), FileMode.Create)
-            SystemIcons.Application.Save(oStream)
-        End Using
 
         oTable.Columns.Add("AccountName", GetType(String))
         oTable.Columns.Add("Balance", GetType(Double))
