@@ -379,10 +379,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuToolsClick")
     End Sub
 
-    Public Sub mnuHelpDalrizaClubClick() Implements IVTMDIMain.mnuHelpDalrizaClubClick
-        NotJoined("mnuHelpDalrizaClubClick")
-    End Sub
-
     Public Sub mnuHolidayEditClick() Implements IVTMDIMain.mnuHolidayEditClick
         NotJoined("mnuHolidayEditClick")
     End Sub
@@ -423,44 +419,12 @@ Partial Public Class CCoreLib
         NotJoined("mnuToolsMoneyZoneClick")
     End Sub
 
-    Public Sub mnuHelpManualClick(ByVal sPath As String) Implements IVTMDIMain.mnuHelpManualClick
-        NotJoined("mnuHelpManualClick")
-    End Sub
-
-    Public Sub mnuHelpContentsClick() Implements IVTMDIMain.mnuHelpContentsClick
-        NotJoined("mnuHelpContentsClick")
-    End Sub
-
-    Public Sub mnuHelpIndicatorsSystemsClick() Implements IVTMDIMain.mnuHelpIndicatorsSystemsClick
-        NotJoined("mnuHelpIndicatorsSystemsClick")
-    End Sub
-
     Public Sub mnuWhatsNewClick() Implements IVTMDIMain.mnuWhatsNewClick
         NotJoined("mnuWhatsNewClick")
     End Sub
 
-    Public Sub mnuHelpTutorialsClick() Implements IVTMDIMain.mnuHelpTutorialsClick
-        NotJoined("mnuHelpTutorialsClick")
-    End Sub
-
-    Public Sub mnuHelpVisualTraderHomeClick() Implements IVTMDIMain.mnuHelpVisualTraderHomeClick
-        NotJoined("mnuHelpVisualTraderHomeClick")
-    End Sub
-
-    Public Sub mnuHelpTechnicalSupportClick() Implements IVTMDIMain.mnuHelpTechnicalSupportClick
-        NotJoined("mnuHelpTechnicalSupportClick")
-    End Sub
-
-    Public Sub mnuHelpForumClick() Implements IVTMDIMain.mnuHelpForumClick
-        NotJoined("mnuHelpForumClick")
-    End Sub
-
     Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
         NotJoined("mnuHelpRegistrationClick")
-    End Sub
-
-    Public Sub mnuHelpAboutClick() Implements IVTMDIMain.mnuHelpAboutClick
-        NotJoined("mnuHelpAboutClick")
     End Sub
 
     Public Sub mnuTestAllFullRunClick() Implements IVTMDIMain.mnuTestAllFullRunClick
