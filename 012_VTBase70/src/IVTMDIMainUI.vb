@@ -84,6 +84,8 @@ Public Interface IVTMDIMainUI
     Property mnuViewPositionsChecked() As Boolean
 
     Property mnuToolsInitializeDatafeedCaption() As String
+    Property mnuToolsInitializeDatafeedEnabled() As Boolean
+    Property mnuToolsDisconnectEnabled() As Boolean
     'Menu visibility
     Property mnuViewChartsChecked() As Boolean
     Property mnuViewListChecked() As Boolean

@@ -1098,6 +1098,18 @@ public partial class mdiMain : frmDirectX, IVTMDIMainUI
         set => mnuToolsInitializeDatafeed.Text = value;
     }
 
+    public bool mnuToolsInitializeDatafeedEnabled
+    {
+        get => mnuToolsInitializeDatafeed.Enabled;
+        set => mnuToolsInitializeDatafeed.Enabled = value;
+    }
+
+    public bool mnuToolsDisconnectEnabled
+    {
+        get => mnuToolsDisconnect.Enabled;
+        set => mnuToolsDisconnect.Enabled = value;
+    }
+
     public bool mnuViewChartsChecked
     {
         get => mnuViewCharts.Checked;

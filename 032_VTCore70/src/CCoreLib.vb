@@ -21,7 +21,7 @@ Partial Public Class CCoreLib
 
     Private msAppPath As String
     Private msCommandArgs As String
-    Private moMainUI As IVTMDIMainUI
+    Friend moMainUI As IVTMDIMainUI
     Private mbInitialized As Boolean
     ''' <summary>
     ''' Where the main window stands before the saved layout moves it (View > Reset puts it back).
@@ -375,10 +375,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuPrintReportsClick")
     End Sub
 
-    Public Sub mnuToolsClick() Implements IVTMDIMain.mnuToolsClick
-        NotJoined("mnuToolsClick")
-    End Sub
-
     Public Sub mnuHelpDalrizaClubClick() Implements IVTMDIMain.mnuHelpDalrizaClubClick
         NotJoined("mnuHelpDalrizaClubClick")
     End Sub
@@ -413,10 +409,6 @@ Partial Public Class CCoreLib
 
     Public Sub mnuToolsOptionsClick() Implements IVTMDIMain.mnuToolsOptionsClick
         NotJoined("mnuToolsOptionsClick")
-    End Sub
-
-    Public Sub mnuToolsImportPriorSettingsClick() Implements IVTMDIMain.mnuToolsImportPriorSettingsClick
-        NotJoined("mnuToolsImportPriorSettingsClick")
     End Sub
 
     Public Sub mnuToolsMoneyZoneClick() Implements IVTMDIMain.mnuToolsMoneyZoneClick
