@@ -407,10 +407,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuEditTransformClick")
     End Sub
 
-    Public Sub mnuToolsOptionsClick() Implements IVTMDIMain.mnuToolsOptionsClick
-        NotJoined("mnuToolsOptionsClick")
-    End Sub
-
     Public Sub mnuToolsMoneyZoneClick() Implements IVTMDIMain.mnuToolsMoneyZoneClick
         NotJoined("mnuToolsMoneyZoneClick")
     End Sub

@@ -68,4 +68,40 @@ Public Class ToolsTests
         Assert.Contains("Import prior settings: File not found", sLog)
     End Sub
 
+    ''' <summary>
+    ''' Tools > Options shows the settings table's groups folder; a folder given there and accepted
+    ''' is saved and the custom groups move to it.
+    ''' </summary>
+    <Fact>
+    Public Sub OptionsSavesTheGroupsFolderGivenAndMovesTheGroupsThere()
+        Dim sGroups As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N"))
+        Dim sShown As String = Nothing, sSaved As String = Nothing
+        Dim oTimer As New Windows.Forms.Timer With {.Interval = 100}
+
+        AddHandler oTimer.Tick,
+            Sub()
+                For Each frm As Windows.Forms.Form In Windows.Forms.Application.OpenForms
+                    If TypeOf frm Is frmOptions Then
+                        oTimer.Stop()
+                        Dim txtGroups As Windows.Forms.Control = frm.Controls(5)
+                        sShown = txtGroups.Text
+                        txtGroups.Text = sGroups
+                        CType(frm.AcceptButton, Windows.Forms.Button).PerformClick()
+                        Exit For
+                    End If
+                Next
+            End Sub
+        CoreTests.RunThroughCore(
+            Sub(oCore)
+                oTimer.Start()
+                oCore.mnuToolsOptionsClick()
+                sSaved = goGlobals.goIni.LoadData("Groups", "Location", String.Empty)
+            End Sub)
+        oTimer.Dispose()
+
+        Assert.EndsWith("Groups", sShown)
+        Assert.Equal(sGroups, sSaved)
+        Assert.True(Directory.Exists(sGroups))
+    End Sub
+
 End Class
