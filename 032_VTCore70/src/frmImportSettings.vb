@@ -22,7 +22,7 @@ Public Class frmImportSettings
         Using dlgFolder As New FolderBrowserDialog
             dlgFolder.Description = TL("Select the folder of the prior installation")
             dlgFolder.ShowNewFolderButton = False
-            If dlgFolder.ShowDialog(Me) = DialogResult.OK Then ImportSettings(dlgFolder.SelectedPath)
+            If dlgFolder.ShowDialog() = DialogResult.OK Then ImportSettings(dlgFolder.SelectedPath)
         End Using
     End Sub
 
