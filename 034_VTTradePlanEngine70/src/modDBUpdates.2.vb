@@ -291,7 +291,7 @@ Partial Module modDBUpdates
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             ' This layout holds one order.
-            OrderDetailsToBinary5K(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+            OrderDetailsToBinary5A(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
         End If
 
         If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
@@ -314,38 +314,6 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeCondition.Satisfied)
         oWriter.Write(oTradeCondition.NextStep)
         oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
-    End Sub
-
-    ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary20072C reads, the reader of the next upgrade step.
-    ''' </summary>
-    Private Sub OrderDetailsToBinary5K(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
-        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
-        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
-        oWriter.Write(CBool(oTradePlanOrder.OrderError))
-        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
-        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
-        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
-        oWriter.Write(CShort(oTradePlanOrder.OrderType))
-        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
-        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
-        oWriter.Write(CSng(oTradePlanOrder.Quantity))
-        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(0)
-        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
-        oWriter.Write(0.0)
-        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
-        oWriter.Write(0.0)
-        oWriter.Write(0.0)
-        oWriter.Write(0.0)
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
-        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
-        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
-        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
-        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
 
   ''' <summary>
@@ -649,7 +617,7 @@ Partial Module modDBUpdates
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             ' This layout holds one order.
-            OrderDetailsToBinary20072C(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+            OrderDetailsToBinary5A(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
         End If
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
@@ -672,38 +640,6 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeCondition.Satisfied)
         oWriter.Write(oTradeCondition.NextStep)
         oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
-    End Sub
-
-    ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3A reads, the reader of the next upgrade step.
-    ''' </summary>
-    Private Sub OrderDetailsToBinary20072C(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
-        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
-        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
-        oWriter.Write(CBool(oTradePlanOrder.OrderError))
-        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
-        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
-        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
-        oWriter.Write(CShort(oTradePlanOrder.OrderType))
-        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
-        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
-        oWriter.Write(CSng(oTradePlanOrder.Quantity))
-        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(0)
-        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
-        oWriter.Write(0.0)
-        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
-        oWriter.Write(0.0)
-        oWriter.Write(0.0)
-        oWriter.Write(0.0)
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
-        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
-        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
-        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
-        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
 
   Public Sub OrderDetailsFromBinary20072C(ByVal oBin As BinaryReader, _

@@ -104,7 +104,7 @@ Partial Friend Module modDBUpdates
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             ' This layout holds one order.
-            OrderDetailsToBinary2007PR3A(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+            OrderDetailsToBinary5A(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
         End If
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
@@ -129,37 +129,6 @@ Partial Friend Module modDBUpdates
         oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
     End Sub
 
-    ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3E reads, the reader of the next upgrade step.
-    ''' </summary>
-    Private Sub OrderDetailsToBinary2007PR3A(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
-        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
-        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
-        oWriter.Write(CBool(oTradePlanOrder.OrderError))
-        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
-        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
-        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
-        oWriter.Write(CShort(oTradePlanOrder.OrderType))
-        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
-        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
-        oWriter.Write(CSng(oTradePlanOrder.Quantity))
-        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(0)
-        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
-        oWriter.Write(0.0)
-        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
-        oWriter.Write(0.0)
-        oWriter.Write(0.0)
-        oWriter.Write(0.0)
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
-        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
-        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
-        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
-        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
-    End Sub
     ''' <summary>
     ''' This reads the same order record as the PR3E version, but it leaves the limit offset
     ''' direction and unit untouched.
@@ -515,7 +484,8 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3I reads, the reader of the next upgrade step.
+    ''' Writes an order in the layout OrderDetailsFromBinary2007PR3I reads, the reader of the next upgrade step;
+    ''' 2007 PR3K reads orders the same way, so the 2007 PR3I writer uses it too.
     ''' </summary>
     Private Sub OrderDetailsToBinary2007PR3E(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))

@@ -718,7 +718,8 @@ Partial Friend Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3I reads, the reader of the next upgrade step.
+    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3I reads, the reader of the next upgrade step;
+    ''' 2010 PR3K reads conditions the same way, so the 2010 PR3I writer uses it too.
     ''' </summary>
     Private Sub TradeConditionToBinary2010PR3H(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo

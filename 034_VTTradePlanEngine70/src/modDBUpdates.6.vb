@@ -234,7 +234,7 @@ Partial Module modDBUpdates
         Dim oTradeCondition As ITradeCondition
         For Each oTradeCondition In oTradeStep.Conditions
             If oTradeCondition.ConditionType <> 0 Then
-                TradeConditionToBinary2010PR3I(oTradeCondition, oWriter)
+                TradeConditionToBinary2010PR3H(oTradeCondition, oWriter)
             End If
         Next oTradeCondition
     End Sub
@@ -336,94 +336,6 @@ Partial Module modDBUpdates
         oTradeCondition.VBARule = oReader.ReadString
         oTradeCondition.StopAlwaysActive = oReader.ReadBoolean
         oTradeCondition.SimBasedTesting = oReader.ReadBoolean
-    End Sub
-
-    ''' <summary>
-    ''' Writes a condition in the layout TradeConditionFromBinary2010PR3K reads, the reader of the next upgrade step.
-    ''' </summary>
-    Private Sub TradeConditionToBinary2010PR3I(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
-        Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
-        Dim i As Integer
-
-        oWriter.Write(CShort(oTradeCondition.ConditionType))
-        oWriter.Write(CShort(oTradeCondition.VirtualType))
-        oWriter.Write(0)
-
-        If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
-            oWriter.Write(oTradeCondition.Orders.Count)
-            For Each oOrder As ITradePlanOrder In oTradeCondition.Orders
-                OrderDetailsToBinary2010PR3I(oWriter, oOrder)
-            Next
-        End If
-
-        If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
-            oWriter.Write(CByte(Len(tStopInfo.sName)))
-            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
-            oWriter.Write(tStopInfo.nNumParams)
-            For i = 0 To tStopInfo.nNumParams - 1
-                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
-                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
-                oWriter.Write(tStopInfo.afParamValues(i))
-            Next
-            oWriter.Write(CInt(tStopInfo.nEntryCalcOption))
-            oWriter.Write(tStopInfo.bUseClosePrice)
-            oWriter.Write(CShort(tStopInfo.nUnit))
-        End If
-
-        oWriter.Write(oTradeCondition.CurrentLevel)
-        oWriter.Write(oTradeCondition.DateSatisfied.ToOADate)
-        oWriter.Write(oTradeCondition.DateModified.ToOADate)
-        oWriter.Write(oTradeCondition.ConditionMet)
-        oWriter.Write(oTradeCondition.Satisfied)
-        oWriter.Write(oTradeCondition.NextStep)
-        oWriter.Write(If(oTradeCondition.VBARule, String.Empty))
-        oWriter.Write(oTradeCondition.StopAlwaysActive)
-        oWriter.Write(oTradeCondition.SimBasedTesting)
-    End Sub
-
-    ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary2010PR3K reads, the reader of the next upgrade step.
-    ''' </summary>
-    Private Sub OrderDetailsToBinary2010PR3I(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
-        oWriter.Write(CShort(oTradePlanOrder.OrderClass))
-        oWriter.Write(CInt(oTradePlanOrder.LegID))
-        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
-        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
-        oWriter.Write(CBool(oTradePlanOrder.OrderError))
-        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
-        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
-        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
-        oWriter.Write(CShort(oTradePlanOrder.OrderType))
-        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
-        oWriter.Write(CInt(oTradePlanOrder.ATRPeriods))
-        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
-        oWriter.Write(CSng(oTradePlanOrder.Quantity))
-        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
-        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
-        oWriter.Write(oTradePlanOrder.TriggerTime.ToOADate)
-        oWriter.Write(CDbl(oTradePlanOrder.SubmittedStopPrice))
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
-        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetDirection))
-        oWriter.Write(CShort(oTradePlanOrder.LimitOffsetUnit))
-        oWriter.Write(CBool(oTradePlanOrder.TriggerAtTime))
-        oWriter.Write(CBool(oTradePlanOrder.AllorNone))
-        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
-        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
-        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
-        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
-        If (oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuCall OrElse oTradePlanOrder.OrderClass = IOrder.enuOrderClass.enuPut) Then
-            oWriter.Write(CInt(oTradePlanOrder.OptionRoll))
-            oWriter.Write(CInt(oTradePlanOrder.OptionExpiration))
-            oWriter.Write(0)
-            If oTradePlanOrder.OrderSubmitted Then
-                If oTradePlanOrder.OptionContract Is Nothing Then oTradePlanOrder.OptionContract = New COption
-                oTradePlanOrder.OptionContract.ToBinary(oWriter)
-            End If
-        End If
     End Sub
 
     'This method restores the trading order details from the binary stream

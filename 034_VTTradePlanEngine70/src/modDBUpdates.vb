@@ -628,7 +628,8 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary5D reads, the reader of the next upgrade step.
+    ''' Writes an order in the layout OrderDetailsFromBinary5D reads, the reader of the next upgrade step;
+    ''' the readers up to 2007 PR3E read orders the same way, so the writers up to 2007 PR3A use it.
     ''' </summary>
     Private Sub OrderDetailsToBinary5A(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
         oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
@@ -1068,7 +1069,7 @@ Partial Module modDBUpdates
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuOrder Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth Then
             ' This layout holds one order.
-            OrderDetailsToBinary5D(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
+            OrderDetailsToBinary5A(oWriter, If(oTradeCondition.Orders.Count > 0, oTradeCondition.Orders(0), New CTradePlanOrder))
         End If
 
         If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
@@ -1090,38 +1091,6 @@ Partial Module modDBUpdates
         oWriter.Write(oTradeCondition.ConditionMet)
         oWriter.Write(oTradeCondition.Satisfied)
         oWriter.Write(oTradeCondition.NextStep)
-    End Sub
-
-    ''' <summary>
-    ''' Writes an order in the layout OrderDetailsFromBinary5K reads, the reader of the next upgrade step.
-    ''' </summary>
-    Private Sub OrderDetailsToBinary5D(ByVal oWriter As BinaryWriter, ByVal oTradePlanOrder As ITradePlanOrder)
-        oWriter.Write(CBool(oTradePlanOrder.OrderSubmitted))
-        oWriter.Write(CBool(oTradePlanOrder.OrderFilled))
-        oWriter.Write(CBool(oTradePlanOrder.OrderError))
-        oWriter.Write(If(oTradePlanOrder.OrderRoute, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderToken, String.Empty))
-        oWriter.Write(If(oTradePlanOrder.OrderNumber, String.Empty))
-        oWriter.Write(CShort(oTradePlanOrder.OrderEvent))
-        oWriter.Write(CShort(oTradePlanOrder.OrderAction))
-        oWriter.Write(CShort(oTradePlanOrder.OrderType))
-        oWriter.Write(CShort(oTradePlanOrder.OrderTIF))
-        oWriter.Write(CInt(oTradePlanOrder.TimeLimit))
-        oWriter.Write(CSng(oTradePlanOrder.Quantity))
-        oWriter.Write(CSng(oTradePlanOrder.QuantityPercent))
-        oWriter.Write(0)
-        oWriter.Write(CDbl(oTradePlanOrder.LimitOffset))
-        oWriter.Write(0.0)
-        oWriter.Write(CDbl(oTradePlanOrder.StopOffset))
-        oWriter.Write(0.0)
-        oWriter.Write(0.0)
-        oWriter.Write(0.0)
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetDirection))
-        oWriter.Write(CShort(oTradePlanOrder.StopOffsetUnit))
-        oWriter.Write(oTradePlanOrder.DateSubmitted.ToOADate)
-        oWriter.Write(oTradePlanOrder.DateExecuted.ToOADate)
-        oWriter.Write(CDbl(oTradePlanOrder.SubmittedPrice))
-        oWriter.Write(CDbl(oTradePlanOrder.ExecutedPrice))
     End Sub
 
     Public Sub OrderDetailsFromBinary5D(ByVal oBin As BinaryReader, ByRef oTradePlanOrder As ITradePlanOrder)
