@@ -473,6 +473,20 @@ public partial class mdiMain : frmDirectX, IVTMDIMainUI
         }
     }
 
+    public void mnuPrintReports_Click(object eventSender, EventArgs eventArgs)
+    {
+        string exceptionDetails = string.Empty;
+        try
+        {
+            modMain.goConverted.mnuPrintReportsClick();
+        }
+        catch (Exception ex) when (RecordProjectError(ex) && modOTError.FilterNativeException(Marshal.GetExceptionPointers(), ref exceptionDetails))
+        {
+            modOTError.LogError(ex, Information.Err().Number, Information.Err().Description, ex.StackTrace + Constants.vbCrLf + Constants.vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + Constants.vbCrLf + exceptionDetails, true);
+            ProjectData.ClearProjectError();
+        }
+    }
+
     public void mnuEditDataSettings_Click(object eventSender, EventArgs eventArgs)
     {
         string exceptionDetails = string.Empty;

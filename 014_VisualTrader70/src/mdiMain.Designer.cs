@@ -715,6 +715,24 @@ namespace VisualTrader70
             }
         }
 
+        public virtual ToolStripMenuItem mnuPrintReports {
+            get => _mnuPrintReports;
+            [MethodImpl(MethodImplOptions.Synchronized)]
+            set {
+                EventHandler handler = new EventHandler(mnuPrintReports_Click);
+                if (_mnuPrintReports != null)
+                {
+                    _mnuPrintReports.Click -= handler;
+                }
+
+                _mnuPrintReports = value;
+                if (_mnuPrintReports != null)
+                {
+                    _mnuPrintReports.Click += handler;
+                }
+            }
+        }
+
         public virtual ToolStripMenuItem mnuFileExit {
             get => _mnuFileExit;
             [MethodImpl(MethodImplOptions.Synchronized)]
@@ -1562,6 +1580,8 @@ namespace VisualTrader70
         private ToolStripMenuItem _mnuFile;
         [AccessedThroughProperty("mnuFileImportData")]
         private ToolStripMenuItem _mnuFileImportData;
+        [AccessedThroughProperty("mnuPrintReports")]
+        private ToolStripMenuItem _mnuPrintReports;
         [AccessedThroughProperty("mnuFileExit")]
         private ToolStripMenuItem _mnuFileExit;
         [AccessedThroughProperty("mnuEdit")]
@@ -1802,6 +1822,7 @@ namespace VisualTrader70
             mnuMain = new MenuStrip();
             mnuFile = new ToolStripMenuItem();
             mnuFileImportData = new ToolStripMenuItem();
+            mnuPrintReports = new ToolStripMenuItem();
             mnuFileExit = new ToolStripMenuItem();
             mnuEdit = new ToolStripMenuItem();
             mnuEditDataSettings = new ToolStripMenuItem();
@@ -1915,7 +1936,7 @@ namespace VisualTrader70
             //
             // mnuFile
             //
-            mnuFile.DropDownItems.AddRange(new ToolStripItem[] {mnuFileImportData, mnuFileExit});
+            mnuFile.DropDownItems.AddRange(new ToolStripItem[] {mnuFileImportData, mnuPrintReports, mnuFileExit});
             mnuFile.Name = "mnuFile";
             mnuFile.Text = "&File";
             //
@@ -1923,6 +1944,11 @@ namespace VisualTrader70
             //
             mnuFileImportData.Name = "mnuFileImportData";
             mnuFileImportData.Text = "&Import Data...";
+            //
+            // mnuPrintReports
+            //
+            mnuPrintReports.Name = "mnuPrintReports";
+            mnuPrintReports.Text = "&Print Reports...";
             //
             // mnuFileExit
             //

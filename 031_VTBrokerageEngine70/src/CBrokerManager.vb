@@ -18,7 +18,7 @@ Imports VTBrokerageUI70
 Public Class CBrokerManager
     Implements IBrokerManager
 
-    Private Const ELITE_BROKER As String = "Elite Broker"
+    Public Const ELITE_BROKER As String = "Elite Broker"
     Private Const ELITE_CLIENT_PROGID As String = "VTDalrizaBroker70.CEliteClient"
 
     Private ReadOnly mcolNotJoined As New Generic.HashSet(Of String)

@@ -63,6 +63,29 @@ Partial Public Class CCoreLib
     End Function
 
     ''' <summary>
+    ''' File > Print Reports: the brokerage reports of the broker the broker manager reports on (the
+    ''' default one, else the connected Elite client): its accounts, then each account's positions
+    ''' closed this year, each in the report window.
+    ''' </summary>
+    Public Sub mnuPrintReportsClick() Implements IVTMDIMain.mnuPrintReportsClick
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Dim oBrokerManager As IBrokerManager = modUtilityMain.goBrokerManager
+            Dim oBroker As IBrokerClient = oBrokerManager.DefaultBroker
+            If Not oBrokerManager.GenerateReport(Nothing, enuReportTypes.enuPortfolioAccountSummary, String.Empty, Today, Today, False, True) Then
+                ReportTest(TL("Print Reports"), TL("No broker is connected."))
+                Exit Sub
+            End If
+            If oBroker Is Nothing OrElse Not oBroker.Connected Then oBroker = oBrokerManager.BrokerClients.Client(VTBrokerageEngine70.CBrokerManager.ELITE_BROKER)
+            For Each oAccount As IAccount In oBroker.AccountCollection.Accounts
+                oBrokerManager.GenerateReport(Nothing, enuReportTypes.enuPortfolioClosedPositions, oAccount.AccountName, New Date(Today.Year, 1, 1), Today, False, True)
+            Next
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Test > Alerts: shows the alert window as the trade-plan engine does, with a test title and
     ''' message and its countdown; the window closes itself when the countdown ends.
     ''' </summary>

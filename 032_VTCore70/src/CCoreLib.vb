@@ -371,10 +371,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuPopupPositionsPropertiesClick")
     End Sub
 
-    Public Sub mnuPrintReportsClick() Implements IVTMDIMain.mnuPrintReportsClick
-        NotJoined("mnuPrintReportsClick")
-    End Sub
-
     Public Sub mnuHolidayEditClick() Implements IVTMDIMain.mnuHolidayEditClick
         NotJoined("mnuHolidayEditClick")
     End Sub
