@@ -791,6 +791,7 @@ ProcExit:
         ' Symbols are looked up with the fixed Country "US".
         If moOTUtility.GetSymbolInfo(tOrderDetails.sSymbol, Country, oSymbol) Then
             If oSymbol.SymbolType <> enuSymbolType.enuSymbolTypeStock AndAlso
+               oSymbol.SymbolType <> enuSymbolType.enuSymbolTypeOptionableEquity AndAlso
                oSymbol.SymbolType <> enuSymbolType.enuSymbolTypeForex Then
                 sOrderToken = TL("Symbol type is not supported with Elite Broker!")
                 Return False

@@ -72,16 +72,19 @@ Partial Public Class CCoreLib
     End Sub
 
     ''' <summary>
-    ''' The symbol of the country as the price-data store holds it (with its exchange); False, and
-    ''' oSymbol Nothing, when the store has no bars of it.
+    ''' The symbol of the country as the price-data store holds it (with its exchange), of the type
+    ''' the profile gives it (as its chart has it), else a stock; False, and oSymbol Nothing, when the
+    ''' store has no bars of it.
     ''' </summary>
     Private Function IOTUtility_GetSymbolInfo(ByVal sSymbol As String, ByVal sCountry As String, ByRef oSymbol As INSSymbol) As Boolean Implements IOTUtility.GetSymbolInfo
         Dim tInfo As TypeSymbolInfo = Nothing
+        Dim nSymbolType As enuSymbolType = enuSymbolType.enuSymbolTypeStock
 
         oSymbol = Nothing
         If goGlobals.goLoadSave Is Nothing OrElse Not goGlobals.goLoadSave.GetSymbolInfo(String.Empty, sSymbol, tInfo) Then Return False
         If Not String.Equals(tInfo.sCountry, sCountry, StringComparison.OrdinalIgnoreCase) Then Return False
-        oSymbol = New VTProcess70.CSymbol().GetSymbol(sSymbol, tInfo.sCountry, tInfo.sExchange, enuSymbolType.enuSymbolTypeStock)
+        If Not goWorld Is Nothing Then goWorld.FindSymbolEx(sSymbol, Nothing, Nothing, Nothing, Nothing, Nothing, nSymbolType)
+        oSymbol = New VTProcess70.CSymbol().GetSymbol(sSymbol, tInfo.sCountry, tInfo.sExchange, nSymbolType)
         Return True
     End Function
 

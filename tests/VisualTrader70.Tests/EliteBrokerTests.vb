@@ -14,7 +14,7 @@ Public Class EliteBrokerTests
     ''' Through the client an account is added, a market order fills at the store's last close and a
     ''' limit order below the market works: the window lists the account, the working order and the
     ''' position, which holds the fill. Sold again, the position is the one row of the report of the
-    ''' account's positions closed today.
+    ''' account's positions closed this year that File > Print Reports opens after the accounts'.
     ''' </summary>
     <Fact>
     Public Sub OrdersThroughTheEliteClientReachTheBrokerWindowsLists()
@@ -55,8 +55,8 @@ Public Class EliteBrokerTests
                 For n As Integer = 1 To 20
                     Application.DoEvents()
                 Next n
-                Assert.True(modUtilityMain.goBrokerManager.GenerateReport(Nothing, enuReportTypes.enuPortfolioClosedPositions, "Trading", Today, Today, False, False))
-                Dim oReport As CrystalDecisions.CrystalReports.Engine.ReportDocument = CType(Application.OpenForms.OfType(Of VTReportingEngine70.frmReport).Single.crvReport.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
+                oCore.mnuPrintReportsClick()
+                Dim oReport As CrystalDecisions.CrystalReports.Engine.ReportDocument = CType(Application.OpenForms.OfType(Of VTReportingEngine70.frmReport).Last.crvReport.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
                 Assert.Equal(SYMBOL, CStr(oReport.Rows(0)("Symbol")))
                 Assert.Equal(1, oReport.Rows.Count)
                 modUtilityMain.goBrokerManager.Shutdown()
