@@ -292,16 +292,6 @@ Partial Public Class CCoreLib
         modOTError.Log("CCoreLib.{0}: not joined yet", sMember)
     End Sub
 
-    Public Function RunSmokeTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single) As Boolean Implements IVTMDIMain.RunSmokeTest
-        NotJoined("RunSmokeTest")
-        Return Nothing
-    End Function
-
-    Public Function RunFullTest(ByRef sDiagnosticMsg As String, ByRef fTotalRunTime As Single, ByRef sCulpritsEmails As String) As Boolean Implements IVTMDIMain.RunFullTest
-        NotJoined("RunFullTest")
-        Return Nothing
-    End Function
-
     Public Sub SubmitLogs() Implements IVTMDIMain.SubmitLogs, IOTProcessCallback.SubmitLogs
         NotJoined("SubmitLogs")
     End Sub
@@ -415,24 +405,8 @@ Partial Public Class CCoreLib
         NotJoined("mnuHelpRegistrationClick")
     End Sub
 
-    Public Sub mnuTestAllFullRunClick() Implements IVTMDIMain.mnuTestAllFullRunClick
-        NotJoined("mnuTestAllFullRunClick")
-    End Sub
-
-    Public Sub mnuTestAllShortRunClick() Implements IVTMDIMain.mnuTestAllShortRunClick
-        NotJoined("mnuTestAllShortRunClick")
-    End Sub
-
     Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
         NotJoined("mnuTestSizingClick")
-    End Sub
-
-    Public Sub mnuTestSmokeClick() Implements IVTMDIMain.mnuTestSmokeClick
-        NotJoined("mnuTestSmokeClick")
-    End Sub
-
-    Public Sub mnuTestFullTestClick() Implements IVTMDIMain.mnuTestFullTestClick
-        NotJoined("mnuTestFullTestClick")
     End Sub
 
     Public Sub mnuTestLocaleSetToInternationalClick() Implements IVTMDIMain.mnuTestLocaleSetToInternationalClick

@@ -23,6 +23,12 @@ Public Class CTesting
 
     Private moDP As IOTDP
     Private mbTesting As Boolean
+    Private moGraphMgr As IOTGraphManager
+    Private ReadOnly moRandom As New Random
+    ''' <summary>
+    ''' The tests RunTests runs, in order, each with whether it is to log an error.
+    ''' </summary>
+    Private ReadOnly mcolTests As New Generic.List(Of KeyValuePair(Of Action, Boolean))
 
     ''' <summary>
     ''' Fills oDP with nNumRec bars of the test exchange ending at its last trade date: data set
@@ -111,42 +117,121 @@ Public Class CTesting
         End Try
     End Sub
 
-#Region " Not joined yet "
-
-    Private Sub NotJoined(ByVal sMember As String)
-        modOTError.Log("CTesting.{0}: not joined yet", sMember)
+    ''' <summary>
+    ''' Adds a test for RunTests; bLogsError for a test of the error handling, which is to log an
+    ''' error.
+    ''' </summary>
+    Friend Sub AddTest(ByVal oTest As Action, ByVal bLogsError As Boolean)
+        mcolTests.Add(New KeyValuePair(Of Action, Boolean)(oTest, bLogsError))
     End Sub
 
+    ''' <summary>
+    ''' Runs the tests added, one after another, in testing mode. A test fails when it raises, or
+    ''' when it logs an error (a test of the error handling: when it logs none); sResults gets a
+    ''' line for each failure, named by the test's member. True when none failed.
+    ''' </summary>
     Public Function RunTests(ByRef sResults As String, ByRef nFailedTests As Integer) As Boolean Implements IOTTesting.RunTests
-        NotJoined("RunTests")
-        Return Nothing
+        Dim sFailure As String
+
+        sResults = String.Empty
+        nFailedTests = 0
+        mbTesting = True
+        Try
+            For Each oTest As KeyValuePair(Of Action, Boolean) In mcolTests
+                sFailure = RunTest(oTest.Key, oTest.Value)
+                If sFailure.Length > 0 Then
+                    nFailedTests += 1
+                    sResults &= If(sResults.Length = 0, String.Empty, vbCrLf) & oTest.Key.Method.Name & ": " & sFailure
+                End If
+            Next
+        Finally
+            mbTesting = False
+        End Try
+        Return nFailedTests = 0
     End Function
 
+    ''' <summary>
+    ''' Runs one test; what went wrong, or an empty string.
+    ''' </summary>
+    Private Function RunTest(ByVal oTest As Action, ByVal bLogsError As Boolean) As String
+        Dim sNativeInfo As String = String.Empty
+
+        modOTError.ResetError()
+        Try
+            oTest()
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+            Return TL("raised %1", ex.Message)
+        End Try
+        If modOTError.ErrorOccurred() = bLogsError Then Return String.Empty
+        Return If(bLogsError, TL("logged no error"), TL("logged an error"))
+    End Function
+
+    ''' <summary>
+    ''' Writes the bars of oDP to the log, a line a bar, under sSymbol.
+    ''' </summary>
     Public Sub DumpData(ByVal oDP As IOTDP, ByVal sSymbol As String) Implements IOTTesting.DumpData
-        NotJoined("DumpData")
+        Dim sNativeInfo As String = String.Empty
+        Try
+            modOTError.Log("{0}: {1} bars", sSymbol, oDP.NumRec)
+            For j As Integer = 0 To oDP.NumRec - 1
+                modOTError.Log("{0} {1}: {2} O {3} H {4} L {5} C {6} V {7}", sSymbol, j, oDP.Date(j), oDP.Open(j), oDP.High(j), oDP.Low(j), oDP.Close(j), oDP.Volume(j))
+            Next j
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
     End Sub
 
+    ''' <summary>
+    ''' The data of the focus list's symbols (the world of the profile open, in its order) in the
+    ''' periodicity and compression asked for; a symbol that does not load them is left out.
+    ''' </summary>
     Public Sub GetFocusListData(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef aoDP() As IOTDP, ByRef nNumSymbols As Integer) Implements IOTTesting.GetFocusListData
-        NotJoined("GetFocusListData")
+        Dim colDP As New Generic.List(Of IOTDP)
+        Dim oWorld As CWorld = CType(goWorld, CWorld)
+
+        If Not oWorld Is Nothing Then
+            For j As Integer = 0 To oWorld.NumSymbols - 1
+                Dim oDP As IOTDP = oWorld.SymbolData(j).DP(nPeriodicity, nCompression)
+                If Not oDP Is Nothing Then colDP.Add(oDP)
+            Next j
+        End If
+        aoDP = colDP.ToArray
+        nNumSymbols = colDP.Count
     End Sub
 
+    ''' <summary>
+    ''' A system plot named sPlotName of oDP, made by the graph manager oGraphMgr (a chart), which
+    ''' GetGraphManager gives from then on.
+    ''' </summary>
     Public Function CreatePlot(ByVal sPlotName As String, ByVal oDP As IOTDP, ByVal oGraphMgr As IOTGraphManager) As IOTSystemPlotEx Implements IOTTesting.CreatePlot
-        NotJoined("CreatePlot")
-        Return Nothing
+        moGraphMgr = oGraphMgr
+        Return oGraphMgr.CreateSystemPlot(oDP, oDP.Periodicity, oDP.Compression, sPlotName, sPlotName, enuPlotType.enuPlotTypeSystem, String.Empty, Nothing)
     End Function
 
+    ''' <summary>
+    ''' The graph manager of the plot made last.
+    ''' </summary>
     Public ReadOnly Property GetGraphManager() As IOTGraphManager Implements IOTTesting.GetGraphManager
         Get
-            NotJoined("GetGraphManager")
-            Return Nothing
+            Return moGraphMgr
         End Get
     End Property
 
+    ''' <summary>
+    ''' A symbol of the focus list (the world of the profile open) picked at random; False when
+    ''' the list is empty.
+    ''' </summary>
     Public Function FLRandomSymbol(ByRef sSymbol As String, ByRef sCountry As String, ByRef sExchange As String, ByRef nType As enuSymbolType) As Boolean Implements IOTTesting.FLRandomSymbol
-        NotJoined("FLRandomSymbol")
-        Return Nothing
-    End Function
+        Dim oWorld As CWorld = CType(goWorld, CWorld)
 
-#End Region
+        If oWorld Is Nothing OrElse oWorld.NumSymbols = 0 Then Return False
+        Dim oData As VTProcess70.CRTData = oWorld.SymbolData(moRandom.Next(oWorld.NumSymbols))
+        sSymbol = oData.Symbol
+        sCountry = oData.Country
+        sExchange = oData.Exchange
+        nType = oData.SymbolType
+        Return True
+    End Function
 
 End Class
