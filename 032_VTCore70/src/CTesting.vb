@@ -6,7 +6,8 @@ Imports VTBase70
 Imports VTUtility70
 
 ''' <summary>
-''' The core's test support: data sets made by the program, with no files, for the Test menu.
+''' The core's test support: data sets made by the program, with no files, for the Test menu, and
+''' the runner of the menu's runs (RunTests).
 ''' </summary>
 <ComClass(CTestingClassId, CTestingInterfaceId)> _
 Public Class CTesting
