@@ -300,20 +300,12 @@ Partial Public Class CCoreLib
         NotJoined("IOTProcessCallback.EditTradeplans")
     End Sub
 
-    Private Sub IOTProcessCallback_ImportPriorSettings(ByVal bOnStartup As Boolean) Implements IOTProcessCallback.ImportPriorSettings
-        NotJoined("IOTProcessCallback.ImportPriorSettings")
-    End Sub
-
     Private Sub IOTProcessCallback_ShowRepairForm() Implements IOTProcessCallback.ShowRepairForm
         NotJoined("IOTProcessCallback.ShowRepairForm")
     End Sub
 
     Private Sub IOTProcessCallback_CloseAllCharts() Implements IOTProcessCallback.CloseAllCharts
         NotJoined("IOTProcessCallback.CloseAllCharts")
-    End Sub
-
-    Private Sub IOTProcessCallback_ShowRegistration() Implements IOTProcessCallback.ShowRegistration
-        NotJoined("IOTProcessCallback.ShowRegistration")
     End Sub
 
     Private Function IOTProcessCallback_Edition(ByVal bMainProductOnly As Boolean) As String Implements IOTProcessCallback.Edition

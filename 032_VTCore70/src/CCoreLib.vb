@@ -407,14 +407,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuToolsMoneyZoneClick")
     End Sub
 
-    Public Sub mnuWhatsNewClick() Implements IVTMDIMain.mnuWhatsNewClick
-        NotJoined("mnuWhatsNewClick")
-    End Sub
-
-    Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
-        NotJoined("mnuHelpRegistrationClick")
-    End Sub
-
     Public Sub mnuTestAllFullRunClick() Implements IVTMDIMain.mnuTestAllFullRunClick
         NotJoined("mnuTestAllFullRunClick")
     End Sub
