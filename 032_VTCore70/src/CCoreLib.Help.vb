@@ -90,7 +90,7 @@ Partial Public Class CCoreLib
             Dim bPreRelease As Boolean
             Dim nNumDays As Integer
             If Not NewerRelease(sRelease, bPreRelease) Then
-                HelpMessage(TL("VisualTrader %1 is up to date.", ProgramVersion))
+                HelpMessage(TL("VisualTrader %1 is up to date.", ProgramVersion), MsgBoxStyle.Information)
                 Exit Sub
             End If
             Using frm As New frmUpdateRelease
@@ -203,12 +203,12 @@ Partial Public Class CCoreLib
     End Sub
 
     ''' <summary>
-    ''' Logs why a Help item opens nothing and tells the user, unless the program runs its own
-    ''' tests.
+    ''' Logs what a Help item reports and tells the user (nStyle: the message box's icon), unless
+    ''' the program runs its own tests.
     ''' </summary>
-    Private Sub HelpMessage(ByVal sMessage As String)
+    Private Sub HelpMessage(ByVal sMessage As String, Optional ByVal nStyle As MsgBoxStyle = MsgBoxStyle.Exclamation)
         modOTError.Log("Help: {0}", sMessage)
-        If Not gbAutoTesting Then MsgBox(sMessage, MsgBoxStyle.Exclamation, TL("Help"))
+        If Not gbAutoTesting Then MsgBox(sMessage, nStyle, TL("Help"))
     End Sub
 
 End Class
