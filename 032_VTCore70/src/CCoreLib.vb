@@ -393,14 +393,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuToolsMoneyZoneClick")
     End Sub
 
-    Public Sub mnuWhatsNewClick() Implements IVTMDIMain.mnuWhatsNewClick
-        NotJoined("mnuWhatsNewClick")
-    End Sub
-
-    Public Sub mnuHelpRegistrationClick() Implements IVTMDIMain.mnuHelpRegistrationClick
-        NotJoined("mnuHelpRegistrationClick")
-    End Sub
-
     Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
         NotJoined("mnuTestSizingClick")
     End Sub
