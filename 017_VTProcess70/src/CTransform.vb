@@ -69,6 +69,24 @@ Public Class CTransform
     End Sub
 
     ''' <summary>
+    ''' The side of a signal: 1 for a long one (a buy, reinforcing, counter-trend, latch or trend
+    ''' long), -1 for a short one, 0 for none or an exit.
+    ''' </summary>
+    Public Shared Function SignalSide(ByVal nSignal As Int32) As Int32
+        If (nSignal And (enuSignals.enuSignalsLong Or enuSignals.enuSignalsReinforcingLong Or enuSignals.enuSignalsCounterTrendLong Or enuSignals.enuSignalsLatchLong Or enuSignals.enuSignalsTrendLong)) <> 0 Then Return 1
+        If (nSignal And (enuSignals.enuSignalsShort Or enuSignals.enuSignalsReinforcingShort Or enuSignals.enuSignalsCounterTrendShort Or enuSignals.enuSignalsLatchShort Or enuSignals.enuSignalsTrendShort)) <> 0 Then Return -1
+        Return 0
+    End Function
+
+    ''' <summary>
+    ''' The colour-bar index that colours a symbol by its signal: ColorUp's end (255) for a long
+    ''' signal, ColorDown's (0) for a short one, the middle (ColorMedian) for none.
+    ''' </summary>
+    Public Function SignalColor(ByVal nSignal As Int32) As Byte
+        Return CByte(Math.Min(255, COLOR_MIDDLE + SignalSide(nSignal) * COLOR_MIDDLE))
+    End Function
+
+    ''' <summary>
     ''' The colours, saturations and timeframe saved in the program's settings, or the defaults. A
     ''' minute timeframe needs real-time data (bAuthorizedRT); without it the map shows daily bars.
     ''' </summary>

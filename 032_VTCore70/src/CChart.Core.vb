@@ -1076,6 +1076,33 @@ Partial Public Class CChart
         Return If(bShort, TL("Sy"), TL("Symbol"))
     End Function
 
+    ''' <summary>
+    ''' The symbol lock: a locked chart keeps its symbol when a chart window linked to it changes
+    ''' symbol (frmChart.ChangeSymbol); its lock button shows the symbol.
+    ''' </summary>
+    Public Property LockSymbol() As Boolean
+        Get
+            Return mbLockSymbol
+        End Get
+        Set(ByVal Value As Boolean)
+            mbLockSymbol = Value
+            SetDirty("LockSymbol")
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Pages the bars shown by nPages screens of as many bars as are shown, back (negative) or
+    ''' forward, within the first and the last bar; the scales follow. Paged to the last bar, the
+    ''' chart follows new bars again.
+    ''' </summary>
+    Private Sub PageBars(ByVal nPages As Integer)
+        If moDP Is Nothing OrElse mnLastRec < 0 Then Exit Sub
+        Dim nBars As Integer = mnLastRec - mnFirstRec + 1
+        Dim nRec As Integer = Math.Min(moDP.NumRec - 1, Math.Max(nBars - 1, mnLastRec + nPages * nBars))
+
+        INSChart_RightDate = If(nRec = moDP.NumRec - 1, Date.MinValue, moDP.Date(nRec))
+    End Sub
+
 #End Region
 
 
@@ -1849,9 +1876,14 @@ Partial Public Class CChart
     End Property
 
     ''' <summary>
-    ''' Delete deletes the selected graph; other keys go to it.
+    ''' Page Up and Page Down page the bars shown; Delete deletes the selected graph; other keys go
+    ''' to it.
     ''' </summary>
     Public Function KeyDown(ByVal nKeyCode As Short, ByVal nShift As enuKeyMasks) As Boolean Implements IOTGraphManager.KeyDown, IOTGraph.KeyDown
+        If nKeyCode = Keys.PageUp OrElse nKeyCode = Keys.PageDown Then
+            PageBars(If(nKeyCode = Keys.PageUp, -1, 1))
+            Return True
+        End If
         If moSelectedGraph Is Nothing Then Return False
         If nKeyCode = Keys.Delete Then
             IOTGraphManager_DeleteGraph(moSelectedGraph)

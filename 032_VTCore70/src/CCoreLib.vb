@@ -423,10 +423,6 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestAllShortRunClick")
     End Sub
 
-    Public Sub mnuTestSizingClick() Implements IVTMDIMain.mnuTestSizingClick
-        NotJoined("mnuTestSizingClick")
-    End Sub
-
     Public Sub mnuTestSmokeClick() Implements IVTMDIMain.mnuTestSmokeClick
         NotJoined("mnuTestSmokeClick")
     End Sub
@@ -435,32 +431,12 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestFullTestClick")
     End Sub
 
-    Public Sub mnuTestLocaleSetToInternationalClick() Implements IVTMDIMain.mnuTestLocaleSetToInternationalClick
-        NotJoined("mnuTestLocaleSetToInternationalClick")
-    End Sub
-
-    Public Sub mnuTestLocaleResetToEnglishClick() Implements IVTMDIMain.mnuTestLocaleResetToEnglishClick
-        NotJoined("mnuTestLocaleResetToEnglishClick")
-    End Sub
-
-    Public Sub mnuTestLinksClick() Implements IVTMDIMain.mnuTestLinksClick
-        NotJoined("mnuTestLinksClick")
-    End Sub
-
-    Public Sub mnuTestTransformsClick() Implements IVTMDIMain.mnuTestTransformsClick
-        NotJoined("mnuTestTransformsClick")
-    End Sub
-
     Public Sub mnuTestUserInterfaceRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceRandomClick
         NotJoined("mnuTestUserInterfaceRandomClick")
     End Sub
 
     Public Sub mnuTestUserInterfaceSpecificRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceSpecificRandomClick
         NotJoined("mnuTestUserInterfaceSpecificRandomClick")
-    End Sub
-
-    Public Sub mnuTestPageUpDownClick() Implements IVTMDIMain.mnuTestPageUpDownClick
-        NotJoined("mnuTestPageUpDownClick")
     End Sub
 
     Public Sub tmrEODUpdateTimer() Implements IVTMDIMain.tmrEODUpdateTimer

@@ -265,6 +265,19 @@ Public Class CWorld
         Next oSymbol
     End Sub
 
+    ''' <summary>
+    ''' Runs the symbols through the map's transform: each symbol's geometry takes the current
+    ''' signal of its analysis in the transform's timeframe, coloured by that signal.
+    ''' </summary>
+    Public Sub Transform() Implements IWorld.Transform
+        Dim nSignal As Integer
+
+        For Each oSymbol As CWorldSymbol In mcolSymbols
+            nSignal = CType(oSymbol.oAnalyze, IAnalyze).CurrentSignal(VTProcess70.goTransform.Periodicity, VTProcess70.goTransform.Compression)
+            oSymbol.oAnalyze.Geometry.SetSignalData(nSignal, VTProcess70.goTransform.SignalColor(nSignal))
+        Next oSymbol
+    End Sub
+
 #End Region
 
 #Region " IOTDataNotify "
@@ -310,10 +323,6 @@ Public Class CWorld
             If Not mcolNotJoined.Add(sMember) Then Exit Sub
         End SyncLock
         modOTError.Log("CWorld.{0}: not joined yet", sMember)
-    End Sub
-
-    Public Sub Transform() Implements IWorld.Transform
-        NotJoined("Transform")
     End Sub
 
     Public Sub ClickVote(ByVal nButton As enuMouseButtons, ByVal nShift As enuKeyMasks, ByVal nRec As Integer, ByVal oDP As IOTDP, ByVal oAnalyze As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IWorld.ClickVote

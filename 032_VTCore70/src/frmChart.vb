@@ -29,7 +29,6 @@ Public Class frmChart
     Public Sub New(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
         mnPeriodicity = nPeriodicity
         mnCompression = nCompression
-        Text = TL("%1 - %2", sSymbol, CPeriod.GetDescription(nPeriodicity, nCompression, CPeriod.enuCPeriodDescription.enuRegular))
         Size = New Size(640, 420)
         pnlChart.Dock = DockStyle.Fill
         pnlChart.BackColor = Color.Black
@@ -37,14 +36,42 @@ Public Class frmChart
 
         moPicture = New Picture.CPicture(pnlChart)
         moChart.Initialize(moPicture, sSymbol & "|" & CPeriod.FieldPrefix(nPeriodicity, nCompression))
-        moRTData = VTProcess70.goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, moChart)
-        moRTData.AddPCToLoad(nPeriodicity, nCompression, CHART_BARS)
-        moRTData.LoadData(String.Empty, 0)
-        moChart.SetData(moRTData.DP(nPeriodicity, nCompression), moRTData)
+        LoadSymbol(sSymbol, sCountry, sExchange, nSymbolType)
         AddHandler pnlChart.Resize, AddressOf pnlChart_Resize
         AddHandler pnlChart.MouseDown, AddressOf pnlChart_MouseDown
         AddHandler pnlChart.MouseMove, AddressOf pnlChart_MouseMove
         AddHandler pnlChart.MouseUp, AddressOf pnlChart_MouseUp
+    End Sub
+
+    ''' <summary>
+    ''' The chart shows a symbol's bars of the window's timeframe.
+    ''' </summary>
+    Private Sub LoadSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType)
+        Text = TL("%1 - %2", sSymbol, CPeriod.GetDescription(mnPeriodicity, mnCompression, CPeriod.enuCPeriodDescription.enuRegular))
+        moRTData = VTProcess70.goDataServer.GetReference(sSymbol, sCountry, sExchange, nSymbolType, moChart)
+        moRTData.AddPCToLoad(mnPeriodicity, mnCompression, CHART_BARS)
+        moRTData.LoadData(String.Empty, 0)
+        moChart.SetData(moRTData.DP(mnPeriodicity, mnCompression), moRTData)
+    End Sub
+
+    ''' <summary>
+    ''' Shows another symbol's bars in the window's timeframe. The chart windows linked to this one
+    ''' (every other one whose symbol is not locked) follow; bFollowing: this window follows
+    ''' another's change and passes it on to none.
+    ''' </summary>
+    Public Sub ChangeSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, Optional ByVal bFollowing As Boolean = False)
+        Dim sNativeInfo As String = String.Empty
+        Try
+            VTProcess70.goDataServer.FreeReference(moRTData, moChart)
+            LoadSymbol(sSymbol, sCountry, sExchange, nSymbolType)
+            Redraw()
+            If bFollowing Then Exit Sub
+            For Each frm As frmChart In Application.OpenForms.OfType(Of frmChart).ToArray
+                If Not frm Is Me AndAlso Not frm.Chart.LockSymbol Then frm.ChangeSymbol(sSymbol, sCountry, sExchange, nSymbolType, True)
+            Next frm
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
     End Sub
 
     ''' <summary>
@@ -133,6 +160,14 @@ Public Class frmChart
         If (ModifierKeys And Keys.Alt) <> 0 Then nKeys = nKeys Or enuKeyMasks.enuAltMask
         Return nKeys
     End Function
+
+    ''' <summary>
+    ''' Keys go to the chart (Page Up/Down page its bars), which is drawn again when it takes one.
+    ''' </summary>
+    Protected Overrides Sub OnKeyDown(ByVal e As KeyEventArgs)
+        MyBase.OnKeyDown(e)
+        If moChart.KeyDown(CShort(e.KeyCode), ChartKeys()) Then Redraw()
+    End Sub
 
     Protected Overrides Sub OnShown(ByVal e As EventArgs)
         MyBase.OnShown(e)
