@@ -56,8 +56,8 @@ Public Class frmChart
 
     ''' <summary>
     ''' Shows another symbol's bars in the window's timeframe. The chart windows linked to this one
-    ''' (every other one whose symbol is not locked) follow; bFollowing: this window follows
-    ''' another's change and passes it on to none.
+    ''' (every other one of the same main window whose symbol is not locked) follow; bFollowing:
+    ''' this window follows another's change and passes it on to none.
     ''' </summary>
     Public Sub ChangeSymbol(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, Optional ByVal bFollowing As Boolean = False)
         Dim sNativeInfo As String = String.Empty
@@ -67,7 +67,7 @@ Public Class frmChart
             Redraw()
             If bFollowing Then Exit Sub
             For Each frm As frmChart In Application.OpenForms.OfType(Of frmChart).ToArray
-                If Not frm Is Me AndAlso Not frm.Chart.LockSymbol Then frm.ChangeSymbol(sSymbol, sCountry, sExchange, nSymbolType, True)
+                If Not frm Is Me AndAlso frm.MdiParent Is MdiParent AndAlso Not frm.Chart.LockSymbol Then frm.ChangeSymbol(sSymbol, sCountry, sExchange, nSymbolType, True)
             Next frm
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
