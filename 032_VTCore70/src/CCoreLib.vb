@@ -70,6 +70,7 @@ Partial Public Class CCoreLib
             moMainUI.InitializeProfileList()
             ShowProfile()
             FormLoad()
+            moMainUI.tmrEODUpdateEnabled = True
             moMainUI.Show()
             mbInitialized = True
             Application.Run(CType(moMainUI, Form))
@@ -451,24 +452,8 @@ Partial Public Class CCoreLib
         NotJoined("mnuTestTransformsClick")
     End Sub
 
-    Public Sub mnuTestUserInterfaceRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceRandomClick
-        NotJoined("mnuTestUserInterfaceRandomClick")
-    End Sub
-
-    Public Sub mnuTestUserInterfaceSpecificRandomClick() Implements IVTMDIMain.mnuTestUserInterfaceSpecificRandomClick
-        NotJoined("mnuTestUserInterfaceSpecificRandomClick")
-    End Sub
-
     Public Sub mnuTestPageUpDownClick() Implements IVTMDIMain.mnuTestPageUpDownClick
         NotJoined("mnuTestPageUpDownClick")
-    End Sub
-
-    Public Sub tmrEODUpdateTimer() Implements IVTMDIMain.tmrEODUpdateTimer
-        NotJoined("tmrEODUpdateTimer")
-    End Sub
-
-    Public Sub tmrTestingTimer() Implements IVTMDIMain.tmrTestingTimer
-        NotJoined("tmrTestingTimer")
     End Sub
 
     Public Sub mnuPopupAlertsDeleteClick() Implements IVTMDIMain.mnuPopupAlertsDeleteClick
