@@ -39,8 +39,8 @@ Partial Public Class CCoreLib
     Private mcolUIRandomErrors As Generic.List(Of String)
     Private mbUIRandomAutoTesting As Boolean
     ''' <summary>
-    ''' The EOD timer does nothing before this time: the next day after an update, the close of an
-    ''' exchange still trading.
+    ''' The EOD timer does nothing before this time: a minute on, the close of an exchange still
+    ''' trading, or the next day after an update.
     ''' </summary>
     Private mdEODNextCheck As Date
 
@@ -158,22 +158,29 @@ Partial Public Class CCoreLib
         Try
             Dim dNow As Date = goGlobals.OT_Now
             If dNow < mdEODNextCheck Then Exit Sub
-            mdEODNextCheck = dNow.Date.AddDays(1)
-            If goGlobals.goIni.LoadData(INI_SECTION_EOD, INI_ITEM_EOD_LAST_DAY, Date.MinValue) >= dNow.Date Then Exit Sub
+            mdEODNextCheck = dNow.AddMinutes(1)
+            If goGlobals.goIni.LoadData(INI_SECTION_EOD, INI_ITEM_EOD_LAST_DAY, Date.MinValue) >= dNow.Date Then
+                mdEODNextCheck = dNow.Date.AddDays(1)
+                Exit Sub
+            End If
 
             Dim oWorld As CWorld = CType(goWorld, CWorld)
             Dim nBars As Integer
+            If oWorld.NumSymbols = 0 Then Exit Sub
             For i As Integer = 0 To oWorld.NumSymbols - 1
                 Dim oData As VTProcess70.CRTData = oWorld.SymbolData(i)
                 Dim oTP As INSTradePeriodPC = oData.TP(enuPeriodicity.enuPeriodDaily, 1)
                 If oTP Is Nothing Then Continue For
-                Dim dClose As Date = oTP.MakeCloseDate(dNow)
-                If dNow < dClose Then
-                    mdEODNextCheck = dClose
+                ' The exchange's time now and the last close of its trade day, in its time zone.
+                Dim dExchangeNow As Date = CType(goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).TimeZoneMgr.ConvertDate(dNow, enuNSTimeZone.enuTZSystem, oTP.TimeZone, True)
+                Dim dClose As Date = oTP.MakeCloseDate(dExchangeNow)
+                If dExchangeNow < dClose Then
+                    mdEODNextCheck = dNow.Add(dClose - dExchangeNow)
                     Exit Sub
                 End If
                 nBars += AddNewDailyBars(oData, dClose.Date)
             Next i
+            mdEODNextCheck = dNow.Date.AddDays(1)
             goGlobals.goIni.SaveData(INI_SECTION_EOD, INI_ITEM_EOD_LAST_DAY, dNow.Date)
             modOTError.Log("EOD update: {0} daily bars of {1} symbols added to the data store", nBars, oWorld.NumSymbols)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)

@@ -36,15 +36,15 @@ Public Class TestUITests
     End Sub
 
     ''' <summary>
-    ''' After the close, the EOD update adds to the store the day's bar that the feed's ticks made;
-    ''' a second tick of the EOD timer the same day adds nothing.
+    ''' The EOD update adds to the store the day's bar that the feed's ticks made, not before the
+    ''' close but after it; a second tick of the EOD timer the same day adds nothing.
     ''' </summary>
     <Fact>
     Public Sub EODUpdateAddsTheDaysBarFromTheFeedOnce()
         Dim sFile As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid.ToString("N") & ".csv")
         Dim dLast As Date = Today.AddDays(-3)
         Dim asLines As New List(Of String)
-        Dim anStored(2) As Integer
+        Dim anStored(3) As Integer
 
         Do While dLast.DayOfWeek = DayOfWeek.Saturday OrElse dLast.DayOfWeek = DayOfWeek.Sunday
             dLast = dLast.AddDays(-1)
@@ -68,17 +68,20 @@ Public Class TestUITests
                 Loop
 
                 anStored(0) = StoredBars()
-                modUtilityMain.goGlobals.LabMarketDate = oData.TP(enuPeriodicity.enuPeriodDaily, 1).MakeCloseDate(oDP.Date(oDP.NumRec - 1)).AddMinutes(1)
+                ' A minute before and a minute after the close of the bar's day, in the computer's time.
+                Dim oTP As INSTradePeriodPC = oData.TP(enuPeriodicity.enuPeriodDaily, 1)
+                Dim dClose As Date = CType(modUtilityMain.goTradePeriodMgr, VTExchangeMgr70.CTradePeriodMgr).TimeZoneMgr.ConvertDate(oTP.MakeCloseDate(oDP.Date(oDP.NumRec - 1)), oTP.TimeZone, enuNSTimeZone.enuTZSystem, True)
                 modUtilityMain.goGlobals.LabModeBegin = True
-                oCore.tmrEODUpdateTimer()
-                anStored(1) = StoredBars()
-                oCore.tmrEODUpdateTimer()
-                anStored(2) = StoredBars()
+                For j As Integer = 1 To 3
+                    modUtilityMain.goGlobals.LabMarketDate = dClose.AddMinutes(If(j = 1, -1, 1))
+                    oCore.tmrEODUpdateTimer()
+                    anStored(j) = StoredBars()
+                Next j
                 modUtilityMain.goGlobals.LabModeBegin = False
                 oCore.mnuToolsDisconnectClick()
             End Sub)
 
-        Assert.Equal({asLines.Count, asLines.Count + 1, asLines.Count + 1}, anStored)
+        Assert.Equal({asLines.Count, asLines.Count, asLines.Count + 1, asLines.Count + 1}, anStored)
         Assert.Single(Regex.Matches(sLog, "EOD update: 1 daily bars of 1 symbols added to the data store").Cast(Of Match))
     End Sub
 
