@@ -66,7 +66,7 @@ Partial Public Class CCoreLib
         Try
             Dim sMenu As String = UI_RANDOM_DEFAULT_MENU
             Dim nSeed As Integer
-            If Not gbAutoTesting Then sMenu = InputBox(TL("The menu whose commands run (its caption, e.g. Tools or Error Handling):"), TL("User interface specific random"), sMenu).Trim
+            If Not gbAutoTesting Then sMenu = InputBox(TL("Menu (e.g. Tools, Error Handling):"), TL("User interface specific random"), sMenu).Trim
             If sMenu.Length > 0 AndAlso AskUIRandomSeed(nSeed) Then StartUIRandom(nSeed, sMenu)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -80,7 +80,7 @@ Partial Public Class CCoreLib
     Private Function AskUIRandomSeed(ByRef nSeed As Integer) As Boolean
         nSeed = Environment.TickCount And Integer.MaxValue
         If gbAutoTesting Then Return True
-        Return Integer.TryParse(InputBox(TL("The seed of the run (the same seed runs the same commands):"), TL("User interface random"), CStr(nSeed)), nSeed)
+        Return Integer.TryParse(InputBox(TL("Seed (the same one repeats a run):"), TL("User interface random"), CStr(nSeed)), nSeed)
     End Function
 
     ''' <summary>
@@ -98,7 +98,8 @@ Partial Public Class CCoreLib
         mnUIRandomSeed = nSeed
         mnUIRandomStep = 0
         mcolUIRandomErrors = New Generic.List(Of String)
-        mbUIRandomAutoTesting = gbAutoTesting
+        ' A run started inside a run keeps the setting from before the first.
+        If moMainUI.tmrTestingTag <> UI_RANDOM_TAG Then mbUIRandomAutoTesting = gbAutoTesting
         gbAutoTesting = True
         modOTError.Log("User interface random: seed {0}, {1} commands of {2}", nSeed, mcolUIRandomItems.Count, If(sMenu.Length = 0, "every menu", sMenu))
         moMainUI.tmrTestingTag = UI_RANDOM_TAG
