@@ -49,8 +49,6 @@ Public Class CTradeCondition
     ''' </summary>
     Private Sub ITradeCondition_ToBinary(ByVal oWriter As System.IO.BinaryWriter) Implements ITradeCondition.ToBinary
 
-        Dim i As Integer
-
         oWriter.Write(CShort(mnConditionType))
         oWriter.Write(CShort(mnVirtualType))
 
@@ -64,17 +62,7 @@ Public Class CTradeCondition
 
         If mnConditionType = ITradeCondition.enuConditionType.enuVirtual Or _
         (mnConditionType = ITradeCondition.enuConditionType.enuBoth And mnVirtualType = ITradeCondition.enuVirtualType.enuStop) Then
-            oWriter.Write(CByte(Len(mtStopInfo.sName)))
-            oWriter.Write(If(mtStopInfo.sName, String.Empty).ToCharArray)
-            oWriter.Write(mtStopInfo.nNumParams)
-            For i = 0 To mtStopInfo.nNumParams - 1
-                oWriter.Write(CByte(Len(mtStopInfo.asParamNames(i))))
-                oWriter.Write(If(mtStopInfo.asParamNames(i), String.Empty).ToCharArray)
-                oWriter.Write(mtStopInfo.afParamValues(i))
-            Next i
-            oWriter.Write(CInt(mtStopInfo.nEntryCalcOption))
-            oWriter.Write(mtStopInfo.bUseClosePrice)
-            oWriter.Write(CShort(mtStopInfo.nUnit))
+            StopInfoToBinary(oWriter, mtStopInfo, True)
         End If
 
         oWriter.Write(mdCurrentLevel)

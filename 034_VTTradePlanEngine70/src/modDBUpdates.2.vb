@@ -295,16 +295,7 @@ Partial Module modDBUpdates
         End If
 
         If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
-            oWriter.Write(CByte(Len(tStopInfo.sName)))
-            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
-            oWriter.Write(tStopInfo.nNumParams)
-            For i = 0 To tStopInfo.nNumParams - 1
-                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
-                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
-                oWriter.Write(tStopInfo.afParamValues(i))
-            Next
-            oWriter.Write(tStopInfo.bUseClosePrice)
-            oWriter.Write(CShort(tStopInfo.nUnit))
+            StopInfoToBinary(oWriter, tStopInfo, False)
         End If
 
         oWriter.Write(oTradeCondition.CurrentLevel)
@@ -621,16 +612,7 @@ Partial Module modDBUpdates
         End If
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
-            oWriter.Write(CByte(Len(tStopInfo.sName)))
-            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
-            oWriter.Write(tStopInfo.nNumParams)
-            For i = 0 To tStopInfo.nNumParams - 1
-                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
-                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
-                oWriter.Write(tStopInfo.afParamValues(i))
-            Next
-            oWriter.Write(tStopInfo.bUseClosePrice)
-            oWriter.Write(CShort(tStopInfo.nUnit))
+            StopInfoToBinary(oWriter, tStopInfo, False)
         End If
 
         oWriter.Write(oTradeCondition.CurrentLevel)

@@ -96,7 +96,6 @@ Partial Friend Module modDBUpdates
     ''' </summary>
     Private Sub TradeConditionToBinary2007PR3A(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
-        Dim i As Integer
 
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
@@ -108,16 +107,7 @@ Partial Friend Module modDBUpdates
         End If
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
-            oWriter.Write(CByte(Len(tStopInfo.sName)))
-            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
-            oWriter.Write(tStopInfo.nNumParams)
-            For i = 0 To tStopInfo.nNumParams - 1
-                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
-                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
-                oWriter.Write(tStopInfo.afParamValues(i))
-            Next
-            oWriter.Write(tStopInfo.bUseClosePrice)
-            oWriter.Write(CShort(tStopInfo.nUnit))
+            StopInfoToBinary(oWriter, tStopInfo, False)
         End If
 
         oWriter.Write(oTradeCondition.CurrentLevel)
@@ -449,7 +439,6 @@ Partial Friend Module modDBUpdates
     ''' </summary>
     Private Sub TradeConditionToBinary2007PR3E(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
-        Dim i As Integer
 
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
@@ -461,16 +450,7 @@ Partial Friend Module modDBUpdates
         End If
 
         If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
-            oWriter.Write(CByte(Len(tStopInfo.sName)))
-            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
-            oWriter.Write(tStopInfo.nNumParams)
-            For i = 0 To tStopInfo.nNumParams - 1
-                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
-                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
-                oWriter.Write(tStopInfo.afParamValues(i))
-            Next
-            oWriter.Write(tStopInfo.bUseClosePrice)
-            oWriter.Write(CShort(tStopInfo.nUnit))
+            StopInfoToBinary(oWriter, tStopInfo, False)
         End If
 
         oWriter.Write(oTradeCondition.CurrentLevel)

@@ -165,7 +165,6 @@ Partial Module modDBUpdates
     ''' </summary>
     Private Sub TradeConditionToBinary2010PR3L(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
-        Dim i As Integer
 
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
@@ -178,17 +177,7 @@ Partial Module modDBUpdates
         End If
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
-            oWriter.Write(CByte(Len(tStopInfo.sName)))
-            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
-            oWriter.Write(tStopInfo.nNumParams)
-            For i = 0 To tStopInfo.nNumParams - 1
-                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
-                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
-                oWriter.Write(tStopInfo.afParamValues(i))
-            Next
-            oWriter.Write(CInt(tStopInfo.nEntryCalcOption))
-            oWriter.Write(tStopInfo.bUseClosePrice)
-            oWriter.Write(CShort(tStopInfo.nUnit))
+            StopInfoToBinary(oWriter, tStopInfo, True)
         End If
 
         oWriter.Write(oTradeCondition.CurrentLevel)

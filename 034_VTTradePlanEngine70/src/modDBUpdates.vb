@@ -592,11 +592,28 @@ Partial Module modDBUpdates
     End Sub
 
     ''' <summary>
+    ''' Writes a stop condition's stop: its name, its parameters' names and values, then (where the
+    ''' layout holds it, bEntryCalcOption) its entry calculation, its close-price choice and its unit.
+    ''' </summary>
+    Friend Sub StopInfoToBinary(ByVal oWriter As BinaryWriter, ByVal tStopInfo As ITradeCondition.TypeStopInfo, ByVal bEntryCalcOption As Boolean)
+        oWriter.Write(CByte(Len(tStopInfo.sName)))
+        oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
+        oWriter.Write(tStopInfo.nNumParams)
+        For i As Integer = 0 To tStopInfo.nNumParams - 1
+            oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
+            oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
+            oWriter.Write(tStopInfo.afParamValues(i))
+        Next
+        If bEntryCalcOption Then oWriter.Write(CInt(tStopInfo.nEntryCalcOption))
+        oWriter.Write(tStopInfo.bUseClosePrice)
+        oWriter.Write(CShort(tStopInfo.nUnit))
+    End Sub
+
+    ''' <summary>
     ''' Writes a condition in the layout TradeConditionFromBinary5D reads, the reader of the next upgrade step.
     ''' </summary>
     Private Sub TradeConditionToBinary5A(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
-        Dim i As Integer
 
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
@@ -607,16 +624,7 @@ Partial Module modDBUpdates
         End If
 
         If oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop) Then
-            oWriter.Write(CByte(Len(tStopInfo.sName)))
-            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
-            oWriter.Write(tStopInfo.nNumParams)
-            For i = 0 To tStopInfo.nNumParams - 1
-                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
-                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
-                oWriter.Write(tStopInfo.afParamValues(i))
-            Next
-            oWriter.Write(tStopInfo.bUseClosePrice)
-            oWriter.Write(CShort(tStopInfo.nUnit))
+            StopInfoToBinary(oWriter, tStopInfo, False)
         End If
 
         oWriter.Write(oTradeCondition.CurrentLevel)
@@ -1062,7 +1070,6 @@ Partial Module modDBUpdates
     ''' </summary>
     Private Sub TradeConditionToBinary5D(ByVal oTradeCondition As ITradeCondition, ByVal oWriter As BinaryWriter)
         Dim tStopInfo As ITradeCondition.TypeStopInfo = oTradeCondition.StopInfo
-        Dim i As Integer
 
         oWriter.Write(CShort(oTradeCondition.ConditionType))
         oWriter.Write(CShort(oTradeCondition.VirtualType))
@@ -1073,16 +1080,7 @@ Partial Module modDBUpdates
         End If
 
         If (oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuVirtual Or oTradeCondition.ConditionType = ITradeCondition.enuConditionType.enuBoth) And oTradeCondition.VirtualType = ITradeCondition.enuVirtualType.enuStop Then
-            oWriter.Write(CByte(Len(tStopInfo.sName)))
-            oWriter.Write(If(tStopInfo.sName, String.Empty).ToCharArray)
-            oWriter.Write(tStopInfo.nNumParams)
-            For i = 0 To tStopInfo.nNumParams - 1
-                oWriter.Write(CByte(Len(tStopInfo.asParamNames(i))))
-                oWriter.Write(If(tStopInfo.asParamNames(i), String.Empty).ToCharArray)
-                oWriter.Write(tStopInfo.afParamValues(i))
-            Next
-            oWriter.Write(tStopInfo.bUseClosePrice)
-            oWriter.Write(CShort(tStopInfo.nUnit))
+            StopInfoToBinary(oWriter, tStopInfo, False)
         End If
 
         oWriter.Write(oTradeCondition.CurrentLevel)
