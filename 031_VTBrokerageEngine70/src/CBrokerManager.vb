@@ -18,7 +18,7 @@ Imports VTBrokerageUI70
 Public Class CBrokerManager
     Implements IBrokerManager
 
-    Public Const ELITE_BROKER As String = "Elite Broker"
+    Private Const ELITE_BROKER As String = "Elite Broker"
     Private Const ELITE_CLIENT_PROGID As String = "VTDalrizaBroker70.CEliteClient"
 
     Private ReadOnly mcolNotJoined As New Generic.HashSet(Of String)
@@ -322,23 +322,34 @@ Public Class CBrokerManager
     End Property
 
     ''' <summary>
-    ''' The brokerage reports of the default broker client, else the connected Elite client, through
-    ''' the reporting engine: its
-    ''' accounts (enuPortfolioAccountSummary), or an account's positions closed between the two
+    ''' The broker the reports are of: the default broker client when it is connected, else the
+    ''' connected Elite client; Nothing with neither.
+    ''' </summary>
+    Public ReadOnly Property ReportBroker() As IBrokerClient
+        Get
+            Dim oBroker As IBrokerClient = DefaultBroker
+            If (oBroker Is Nothing OrElse Not oBroker.Connected) AndAlso EliteConnected Then oBroker = moClients(ELITE_BROKER)
+            Return If(oBroker Is Nothing OrElse Not oBroker.Connected, Nothing, oBroker)
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The brokerage reports of the ReportBroker through the reporting engine: its accounts
+    ''' (enuPortfolioAccountSummary), or an account's positions closed between the two
     ''' dates (enuPortfolioClosedPositions), shown in the report window. Other report types, or no
     ''' connected client, give False. The program has no printer, so bPrint shows the report too.
     ''' </summary>
     Public Function GenerateReport(ByVal oDPMgr As IOTDPMgr, ByVal nReportType As enuReportTypes, ByVal sAccountName As String, ByVal dBeginDate As Date, ByVal dEndDate As Date, ByVal bShortTerm As Boolean, ByVal bPrint As Boolean) As Boolean Implements IBrokerManager.GenerateReport
         Dim sNativeInfo As String = String.Empty
-        Dim oBroker As IBrokerClient = DefaultBroker
+        Dim oBroker As IBrokerClient
         Dim oReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
         Dim dtRows As New DataTable("Report")
         Dim colSortFields As New SortedList
         Dim sTitle As String
 
         Try
-            If (oBroker Is Nothing OrElse Not oBroker.Connected) AndAlso EliteConnected Then oBroker = moClients(ELITE_BROKER)
-            If oBroker Is Nothing OrElse Not oBroker.Connected Then Return False
+            oBroker = ReportBroker
+            If oBroker Is Nothing Then Return False
             Select Case nReportType
                 Case enuReportTypes.enuPortfolioAccountSummary
                     sTitle = TL("Accounts of %1", oBroker.Broker)

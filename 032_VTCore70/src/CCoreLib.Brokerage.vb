@@ -63,21 +63,18 @@ Partial Public Class CCoreLib
     End Function
 
     ''' <summary>
-    ''' File > Print Reports: the brokerage reports of the broker the broker manager reports on (the
-    ''' default one, else the connected Elite client): its accounts, then each account's positions
-    ''' closed this year, each in the report window.
+    ''' File > Print Reports: the brokerage reports of the broker manager's ReportBroker: its
+    ''' accounts, then each account's positions closed this year, each in the report window.
     ''' </summary>
     Public Sub mnuPrintReportsClick() Implements IVTMDIMain.mnuPrintReportsClick
         Dim sNativeInfo As String = String.Empty
         Try
-            Dim oBrokerManager As IBrokerManager = modUtilityMain.goBrokerManager
-            Dim oBroker As IBrokerClient = oBrokerManager.DefaultBroker
+            Dim oBrokerManager As VTBrokerageEngine70.CBrokerManager = CType(modUtilityMain.goBrokerManager, VTBrokerageEngine70.CBrokerManager)
             If Not oBrokerManager.GenerateReport(Nothing, enuReportTypes.enuPortfolioAccountSummary, String.Empty, Today, Today, False, True) Then
                 ReportTest(TL("Print Reports"), TL("No broker is connected."))
                 Exit Sub
             End If
-            If oBroker Is Nothing OrElse Not oBroker.Connected Then oBroker = oBrokerManager.BrokerClients.Client(VTBrokerageEngine70.CBrokerManager.ELITE_BROKER)
-            For Each oAccount As IAccount In oBroker.AccountCollection.Accounts
+            For Each oAccount As IAccount In oBrokerManager.ReportBroker.AccountCollection.Accounts
                 oBrokerManager.GenerateReport(Nothing, enuReportTypes.enuPortfolioClosedPositions, oAccount.AccountName, New Date(Today.Year, 1, 1), Today, False, True)
             Next
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
