@@ -1,14 +1,14 @@
 Imports VTUtility70
 Imports VTBrokerageUtility70
 
-Friend Class CEliteAccountManager
+Public Class CEliteAccountManager
 	''' <summary>
 	''' Per-broker, per-account send switches cached from the INI table. Both levels compare
 	''' keys ignoring case under the current culture.
 	''' </summary>
 	Private mcolSend As New SortedList(Of String, SortedList(Of String, Boolean))(StringComparer.CurrentCultureIgnoreCase)
 
-	Default Friend Property SendTrades(ByVal sBroker As String, ByVal sAccountName As String) As Boolean
+	Default Public Property SendTrades(ByVal sBroker As String, ByVal sAccountName As String) As Boolean
 		Get
 			' The INI section becomes "TradeProcessor_EliteTrader_" plus the broker name.
 			sBroker = "EliteTrader_" & sBroker

@@ -64,15 +64,22 @@ Partial Public Class CCoreLib
                 Exit Sub
             End If
 
-            If Not mfrmChart Is Nothing Then mfrmChart.Close()
-            mfrmChart = New frmChart(sSymbol, sCountry, sExchange, nSymbolType, enuPeriodicity.enuPeriodDaily, 1)
-            AddHandler mfrmChart.FormClosed, AddressOf ChartClosed
-            If Not moMainUI Is Nothing Then mfrmChart.MdiParent = CType(moMainUI, Form)
-            mfrmChart.Show()
-            If Not moMainUI Is Nothing Then moMainUI.mnuViewChartsChecked = True
+            ShowChart(sSymbol, sCountry, sExchange, nSymbolType, enuPeriodicity.enuPeriodDaily, 1)
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, True)
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' Shows the symbol's bars of that timeframe in the chart window, in place of the chart shown.
+    ''' </summary>
+    Private Sub ShowChart(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short)
+        If Not mfrmChart Is Nothing Then mfrmChart.Close()
+        mfrmChart = New frmChart(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
+        AddHandler mfrmChart.FormClosed, AddressOf ChartClosed
+        If Not moMainUI Is Nothing Then mfrmChart.MdiParent = CType(moMainUI, Form)
+        mfrmChart.Show()
+        If Not moMainUI Is Nothing Then moMainUI.mnuViewChartsChecked = True
     End Sub
 
     ''' <summary>

@@ -52,12 +52,24 @@ Partial Public Class CCoreLib
     End Function
 
     ''' <summary>
+    ''' The analyses asked for while the queue is paused (PauseQueue), each once, in order.
+    ''' </summary>
+    Private ReadOnly mcolQueuedAnalyses As New Generic.List(Of Tuple(Of IAnalyze, enuPeriodicity, Short))
+    Private mbQueuePaused As Boolean
+
+    ''' <summary>
     ''' Runs a symbol's analysis of a timeframe at once, with the analysis settings of the
-    ''' profile open; with none open there is nothing to analyse for.
+    ''' profile open (with none open there is nothing to analyse for); while the queue is paused
+    ''' it waits there.
     ''' </summary>
     Private Sub QueueAnalysis(ByVal oAnalyze As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTProcessCallback.QueueAnalysis
         Dim sNativeInfo As String = String.Empty
         Try
+            If mbQueuePaused Then
+                Dim tItem As Tuple(Of IAnalyze, enuPeriodicity, Short) = Tuple.Create(oAnalyze, nPeriodicity, nCompression)
+                If Not mcolQueuedAnalyses.Contains(tItem) Then mcolQueuedAnalyses.Add(tItem)
+                Exit Sub
+            End If
             Dim tSettings As TypeAnalyzeSettings
             ' CAnalyze's Analyze is not a member of IAnalyze: it is called through the object.
             Dim oAnalysis As Object = oAnalyze
@@ -165,8 +177,17 @@ Partial Public Class CCoreLib
         Application.DoEvents()
     End Sub
 
+    ''' <summary>
+    ''' Pauses the analysis queue, or resumes it: the analyses asked for meanwhile run.
+    ''' </summary>
     Private Sub PauseQueue(ByVal bPause As Boolean) Implements IOTProcessStatus.PauseQueue
-        NotJoined("IOTProcessStatus.PauseQueue")
+        mbQueuePaused = bPause
+        If bPause Then Exit Sub
+        Dim atQueued() As Tuple(Of IAnalyze, enuPeriodicity, Short) = mcolQueuedAnalyses.ToArray
+        mcolQueuedAnalyses.Clear()
+        For Each tItem As Tuple(Of IAnalyze, enuPeriodicity, Short) In atQueued
+            QueueAnalysis(tItem.Item1, tItem.Item2, tItem.Item3)
+        Next tItem
     End Sub
 
     Private Sub PauseDataServer(ByVal bPause As Boolean) Implements IOTProcessStatus.PauseDataServer

@@ -87,7 +87,8 @@ Partial Public Class CCoreLib
     ''' <summary>
     ''' Opens the profile sProfile in place of the one open: its database and settings, and the
     ''' world of its symbols, whose data loads and is analysed (the analysis server is switched
-    ''' on). It is the profile used last from now on.
+    ''' on); the program's mode is the profile's (end of day, else real time). It is the profile
+    ''' used last from now on.
     ''' </summary>
     Private Function OpenProfile(ByVal sProfile As String) As Boolean
         If Not goGlobals.gcolProfiles.ContainsKey(sProfile) Then
@@ -99,6 +100,7 @@ Partial Public Class CCoreLib
         Dim oProfile As CProfile = CProfile.Open(CProfile.PathOf(sProfile))
         goProfile = oProfile
         goGlobals.gdbProfile = oProfile.Database
+        goGlobals.Mode = If(oProfile.ProfileMode = enuProfileMode.enuEOD, enuMode.EOD_PROFILE_MODE, enuMode.REAL_MODE)
         VTProcess70.goProfileIni = oProfile.Ini
         VTProcess70.goAnalyzeServer.Analyze = True
         VTProcess70.goAnalyzeServer.AnalyzeSignals = True

@@ -49,10 +49,6 @@ Partial Public Class CCoreLib
 
 #Region " IOTSignalWatch, not joined yet "
 
-    Private Sub IOTSignalWatch_PeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTSignalWatch.PeriodicityCompression
-        NotJoined("IOTSignalWatch.PeriodicityCompression")
-    End Sub
-
     Private ReadOnly Property IOTSignalWatch_Periodicity() As enuPeriodicity Implements IOTSignalWatch.Periodicity
         Get
             NotJoined("IOTSignalWatch.Periodicity")
@@ -226,14 +222,6 @@ Partial Public Class CCoreLib
         End Get
     End Property
 
-    Private Sub IOTSignalWatch_SubscribeAnalyzeNotification(ByVal oNotifee As INSAnalyzeNotify, ByRef sHandle As String) Implements IOTSignalWatch.SubscribeAnalyzeNotification
-        NotJoined("IOTSignalWatch.SubscribeAnalyzeNotification")
-    End Sub
-
-    Private Sub IOTSignalWatch_UnSubscribeAnalyzeNotification(ByVal sHandle As String) Implements IOTSignalWatch.UnSubscribeAnalyzeNotification
-        NotJoined("IOTSignalWatch.UnSubscribeAnalyzeNotification")
-    End Sub
-
     Private Sub IOTSignalWatch_SubscribeOrderNotification(ByVal oNotifee As IOrderEventsNotify, ByRef sHandle As String) Implements IOTSignalWatch.SubscribeOrderNotification
         NotJoined("IOTSignalWatch.SubscribeOrderNotification")
     End Sub
@@ -300,11 +288,6 @@ Partial Public Class CCoreLib
     Private Sub IOTSignalWatch_ReplaceChart(ByVal sSymbol As String, ByVal bRequireInProfile As Boolean, ByVal bAddIfNotInProfile As Boolean) Implements IOTSignalWatch.ReplaceChart
         NotJoined("IOTSignalWatch.ReplaceChart")
     End Sub
-
-    Private Function IOTSignalWatch_CurrentOrderDetails(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef dSignalDate As Date, ByRef dEntryDate As Date, ByRef nAdvisor As Integer, ByRef sClosestStop As String, ByRef fClosestStopLevel As Single) As Boolean Implements IOTSignalWatch.CurrentOrderDetails
-        NotJoined("IOTSignalWatch.CurrentOrderDetails")
-        Return Nothing
-    End Function
 
     Private Sub IOTSignalWatch_CloseCharts() Implements IOTSignalWatch.CloseCharts
         NotJoined("IOTSignalWatch.CloseCharts")
@@ -580,11 +563,6 @@ Partial Public Class CCoreLib
         Return Nothing
     End Function
 
-    Private Function IOTSignalWatch_ResetOpenPositions() As Boolean Implements IOTSignalWatch.ResetOpenPositions
-        NotJoined("IOTSignalWatch.ResetOpenPositions")
-        Return Nothing
-    End Function
-
     Private Function IOTSignalWatch_RefreshList(ByVal sListID As String) As Boolean Implements IOTSignalWatch.RefreshList
         NotJoined("IOTSignalWatch.RefreshList")
         Return Nothing
@@ -608,10 +586,6 @@ Partial Public Class CCoreLib
         NotJoined("IOTSignalWatch.BrokerReconnected")
     End Sub
 
-    Private Sub IOTSignalWatch_EliteConnectionUpdate(ByVal bConnected As Boolean) Implements IOTSignalWatch.EliteConnectionUpdate
-        NotJoined("IOTSignalWatch.EliteConnectionUpdate")
-    End Sub
-
     Private Function IOTSignalWatch_DoBrokerageAgreementCheck() As Boolean Implements IOTSignalWatch.DoBrokerageAgreementCheck
         NotJoined("IOTSignalWatch.DoBrokerageAgreementCheck")
         Return Nothing
@@ -625,9 +599,6 @@ Partial Public Class CCoreLib
         NotJoined("IOTSignalWatch.SetMarketDate")
     End Sub
 
-    Private Sub IOTSignalWatch_SwitchSessionsView(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IOTSignalWatch.SwitchSessionsView
-        NotJoined("IOTSignalWatch.SwitchSessionsView")
-    End Sub
 #End Region
 
 End Class

@@ -8,10 +8,21 @@ Imports VTUtility70
 ''' <summary>
 ''' The core's host services for the plug-ins (IOTUtility): it makes the exit stops from their
 ''' ProgID, hands out the indicator library and the program's mode, finds symbols in the price-data
-''' store and gives the main window.
+''' store and gives the main window; it tells the analysis' subscribers of its votes, shows the
+''' brokers' positions in the focus list and switches the chart a trade plan's chevron names.
 ''' </summary>
 Partial Public Class CCoreLib
     Implements IOTUtility
+
+    Private WithEvents moAnalyzeServer As VTProcess70.CAnalyzeServer
+    ''' <summary>
+    ''' The analysis' subscribers (SubscribeAnalyzeNotification) by their handles.
+    ''' </summary>
+    Private ReadOnly mcolAnalyzeNotify As New Generic.Dictionary(Of String, INSAnalyzeNotify)
+    ''' <summary>
+    ''' The brokerage options' send-to-Elite flags of the brokers' accounts.
+    ''' </summary>
+    Private ReadOnly moEliteAccounts As New VTBrokerageEngine70.CEliteAccountManager
 
     ''' <summary>
     ''' Makes the stop of ProgID sProgID ("Assembly.Class", e.g.
@@ -51,17 +62,41 @@ Partial Public Class CCoreLib
         End Get
     End Property
 
+    ''' <summary>
+    ''' The Elite client's connection state (its Connected and Disconnected callbacks), handed on
+    ''' as the Elite connection's.
+    ''' </summary>
     Private Sub IOTUtility_RelayBrokerConnection(ByVal bConnection As Boolean) Implements IOTUtility.RelayBrokerConnection
-        NotJoined("IOTUtility.RelayBrokerConnection")
+        IOTUtility_RelayEliteConnection(bConnection)
     End Sub
 
-    Private Function IOTUtility_ResetOpenPositions() As Boolean Implements IOTUtility.ResetOpenPositions
-        NotJoined("IOTUtility.ResetOpenPositions")
-        Return Nothing
+    ''' <summary>
+    ''' Clears the positions the focus list shows, before a broker loads its open positions; False
+    ''' with no profile open.
+    ''' </summary>
+    Private Function IOTUtility_ResetOpenPositions() As Boolean Implements IOTUtility.ResetOpenPositions, IOTSignalWatch.ResetOpenPositions
+        If goProfile Is Nothing Then Return False
+        CType(goProfile, CProfile).ClearPositions()
+        FLRefresh()
+        Return True
     End Function
 
+    ''' <summary>
+    ''' Shows a broker's position on the focus list's row of its symbol: the quantity held (negative
+    ''' when short), its current price and the date of its last trade; a closed position clears
+    ''' them.
+    ''' </summary>
     Private Sub IOTUtility_SetFLPositionValue(ByVal oPosition As IPosition) Implements IOTUtility.SetFLPositionValue
-        NotJoined("IOTUtility.SetFLPositionValue")
+        Dim dLastTrade As Date = Nothing
+
+        If goProfile Is Nothing OrElse oPosition Is Nothing Then Exit Sub
+        If Not oPosition.Transactions Is Nothing Then
+            For Each tTransaction As IPosition.TypePositionTransaction In oPosition.Transactions
+                If tTransaction.dTransDate > dLastTrade Then dLastTrade = tTransaction.dTransDate
+            Next tTransaction
+        End If
+        CType(goProfile, CProfile).SetPosition(oPosition.UnderlyerSymbol, oPosition.UnderlyerCountry, oPosition.CloseableQuantity, oPosition.LastPrice, dLastTrade)
+        FLRefresh()
     End Sub
 
     ''' <summary>
@@ -124,12 +159,51 @@ Partial Public Class CCoreLib
         NotJoined("IOTUtility.FreeDataReference")
     End Sub
 
-    Private Sub IOTUtility_SubscribeAnalyzeNotification(ByVal oNotify As INSAnalyzeNotify, ByRef sHandle As String) Implements IOTUtility.SubscribeAnalyzeNotification
-        NotJoined("IOTUtility.SubscribeAnalyzeNotification")
+    ''' <summary>
+    ''' Keeps oNotify under a new handle: after each analysis of a symbol it is told of the vote of
+    ''' the timeframe analysed and of the patterns found (moAnalyzeServer_Voted).
+    ''' </summary>
+    Private Sub IOTUtility_SubscribeAnalyzeNotification(ByVal oNotify As INSAnalyzeNotify, ByRef sHandle As String) Implements IOTUtility.SubscribeAnalyzeNotification, IOTSignalWatch.SubscribeAnalyzeNotification
+        sHandle = Guid.NewGuid.ToString
+        SyncLock mcolAnalyzeNotify
+            mcolAnalyzeNotify.Add(sHandle, oNotify)
+        End SyncLock
+        moAnalyzeServer = VTProcess70.goAnalyzeServer
     End Sub
 
-    Private Sub IOTUtility_UnSubscribeAnalyzeNotification(ByVal sHandle As String) Implements IOTUtility.UnSubscribeAnalyzeNotification
-        NotJoined("IOTUtility.UnSubscribeAnalyzeNotification")
+    Private Sub IOTUtility_UnSubscribeAnalyzeNotification(ByVal sHandle As String) Implements IOTUtility.UnSubscribeAnalyzeNotification, IOTSignalWatch.UnSubscribeAnalyzeNotification
+        SyncLock mcolAnalyzeNotify
+            mcolAnalyzeNotify.Remove(sHandle)
+        End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' A symbol's analysis voted on a timeframe: each subscriber is told of the vote (the current
+    ''' and previous bar's signal and advisor of the strategy shown) and of the patterns found, for
+    ''' the profile open.
+    ''' </summary>
+    Private Sub moAnalyzeServer_Voted(ByVal oAnalysis As IAnalyze, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Handles moAnalyzeServer.Voted
+        Dim sNativeInfo As String = String.Empty
+        Try
+            Dim aoNotify() As INSAnalyzeNotify
+            Dim nSignal, nPreviousSignal, nSignalOP, nPreviousSignalOP As Integer
+            Dim nAdv, nPreviousAdv As Short
+            Dim sStrategy As String = String.Empty
+            Dim atPatterns() As TypePatternInfo = Nothing
+
+            SyncLock mcolAnalyzeNotify
+                aoNotify = mcolAnalyzeNotify.Values.ToArray
+            End SyncLock
+            If aoNotify.Length = 0 Then Exit Sub
+            oAnalysis.GetSignalInfo(nPeriodicity, nCompression, nSignal, nAdv, nPreviousSignal, nPreviousAdv, nSignalOP, nPreviousSignalOP, sStrategy)
+            oAnalysis.GetPatternInfo(nPeriodicity, nCompression, atPatterns)
+            For Each oNotify As INSAnalyzeNotify In aoNotify
+                oNotify.NotifyVote(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType, nPeriodicity, nCompression, OpenProfileName(), sStrategy, nSignal, nAdv, nPreviousSignal, nPreviousAdv, nSignalOP, nPreviousSignalOP)
+                If Not atPatterns Is Nothing AndAlso atPatterns.Length > 0 Then oNotify.NotifyPattern(oAnalysis.Symbol, oAnalysis.Country, oAnalysis.Exchange, oAnalysis.SymbolType, nPeriodicity, nCompression, OpenProfileName(), atPatterns)
+            Next oNotify
+        Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
+            modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
+        End Try
     End Sub
 
     ''' <summary>
@@ -217,8 +291,12 @@ Partial Public Class CCoreLib
         ReplaceChart(sSymbol, False, False)
     End Sub
 
-    Private Sub IOTUtility_PeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTUtility.PeriodicityCompression
-        NotJoined("IOTUtility.PeriodicityCompression")
+    ''' <summary>
+    ''' Switches the active chart to the bars of that periodicity and compression.
+    ''' </summary>
+    Private Sub IOTUtility_PeriodicityCompression(ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short) Implements IOTUtility.PeriodicityCompression, IOTSignalWatch.PeriodicityCompression
+        If mfrmChart Is Nothing Then Exit Sub
+        ShowChart(mfrmChart.RTData.Symbol, mfrmChart.RTData.Country, mfrmChart.RTData.Exchange, mfrmChart.RTData.SymbolType, nPeriodicity, nCompression)
     End Sub
 
     Private Sub IOTUtility_MainChartDetails(ByRef oWindow As IWindowInfo) Implements IOTUtility.MainChartDetails
@@ -237,8 +315,12 @@ Partial Public Class CCoreLib
         NotJoined("IOTUtility.RefreshBrokerList")
     End Sub
 
-    Private Sub IOTUtility_RelayEliteConnection(ByVal bConnection As Boolean) Implements IOTUtility.RelayEliteConnection
-        NotJoined("IOTUtility.RelayEliteConnection")
+    ''' <summary>
+    ''' The Elite connection changed: its client keeps the state (the broker manager's
+    ''' EliteConnected reads it there), and the change is logged.
+    ''' </summary>
+    Private Sub IOTUtility_RelayEliteConnection(ByVal bConnection As Boolean) Implements IOTUtility.RelayEliteConnection, IOTSignalWatch.EliteConnectionUpdate
+        modOTError.Log("Elite Broker {0}", If(bConnection, "connected", "disconnected"))
     End Sub
 
     Private Function IOTUtility_DoBrokerageAgreementCheck() As Boolean Implements IOTUtility.DoBrokerageAgreementCheck
@@ -246,22 +328,58 @@ Partial Public Class CCoreLib
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Whether the trades of the broker's account are sent to Elite: the brokerage options' flag
+    ''' (CEliteAccountManager), False until set.
+    ''' </summary>
     Private Function IOTUtility_GetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String) As Boolean Implements IOTUtility.GetSendTradesToElite
-        NotJoined("IOTUtility.GetSendTradesToElite")
-        Return Nothing
+        Return moEliteAccounts(sBroker, sAccountName)
     End Function
 
     Private Sub IOTUtility_SetSendTradesToElite(ByVal sBroker As String, ByVal sAccountName As String, ByVal bSend As Boolean) Implements IOTUtility.SetSendTradesToElite
-        NotJoined("IOTUtility.SetSendTradesToElite")
+        moEliteAccounts(sBroker, sAccountName) = bSend
     End Sub
 
-    Private Function IOTUtility_CurrentOrderDetails(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef dSignalDate As Date, ByRef dEntryDate As Date, ByRef nAdvisor As Integer, ByRef sClosestStop As String, ByRef fClosestStopLevel As Single) As Boolean Implements IOTUtility.CurrentOrderDetails
-        NotJoined("IOTUtility.CurrentOrderDetails")
-        Return Nothing
+    ''' <summary>
+    ''' The current vote of the symbol's analysis of that timeframe: the date of the bar the signal
+    ''' began on, of the bar after it (the entry; the signal's own on the last bar), its advisor, and
+    ''' the closest stop (the strategies make no stops: none, at 0); False, the arguments as they
+    ''' were, when the profile's symbol has no signal there.
+    ''' </summary>
+    Private Function IOTUtility_CurrentOrderDetails(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType, ByVal nPeriodicity As enuPeriodicity, ByVal nCompression As Short, ByRef dSignalDate As Date, ByRef dEntryDate As Date, ByRef nAdvisor As Integer, ByRef sClosestStop As String, ByRef fClosestStopLevel As Single) As Boolean Implements IOTUtility.CurrentOrderDetails, IOTSignalWatch.CurrentOrderDetails
+        Dim oWorld As CWorld = TryCast(goWorld, CWorld)
+        Dim tStats As TSTATS = Nothing
+
+        If oWorld Is Nothing Then Return False
+        For j As Integer = 0 To oWorld.NumSymbols - 1
+            Dim oData As VTProcess70.CRTData = oWorld.SymbolData(j)
+            If String.Equals(oData.Symbol, sSymbol, StringComparison.OrdinalIgnoreCase) AndAlso String.Equals(oData.Country, sCountry, StringComparison.OrdinalIgnoreCase) Then
+                Dim oDP As IOTDP = oData.DP(nPeriodicity, nCompression)
+                Dim oSignals As INSVotingSignals = CType(oWorld.SymbolAnalysis(j), IAnalyze).SignalsPC(String.Empty, nPeriodicity, nCompression)
+                If oDP Is Nothing OrElse oSignals Is Nothing Then Return False
+                oSignals.VotedStatistics(nPeriodicity, nCompression, tStats)
+                If tStats.sig = enuVotingSignals.novs_none OrElse tStats.DaysInSig <= 0 OrElse tStats.DaysInSig > oDP.NumRec Then Return False
+                dSignalDate = oDP.Date(oDP.NumRec - tStats.DaysInSig)
+                dEntryDate = oDP.Date(Math.Min(oDP.NumRec - tStats.DaysInSig + 1, oDP.NumRec - 1))
+                nAdvisor = tStats.adv
+                sClosestStop = String.Empty
+                fClosestStopLevel = 0
+                Return True
+            End If
+        Next j
+        Return False
     End Function
 
-    Private Sub IOTUtility_SwitchSessionsView(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IOTUtility.SwitchSessionsView
-        NotJoined("IOTUtility.SwitchSessionsView")
+    ''' <summary>
+    ''' The program has one view of a symbol's sessions: the symbol's chart is shown in the active
+    ''' chart's timeframe (daily without one).
+    ''' </summary>
+    Private Sub IOTUtility_SwitchSessionsView(ByVal sSymbol As String, ByVal sCountry As String, ByVal sExchange As String, ByVal nSymbolType As enuSymbolType) Implements IOTUtility.SwitchSessionsView, IOTSignalWatch.SwitchSessionsView
+        If mfrmChart Is Nothing Then
+            ShowChart(sSymbol, sCountry, sExchange, nSymbolType, enuPeriodicity.enuPeriodDaily, 1)
+        Else
+            ShowChart(sSymbol, sCountry, sExchange, nSymbolType, mfrmChart.Periodicity, mfrmChart.Compression)
+        End If
     End Sub
 
     Private ReadOnly Property IOTUtility_ActiveChartHandle() As Integer Implements IOTUtility.ActiveChartHandle
@@ -277,10 +395,13 @@ Partial Public Class CCoreLib
         End Get
     End Property
 
+    ''' <summary>
+    ''' The customer number of this installation's registration: registration is refused here
+    ''' (CSecurity), so there is none, 0, as the broker manager is given at start.
+    ''' </summary>
     Private ReadOnly Property IOTUtility_CustNum() As Integer Implements IOTUtility.CustNum
         Get
-            NotJoined("IOTUtility.CustNum")
-            Return Nothing
+            Return 0
         End Get
     End Property
 
@@ -342,8 +463,12 @@ Partial Public Class CCoreLib
         NotJoined("IOTUtility.OrderRemoved")
     End Sub
 
+    ''' <summary>
+    ''' An order could not be submitted or processed: the log and the user are told why.
+    ''' </summary>
     Private Sub IOTUtility_OrderSubmissionError(ByVal oOrder As IOrder, ByVal sError As String) Implements IOrderEventsNotify.OrderSubmissionError
-        NotJoined("IOTUtility.OrderSubmissionError")
+        modOTError.Log("Order submission error, {0}: {1}", If(oOrder Is Nothing, String.Empty, oOrder.Symbol), sError)
+        If Not gbAutoTesting Then Call New VTBrokerageUI70.frmAlert().ShowAlert(TL("Order Failed"), sError, 60)
     End Sub
 
     Private Sub IOTUtility_OrderHistoryAdded(ByVal oOrder As IOrder) Implements IOrderEventsNotify.OrderHistoryAdded

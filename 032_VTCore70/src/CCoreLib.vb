@@ -272,6 +272,9 @@ Partial Public Class CCoreLib
     Public Sub FormMouseLeave(ByVal nWindowID As Short) Implements IVTMDIMain.FormMouseLeave
     End Sub
 
+    Public Sub FormKeyDown(ByVal nWindowID As Short, ByRef nKeyAscii As Short, ByRef nShift As Short) Implements IVTMDIMain.FormKeyDown
+    End Sub
+
     ''' <summary>
     ''' A key typed on the main window goes to the symbol box.
     ''' </summary>
@@ -295,10 +298,6 @@ Partial Public Class CCoreLib
 
     Public Sub SubmitLogs() Implements IVTMDIMain.SubmitLogs, IOTProcessCallback.SubmitLogs
         NotJoined("SubmitLogs")
-    End Sub
-
-    Public Sub FormKeyDown(ByVal nWindowID As Short, ByRef nKeyAscii As Short, ByRef nShift As Short) Implements IVTMDIMain.FormKeyDown
-        NotJoined("FormKeyDown")
     End Sub
 
     Public Function FormatSubscriptionsInfo() As String Implements IVTMDIMain.FormatSubscriptionsInfo, IOTProcessCallback.FormatSubscriptionsInfo

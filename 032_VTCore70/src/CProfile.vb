@@ -35,6 +35,13 @@ Public Class CProfile
     ''' </summary>
     Private Shared ReadOnly masFLColumns() As String = {"Signal", "Adv", "Strategy", "GSig", "GSigCount", "PName", "PAT", "STR", "PD"}
     Private Shared ReadOnly masFLTypes() As String = {"LONG", "LONG", "TEXT(255)", "LONG", "DOUBLE", "TEXT(255)", "TEXT(255)", "LONG", "LONG"}
+    ''' <summary>
+    ''' The position columns of FocusList, which a broker's open position of the symbol fills
+    ''' (IOTUtility.SetFLPositionValue): the quantity held (negative when short), its current price
+    ''' and the date of its last trade.
+    ''' </summary>
+    Friend Shared ReadOnly masFLPositionColumns() As String = {"Position", "PositionPrice", "PositionDate"}
+    Private Shared ReadOnly masFLPositionTypes() As String = {"DOUBLE", "DOUBLE", "DATETIME"}
 
     ''' <summary>
     ''' The folder of the profiles, Profiles under the program's folder; the core sets it at start.
@@ -151,6 +158,9 @@ Public Class CProfile
             Next k
         Next j
         CreateTable(FOCUS_LIST, sColumns, False)
+        For k As Integer = 0 To masFLPositionColumns.Length - 1
+            AddColumn(FOCUS_LIST, masFLPositionColumns(k), masFLPositionTypes(k))
+        Next k
         For j As Integer = 0 To VTProcess70.goVote.NumStrategies - 1
             CreateTable(FOCUS_LIST & "_" & VTProcess70.goVote.Strategy(j), sColumns, True)
         Next j
@@ -197,6 +207,40 @@ Public Class CProfile
             qdf.Parameters("parGroup").Value = sGroup
             qdf.Execute(DAO.RecordsetOptionEnum.dbFailOnError)
         Next sTable
+    End Sub
+
+    ''' <summary>
+    ''' Adds column sColumn of type sType to table sTable unless it has it (a profile made before
+    ''' the column was).
+    ''' </summary>
+    Private Sub AddColumn(ByVal sTable As String, ByVal sColumn As String, ByVal sType As String)
+        Try
+            moDB.OpenRecordset("SELECT [" & sColumn & "] FROM [" & SQLFixup(sTable) & "] WHERE 1 = 0").Close()
+        Catch ex As Exception
+            moDB.Execute("ALTER TABLE [" & SQLFixup(sTable) & "] ADD COLUMN [" & sColumn & "] " & sType, DAO.RecordsetOptionEnum.dbFailOnError)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Shows a position on the FocusList rows of the symbol: fQuantity held at dPrice, last traded
+    ''' on dLastTrade; a quantity of 0 clears them.
+    ''' </summary>
+    Friend Sub SetPosition(ByVal sSymbol As String, ByVal sCountry As String, ByVal fQuantity As Single, ByVal dPrice As Double, ByVal dLastTrade As Date)
+        Dim qdf As DAO.QueryDef = moDB.CreateQueryDef("", "PARAMETERS parSymbol Text ( 255 ), parCountry Text ( 255 ), parQuantity Double, parPrice Double, parDate DateTime; " _
+            & "UPDATE [" & FOCUS_LIST & "] SET [Position] = parQuantity, [PositionPrice] = parPrice, [PositionDate] = parDate WHERE [Symbol] = parSymbol AND [Country] = parCountry")
+        qdf.Parameters("parSymbol").Value = sSymbol
+        qdf.Parameters("parCountry").Value = sCountry
+        qdf.Parameters("parQuantity").Value = If(fQuantity = 0, Nothing, CObj(CDbl(fQuantity)))
+        qdf.Parameters("parPrice").Value = If(fQuantity = 0, Nothing, CObj(dPrice))
+        qdf.Parameters("parDate").Value = If(fQuantity = 0, Nothing, CObj(dLastTrade))
+        qdf.Execute(DAO.RecordsetOptionEnum.dbFailOnError)
+    End Sub
+
+    ''' <summary>
+    ''' Clears the positions FocusList shows.
+    ''' </summary>
+    Friend Sub ClearPositions()
+        moDB.Execute("UPDATE [" & FOCUS_LIST & "] SET [Position] = Null, [PositionPrice] = Null, [PositionDate] = Null", DAO.RecordsetOptionEnum.dbFailOnError)
     End Sub
 
     ''' <summary>

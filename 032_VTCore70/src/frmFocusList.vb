@@ -37,7 +37,8 @@ Public Class frmFocusList
     End Sub
 
     ''' <summary>
-    ''' Reads the table: symbol and name, then per timeframe of the world its signal and strategy.
+    ''' Reads the table: symbol and name, then per timeframe of the world its signal and strategy;
+    ''' FocusList then the position held of the symbol (quantity, price, last trade).
     ''' </summary>
     Public Sub RefreshList()
         Dim sNativeInfo As String = String.Empty
@@ -58,6 +59,12 @@ Public Class frmFocusList
                     oTable.Columns.Add(TL("%1 strategy", CPeriod.GetDescription(nPeriodicity, nCompression, CPeriod.enuCPeriodDescription.enuShort)))
                 Next j
             End If
+            Dim bPositions As Boolean = String.Equals(msTable, CProfile.FOCUS_LIST, StringComparison.OrdinalIgnoreCase)
+            If bPositions Then
+                oTable.Columns.Add(TL("Position"))
+                oTable.Columns.Add(TL("Price"))
+                oTable.Columns.Add(TL("Last trade"))
+            End If
 
             If Not goGlobals.gdbProfile Is Nothing Then
                 Dim rs As dao.Recordset = goGlobals.gdbProfile.OpenRecordset("SELECT * FROM [" & SQLFixup(msTable) & "] ORDER BY [Symbol]")
@@ -69,6 +76,11 @@ Public Class frmFocusList
                         aoRow.Add(SignalText(rs.Fields(sPrefix & "Signal").Value))
                         aoRow.Add(rs.Fields(sPrefix & "Strategy").Value)
                     Next sPrefix
+                    If bPositions Then
+                        For Each sColumn As String In CProfile.masFLPositionColumns
+                            aoRow.Add(rs.Fields(sColumn).Value)
+                        Next sColumn
+                    End If
                     oTable.Rows.Add(aoRow.ToArray)
                     rs.MoveNext()
                 Loop

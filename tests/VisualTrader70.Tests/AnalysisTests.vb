@@ -89,4 +89,36 @@ Public Class AnalysisTests
         Assert.Equal({CInt(enuSignals.enuSignalsLong), CInt(enuSignals.enuSignalsNone)}, anSig)
     End Sub
 
+    ''' <summary>
+    ''' While the queue is paused (as the genetic-algorithm run pauses it) an analysis asked for
+    ''' waits and votes only when the queue resumes.
+    ''' </summary>
+    <Fact>
+    Public Sub APausedQueueRunsTheAnalysisAskedForWhenResumed()
+        Dim nPaused, nResumed As Integer
+
+        Dim sLog As String = CoreTests.RunThroughCore(
+            Sub(oCore)
+                Dim nVotes As Integer
+                Dim oDP As New CDP
+                oDP.Initialize("VOTE", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, 0.01, enuPeriodicity.enuPeriodDaily, 1, Nothing, Nothing, Nothing, Nothing)
+                Call New VTCore70.CTesting().CreateDataSet(1, oDP, 300, enuPeriodicity.enuPeriodDaily, 1, False)
+                goGlobals.goLoadSave.SaveData("VOTE", "US", "NYSE", enuSymbolType.enuSymbolTypeStock, "VOTE", String.Empty, enuProfileMode.enuRT, enuPeriodicity.enuPeriodDaily, 1, False, oDP.NumRec, oDP.ArrDate, oDP.ArrOpen, oDP.ArrHigh, oDP.ArrLow, oDP.ArrClose, oDP.ArrVolume, oDP.ArrOpenInt, 0)
+                oCore.mnuFileNewClick("Queue")
+                AddHandler VTProcess70.goAnalyzeServer.Voted, Sub(oAnalysis, nPeriodicity, nCompression) nVotes += 1
+
+                Dim oAnalyze As VTProcess70.CAnalyze = CType(goWorld, VTCore70.CWorld).SymbolAnalysis(0)
+                oAnalyze.Revote()
+                CType(oCore, IOTProcessStatus).PauseQueue(True)
+                CType(oCore, IOTProcessCallback).QueueAnalysis(oAnalyze, enuPeriodicity.enuPeriodDaily, 1)
+                nPaused = nVotes
+                CType(oCore, IOTProcessStatus).PauseQueue(False)
+                nResumed = nVotes
+            End Sub)
+
+        Assert.DoesNotContain("Error", sLog)
+        Assert.Equal(0, nPaused)
+        Assert.Equal(1, nResumed)
+    End Sub
+
 End Class

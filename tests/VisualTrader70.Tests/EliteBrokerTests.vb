@@ -1,5 +1,6 @@
 Imports VTBase70
 Imports VTBrokerageUI70
+Imports VTCore70
 Imports VTUtility70
 Imports Xunit
 
@@ -64,6 +65,73 @@ Public Class EliteBrokerTests
 
         Assert.DoesNotContain("Error", sLog)
     End Sub
+
+    ''' <summary>
+    ''' A trade plan started through the connected Elite client on a symbol of the profile open
+    ''' fills its entry: the focus list shows the position. The next analysis of the symbol votes,
+    ''' and the vote reaches the plan manager through the core's analysis subscription, which
+    ''' advances the plan on the last bar. Sold, the position leaves the focus list.
+    ''' </summary>
+    <Fact>
+    Public Sub APlansPositionShowsInTheFocusListAndTheAnalysisVotesReachThePlan()
+        Dim aoOpen(), aoClosed() As Object
+        Dim dProcessed As Date
+
+        Dim sLog As String = CoreTests.RunThroughCore(
+            Sub(oCore)
+                Dim sError As String = String.Empty
+
+                SaveBars()
+                oCore.mnuFileNewClick("Plans")
+                Using oIni As New CIni(VTBrokerageUtility70.CDBUtils.OTDBPath, VTBrokerageUtility70.CDBUtils.INITableName)
+                    oIni.SaveData("EliteBrokerServer", "Debug", "elite.test")
+                    oIni.SaveData("Registration", "UserID", "trader")
+                    oIni.SaveData("Registration", "Password", "s3cret")
+                End Using
+                modUtilityMain.goMainWindow = New VisualTrader70.mdiMain
+                modUtilityMain.goBrokerManager.ShowAccountInfo()
+                Dim oClient As IBrokerClient = modUtilityMain.goBrokerManager.BrokerClients("Elite Broker")
+                Assert.True(oClient.AddAccount("Trading", String.Empty, 100000, Nothing, 0.5, True, sError), sError)
+                Assert.True(oClient.TradePlanManager.CreateTradePlanAutoEx("Plans", "Standard", SYMBOL, "US", "Trading", IOrder.enuOrderAction.enuBuy, 100, sError), sError)
+                For n As Integer = 1 To 20
+                    Application.DoEvents()
+                Next n
+                aoOpen = FocusListRow()
+
+                Dim oPlan As ITradePlan = oClient.TradePlanManager.ActiveTradePlan("Trading", SYMBOL, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
+                oPlan.ProcessedDate = Nothing
+                Dim oAnalyze As VTProcess70.CAnalyze = CType(modUtilityMain.goWorld, CWorld).SymbolAnalysis(0)
+                oAnalyze.Revote()
+                CType(oCore, IOTProcessCallback).QueueAnalysis(oAnalyze, enuPeriodicity.enuPeriodDaily, 1)
+                dProcessed = oPlan.ProcessedDate
+
+                Dim tSell As IBrokerClient.TypePlaceOrderDetails = Order(IOrder.enuOrderType.enuMarket, 0)
+                tSell.nOrderAction = IOrder.enuOrderAction.enuSell
+                Assert.True(oClient.PlaceOrder(tSell, sError), sError)
+                For n As Integer = 1 To 20
+                    Application.DoEvents()
+                Next n
+                aoClosed = FocusListRow()
+                modUtilityMain.goBrokerManager.Shutdown()
+            End Sub)
+
+        Assert.DoesNotContain("Error", sLog)
+        Assert.DoesNotContain("not joined yet", sLog)
+        Assert.Equal(Today.AddDays(-1), dProcessed)
+        Assert.Equal({"100", CStr(90.0 + BARS - 1)}, {CStr(aoOpen(0)), CStr(aoOpen(1))})
+        Assert.Equal(Today, CDate(aoOpen(2)).Date)
+        Assert.All(aoClosed, Sub(oValue) Assert.True(IsDBNull(oValue)))
+    End Sub
+
+    ''' <summary>
+    ''' The position columns of the focus list's one row (View > List).
+    ''' </summary>
+    Private Shared Function FocusListRow() As Object()
+        Using oList As New frmFocusList("FocusList", String.Empty)
+            Dim oRow As DataRow = CType(CType(oList.Controls(0), DataGridView).DataSource, DataTable).Rows.Cast(Of DataRow).Single
+            Return oRow.ItemArray.Skip(oRow.ItemArray.Length - 3).ToArray
+        End Using
+    End Function
 
     Private Shared Function Order(ByVal nOrderType As IOrder.enuOrderType, ByVal dLimitPrice As Double) As IBrokerClient.TypePlaceOrderDetails
         Dim tOrder As IBrokerClient.TypePlaceOrderDetails
