@@ -24,22 +24,10 @@ Public Class EliteBrokerTests
                 Dim sError As String = String.Empty
 
                 SaveBars()
-                Using oIni As New CIni(VTBrokerageUtility70.CDBUtils.OTDBPath, VTBrokerageUtility70.CDBUtils.INITableName)
-                    oIni.SaveData("EliteBrokerServer", "Debug", "elite.test")
-                    oIni.SaveData("Registration", "UserID", "trader")
-                    oIni.SaveData("Registration", "Password", "s3cret")
-                End Using
-                modUtilityMain.goMainWindow = New VisualTrader70.mdiMain
-
-                modUtilityMain.goBrokerManager.ShowAccountInfo()
-                Dim oClient As IBrokerClient = modUtilityMain.goBrokerManager.BrokerClients("Elite Broker")
-                Assert.True(oClient.Connected)
-                Assert.True(oClient.AddAccount("Trading", String.Empty, 100000, Nothing, 0.5, True, sError), sError)
+                Dim oClient As IBrokerClient = ConnectWithAccount()
                 Assert.True(oClient.PlaceOrder(Order(IOrder.enuOrderType.enuMarket, 0), sError), sError)
                 Assert.True(oClient.PlaceOrder(Order(IOrder.enuOrderType.enuLimit, 50), sError), sError)
-                For n As Integer = 1 To 20
-                    Application.DoEvents()
-                Next n
+                Settle()
 
                 Dim frmWindow As frmBrokerManager = Application.OpenForms.OfType(Of frmBrokerManager).Single
                 Dim oPosition As IPosition = oClient.OpenPositionCollection.SubPositions.Single
@@ -50,12 +38,7 @@ Public Class EliteBrokerTests
                 Assert.Equal(90.0 + BARS - 1, oPosition.EntryPrice)
                 Assert.Equal(100000 - 100 * (90.0 + BARS - 1), oClient.DefaultAccount.CurrentCash)
 
-                Dim tSell As IBrokerClient.TypePlaceOrderDetails = Order(IOrder.enuOrderType.enuMarket, 0)
-                tSell.nOrderAction = IOrder.enuOrderAction.enuSell
-                Assert.True(oClient.PlaceOrder(tSell, sError), sError)
-                For n As Integer = 1 To 20
-                    Application.DoEvents()
-                Next n
+                SellAtMarket(oClient)
                 oCore.mnuPrintReportsClick()
                 Dim oReport As CrystalDecisions.CrystalReports.Engine.ReportDocument = CType(Application.OpenForms.OfType(Of VTReportingEngine70.frmReport).Last.crvReport.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
                 Assert.Equal(SYMBOL, CStr(oReport.Rows(0)("Symbol")))
@@ -83,19 +66,9 @@ Public Class EliteBrokerTests
 
                 SaveBars()
                 oCore.mnuFileNewClick("Plans")
-                Using oIni As New CIni(VTBrokerageUtility70.CDBUtils.OTDBPath, VTBrokerageUtility70.CDBUtils.INITableName)
-                    oIni.SaveData("EliteBrokerServer", "Debug", "elite.test")
-                    oIni.SaveData("Registration", "UserID", "trader")
-                    oIni.SaveData("Registration", "Password", "s3cret")
-                End Using
-                modUtilityMain.goMainWindow = New VisualTrader70.mdiMain
-                modUtilityMain.goBrokerManager.ShowAccountInfo()
-                Dim oClient As IBrokerClient = modUtilityMain.goBrokerManager.BrokerClients("Elite Broker")
-                Assert.True(oClient.AddAccount("Trading", String.Empty, 100000, Nothing, 0.5, True, sError), sError)
+                Dim oClient As IBrokerClient = ConnectWithAccount()
                 Assert.True(oClient.TradePlanManager.CreateTradePlanAutoEx("Plans", "Standard", SYMBOL, "US", "Trading", IOrder.enuOrderAction.enuBuy, 100, sError), sError)
-                For n As Integer = 1 To 20
-                    Application.DoEvents()
-                Next n
+                Settle()
                 aoOpen = FocusListRow()
 
                 Dim oPlan As ITradePlan = oClient.TradePlanManager.ActiveTradePlan("Trading", SYMBOL, "US", "NYSE", enuSymbolType.enuSymbolTypeStock)
@@ -105,12 +78,7 @@ Public Class EliteBrokerTests
                 CType(oCore, IOTProcessCallback).QueueAnalysis(oAnalyze, enuPeriodicity.enuPeriodDaily, 1)
                 dProcessed = oPlan.ProcessedDate
 
-                Dim tSell As IBrokerClient.TypePlaceOrderDetails = Order(IOrder.enuOrderType.enuMarket, 0)
-                tSell.nOrderAction = IOrder.enuOrderAction.enuSell
-                Assert.True(oClient.PlaceOrder(tSell, sError), sError)
-                For n As Integer = 1 To 20
-                    Application.DoEvents()
-                Next n
+                SellAtMarket(oClient)
                 aoClosed = FocusListRow()
                 modUtilityMain.goBrokerManager.Shutdown()
             End Sub)
@@ -132,6 +100,47 @@ Public Class EliteBrokerTests
             Return oRow.ItemArray.Skip(oRow.ItemArray.Length - 3).ToArray
         End Using
     End Function
+
+    ''' <summary>
+    ''' The Elite client connected as View > Brokerage connects it (the server address and the login
+    ''' in the settings), with the account "Trading" of 100,000 added.
+    ''' </summary>
+    Private Shared Function ConnectWithAccount() As IBrokerClient
+        Dim sError As String = String.Empty
+
+        Using oIni As New CIni(VTBrokerageUtility70.CDBUtils.OTDBPath, VTBrokerageUtility70.CDBUtils.INITableName)
+            oIni.SaveData("EliteBrokerServer", "Debug", "elite.test")
+            oIni.SaveData("Registration", "UserID", "trader")
+            oIni.SaveData("Registration", "Password", "s3cret")
+        End Using
+        modUtilityMain.goMainWindow = New VisualTrader70.mdiMain
+        modUtilityMain.goBrokerManager.ShowAccountInfo()
+        Dim oClient As IBrokerClient = modUtilityMain.goBrokerManager.BrokerClients("Elite Broker")
+        Assert.True(oClient.Connected)
+        Assert.True(oClient.AddAccount("Trading", String.Empty, 100000, Nothing, 0.5, True, sError), sError)
+        Return oClient
+    End Function
+
+    ''' <summary>
+    ''' Sells the position at market and lets the fill's callbacks arrive.
+    ''' </summary>
+    Private Shared Sub SellAtMarket(ByVal oClient As IBrokerClient)
+        Dim sError As String = String.Empty
+        Dim tSell As IBrokerClient.TypePlaceOrderDetails = Order(IOrder.enuOrderType.enuMarket, 0)
+
+        tSell.nOrderAction = IOrder.enuOrderAction.enuSell
+        Assert.True(oClient.PlaceOrder(tSell, sError), sError)
+        Settle()
+    End Sub
+
+    ''' <summary>
+    ''' Lets the server's callbacks, queued on the window thread, arrive.
+    ''' </summary>
+    Private Shared Sub Settle()
+        For n As Integer = 1 To 20
+            Application.DoEvents()
+        Next n
+    End Sub
 
     Private Shared Function Order(ByVal nOrderType As IOrder.enuOrderType, ByVal dLimitPrice As Double) As IBrokerClient.TypePlaceOrderDetails
         Dim tOrder As IBrokerClient.TypePlaceOrderDetails
