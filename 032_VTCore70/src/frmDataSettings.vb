@@ -12,6 +12,11 @@ Imports VTBase70
 Public Class frmDataSettings
     Inherits Form
 
+    ''' <summary>
+    ''' The data sources offered (CGlobals knows them by these names); Options offers the same.
+    ''' </summary>
+    Friend Shared ReadOnly masDataSources() As String = {"Omnidata", "Metastock", "AIQ", "Worden", "CSI", "CSV"}
+
     Private ReadOnly cboSource As New ComboBox
     Private ReadOnly txtFolder As New TextBox
     Private ReadOnly cmdBrowse As New Button
@@ -32,7 +37,7 @@ Public Class frmDataSettings
         lblSource.Text = TL("Data source:")
         lblSource.SetBounds(10, 14, 100, 20)
         cboSource.DropDownStyle = ComboBoxStyle.DropDownList
-        cboSource.Items.AddRange(New Object() {"Omnidata", "Metastock", "AIQ", "Worden", "CSI", "CSV"})
+        cboSource.Items.AddRange(masDataSources)
         cboSource.SetBounds(115, 10, 150, 24)
         cboSource.SelectedIndex = Math.Max(0, cboSource.FindStringExact(sSource))
 

@@ -33,7 +33,7 @@ Public Class frmOptions
         lblSource.Text = TL("Data source:")
         lblSource.SetBounds(10, 14, 100, 20)
         cboSource.DropDownStyle = ComboBoxStyle.DropDownList
-        cboSource.Items.AddRange(New Object() {"Omnidata", "Metastock", "AIQ", "Worden", "CSI", "CSV"})
+        cboSource.Items.AddRange(frmDataSettings.masDataSources)
         cboSource.SetBounds(115, 10, 150, 24)
         cboSource.SelectedIndex = Math.Max(0, cboSource.FindStringExact(sSource))
 
