@@ -40,7 +40,7 @@ Public Class COptionsDataManager
             If goDBCD Is Nothing Then Exit Sub
 
             oDB = goDBCD.GetSymbolsDatabase("US", CType(10, enuSymbolType))
-            If oDB.DatabaseVersion < moDbVersionRequired Then _
+            If oDB IsNot Nothing AndAlso oDB.DatabaseVersion < moDbVersionRequired Then _
                 modOTError.Log("Incorrent version for options database: installed={0}, required={1}", oDB.DatabaseVersion.ToString, moDbVersionRequired.ToString)
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
