@@ -122,13 +122,14 @@ Public Class CProxySettings
     End Sub
 
     Public Sub EditSettings(ByVal oIni As VTUtility70.CIni, ByVal sSection As String)
-        Dim oProxySettings As New frmProxySettings
+        Using oProxySettings As New frmProxySettings
 
-        oProxySettings.Initialize(mbProxyEnabled, msProxyHost, mnProxyPort, mnProxyType, msProxyLogin, msProxyPassword)
-        If oProxySettings.ShowDialog = Windows.Forms.DialogResult.OK Then
-            oProxySettings.GetValues(mbProxyEnabled, msProxyHost, mnProxyPort, mnProxyType, msProxyLogin, msProxyPassword)
-            Call Save(oIni, sSection)
-        End If
+            oProxySettings.Initialize(mbProxyEnabled, msProxyHost, mnProxyPort, mnProxyType, msProxyLogin, msProxyPassword)
+            If oProxySettings.ShowDialog = Windows.Forms.DialogResult.OK Then
+                oProxySettings.GetValues(mbProxyEnabled, msProxyHost, mnProxyPort, mnProxyType, msProxyLogin, msProxyPassword)
+                Call Save(oIni, sSection)
+            End If
+        End Using
 
     End Sub
 
