@@ -1112,7 +1112,7 @@ Imports VTVBA70.modGlobals
             End If
 
             ' Success is judged after ReformatErrors, which may empty sErrors.
-            Compile = (sErrors.Length = 0)
+            Compile = (sErrors.Length = 0) AndAlso bAllRulesSaved
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
         End Try
@@ -1126,10 +1126,9 @@ Imports VTVBA70.modGlobals
     Private Function ReformatErrors(ByRef sErrors As String, ByVal nCurrentRuleIndex As Integer) As Boolean
         Dim bCurrentRuleFailed As Boolean, j As Integer, i As Integer, sRuleErrors As String = "", asStrings() As String, sCurRuleErrors As String = "", sModuleName As String
 
-        ' When ListFileName does not occur after the first character, sErrors is emptied and False
-        ' is returned, so the caller then sees no errors at all.
+        ' When ListFileName does not occur after the first character, sErrors is left as it is and
+        ' False is returned, so the caller still sees those errors.
         If sErrors.IndexOf(ListFileName) < 1 Then
-            sErrors = ""
             Return False
         End If
 
