@@ -99,7 +99,7 @@ Public Structure TypeQuote
             '************************************
             ' Check for zeroes or negatives
             If Me.CheckForZeroPrices(False, tCorrectedQuote, nPrice, bCorrected) Then
-                If (nPrice And enuPriceMask.enuClose) <> 0 OrElse nPrice <> enuPriceMask.enuClose Then
+                If (nPrice And enuPriceMask.enuClose) = 0 OrElse nPrice <> enuPriceMask.enuClose Then
                     nRC = enuPriceError.enuZero
                 Else
                     ' If only close is zero and nothing else is zero - this is still OK
