@@ -353,7 +353,7 @@ Partial Public Class CTradePeriodPCNT
     Public Function MakeTradeDate(ByVal dDate As Date) As Date Implements VTBase70.INSTradePeriodPC.MakeTradeDate
         Dim sNativeInfo As String = String.Empty
         Try
-            If moDP Is Nothing Then
+            If moDP Is Nothing OrElse moDP.NumRec = 0 Then
                 MakeTradeDate = dDate
                 Exit Function
             End If
@@ -370,7 +370,7 @@ Partial Public Class CTradePeriodPCNT
         Try
             ' Without price data, bars are counted on the one-minute calendar instead of by loaded
             ' positions.
-            If moDP Is Nothing Then
+            If moDP Is Nothing OrElse moDP.NumRec = 0 Then
                 DateBarsAfter = mo1MinPC.DateBarsAfter(dDate, lNumBars)
                 Exit Function
             End If
