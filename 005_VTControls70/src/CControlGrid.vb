@@ -654,6 +654,7 @@ Imports VTUtility70
 
             nColumn = mcolColumnNames(nHierarchy).Item(sColumnName)
             SetDirty("DataDate")
+            matData(nHierarchy, nColumn, lRow).dData = Value
         End Set
     End Property
 
