@@ -71,8 +71,7 @@ Public Module modBrokerageUtility
     End Sub
 
     Friend Function GetConnectionHandle() As Integer
-        Threading.Interlocked.Increment(mnConnectionHandle)
-        GetConnectionHandle = mnConnectionHandle
+        GetConnectionHandle = Threading.Interlocked.Increment(mnConnectionHandle)
     End Function
 
 End Module
