@@ -701,10 +701,8 @@ Public Class frmGARun
 
             ' Copied so the short pass can still plot the long curve.
             If bLong Then
-                ReDim Preserve mafAvgFittestLong(0 To nNumIterations)
-                mafAvgFittestLong(nNumIterations) = afAvgFittest(nNumIterations)
-                ReDim Preserve manNumRulesLong(0 To nNumIterations)
-                manNumRulesLong(nNumIterations) = anNumRules(nNumIterations)
+                mafAvgFittestLong = CType(afAvgFittest.Clone(), Single())
+                manNumRulesLong = CType(anNumRules.Clone(), Integer())
                 mnLongIterations = nNumIterations
             End If
 
