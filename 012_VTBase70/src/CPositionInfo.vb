@@ -63,6 +63,7 @@ Partial Public Class CPositionInfo
             [oR].Bid = mfBid
             [oR].Last = mfLast
             [oR].Volume = mfVolume
+            [oR].IVActual = mfIV
             [oR].Margin = mdMargin
 
             ' Contract is an interface reference, so the copy and the original share the same
