@@ -21,7 +21,7 @@ Public Class frmMsgBox
             Dim sngCaptionHeight, sngTextHeight As Single
             Dim nPtr As Integer
             Dim nLineCount, nLineStart As Integer
-            Dim oGraphics As Graphics
+            Dim oGraphics As Graphics = Nothing
             Dim Size As SizeF
 
             Try
@@ -42,7 +42,7 @@ Public Class frmMsgBox
                     If Asc(Mid(sCaption, nPtr, 1)) = Keys.Return Then
                         nLineCount = nLineCount + 1
                         nLineStart = nPtr
-                    ElseIf oGraphics.MeasureString(Mid(sCaption, nPtr, nPtr - nLineStart), Font).Height > lblMessage.Width Then
+                    ElseIf oGraphics.MeasureString(Mid(sCaption, nLineStart + 1, nPtr - nLineStart), Font).Width > lblMessage.Width Then
                         nLineCount = nLineCount + 1
                         nLineStart = nPtr
                     End If
@@ -94,6 +94,8 @@ Public Class frmMsgBox
                 Exit Sub
             Catch ex As Exception
                 LogError(ex, Err.Number, Err.Description, True)
+            Finally
+                If oGraphics IsNot Nothing Then oGraphics.Dispose()
             End Try
         Catch exNative As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
             LogError(exNative, Err.Number, Err.Description, exNative.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sNativeInfo, False)
@@ -128,7 +130,8 @@ Public Class frmMsgBox
                 Try
                     Dim fElapsed As Double
 
-                    fElapsed = Math.Abs(VB.Timer() - mfTimer)
+                    fElapsed = VB.Timer() - mfTimer
+                    If fElapsed < 0 Then fElapsed = fElapsed + 86400
 
                     ' The form closes on the first tick after more than nTimeout seconds. With a
                     ' timeout of 0 it closes on the first tick.

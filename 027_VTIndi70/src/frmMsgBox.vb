@@ -116,9 +116,9 @@ Public Class frmMsgBox
         Try
             Try
                 Try
-                    'don't use negatives! (not sure how a negative number in mfTimer
-                    'can happen...)
-                    Dim fElapsedSecs As Double = Math.Abs(DateAndTime.Timer - mfTimer)
+                    ' Timer restarts from 0 at midnight, so a negative difference gains a day.
+                    Dim fElapsedSecs As Double = DateAndTime.Timer - mfTimer
+                    If fElapsedSecs < 0 Then fElapsedSecs = fElapsedSecs + 86400
                     ' DateAndTime.Timer counts seconds since midnight. The dialog closes only once
                     ' the elapsed time exceeds the timeout; with 10 seconds and 3.7 elapsed, Fix
                     ' drops the fraction and the label shows 7.
