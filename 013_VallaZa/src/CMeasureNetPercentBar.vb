@@ -112,6 +112,10 @@ Public Class CMeasureNetPercentBar
                 ' bar reads the earlier close directly. Or evaluates both sides, so both
                 ' conditions are always read.
                 If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> VTBase70.enuPeriodicity.enuPeriodMinutes Then
+                    If lRec - mnNumBars < 0 Then
+                        Transform = False
+                        Exit Function
+                    End If
                     fClosehalf = oDP.Close(lRec - mnNumBars)
                 Else
                     lHalfWay = lRec - mnNumBars
@@ -125,7 +129,7 @@ Public Class CMeasureNetPercentBar
                     'begin with a day ago but will possibly act upon current day's data as well
                     '   in a partial day needs to be current rather than yesterday's value
                     oTradePeriod = oDP.TradePeriod(oDP.Periodicity, oDP.Compression)
-                    fClosehalf = VTUtility70.CUtility.CalculateTimeRatio(oTradePeriod, oDP.Date(lHalfWay), dLastTick, oDP.Close(lHalfWay - 1), oDP.Close(lHalfWay))
+                    fClosehalf = VTUtility70.CUtility.CalculateTimeRatio(oTradePeriod, oDP.Date(lRec), dLastTick, oDP.Close(lHalfWay - 1), oDP.Close(lHalfWay))
                 End If
 
                 ' Single division by zero gives infinity or NaN rather than an exception, so a
