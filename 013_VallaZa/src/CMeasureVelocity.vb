@@ -101,7 +101,7 @@ Public Class CMeasureVelocity
             fClose = oDP.Close(lRec)
 
             ' Only the last record of a Daily series takes the CalculateTimeRatio path, which is
-            ' passed the reference bar's date, the last tick time and the two closes around the
+            ' passed the current bar's date, the last tick time and the two closes around the
             ' reference bar; every other record uses the plain close MOM_BARS back.
             If lRec < oDP.NumRec - 1 Or oDP.Periodicity <> enuPeriodicity.enuPeriodDaily Then
                 fOldClose = oDP.Close(lRec - MOM_BARS)
@@ -112,7 +112,7 @@ Public Class CMeasureVelocity
                 End If
 
                 oTradePriod = oDP.TradePeriod(oDP.Periodicity, oDP.Compression)
-                fOldClose = VTUtility70.CUtility.CalculateTimeRatio(oTradePriod, oDP.Date(lRec - MOM_BARS), dLastTick, oDP.Close(lRec - 1 - MOM_BARS), oDP.Close(lRec - MOM_BARS))
+                fOldClose = VTUtility70.CUtility.CalculateTimeRatio(oTradePriod, oDP.Date(lRec), dLastTick, oDP.Close(lRec - 1 - MOM_BARS), oDP.Close(lRec - MOM_BARS))
             End If
 
             ' Example: closes 50 then 51, Daily with compression 1 (full scale 2) gives 100 * 1 /
