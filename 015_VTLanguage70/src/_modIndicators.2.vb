@@ -342,7 +342,7 @@ COTLanguageFunctions()> _
         Dim sTrace As String = String.Empty
         Try
             Dim nStart As Integer = 0
-            Dim nEnd As Integer = afData.Length - 1
+            Dim nEnd As Integer = afData.Length
 
             Dim sResult() As Single = Nothing
             ' For this method the period comes before the data series.
