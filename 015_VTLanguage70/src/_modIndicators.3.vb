@@ -43,19 +43,22 @@ Partial Public Module _modIndicators
             ' The symbol object supplies the margin and price factor the index needs, and it is
             ' disposed once the call has finished with them.
             With CType(SymbolData, IOTDP).GetSymbolObject
-                ' Valid function call
-                If SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso moIndicators.indCommoditySelectionIndex(nErrorCode, nDataLength, afHigh, afLow, afClose, .Margin, .PriceFactor, nPeriods, fCommission, afCSI) Then
-                    ' Values that CleanData cannot clean are flagged as a failure, but the
-                    ' computed series is still returned.
-                    If Not CIndicatorLib.CleanData(afCSI) Then _SetVBAFailure(True)
-                Else
-                    _SetVBAFailure(True)
-                    ' On failure the result keeps one entry per bar so callers can still index it
-                    ' by bar. For example, 250 bars gives ReDim afCSI(249), which is 250 zeros. An
-                    ' empty input gives ReDim (-1), which is an empty array.
-                    ReDim afCSI(afHigh.Length - 1)
-                End If
-                .Dispose()
+                Try
+                    ' Valid function call
+                    If SymbolData.SymbolType = enuSymbolType.enuSymbolTypeFuture AndAlso moIndicators.indCommoditySelectionIndex(nErrorCode, nDataLength, afHigh, afLow, afClose, .Margin, .PriceFactor, nPeriods, fCommission, afCSI) Then
+                        ' Values that CleanData cannot clean are flagged as a failure, but the
+                        ' computed series is still returned.
+                        If Not CIndicatorLib.CleanData(afCSI) Then _SetVBAFailure(True)
+                    Else
+                        _SetVBAFailure(True)
+                        ' On failure the result keeps one entry per bar so callers can still index it
+                        ' by bar. For example, 250 bars gives ReDim afCSI(249), which is 250 zeros. An
+                        ' empty input gives ReDim (-1), which is an empty array.
+                        ReDim afCSI(afHigh.Length - 1)
+                    End If
+                Finally
+                    .Dispose()
+                End Try
             End With
 
             Return afCSI
