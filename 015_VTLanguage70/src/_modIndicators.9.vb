@@ -19,8 +19,8 @@ Partial Public Module _modIndicators
       Dim afOutData() As Single
 
       nBeg = 0
-      ' Here nEnd is the last valid index, so 100 values give the range 0..99.
-      nEnd = afData.Length - 1
+      ' Here nEnd is the array length, one past the last index, so 100 values give 0..99.
+      nEnd = afData.Length
 
       If (moIndicators.indTimeSeriesForecast(nBeg, nEnd, nPeriods, afData, afOutData)) Then
         ' A False from CleanData flags the failure, but the series returned by the library is
