@@ -175,8 +175,8 @@ Public Class CEliteClient
             moOTUtility.ResetOpenPositions()
 
             ' Load order matters: accounts, open positions, open orders, historical positions,
-            ' historical orders. GetHistoricalPositionsProgress looks positions up in
-            ' mcolOpenPositions, so open positions must already be loaded. A failing step tears
+            ' historical orders. GetHistoricalPositionsProgress files each historical position
+            ' under its own manager in mcolHistPositions. A failing step tears
             ' everything down through Disconnect, which raises beDisconnect, and returns the last
             ' server error; beConnect is not raised on these paths.
             If Not moEliteBroker.GetAccounts() Then
@@ -521,7 +521,7 @@ Public Class CEliteClient
                 bReturn = bReturn And PlaceOrder(tOrderDetails, sPlaceOrderToken)
 
                 If Not bReturn Then
-                    sError = msLastError
+                    sError = sPlaceOrderToken
                     GoTo ProcError
                 End If
 
@@ -724,6 +724,11 @@ ProcExit:
             ' AccountRemoved checks ContainsAccount before removing, so a server removal event for
             ' this account does not remove it twice.
             Call mcolAccounts.RemoveAccount(oAccount.AccountName)
+            Dim sRemainingNames As String()
+            If oAccount.DefaultAccount AndAlso mcolAccounts.GetAccountNames(sRemainingNames) > 0 Then
+                Call mcolAccounts.SetDefaultAccount(sRemainingNames(0))
+                Call moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.aeSetDefault, mcolAccounts.DefaultAccount)
+            End If
             Call moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.aeDelete, oAccount)
         Else
             sError = msLastError
@@ -841,6 +846,9 @@ ProcExit:
         ' time is the same fixed literal CreateEliteOrder uses; the other fields of tOrderDetails
         ' are not sent.
         bReturn = moEliteBroker.ReplaceOrder(CLng(sOrderNumber), tOrderDetails.dStopPrice, tOrderDetails.dLimitPrice, 0, False, #1/1/1970#)
+        If Not bReturn Then
+            sError = msLastError
+        End If
 
         Return bReturn
     End Function
@@ -1171,6 +1179,10 @@ ProcExit:
         Dim oPositionManager As VTBase70.IPositionManager
         Dim sAccountNames As String()
 
+        If mcolAccounts Is Nothing Then
+            Exit Sub
+        End If
+
         oAccount = Me.AccountEliteToNS(oEliteAccount)
 
         ' Orders, positions and trade plans of the account are dropped before the account itself.
@@ -1188,7 +1200,9 @@ ProcExit:
             Call mcolHistPositions.RemovePosition(oPositionManager)
         Next oPositionManager
 
-        Call moTradePlanManager.RemovePlansByAccount(oAccount.AccountName)
+        If Not moTradePlanManager Is Nothing Then
+            Call moTradePlanManager.RemovePlansByAccount(oAccount.AccountName)
+        End If
 
         If mcolAccounts.ContainsAccount(oAccount.AccountName) Then
             Call mcolAccounts.RemoveAccount(oAccount.AccountName)
@@ -1294,6 +1308,10 @@ ProcExit:
     Private Sub OrderUpdated(ByVal oEliteOrder As SWLiveBase.ISWLiveEliteOrder) Implements SWLiveBase.ISWLiveEliteBrokerAPIClient.OrderUpdated
         Dim oOrder As VTBase70.IOrder
         Dim oReturnOrder As VTBase70.IOrder
+
+        If mcolOpenOrders Is Nothing Then
+            Exit Sub
+        End If
 
         oOrder = OrderEliteToNS(oEliteOrder)
 
@@ -1445,11 +1463,8 @@ ProcExit:
             oPosition = PositionEliteToNS(aoPositions(nLoopID1))
 
             If Not oPosition Is Nothing Then
-                oPositionManager = mcolOpenPositions.Position(oPosition.AccountName, oPosition.UnderlyerSymbol, oPosition.UnderlyerCountry, oPosition.UnderlyerExchange, oPosition.UnderlyerSymbolType)
-                If oPositionManager Is Nothing Then
-                    oPositionManager = CBrokerUtils.CreatePosition(oPosition)
-                    Call mcolHistPositions.AddPosition(oPositionManager)
-                End If
+                oPositionManager = CBrokerUtils.CreatePosition(oPosition)
+                Call mcolHistPositions.AddPosition(oPositionManager)
                 oPositionManager.AddPosition(oPosition)
             End If
         Next nLoopID1
@@ -1497,6 +1512,8 @@ ProcExit:
                 If Not Me.AddAccount(oAccount.AccountName, oAccount.AccountNumber, oAccount.CurrentCash, oAccount.Commissions, oAccount.Margin, True, sError) Then
                     Call moNSManager.ShowError(sError)
                 End If
+            Else
+                Call fAccountSetup.Dispose()
             End If
 
         Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
@@ -1683,11 +1700,14 @@ ProcExit:
                     tOrderDetails.dStopPrice = oOrder.StopPrice
                     tOrderDetails.dLimitPrice = oOrder.LimitPrice
 
-                    Call Me.PlaceOrder(tOrderDetails, sError)
+                    If Not Me.PlaceOrder(tOrderDetails, sError) Then
+                        Call moNSManager.ShowError(sError)
+                    End If
                 Else
                     MsgBox(TL("Symbol Not found."), MsgBoxStyle.Information, TL("Invalid Symbol"))
                 End If
             End If
+            Call fOrderSetup.Dispose()
 
         Catch exc As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeError)
             LogError(exc, Err.Number, Err.Description, exc.StackTrace + vbNewLine + vbNewLine + "NATIVE EXCEPTION INFO/STACK:" + vbNewLine + sNativeError, True)

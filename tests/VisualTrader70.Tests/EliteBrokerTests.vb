@@ -16,6 +16,7 @@ Public Class EliteBrokerTests
     ''' limit order below the market works: the window lists the account, the working order and the
     ''' position, which holds the fill. Sold again, the position is the one row of the report of the
     ''' account's positions closed this year that File > Print Reports opens after the accounts'.
+    ''' Bought again and connected anew, the sold position is history and the open one is new.
     ''' </summary>
     <Fact>
     Public Sub OrdersThroughTheEliteClientReachTheBrokerWindowsLists()
@@ -43,6 +44,15 @@ Public Class EliteBrokerTests
                 Dim oReport As CrystalDecisions.CrystalReports.Engine.ReportDocument = CType(Application.OpenForms.OfType(Of VTReportingEngine70.frmReport).Last.crvReport.ReportSource, CrystalDecisions.CrystalReports.Engine.ReportDocument)
                 Assert.Equal(SYMBOL, CStr(oReport.Rows(0)("Symbol")))
                 Assert.Equal(1, oReport.Rows.Count)
+
+                ' Bought again and connected anew, as at the next start: the sold position is
+                ' history and the open one holds only the new fill.
+                Assert.True(oClient.PlaceOrder(Order(IOrder.enuOrderType.enuMarket, 0), sError), sError)
+                Settle()
+                Assert.True(oClient.Connect(String.Empty, String.Empty, "Trading", String.Empty, 0, 0, 0, 2, String.Empty, String.Empty, sError), sError)
+                Settle()
+                Assert.Equal(100.0F, oClient.OpenPositionCollection.SubPositions.Single.CloseableQuantity)
+                Assert.Single(oClient.HistPositionCollection.PositionsByAccount("Trading"))
                 modUtilityMain.goBrokerManager.Shutdown()
             End Sub)
 
