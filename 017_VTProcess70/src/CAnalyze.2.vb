@@ -313,9 +313,9 @@ Partial Public Class CAnalyze
       rs = goGlobals.gdbProfile.OpenRecordset(sSQL)
       If rs.EOF Then
         rs.AddNew()
-        rs.Fields("Symbol").Value = SQLFixup(oDP.Symbol)
-        rs.Fields("Country").Value = SQLFixup(oDP.Country)
-        rs.Fields("Exchange").Value = SQLFixup(oDP.Exchange)
+        rs.Fields("Symbol").Value = oDP.Symbol
+        rs.Fields("Country").Value = oDP.Country
+        rs.Fields("Exchange").Value = oDP.Exchange
         rs.Fields("SymbolType").Value = oDP.SymbolType
         rs.Fields("Periodicity").Value = oDP.Periodicity
         rs.Fields("Compression").Value = oDP.Compression
