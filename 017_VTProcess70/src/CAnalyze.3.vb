@@ -36,17 +36,18 @@ Partial Public Class CAnalyze
            If moData Is Nothing Then Return
            If goAnalyzeServer.Analyze = False Or goAnalyzeServer.AnalyzeDisabled = True Then Exit Sub
 
+           Dim oDPTemp As CDP = Nothing
+
            Try
                goAnalyzeServer.Busy = True
 
                'get copy of requested datapackage
                Dim oDPMain As CDP
-               Dim oDPTemp As CDP
 
                oDPMain = CType(moData.DP(nPeriodicity, nCompression), CDP)
 
-               ' Analysis works on a copy of the data package, which is disposed once the
-               ' geometry is updated.
+               ' Analysis works on a copy of the data package, which is disposed when this
+               ' sub ends.
                oDPTemp = CType(oDPMain.Copy, CDP)
 
                'if we are using offset then don't check for recent bar because when running analyze
@@ -78,9 +79,12 @@ Partial Public Class CAnalyze
                    NotifyClientsPC(nPeriodicity, nCompression)
                End If
 
-               'clean up temp DP
-               oDPTemp.Dispose()
            Finally
+               'clean up temp DP
+               If oDPTemp IsNot Nothing Then
+                   oDPTemp.Dispose()
+               End If
+
                'not busy anymore...
                If Not goAnalyzeServer Is Nothing Then
                    ' Busy is reset even after an early exit from the try block.
