@@ -139,7 +139,9 @@ Partial Public Class CAnalyze
             'default values when there is no current signal
             lSignals = Nothing
             ' These defaults are what the caller receives on every early exit below;
-            ' nSignalCurrentOP and nSignalPreviousOP are not reset here.
+            ' nSignalCurrentOP and nSignalPreviousOP are reset here as well.
+            nSignalCurrentOP = 0
+            nSignalPreviousOP = 0
             nNumSignals = 0
             lSignalCurrent = 0
             lSignalPreviousBar = 0
