@@ -528,8 +528,8 @@ Public Class CGeometry
 				nRadius = CByte(.nRadiusOld + ((CInt(.nRadius) - .nRadiusOld) * CSng(nStep / nNumSteps)))
 				nBodyColor = CByte(.nBodyColorOld + ((CInt(.nBodyColor) - .nBodyColorOld) * CSng(nStep / nNumSteps)))
 				nRoofColor = CByte(.nRoofColorOld + ((CInt(.nRoofColor) - .nRoofColorOld) * CSng(nStep / nNumSteps)))
-				' The loaded flag comes from the current fields, not from the record.
-				bDataLoaded = mbDataLoaded
+				' The loaded flag comes from the record.
+				bDataLoaded = .bDataLoaded
 			End With
 
 			' See if we cross the zero height boundry...
@@ -589,6 +589,8 @@ Public Class CGeometry
 
 			' Flag it as fetched...
 			With matGeometryPC(Index)
+				.nPeriodicity = nPeriodicity
+				.nCompression = nCompression
 				mnHeight = .nHeight
 				mnTrailHeight = .nTrailHeight
 				mnRadius = .nRadius
