@@ -353,6 +353,8 @@ Let_Error:
         If nNewPointer > 1 Then
             manBBlob = nBigBlob
             ReDim Preserve manBBlob(nNewPointer + 2)
+        Else
+            ReDim manBBlob(4)
         End If
     End Sub
 
