@@ -62,7 +62,7 @@ Partial Public Class CRTData
 
       nPCIndex = GetPCIndex(nPeriodicity, nCompression)
 
-      Call Me.RequestIntradayDataByIndex(nPCIndex)
+      If nPCIndex >= 0 Then Call Me.RequestIntradayDataByIndex(nPCIndex)
 
     Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, _
                                                      sCODE_LOCATION)
@@ -787,7 +787,7 @@ Partial Public Class CRTData
 
     ' The threshold is 10% of the original value. With an original of 100, a new value of 111 is
     ' bad (difference 11 > 10) and 109 is accepted.
-    If Math.Abs(fOrigValue - fNewValue) > (fOrigValue * 0.1) Then
+    If Math.Abs(fOrigValue - fNewValue) > Math.Abs(fOrigValue * 0.1) Then
       sReport = Now.ToString & " - Bad tick received for "
       Select Case nField
         Case enuField.enuFieldOpen : sReport += "Open - "
