@@ -225,16 +225,16 @@ Partial Public Class CRTData
 
         '-- Set reference to DPDaily of spread pairs 
         oPair1DPD = CType(oDpD.PairDP1, CDP)
+        oPair2DPD = CType(oDpD.PairDP2, CDP)
+        If oPair1DPD Is Nothing OrElse oPair2DPD Is Nothing Then Exit Sub
         oPair1Ref = goDataServer.GetReference(oPair1DPD.Symbol, oPair1DPD.Country, oPair1DPD.Exchange, oPair1DPD.SymbolType, Nothing)
         oPair1DPW = CType(oPair1Ref.DPObject(oDPW.Periodicity, oDPW.Compression), CDP)
-        oPair2DPD = CType(oDpD.PairDP2, CDP)
         goDataServer.FreeReference(oPair1Ref, Nothing)
         oPair2Ref = goDataServer.GetReference(oPair2DPD.Symbol, oPair2DPD.Country, oPair2DPD.Exchange, oPair2DPD.SymbolType, Nothing)
         oPair2DPW = CType(oPair2Ref.DPObject(oDPW.Periodicity, oDPW.Compression), CDP)
         goDataServer.FreeReference(oPair2Ref, Nothing)
 
         '-- Set the weekly pair1 DP
-        If oPair1DPD Is Nothing OrElse oPair2DPD Is Nothing Then Exit Sub
         ' If either leg has no bars, oDPW stays as it was.
         If oPair1DPD.NumRec = 0 OrElse oPair2DPD.NumRec = 0 Then Exit Sub
 
@@ -341,7 +341,7 @@ Partial Public Class CRTData
     ''' </summary>
     Private Function UpdateDPAndNotifyClients(ByVal bLastTick As Boolean, ByVal nDailyFields As Integer, ByVal bUpdateDaily As Boolean) As Boolean
         Dim i As Integer
-        Dim bReturn As Boolean
+        Dim bReturn As Boolean = True
         Dim nNumBarsBefore As Integer
         Dim nNumBarsAfter As Integer
         Dim bImpliedLastTick As Boolean
@@ -353,6 +353,9 @@ Partial Public Class CRTData
 
                 '-- Data for Daily limited exchanges must only be updated on the daily timeframe
                 nNumBarsBefore = maryPCS(i).oDP.NumRec
+                nNumBarsAfter = -1
+                bImpliedLastTick = False
+                bPriorBarCompletion = False
 
                 '-- Intraday and Daily
                 If maryPCS(i).nTicks > 0 Then
