@@ -286,7 +286,7 @@ Partial Public Class CRTData
             oDP.SetPairPrice2(nRatioLen, oDP2Copy.Open(lRecordIndex2), oDP2Copy.High(lRecordIndex2), oDP2Copy.Low(lRecordIndex2), oDP2Copy.Close(lRecordIndex2), oDP2Copy.Volume(lRecordIndex2), 0)
             oDP.RightEdgePairWeight1 = fSym1Wt
             If mtRatioSettings.UseDetrend OrElse mtRatioSettings.RatioType = enuPairRatioDateType.Dynamic Then
-                oDP.RightEdgePairWeight2 = fRatios(nRatioCalculationDatasize - 1)
+                oDP.RightEdgePairWeight2 = -fRatios(nRatioCalculationDatasize - 1)
             Else
                 oDP.RightEdgePairWeight2 = fSym2Wt
             End If
@@ -295,7 +295,7 @@ Partial Public Class CRTData
             oDP.SetPairPrice1(nRatioLen, oDP2Copy.Open(lRecordIndex2), oDP2Copy.High(lRecordIndex2), oDP2Copy.Low(lRecordIndex2), oDP2Copy.Close(lRecordIndex2), oDP2Copy.Volume(lRecordIndex2), 0)
             oDP.RightEdgePairWeight1 = fSym2Wt
             If mtRatioSettings.UseDetrend OrElse mtRatioSettings.RatioType = enuPairRatioDateType.Dynamic Then
-                oDP.RightEdgePairWeight2 = fRatios(nRatioCalculationDatasize - 1)
+                oDP.RightEdgePairWeight2 = -fRatios(nRatioCalculationDatasize - 1)
             Else
                 oDP.RightEdgePairWeight2 = fSym1Wt
             End If
@@ -453,6 +453,8 @@ Partial Public Class CRTData
                             End If
                         End If
 
+                        If oDP1Copy.Date(lDP1CurRecIndex) <> oDP2Copy.Date(lDP2CurRecIndex) Then Continue While
+
                         If lDataIndex < oDP.NumRec Then
                             ' With the Beta method, the first DetrendPeriod aligned bars are a
                             ' warm-up and produce no output bar. lBarCount counts every
@@ -460,10 +462,10 @@ Partial Public Class CRTData
                             If mtRatioSettings.RatioMethod <> enuSymPairRatioMethod.BetaRatio OrElse (mtRatioSettings.RatioMethod = enuSymPairRatioMethod.BetaRatio AndAlso lBarCount >= mtRatioSettings.DetrendPeriod) Then
                                 dDates(lDataIndex) = oDP1Copy.Date(lDP1CurRecIndex)
                                 If mtRatioSettings.UseDetrend OrElse mtRatioSettings.RatioType = enuPairRatioDateType.Dynamic Then
-                                    ' fRatios is indexed by output bar, not by source record,
-                                    ' so it must be aligned with the output bars.
-                                    fOpen(lDataIndex) = (oDP1Copy.Open(lDP1CurRecIndex) * TIIf(bSym1IsFirstSym, fSym1Wt, -fRatios(lDataIndex))) + (oDP2Copy.Open(lDP2CurRecIndex) * TIIf(Not bSym1IsFirstSym, fSym2Wt, -fRatios(lDataIndex)))
-                                    fClose(lDataIndex) = (oDP1Copy.Close(lDP1CurRecIndex) * TIIf(bSym1IsFirstSym, fSym1Wt, -fRatios(lDataIndex))) + (oDP2Copy.Close(lDP2CurRecIndex) * TIIf(Not bSym1IsFirstSym, fSym2Wt, -fRatios(lDataIndex)))
+                                    ' fRatios is indexed by aligned bar, not by source record,
+                                    ' until the Beta shift below lines it up with the output bars.
+                                    fOpen(lDataIndex) = (oDP1Copy.Open(lDP1CurRecIndex) * TIIf(bSym1IsFirstSym, fSym1Wt, -fRatios(lBarCount))) + (oDP2Copy.Open(lDP2CurRecIndex) * TIIf(Not bSym1IsFirstSym, fSym2Wt, -fRatios(lBarCount)))
+                                    fClose(lDataIndex) = (oDP1Copy.Close(lDP1CurRecIndex) * TIIf(bSym1IsFirstSym, fSym1Wt, -fRatios(lBarCount))) + (oDP2Copy.Close(lDP2CurRecIndex) * TIIf(Not bSym1IsFirstSym, fSym2Wt, -fRatios(lBarCount)))
                                 Else
                                     fOpen(lDataIndex) = (oDP1Copy.Open(lDP1CurRecIndex) * fSym1Wt) + (oDP2Copy.Open(lDP2CurRecIndex) * fSym2Wt)
                                     fClose(lDataIndex) = (oDP1Copy.Close(lDP1CurRecIndex) * fSym1Wt) + (oDP2Copy.Close(lDP2CurRecIndex) * fSym2Wt)
