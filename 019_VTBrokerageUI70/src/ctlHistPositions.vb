@@ -466,6 +466,7 @@ Partial Friend Class ctlHistPositions
         tdbHistPositions.Splits(0).DisplayColumns.Item("Exit Price").DataColumn.NumberFormat = "FormatText Event"
         tdbHistPositions.Splits(0).DisplayColumns.Item("Realized P/L").DataColumn.NumberFormat = "Currency"
 
+        tdbHPTransactions.Splits(0).DisplayColumns.Item("Transaction Date").DataColumn.NumberFormat = "FormatText Event"
         tdbHPTransactions.Splits(0).DisplayColumns.Item("Order Action").DataColumn.NumberFormat = "FormatText Event"
         tdbHPTransactions.Splits(0).DisplayColumns.Item("Order Type").DataColumn.NumberFormat = "FormatText Event"
         tdbHPTransactions.Splits(0).DisplayColumns.Item("Price").DataColumn.NumberFormat = "FormatText Event"
