@@ -394,7 +394,8 @@ Friend Class ctlOpenOrders
         InitializeGrid(oINI)
 
         'Set initial values of controls
-        cmdEditOrder.Visible = (tdbOpenOrders.SelectedRows.Count <> 0) And Not mbLiveBroker
+        cmdEditOrder.Visible = Not mbLiveBroker
+        cmdEditOrder.Enabled = (tdbOpenOrders.SelectedRows.Count <> 0) And Not mbLiveBroker
         ' With Edit hidden, Cancel moves into Edit's slot so no gap is left between buttons.
         If cmdEditOrder.Visible = False Then cmdCancelOrder.Location = cmdEditOrder.Location
         cmdPlaceOrder.Enabled = Not bLiveBroker
