@@ -68,7 +68,8 @@ Public Class frmAlert
 
         Try
             Dim dSec As Double
-            dSec = System.Math.Abs(Microsoft.VisualBasic.DateAndTime.Timer - mfTimer)
+            dSec = CSng(Microsoft.VisualBasic.DateAndTime.Timer) - mfTimer
+            If dSec < 0 Then dSec = dSec + 86400
 
             ' Timer counts seconds since midnight. For example, a start of 100.0 and a tick at
             ' 103.4 with a 10 second timeout leave the label at 10 - 3 = 7. The form closes only
