@@ -240,7 +240,7 @@ Public Class CSystemPATDM
 
 				'pattern heights
 				fLongHeight = Math.Max(afHighPivot(0) - afLowPivot(1), afHighPivot(0) - afLowPivot(0))
-				fShortHeight = Math.Max(afHighPivot(0) - afLowPivot(0), afHighPivot(1) - afLowPivot(1))
+				fShortHeight = Math.Max(afHighPivot(0) - afLowPivot(0), afHighPivot(1) - afLowPivot(0))
 
 				' The anchor levels are fractions of the pattern height. fAnchor 0.5 with height 4
 				' puts the long anchor 2 above the older low.
@@ -263,7 +263,7 @@ Public Class CSystemPATDM
 				End If
 
 				'double top
-				bSignalS = (nPivotType = -1) And (Math.Abs(afHighPivot(0) - afHighPivot(1)) < fWSense * afATR(anLowBar(1)))
+				bSignalS = (nPivotType = -1) And (Math.Abs(afHighPivot(0) - afHighPivot(1)) < fWSense * afATR(anHighBar(1)))
 				bSignalS = bSignalS AndAlso CAnchor.bGoodShortAnchor(anLowBar, afLowPivot, anHighBar, afHighPivot, afHighPivot(1) - fShortAnchor, 250, 1, nSAncIndex)
 				bSignalS = bSignalS And CAnchor.bGoodPivotWidth(anLowBar, anHighBar, nIndex, nWidth, 2)
 				bSignalS = bSignalS And (Math.Abs(fHighCenter - anLowBar(0)) * 50 / fHighSpan < nCenterSym)
