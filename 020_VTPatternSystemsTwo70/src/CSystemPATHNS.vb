@@ -112,7 +112,7 @@ Public Class CSystemPATHNS
         ' Scanning starts nATRPeriods bars in so that ATR values exist. With start 0, end 100 and
         ' 14 periods, bars 14 to 100 are scanned; if no bars are left, nothing is done.
         Dim nStart As Integer = nStartRec + nATRPeriods
-        If nStart >= nEndRec Then Exit Sub
+        If nStart > nEndRec Then Exit Sub
 
         nHighs = oDP.ArrHigh
         nlows = oDP.ArrLow
