@@ -71,9 +71,9 @@ Partial Public Class CDP
         If bValidate Then
           'get rid of the records that have no date (i.e. non-trading days) at the front.
           While mlNumRec > lStartRec
-            ' Removes empty-dated bars from the front one at a time. Each removal shifts every
+            ' Removes empty-dated bars at lStartRec one at a time. Each removal shifts every
             ' later bar down one slot and lowers mlNumRec.
-            If madDate(0) <> DateTime.MinValue Then Exit While
+            If madDate(lStartRec) <> DateTime.MinValue Then Exit While
             'UPGRADE_WARNING: Couldn't resolve default property of object madDate(). Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6A50421D-15FE-4896-8A1B-2EC21E9037B2"'
             For j = lStartRec To mlNumRec - 2
               madDate(j) = madDate(j + 1)
