@@ -49,6 +49,7 @@ Friend Class COptimizator
 		' These fields start at their lowest values so that the first trial scored by them
 		' always replaces the seed.
 		tProfit.nHitRate = Integer.MinValue
+		tProfit.fAvgPerTrade = Single.MinValue
 		tProfit.fAPR = Single.MinValue
 		tProfit.fTotalNet = Single.MinValue
 		tProfit.fSignificanceRating = Single.MinValue
@@ -130,6 +131,7 @@ Friend Class COptimizator
 		End If 'If (bCopySig) Else
 
 		tProfit.nHitRate = Integer.MinValue
+		tProfit.fAvgPerTrade = Single.MinValue
 		tProfit.fAPR = Single.MinValue
 		tProfit.fTotalNet = Single.MinValue
 		tProfit.fSignificanceRating = Single.MinValue
