@@ -17,7 +17,7 @@ Public Class frmMsgBox
             Dim nLines As Integer
             Dim nLastLinePos As Integer
             Dim nLoopCtr As Integer
-            Dim objGraphics As System.Drawing.Graphics
+            Dim objGraphics As System.Drawing.Graphics = Nothing
             Dim szFrmSize As SizeF
             Try
                 objGraphics = CreateGraphics()
@@ -34,7 +34,7 @@ Public Class frmMsgBox
                     If Asc(Mid(sCaption, nLoopCtr, 1)) = System.Windows.Forms.Keys.Return Then
                         nLines = nLines + 1
                         nLastLinePos = nLoopCtr
-                    ElseIf objGraphics.MeasureString(Mid(sCaption, nLoopCtr, (nLoopCtr - nLastLinePos)), Font).Height >
+                    ElseIf objGraphics.MeasureString(Mid(sCaption, nLastLinePos + 1, (nLoopCtr - nLastLinePos)), Font).Width >
                             lblMessage.Width Then
                         nLines = nLines + 1
                         nLastLinePos = nLoopCtr
@@ -80,6 +80,8 @@ Public Class frmMsgBox
 
             Catch ex As Exception
                 Call modOTError.LogError(ex, Err.Number, Err.Description, True)
+            Finally
+                If objGraphics IsNot Nothing Then objGraphics.Dispose()
             End Try
 
         Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativeInfo)
