@@ -111,6 +111,7 @@ Public Class CBrokerSettings : Implements IDisposable
         End If
 
         Ini.Dispose()
+        Form.Dispose()
 
         EditSettings = True
 
