@@ -352,11 +352,12 @@ Public Class CDataManager
 		Dim oData As IOTRTData
 
 		sKey = Key(sSymbol, sCountry, sExchange, nSymbolType)
-		' Whatever GetDataReferenceEx returns is stored, including Nothing. The key then
-		' counts as present, and later calls do not request it again.
+		' A failed acquisition is not cached, so the next call tries again.
 		If Not (mcolDataObjects.ContainsKey(sKey)) Then
 			oData = moSignalWatch.GetDataReferenceEx(sSymbol, sCountry, sExchange, nSymbolType, Me, Me)
-			mcolDataObjects.Add(sKey, oData)
+			If Not (oData Is Nothing) Then
+				mcolDataObjects.Add(sKey, oData)
+			End If
 		End If
 	End Sub
 
