@@ -59,7 +59,7 @@ Partial Public Class CChart
                         'update the graph/the screen
                         moTemplate.Refresh()
                     End If
-                    goOTProcessCallback.PreventShadows(True)
+                    goOTProcessCallback.PreventShadows(False)
                     Exit Sub
                 End If
             End If
@@ -396,25 +396,25 @@ Partial Public Class CChart
                     lLineOffset = lOffset \ 2
                     ' Every edge is lengthened by nLineWidth \ 2 at both ends so the thick corners
                     ' are covered. The bottom edge gets one extra pixel on the right.
-                    DrawClipLine(bAllowMargin, fX1 - nLineWidth \ 2, fY1 - lLineOffset, fX2 + nLineWidth \ 2, fY1 - lLineOffset, lColor, lArea, mnLineStyle)
-                    DrawClipLine(bAllowMargin, fX1 - nLineWidth \ 2, fY2 + lLineOffset, fX2 + nLineWidth \ 2 + 1, fY2 + lLineOffset, lColor, lArea, mnLineStyle)
-                    DrawClipLine(bAllowMargin, fX2 + lLineOffset, fY1 - nLineWidth \ 2, fX2 + lLineOffset, fY2 + nLineWidth \ 2, lColor, lArea, mnLineStyle)
-                    DrawClipLine(bAllowMargin, fX1 - lLineOffset, fY1 - nLineWidth \ 2, fX1 - lLineOffset, fY2 + nLineWidth \ 2, lColor, lArea, mnLineStyle)
+                    DrawClipLine(bAllowMargin, fX1 - nLineWidth \ 2, fY1 - lLineOffset, fX2 + nLineWidth \ 2, fY1 - lLineOffset, lColor, lArea, nLineStyle)
+                    DrawClipLine(bAllowMargin, fX1 - nLineWidth \ 2, fY2 + lLineOffset, fX2 + nLineWidth \ 2 + 1, fY2 + lLineOffset, lColor, lArea, nLineStyle)
+                    DrawClipLine(bAllowMargin, fX2 + lLineOffset, fY1 - nLineWidth \ 2, fX2 + lLineOffset, fY2 + nLineWidth \ 2, lColor, lArea, nLineStyle)
+                    DrawClipLine(bAllowMargin, fX1 - lLineOffset, fY1 - nLineWidth \ 2, fX1 - lLineOffset, fY2 + nLineWidth \ 2, lColor, lArea, nLineStyle)
                 Else
                     lLineOffset = -(lOffset \ 2)
-                    DrawClipLine(bAllowMargin, fX1 - nLineWidth \ 2, fY1 - lLineOffset, fX2 + nLineWidth \ 2, fY1 - lLineOffset, lColor, lArea, mnLineStyle)
-                    DrawClipLine(bAllowMargin, fX1 - nLineWidth \ 2, fY2 + lLineOffset, fX2 + nLineWidth \ 2 + 1, fY2 + lLineOffset, lColor, lArea, mnLineStyle)
-                    DrawClipLine(bAllowMargin, fX2 + lLineOffset, fY1 - nLineWidth \ 2, fX2 + lLineOffset, fY2 + nLineWidth \ 2, lColor, lArea, mnLineStyle)
-                    DrawClipLine(bAllowMargin, fX1 - lLineOffset, fY1 - nLineWidth \ 2, fX1 - lLineOffset, fY2 + nLineWidth \ 2, lColor, lArea, mnLineStyle)
+                    DrawClipLine(bAllowMargin, fX1 - nLineWidth \ 2, fY1 - lLineOffset, fX2 + nLineWidth \ 2, fY1 - lLineOffset, lColor, lArea, nLineStyle)
+                    DrawClipLine(bAllowMargin, fX1 - nLineWidth \ 2, fY2 + lLineOffset, fX2 + nLineWidth \ 2 + 1, fY2 + lLineOffset, lColor, lArea, nLineStyle)
+                    DrawClipLine(bAllowMargin, fX2 + lLineOffset, fY1 - nLineWidth \ 2, fX2 + lLineOffset, fY2 + nLineWidth \ 2, lColor, lArea, nLineStyle)
+                    DrawClipLine(bAllowMargin, fX1 - lLineOffset, fY1 - nLineWidth \ 2, fX1 - lLineOffset, fY2 + nLineWidth \ 2, lColor, lArea, nLineStyle)
                 End If
             Next lOffset
         Else
             ' With a width of 1 or less, the four edges are drawn once at the given coordinates,
             ' without reordering them.
-            DrawClipLine(bAllowMargin, fX1, fY1, fX2, fY1, lColor, lArea, mnLineStyle)
-            DrawClipLine(bAllowMargin, fX1, fY2, fX2, fY2, lColor, lArea, mnLineStyle)
-            DrawClipLine(bAllowMargin, fX1, fY1, fX1, fY2, lColor, lArea, mnLineStyle)
-            DrawClipLine(bAllowMargin, fX2, fY1, fX2, fY2, lColor, lArea, mnLineStyle)
+            DrawClipLine(bAllowMargin, fX1, fY1, fX2, fY1, lColor, lArea, nLineStyle)
+            DrawClipLine(bAllowMargin, fX1, fY2, fX2, fY2, lColor, lArea, nLineStyle)
+            DrawClipLine(bAllowMargin, fX1, fY1, fX1, fY2, lColor, lArea, nLineStyle)
+            DrawClipLine(bAllowMargin, fX2, fY1, fX2, fY2, lColor, lArea, nLineStyle)
         End If
     End Sub
 
@@ -468,7 +468,7 @@ Partial Public Class CChart
                 tp2.fY = fM * (tp2.fX - fX2) + fY2
                 fD = DistPointToLine(fX1, fY1, tP1.fX, tP1.fY, tp2.fX, tp2.fY)
                 If Fix(fD) >= mnLineWidth / 2 Then Exit Do
-                DrawClipLine(tP1.fX, tP1.fY, tp2.fX, tp2.fY, lColor, lArea, nLineStyle)
+                DrawClipLine(bAllowMargin, tP1.fX, tP1.fY, tp2.fX, tp2.fY, lColor, lArea, nLineStyle)
                 If Fix(fD) - 1 < mnLineWidth / 2 Then _
                         DrawClipLine(bAllowMargin, tP1.fX, tP1.fY - 1, tp2.fX, tp2.fY - 1, lColor, lArea, nLineStyle)
                 If Fix(fD) + 1 < mnLineWidth / 2 Then _
@@ -486,7 +486,7 @@ Partial Public Class CChart
                 tp2.fX = fX2 + fM * (fY2 - tp2.fY)
                 fD = DistPointToLine(fX1, fY1, tP1.fX, tP1.fY, tp2.fX, tp2.fY)
                 If Fix(fD) > mnLineWidth / 2 Then Exit Do
-                DrawClipLine(tP1.fX, tP1.fY, tp2.fX, tp2.fY, lColor, lArea, nLineStyle)
+                DrawClipLine(bAllowMargin, tP1.fX, tP1.fY, tp2.fX, tp2.fY, lColor, lArea, nLineStyle)
                 If Fix(fD) + 1 < mnLineWidth / 2 Then _
                         DrawClipLine(bAllowMargin, tP1.fX + 1, tP1.fY, tp2.fX + 1, tp2.fY, lColor, lArea, nLineStyle)
                 If Fix(fD) - 1 < mnLineWidth / 2 Then _
@@ -497,7 +497,7 @@ Partial Public Class CChart
                 tp2.fX = fX2 + fM * (fY2 - tp2.fY)
                 fD = DistPointToLine(fX1, fY1, tP1.fX, tP1.fY, tp2.fX, tp2.fY)
                 If Fix(fD) >= mnLineWidth / 2 Then Exit Do
-                DrawClipLine(tP1.fX, tP1.fY, tp2.fX, tp2.fY, lColor, lArea, nLineStyle)
+                DrawClipLine(bAllowMargin, tP1.fX, tP1.fY, tp2.fX, tp2.fY, lColor, lArea, nLineStyle)
                 If Fix(fD) + 1 < mnLineWidth / 2 Then _
                         DrawClipLine(bAllowMargin, tP1.fX + 1, tP1.fY, tp2.fX + 1, tp2.fY, lColor, lArea, nLineStyle)
                 If Fix(fD) - 1 < mnLineWidth / 2 Then _
