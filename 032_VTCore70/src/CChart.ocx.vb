@@ -210,8 +210,8 @@ Partial Public Class CChart
 			fTime0 = matScales(eChartArea).tDevScale.fOriginX
 			fTime6 = matScales(eChartArea).tDevScale.fOriginY + matScales(eChartArea).tDevScale.fHeight
 
-			' sStatText still holds the template label here, so this long-form width also counts
-			' that label.
+			' sStatText is cleared here, so this long-form width counts only the stats fields.
+			sStatText = String.Empty
 			For nRTField = 0 To mnNumRTFields - 1
 				sStatText += moRTData.GetRTStatisticEx(manRTFields(nRTField), mnPeriodicity, mnCompression, False)
 			Next
@@ -603,9 +603,7 @@ Partial Public Class CChart
 		lTBO = CInt(fTBO)
 
 		lRec = moDP.FindRecordByTBO(lTBO)
-		' A TBO with no matching record maps to record 0, so callers never receive a negative lRec
-		' from this routine.
-		If lRec < 0 Then lRec = 0
+		' A TBO with no matching record leaves lRec negative for the callers to check.
 
 	End Sub
 
