@@ -277,13 +277,13 @@ Public Partial Class CChart
         End If
 
         ' A zero or too-small box is widened to the measured text. The measurement uses
-        ' moPicture's current font, not gFont.
-        If (fTextWidth = 0 Or fTextWidth < moPicture.TextWidth(sText)) Then
-            fTextWidth = moPicture.TextWidth(sText)
+        ' gFont, the font the text is drawn with.
+        If (fTextWidth = 0 Or fTextWidth < moPicture.TextWidthEx(sText, gFont)) Then
+            fTextWidth = moPicture.TextWidthEx(sText, gFont)
         End If
 
-        If (fTextHeight = 0 Or fTextHeight < moPicture.TextHeight(sText)) Then
-            fTextHeight = moPicture.TextHeight(sText)
+        If (fTextHeight = 0 Or fTextHeight < moPicture.TextHeightEx(sText, gFont)) Then
+            fTextHeight = moPicture.TextHeightEx(sText, gFont)
         End If
 
         ' In enuChartAreaZMin, fX and fY are already screen coordinates and the area comes from
@@ -389,6 +389,11 @@ Public Partial Class CChart
             fClipTop = ftmpTop
             fTextWidth = ftmpX - fClipLeft
             fTextHeight = ftmpBottom - fClipTop
+        ElseIf bLeft And bAbove And bRight And bBelow Then
+            fClipLeft = fUserX
+            fClipTop = fUserY
+            fTextWidth = ftmpX - fClipLeft
+            fTextHeight = ftmpY - fClipTop
         End If
 
         ' Text lying fully inside, or flagged with TEXTURESIZE, is drawn at its aligned position
