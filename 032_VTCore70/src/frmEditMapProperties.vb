@@ -155,20 +155,22 @@ Imports VTBase70
             goUserInterface.PlaneSetColor(255, 255, 255)
             goUserInterface.TextColor = &HFF800000
 
-            chkGroupNames.Checked = False
-            chkDisplayTooltips.Checked = True
-            chkDisplaySymbolInfo.Checked = True
+            goUserInterface.TextVisible = False
+            goUserInterface.DisplayTooltips = True
+            goUserInterface.MouseInfoEnabled = True
             chkShowGrid.Checked = True
             goUserInterface.DisplayWorldGrid = True
-            chkDisplayNewSignals.Checked = True
-            chkDisplayReinforcedSignals.Checked = False
-            chkDisplayInTradeSignals.Checked = False
-            chkDisplayExitSignals.Checked = False
+            goUserInterface.DisplayNewSignals = True
+            goUserInterface.DisplayReinforcedSignals = False
+            goUserInterface.DisplayInTradeSignals = False
+            goUserInterface.DisplayExitSignals = False
             ' Setting a different text raises TextChanged, which applies 60 to NumBlinkSeconds
             ' because mbInitializing is False at this point.
             txtNumBlinkSeconds.Text = "60"
 
             Call UpdateTranslateColors()
+            goWorld.UpdateWorld(True)
+            goUserInterface.Render()
             Call Initialize()
             ' This must come after Initialize, which clears mbDirty. Otherwise closing without OK
             ' would not ask, and FormClosed would quietly reload the saved preferences over the
@@ -466,14 +468,12 @@ Imports VTBase70
 
         Try
 
-            ' This box is inverted: checked means auto-sort is off. Only clearing the box marks
-            ' the form dirty and re-renders.
+            ' This box is inverted: checked means auto-sort is off. Either change marks the
+            ' form dirty and re-renders.
             goUserInterface.AutoSortPlateCylinders = Not chkAutoSortPlateCylinders.Checked
 
-            If Not chkAutoSortPlateCylinders.Checked Then
-                mbDirty = True
-                goUserInterface.Render()
-            End If
+            mbDirty = True
+            goUserInterface.Render()
 
         Catch ex As Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sFilter)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbNewLine & vbNewLine & "NATIVE EXCEPTION INFO/STACK:" & vbNewLine & sFilter, True)
