@@ -223,7 +223,7 @@ Public Class CTradeCondition
         End If
 
         'Changed the stop level of 0 on exit given condition second and beyond
-        If mbConditionMet And dCurrentStopLevel > 0 AndAlso Not moStop.PositionBased Then
+        If mbConditionMet And dCurrentStopLevel > 0 AndAlso Not moStop Is Nothing AndAlso Not moStop.PositionBased Then
 
             'Set exit open of stop
             If nEntryRec = nExitRec Then
