@@ -490,8 +490,11 @@ Partial Public Class CTradePlanManager
                 oINI = New VTUtility70.CIni(VTBrokerageUtility70.CDBUtils.BrokerageDBPath, VTBrokerageUtility70.CDBUtils.INITableName)
                 ' The setting is saved before the field is updated, so a failed save leaves
                 ' msDefaultTemplate at its old value.
-                oINI.SaveData("TradePlans", INI_ITEM_DEFAULT_PLAN, sDefault)
-                oINI.Dispose()
+                Try
+                    oINI.SaveData("TradePlans", INI_ITEM_DEFAULT_PLAN, sDefault)
+                Finally
+                    oINI.Dispose()
+                End Try
 
                 msDefaultTemplate = sDefault
             End If
@@ -626,6 +629,8 @@ Partial Public Class CTradePlanManager
             End If
         Catch ex As System.Exception When VTBase70.modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sScratch) = True
             VTBase70.modOTError.LogError(ex, Err.Number, Err.Description, ex.StackTrace & vbCrLf & vbCrLf & "NATIVE EXCEPTION INFO/STACK:" & vbCrLf & sScratch, True)
+        Finally
+            If Not dlgTemplate Is Nothing Then dlgTemplate.Dispose()
         End Try
     End Sub
 
