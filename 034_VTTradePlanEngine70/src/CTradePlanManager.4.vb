@@ -356,7 +356,7 @@ Partial Public Class CTradePlanManager
             Else
                 oPlan = oTemplate.ShortPlan
             End If
-            oPlan.SymbolType = moTradePlanSetup.SymbolType
+            oPlan.SymbolType = moTradePlanLive.SymbolType
             CreateSpreadPlan(oPlan, False)
             TranslatePlan(oPlan)
             EnsureActualPriceUnit(oPlan, dLastClose)
@@ -399,7 +399,7 @@ Partial Public Class CTradePlanManager
             moTradePlanLive.GetSymbolPC(sSymbol, sCountry, sExchange, nSymbolType, nPeriodicity, nCompression)
 
             moTradePlanLive.Shutdown()
-            moTradePlanEditor.Shutdown()
+            If Not moTradePlanEditor Is Nothing Then moTradePlanEditor.Shutdown()
             moTradePlanLive = Nothing
             moTradePlanEditor = Nothing
 
