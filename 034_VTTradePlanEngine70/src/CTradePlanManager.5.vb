@@ -241,7 +241,7 @@ Partial Public Class CTradePlanManager
             oOrder.SymbolType = oDP.SymbolType
             oOrder.OptionContract = order.OptionContract
             oOrder.Periodicity = order.nPeriodicity
-            oOrder.Commission = order.nCompression
+            oOrder.Compression = order.nCompression
             oOrder.OrderAction = order.nOrderAction
             oOrder.OrderType = order.nOrderType
             oOrder.TimeInForce = order.nOrderTIF
