@@ -30,18 +30,24 @@ Partial Public Class CTradePlanManager
 
     Private Sub DeleteTradePlan(ByVal oTradePlan As ITradePlan, ByVal sBroker As String)
         Dim sSQL As String
+        Dim oQuery As dao.QueryDef
 
-        ' Unlike the lookup in UpdateTradePlan, this match has no AccountName term, so it removes
-        ' the plan rows of every account at this brokerage for the symbol and bar setting.
-        sSQL = "Delete From [TradePlans] Where [Brokerage] = '" & modDBUtils.SQLFixup(sBroker) & "' AND " & _
+        ' Like the lookup in UpdateTradePlan, this match has an AccountName term, so it removes
+        ' only this account's plan rows for the symbol and bar setting.
+        sSQL = "PARAMETERS [pAccountName] Text ( 255 ); " & _
+                "Delete From [TradePlans] Where [Brokerage] = '" & modDBUtils.SQLFixup(sBroker) & "' AND " & _
                 "      [Symbol] = '" & modDBUtils.SQLFixup(oTradePlan.Symbol) & "' AND " & _
                 "      [Country] = '" & modDBUtils.SQLFixup(oTradePlan.Country) & "' AND " & _
                 "      [Exchange] = '" & modDBUtils.SQLFixup(oTradePlan.Exchange) & "' AND " & _
                 "      [SymbolType] = " & oTradePlan.SymbolType & " AND " & _
                 "      [Periodicity] = " & oTradePlan.Periodicity & " AND " & _
-                "      [Compression] = " & oTradePlan.Compression
+                "      [Compression] = " & oTradePlan.Compression & " AND " & _
+                "      [AccountName] = [pAccountName]"
 
-        moBrokerageDB.Execute(sSQL)
+        oQuery = moBrokerageDB.CreateQueryDef("", sSQL)
+        oQuery.Parameters("pAccountName").Value = oTradePlan.AccountName
+        oQuery.Execute()
+        oQuery.Close()
 
     End Sub
 
@@ -162,6 +168,11 @@ Partial Public Class CTradePlanManager
 
                                 If oDP Is Nothing Then Exit Sub
 
+                                If oPosition Is Nothing Then
+                                    oPositionMgr = moClient.OpenPositionCollection.Position(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
+                                    If oPositionMgr IsNot Nothing Then oPosition = oPositionMgr.Position(sSymbol, nSymbolType)
+                                End If
+
                                 ' The price falls back from the last bar close, to the position
                                 ' exit price when above zero, to the position last price. With no
                                 ' bars and no position it stays 0.
@@ -173,11 +184,6 @@ Partial Public Class CTradePlanManager
                                     Else
                                         dPrice = oPosition.LastPrice
                                     End If
-                                End If
-
-                                If oPosition Is Nothing Then
-                                    oPositionMgr = moClient.OpenPositionCollection.Position(sAccountName, sSymbol, sCountry, sExchange, nSymbolType)
-                                    If oPositionMgr IsNot Nothing Then oPosition = oPositionMgr.Position(sSymbol, nSymbolType)
                                 End If
 
                                 ' Nothing is sent unless there is either an active plan or a
