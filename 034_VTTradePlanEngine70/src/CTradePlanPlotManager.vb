@@ -1569,7 +1569,7 @@ CheckNextOrd:
                     End If
                 End If
 
-                sDescription = Replace(period.XShortDescriptionTL, " ", "", 1, -1, CompareMethod.Text)
+                sDescription = sDescription & Replace(period.XShortDescriptionTL, " ", "", 1, -1, CompareMethod.Text)
 
                 ' With an underlyer level, the position tag sits at that level and is colored by
                 ' state. Without one, it sits at the last close with the plain period text.
@@ -2337,7 +2337,7 @@ CheckNextOrd:
         fDisplayWidth = moPicture.TextWidthEx(sSymbol, moTemplate.ChevronFont)
         fHeight = moPicture.TextHeightEx(sSymbol, moTemplate.ChevronFont)
         moPicture.EnableBuffer(matTradingChevron(nType).nBuffer, True, 0)
-        moPicture.Line(38, matTradingChevron(nType).afX(1) - s, matTradingChevron(nType).afY(3) - fHeight * mfOnePixelSizeY, matTradingChevron(nType).afX(1) - s + fDisplayWidth, matTradingChevron(nType).afY(3), CType(IIf((mnColorBackground And 16777215) = &HFFFFFFF, &HD0D0D0 Or &HFF000000, &HFFFFFF Or &HFF000000), Integer))
+        moPicture.Line(38, matTradingChevron(nType).afX(1) - s, matTradingChevron(nType).afY(3) - fHeight * mfOnePixelSizeY, matTradingChevron(nType).afX(1) - s + fDisplayWidth, matTradingChevron(nType).afY(3), CType(IIf((mnColorBackground And 16777215) = &HFFFFFF, &HD0D0D0 Or &HFF000000, &HFFFFFF Or &HFF000000), Integer))
         moPicture.Text(sSymbol, matTradingChevron(nType).afX(1) - s, matTradingChevron(nType).afY(3) - fHeight * mfOnePixelSizeY, fDisplayWidth, fHeight, nCtrlColor, moTemplate.ChevronFont, enuTextFormat.enuTextFormatTop)
 
     End Sub
@@ -2388,7 +2388,7 @@ CheckNextOrd:
 
         If tRec.nBottom - tRec.nTop < 2 * mfOnePixelSizeY Then Exit Sub
 
-        moPicture.Line(38, tRec.nRight, tRec.nTop * mfOnePixelSizeY, tRec.nRight + TextWidth(sFlag) + 3 * mfOnePixelSizeX, tRec.nBottom + 1 * mfOnePixelSizeY, nBackColor)
+        moPicture.Line(38, tRec.nRight, tRec.nTop - 1 * mfOnePixelSizeY, tRec.nRight + TextWidth(sFlag) + 3 * mfOnePixelSizeX, tRec.nBottom + 1 * mfOnePixelSizeY, nBackColor)
         moPicture.Line(22, tRec.nRight, tRec.nTop - 1 * mfOnePixelSizeY, tRec.nRight + TextWidth(sFlag) + 3 * mfOnePixelSizeX, tRec.nBottom + 1 * mfOnePixelSizeY, nCtrlColor)
         moPicture.ClipText(matTradingChevron(nType).afX(3) + 2 * mfOnePixelSizeX, matTradingChevron(nType).afY(3) + 1 * mfOnePixelSizeY, ETO_CLIPPED, tRec.nLeft + TextWidth(sFlag), tRec.nRight + TextWidth(sFlag) + 3 * mfOnePixelSizeX, tRec.nTop, tRec.nBottom, sFlag, &HFF000000, CObj(moFont))
     End Sub
