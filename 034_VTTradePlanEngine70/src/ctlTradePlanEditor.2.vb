@@ -65,8 +65,8 @@ Partial Public Class ctlTradePlanEditor
 
             tdb = TryCast(sender, C1TrueDBGrid)
             If tdb Is Nothing Then Exit Sub
-            ' Validation is skipped when the grid has no positive bookmark and no selected row.
-            If tdb.Bookmark <= 0 AndAlso tdb.SelectedRows.Count = 0 Then Exit Sub
+            ' Validation is skipped when the grid has no valid (non-negative) bookmark and no selected row.
+            If tdb.Bookmark < 0 AndAlso tdb.SelectedRows.Count = 0 Then Exit Sub
 
             ' Edits are validated as Single to match the Value column type. Invalid text is put
             ' back to the cell's old value before it is committed.
@@ -364,6 +364,7 @@ Partial Public Class ctlTradePlanEditor
                             AddressOf tdbStopParams_MouseUp)
 
             ofrm.ShowDialog(Me)
+            ofrm.Dispose()
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers, sNativeStack)
             LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativeStack, True)
@@ -636,6 +637,7 @@ Partial Public Class ctlTradePlanEditor
 
         RemoveHandler mnuInsertStep.Click, AddressOf InsertTradeStep
         RemoveHandler mnuDeleteStep.Click, AddressOf DeleteTradeStep
+        RemoveHandler mnuStartStep.Click, AddressOf StartTradeStep
         RemoveHandler mnuAddCondition.Click, AddressOf AddCondition
         RemoveHandler mnuRemoveCondition.Click, AddressOf RemoveCondition
 
