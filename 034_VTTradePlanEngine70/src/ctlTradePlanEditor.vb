@@ -296,6 +296,8 @@ Partial Public Class ctlTradePlanEditor
 				If iStep >= 0 And iCondition >= 0 Then
 					' A condition that has any submitted orders cannot be removed.
 					mnuRemoveCondition.Visible = (Not bPriorBarLocked) AndAlso (moTradePlan.Steps(iStep).Conditions(iCondition).SubmittedOrders.Count <= 0)
+				Else
+					mnuRemoveCondition.Visible = False
 				End If
 				' No context menu appears while locked or while mdelAddParam is set.
 				If Not bPriorBarLocked AndAlso mdelAddParam Is Nothing Then
