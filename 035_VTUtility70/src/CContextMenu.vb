@@ -89,6 +89,11 @@ Public Sub Dispose() Implements System.IDisposable.Dispose
       moMenuItem = Nothing
     End If
 
+    If Not moDummyCtl Is Nothing Then
+      moDummyCtl.Dispose()
+      moDummyCtl = Nothing
+    End If
+
   Catch ex As Exception When modOTError.FilterNativeException(Marshal.GetExceptionPointers(), sNativStack)
     LogError(ex, Err.Number, Err.Description, ex.StackTrace + vbCrLf + vbCrLf + "NATIVE EXCEPTION INFO/STACK:" + vbCrLf + sNativStack, False)
   End Try
