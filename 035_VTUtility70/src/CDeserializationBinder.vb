@@ -1,5 +1,6 @@
 Imports System.Runtime.Serialization
 Imports System.Reflection
+Imports System.Text.RegularExpressions
 
 ''' <summary>
 ''' Redirects types saved by older library assemblies to the running VTUtility70 assembly when a
@@ -14,6 +15,9 @@ Friend NotInheritable Class CDeserializationBinder
         Dim sAssemblyName As String
 
         sAssemblyName = Assembly.GetExecutingAssembly().FullName
+
+        ' Generic type arguments carry their own assembly references inside typeName.
+        typeName = Regex.Replace(typeName, "\[([^\[\],]+),\s*([^\[\]]+)\]", AddressOf RebindArgument)
 
         ' VELVALIA types are rebound by swapping the first namespace part, e.g. "VELVALIA.CFoo"
         ' becomes "VTUtility70.CFoo"; typeName must contain a dot.
@@ -32,4 +36,16 @@ Friend NotInheritable Class CDeserializationBinder
 
         Return typeToDeserialize
     End Function 'BindToType
+
+    Private Shared Function RebindArgument(ByVal m As Match) As String
+        Dim argTypeName As String = m.Groups(1).Value
+        Dim argAssemblyName As String = m.Groups(2).Value
+        If Not (argAssemblyName.ToUpper.StartsWith("VTUtility70".ToUpper)) AndAlso (argAssemblyName.ToUpper.StartsWith("VELVALIA".ToUpper)) Then
+            argAssemblyName = Assembly.GetExecutingAssembly().FullName
+            argTypeName = "VTUtility70" & argTypeName.Substring(argTypeName.IndexOf("."))
+        ElseIf argAssemblyName.ToUpper.StartsWith("VTUtility70".ToUpper) Then
+            argAssemblyName = Assembly.GetExecutingAssembly().FullName
+        End If
+        Return "[" & argTypeName & ", " & argAssemblyName & "]"
+    End Function
 End Class
