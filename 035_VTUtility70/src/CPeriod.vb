@@ -1269,20 +1269,20 @@ Public Class CPeriod
             ' and then find '0' where the underscore belongs.
             If IsNumeric(Mid(sFieldName, 2, 3)) Then
                 nCompression = Mid(sFieldName, 2, 3)
-                sCleanFieldName = Right(sFieldName, Len(sFieldName) - 5)
-                fIsErr = CBool(Mid(sFieldName, 5, 1) = "_")
+                sCleanFieldName = Mid(sFieldName, 6)
+                fIsErr = fIsErr AndAlso CBool(Mid(sFieldName, 5, 1) = "_")
             ElseIf IsNumeric(Mid(sFieldName, 2, 2)) Then
                 nCompression = Mid(sFieldName, 2, 2)
                 sCleanFieldName = Right(sFieldName, Len(sFieldName) - 4)
-                fIsErr = CBool(Mid(sFieldName, 4, 1) = "_")
+                fIsErr = fIsErr AndAlso CBool(Mid(sFieldName, 4, 1) = "_")
             ElseIf IsNumeric(Mid(sFieldName, 2, 1)) Then
                 nCompression = Mid(sFieldName, 2, 1)
                 sCleanFieldName = Right(sFieldName, Len(sFieldName) - 3)
-                fIsErr = CBool(Mid(sFieldName, 3, 1) = "_")
+                fIsErr = fIsErr AndAlso CBool(Mid(sFieldName, 3, 1) = "_")
             Else
                 nCompression = 1
                 sCleanFieldName = Right(sFieldName, Len(sFieldName) - 2)
-                fIsErr = CBool(Mid(sFieldName, 2, 1) = "_")
+                fIsErr = fIsErr AndAlso CBool(Mid(sFieldName, 2, 1) = "_")
             End If
 
             ' On failure, both outputs are set to the number 0 rather than to a named member, and
