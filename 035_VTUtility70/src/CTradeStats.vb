@@ -32,6 +32,7 @@ Public Class CTradeStats
                     If aoPositions(j).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                         oContract = New VTBase70.COption
                         ParseOptionSymbol(aoPositions(j).Symbol, oContract.Call, sUnderlyer, oContract.ExpirationDate, oContract.StrikePrice)
+                        oContract.UnderlyingSymbol = sUnderlyer
                         aoPositions(j).Contract = oContract
                         ' Options keep the underlying price, which the short-option and covered
                         ' rules measure strikes against.
@@ -92,6 +93,7 @@ Public Class CTradeStats
                         If aoPositions(nCount1).SymbolType = enuSymbolType.enuSymbolTypeOption Then
                             oContract = New VTBase70.COption
                             ParseOptionSymbol(aoPositions(nCount1).Symbol, oContract.Call, sUnderlyer, oContract.ExpirationDate, oContract.StrikePrice)
+                            oContract.UnderlyingSymbol = sUnderlyer
                             aoPositions(nCount1).Contract = oContract
                         Else
                             aoPositions(nCount1).Contract = Nothing
@@ -274,7 +276,7 @@ Public Class CTradeStats
 						dMarginPerShare = .EntryPrice + Math.Max(dComputedMargin1, Math.Max(dComputedMargin2, dComputedMargin3))
 					End If
 				Case Else
-					dMarginPerShare = Math.Abs(.Quantity) * .EntryPrice
+					dMarginPerShare = .EntryPrice
 			End Select
 			dMargin = Math.Abs(.Quantity) * dMarginPerShare
 		End With
@@ -398,8 +400,8 @@ Public Class CTradeStats
 		If oPositionLong.Contract.ExpirationDate <> oPositionShort.Contract.ExpirationDate Then Return False
 		If oPositionLong.Contract.UnderlyingSymbol <> oPositionShort.Contract.UnderlyingSymbol OrElse _
 				oPositionLong.Contract.UnderlyingSymbol <> oPositionStock.Symbol Then Return False
-		' Signed quantities are compared, so all three positions must have the same sign and size.
-		If oPositionStock.Quantity <> oPositionLong.Quantity OrElse oPositionStock.Quantity <> oPositionShort.Quantity Then Return False
+		' Absolute quantities are compared, so all three positions must have the same size.
+		If Math.Abs(oPositionStock.Quantity) <> Math.Abs(oPositionLong.Quantity) OrElse Math.Abs(oPositionStock.Quantity) <> Math.Abs(oPositionShort.Quantity) Then Return False
 		Dim oPositionPut, oPositionCall As VTBase70.CPositionInfo
 		If oPositionLong.Quantity > 0 AndAlso oPositionShort.Quantity < 0 Then
 			oPositionPut = oPositionLong : oPositionCall = oPositionShort
@@ -432,10 +434,10 @@ Public Class CTradeStats
 		If aoPositions(0).Contract.UnderlyingSymbol <> aoPositions(1).Contract.UnderlyingSymbol OrElse _
 				aoPositions(0).Contract.UnderlyingSymbol <> aoPositions(2).Contract.UnderlyingSymbol OrElse _
 				aoPositions(0).Contract.UnderlyingSymbol <> aoPositions(3).Contract.UnderlyingSymbol Then Return False
-		' As in the three-leg case, signed quantities must be equal.
-		If aoPositions(0).Quantity <> aoPositions(1).Quantity OrElse _
-				aoPositions(0).Quantity <> aoPositions(2).Quantity OrElse _
-				aoPositions(0).Quantity <> aoPositions(3).Quantity Then Return False
+		' As in the three-leg case, absolute quantities must be equal.
+		If Math.Abs(aoPositions(0).Quantity) <> Math.Abs(aoPositions(1).Quantity) OrElse _
+				Math.Abs(aoPositions(0).Quantity) <> Math.Abs(aoPositions(2).Quantity) OrElse _
+				Math.Abs(aoPositions(0).Quantity) <> Math.Abs(aoPositions(3).Quantity) Then Return False
 
 		Dim oPosCallLow As VTBase70.CPositionInfo, oPosCallHigh As VTBase70.CPositionInfo
 		Dim oPosPutLow As VTBase70.CPositionInfo, oPosPutHigh As VTBase70.CPositionInfo
@@ -524,7 +526,7 @@ Public Class CTradeStats
 			Do While fQuantityX >= fMinQuantity * 0.05F
 				' Cloned, so changing the quantity leaves the caller's positions untouched.
 				Dim oPos As VTBase70.CPositionInfo = aoPositionsSrc(i).Clone
-				oPos.Quantity = TIIf(fQuantityX > fMinQuantity * 0.95, TIIf(fQuantity > 0, fMinQuantity, -fMinQuantity), fQuantity)
+				oPos.Quantity = TIIf(fQuantityX > fMinQuantity * 0.95, TIIf(fQuantity > 0, fMinQuantity, -fMinQuantity), TIIf(fQuantity > 0, fQuantityX, -fQuantityX))
 				aoPositions.Add(oPos)
 				fQuantityX = fQuantityX - fMinQuantity
 			Loop
@@ -562,7 +564,7 @@ Public Class CTradeStats
 			End If
 			oDPCustom = oDP.GetDP(enuDPConfirmation.enuDPConfirmationTimeFrame, enuPeriodicity.enuPeriodDaily, 1)
 			nRecX = oDPCustom.FindRecordByDate(dDate)
-			If nRec < 0 Then Return 0.0#
+			If nRecX < 0 Then Return 0.0#
 			For i As Integer = 0 To aoPositions.Length - 1
 				o = aoPositions(i)
 				If o.SymbolType = enuSymbolType.enuSymbolTypeOption Then

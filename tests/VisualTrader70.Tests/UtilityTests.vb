@@ -57,6 +57,9 @@ Public Class UtilityTests
         ' A stock at 50 with leverage 2 is charged 25 a share: 100 shares, 2500.
         Assert.Equal(2500.0#, CTradeStats.Margin({Position("IBM", enuSymbolType.enuSymbolTypeStock, 100, 50, 50)}, 2))
 
+        ' Another type, here an optionable equity, is charged its full price: 100 at 50, 5000.
+        Assert.Equal(5000.0#, CTradeStats.Margin({Position("IBM", enuSymbolType.enuSymbolTypeOptionableEquity, 100, 50, 50)}, 2))
+
         ' A short call at strike 55, stock at 50, premium 1: 1 + max(0.2*50-5, 0.1*50, 2.5) = 6
         ' a share, 600 for -100.
         Assert.Equal(600.0#, CTradeStats.Margin({Position("IBM   250117C00055000", enuSymbolType.enuSymbolTypeOption, -100, 1, 50)}, 2), 3)
