@@ -323,7 +323,6 @@ Friend Module modGUIDs
     Friend Const enuEntryType_GUID As String = "41B09CE7-2461-489A-8C1D-239B05F25A97"
     Friend Const enuMarketSide_GUID As String = "5BD7B5D7-8EFE-48A8-BF25-279E2C74EA30"
 
-    ' PTS 1913
     Friend Const enuFulcrumArmedRule_GUID As String = "37BEFFCA-CE9B-4A2C-9284-66982D96619C"
     Friend Const enuFulcrumTradeRule_GUID As String = "C89702C8-B989-4AF5-ADE1-3D817CD8D1CB"
     Friend Const enuFulcrumTradeCondition_GUID As String = "881D401D-FF8F-41AC-ACDD-3102BB0C0DDA"
@@ -449,15 +448,14 @@ Friend Module modGUIDs
 
     ' =========================================================================
     Friend Const enuPrice_GUID As String = "8200F5E4-8FB4-43DC-B9A5-A8E4526EF915"
-    ' ========================= MI-102839 Add enuFLGrid =========================
+    ' ========================= Add enuFLGrid =========================
     Friend Const enuFLGrid_GUID As String = "5082BE3D-CF8F-4C1F-BEE4-111F39F9E54C"
-    ' ========================= MI-101710 Add enuDeleteData =========================
+    ' ========================= Add enuDeleteData =========================
     Friend Const enuDeleteData_GUID As String = "7EA2C028-199F-47E6-9417-94027A438354"
     Friend Const TypeCCSymbol_GUID As String = "2F7EBFDF-757F-4899-93DA-1FB60258C84F"
     Friend Const enuSignalAlertDirection_GUID As String = "2FC8213B-08D2-4DB6-9BC7-B0637C46E265"
-    Friend Const TypePatterinfo_GUID As String = "7B427C35-9E32-4D0E-8593-24F72074CEC6" ' MI-83557
+    Friend Const TypePatterinfo_GUID As String = "7B427C35-9E32-4D0E-8593-24F72074CEC6"
     Friend Const enuImportType_GUID As String = "1FF8C83A-FE21-4370-B488-718FA3A8E702"
-    ' First Introduced in GL MI 77747
     Friend Const enuPitchforkProp_GUID As String = "6E013470-A404-4E08-8AFE-C762BAF1A6C7"
     Friend Const enuOutRangeProp_GUID As String = "6B81C796-A647-42d1-88C6-0D235819502C"
     'Option Curves
@@ -470,7 +468,6 @@ Friend Module modGUIDs
     Friend Const TypeTradePlanStateOrder_GUID As String = "E8D59C12-250D-47B9-A660-B72CB57C274C"
     Friend Const TypeTradePlanStateVirtual_GUID As String = "AC69C52C-7415-4E14-9DC2-6EE9CA013415"
     Friend Const TypeTradePlanStateFulcrum_GUID As String = "4CA65402-ED0A-48C7-8723-14862623EBD8"
-    'PTS 2434
     Friend Const enuHigherTimeframesMethod_GUID As String = "01E86C52-54A5-4b38-9701-69EFA4D7DE9B"
     Friend Const ctlBase_GUID As String = "5B7286BD-43A3-431E-94BC-1DA794F9B4F0"
     Friend Const ctlNSListViewExtended_GUID As String = "D588FD42-1919-420A-A2E7-7F8E698BF8DF"
@@ -487,9 +484,7 @@ Friend Module modGUIDs
     Friend Const frmBaseClassID As String = "D8F375BA-17BD-4E13-B483-A11E4C5B89D0"
     Friend Const frmBaseInterfaceID As String = "7575EE31-7030-438A-A8F2-53888090084D"
     Friend Const frmBaseEventID As String = "8BE36FE5-BED9-4F75-90F4-E9672CF5811F"
-    'PTS 5393
     Friend Const IWorldManager_GUID As String = "8637370F-C398-4327-8F16-394BBB464F99"
-    ' MI-279444
     ' IF THIS GUID IS CHANGED, the files IPairTraderModule.cls & PairTraderModule.cls
     ' must also be changed to match this ID.
     Friend Const IPairTraderModuleBase_GUID As String = "736647BC-19F9-4ee2-BA51-787143C8FA22"

@@ -72,7 +72,7 @@ Partial Public Class CChart
 		bShortButtons = mbShortButtons
 		eChartArea = enuChartArea.enuChartAreaBidAsk
 		
-		' VTD-2472: If we want to draw a beveled border we need to leave a one pixel border
+		' If we want to draw a beveled border we need to leave a one pixel border
 		' within the chart area to just start the filling of the chart margin. If we fill
 		' the chart margin at 0,0 for the width and height of the entire chart area then
 		' it will cover the white lines of the bevel edge.
@@ -80,7 +80,7 @@ Partial Public Class CChart
 		fYTr = matScales(eChartArea).tDevScale.fOriginY
 		fWidthTr = matScales(0).tDevScale.fWidth - fOneXPixel
 		
-		' VTD-2472: We want to make sure that the RT stats section doesn't go below the edge
+		' We want to make sure that the RT stats section doesn't go below the edge
 		' of the chart.
 		fHeightTr = matScales(eChartArea).tDevScale.fHeight + mfOnePixelSizeY
 
@@ -169,7 +169,7 @@ Partial Public Class CChart
 		If goGlobals.Mode = enuMode.RTAS_MODE Then
 			Exit Sub
 		End If
-		' VTD-464: We need to erase the bid-ask plot area before returning if
+		' We need to erase the bid-ask plot area before returning if
 		' the moRTData is not valid. This is because in the case of legend charts
 		' we do not have a moRTData set and we need to clear the bid-ask area.
 		moPicture.ClearBuffer(mlBidAskBuffer)
@@ -196,11 +196,11 @@ Partial Public Class CChart
 					matScales(eChartArea).tDevScale.fWidth, _
 					Abs(matScales(eChartArea).tDevScale.fHeight), mlColorRTStatsText, moFont, enuTextFormat.enuTextFormatNoPrefix)
 
-			' VTD-4373: Draw the template button directly on the sliver without putting it in its own area.
+			' Draw the template button directly on the sliver without putting it in its own area.
 			DrawButton(False, matScales(eChartArea).tDevScale.fOriginX + (2), matScales(eChartArea).tDevScale.fOriginY - 2, matScales(eChartArea).tDevScale.fWidth - 4, matScales(eChartArea).tDevScale.fHeight + 4, mlColorRTStatsBackground, True)
 		End If
 
-		' VTD-3536: Make sure that the RT stats for streaming are not drawn in ODBC Expert or 
+		' Make sure that the RT stats for streaming are not drawn in ODBC Expert or 
 		' Trading Blotter mode.
 		If (goGlobals.Mode = enuMode.OT_EXPERT_MODE) Or (goGlobals.Mode = enuMode.TRADING_BLOTTER_MODE) Then Exit Sub
 
@@ -347,7 +347,7 @@ Partial Public Class CChart
 		Dim fTBO As Single
 		Dim fTextWidth As Single
 
-		' VTD-7010: peak width must be fixed for all crosshairs.
+		' peak width must be fixed for all crosshairs.
 		mfCrosshairsX = Me.GetPriceCrosshairsX(mfCrosshairsX)
 
 		GetCurrentRecordHighlightedTBO(mbLogScale, mfCrosshairsX, mfCrosshairsY, lRec, fTBO, fPrice)
@@ -482,7 +482,6 @@ Partial Public Class CChart
 		moPicture.EnableBuffer(mlDataValuesBuffer, True, 0)
 		' The value column starts 11 units past the width of the word Volume.
 		lColumn2 = CInt(moPicture.TextWidth("Volume")) + 11
-		' VTD-001291 changed value from 8 to 11
 		If Not GetDataValuesWindowCorners(lColumn2, fTextWidth, fXTopLeft, fYTopLeft, fXBottomRight, fYBottomRight) Then
 			Exit Sub
 		End If
@@ -501,7 +500,7 @@ Partial Public Class CChart
 		DrawFrameDataWindow(fXTopLeft, fYTopLeft, fXBottomRight, fYBottomRight)
 		fScaleWidth = matScales(0).tDevScale.fWidth
 		fScaleHeight = Abs(matScales(0).tDevScale.fHeight)
-		' VTD-607: Localize new labels wherever possible.
+		' Localize new labels wherever possible.
 		' Prices and straight value now have different labels.
 		sDataMsg = TL("Date") & vbCrLf & _
 					TL("Open") & vbCrLf & _
@@ -520,7 +519,7 @@ Partial Public Class CChart
 
 		' If lRec is outside moDP.NumRec, ATR stays 0.
 		If lRec >= 0 And lRec < moDP.NumRec Then fATR = moDP.ATR(lRec)
-		' VTD-6390: differentiate volume from generic values.
+		' differentiate volume from generic values.
 		sDataMsg = FormatDate(adDate(lRec), mnPeriodicity, mnCompression) & vbCrLf & _
 					FormatPrice(afOpen(lRec)) & vbCrLf & _
 					FormatPrice(afHigh(lRec)) & vbCrLf & _
@@ -541,7 +540,6 @@ Partial Public Class CChart
 
 	End Sub
 
-	' VTD-6600: dot net error trapping
 	Public Sub UpdateCrossHairs(ByRef bRefresh As Boolean, ByRef bOK As Boolean)
 
 		Dim sModule As String = String.Empty

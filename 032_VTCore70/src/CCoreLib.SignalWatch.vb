@@ -6,8 +6,8 @@ Imports VTUtility70
 
 ''' <summary>
 ''' The core as the brokerage's signal watch (IOTSignalWatch): the symbols' data it hands to the
-''' broker manager's data manager comes from the process library's data server; the members no
-''' issue has reached yet log that they are not joined.
+''' broker manager's data manager comes from the process library's data server; the members not
+''' joined yet log that they are not joined.
 ''' </summary>
 Partial Public Class CCoreLib
     Implements IOTSignalWatch
