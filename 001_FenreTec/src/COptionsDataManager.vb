@@ -39,7 +39,7 @@ Public Class COptionsDataManager
 
             If goDBCD Is Nothing Then Exit Sub
 
-            oDB = goDBCD.GetSymbolsDatabase("US", CType(10, enuSymbolType))
+            oDB = goDBCD.GetSymbolsDatabase("US", enuSymbolType.enuSymbolTypeOption)
             If oDB IsNot Nothing AndAlso oDB.DatabaseVersion < moDbVersionRequired Then _
                 modOTError.Log("Incorrent version for options database: installed={0}, required={1}", oDB.DatabaseVersion.ToString, moDbVersionRequired.ToString)
 
@@ -97,11 +97,11 @@ Public Class COptionsDataManager
             End If
 
             oOptionable = New COptionable(sSymbol)
-            oDB = goDBCD.GetSymbolsDatabase(sCountry, CType(10, enuSymbolType))
+            oDB = goDBCD.GetSymbolsDatabase(sCountry, enuSymbolType.enuSymbolTypeOption)
             If oDB IsNot Nothing AndAlso oDB.DatabaseVersion >= moDbVersionUnderlying Then
                 oOptionable.SupportsOptions = Me.IsOptionableSymbol(oDB, sSymbol, sCountry, sExchange, nSymbolType)
             End If
-            tSymbol = New TypeSymbol(sSymbol, sCountry, sExchange, CType(13, enuSymbolType))
+            tSymbol = New TypeSymbol(sSymbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeOptionableEquity)
             Call LoadOptionableChain(oOptionable, tSymbol)
             Call LoadOptionableHistory(tSymbol, oOptionable)
             If Not oOptionable.SupportsOptions Then
@@ -143,10 +143,10 @@ Public Class COptionsDataManager
                     maoOptionData.Add(sSymbol, oOptionable)
                 End If
 
-                tSymbol = New TypeSymbol(sSymbol, sCountry, sExchange, CType(13, enuSymbolType))
+                tSymbol = New TypeSymbol(sSymbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeOptionableEquity)
 
                 If bChain Then
-                    oChain = goOmniDataDownload.DownloadOptionChain(sSymbol, sCountry, sExchange, CType(13, enuSymbolType), Now.Date, dDate)
+                    oChain = goOmniDataDownload.DownloadOptionChain(sSymbol, sCountry, sExchange, enuSymbolType.enuSymbolTypeOptionableEquity, Now.Date, dDate)
                     If oChain Is Nothing Then Return False
 
                     oOptionable.ClearChain()
@@ -158,7 +158,7 @@ Public Class COptionsDataManager
 
                     oOptionable.SupportsOptions = oChain.Count > 0
 
-                    oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, CType(10, enuSymbolType))
+                    oDB = goDBCD.GetSymbolsDatabase(tSymbol.sCountry, enuSymbolType.enuSymbolTypeOption)
                     If oDB IsNot Nothing AndAlso oDB.DatabaseVersion >= moDbVersionUnderlying Then
                         Call UpdateOptionableFlag(oDB, tSymbol.sSymbol, tSymbol.sCountry, tSymbol.sExchange, tSymbol.nType, oOptionable.SupportsOptions)
                     End If

@@ -220,7 +220,7 @@ Partial Public Class CRTData
         Dim fDetrendedRatio As Single = 0.0
 
         ' Only symbol types 4 and 7 are handled. Others leave the DP untouched.
-        If mnSymbolType <> 4 AndAlso mnSymbolType <> 7 Then Exit Sub
+        If mnSymbolType <> enuSymbolType.enuSymbolTypeStockSpread AndAlso mnSymbolType <> enuSymbolType.enuSymbolTypeFutureSpread Then Exit Sub
 
         oDP = maryPCS(nIndex).oDP
         lSize = maryPCS(nIndex).MinRecs
@@ -344,7 +344,7 @@ Partial Public Class CRTData
         Dim lDP1StartDateIndex As Integer, lDP2StartDateIndex As Integer
         Dim lDP1EndDateIndex As Integer, lDP2EndDateIndex As Integer
 
-        If mnSymbolType <> 4 AndAlso mnSymbolType <> 7 Then Exit Sub
+        If mnSymbolType <> enuSymbolType.enuSymbolTypeStockSpread AndAlso mnSymbolType <> enuSymbolType.enuSymbolTypeFutureSpread Then Exit Sub
 
         oDP = maryPCS(nIndex).oDP
         oDP.IsPairTrader = True
