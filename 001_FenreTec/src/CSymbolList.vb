@@ -1769,7 +1769,7 @@ NextList:
             oResult = New CPeriod
             ' -100 marks that no rule has been seen yet, so the first rule is taken as it is. With
             ' no rules the result keeps Periodicity -100.
-            oResult.Periodicity = CType(-100, enuPeriodicity)
+            oResult.Periodicity = enuPeriodicity.enuPeriodInvalid
             For i = 0 To CriteriaRules.Count - 1
                 oRule = CriteriaRules(i)
                 If oResult.Periodicity = -100 OrElse oRule.Timeframe.CompareTo(oResult) < 0 Then

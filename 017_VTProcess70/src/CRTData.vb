@@ -352,7 +352,7 @@ Partial Public Class CRTData
          If mnHandle = 0 Then
             'MarketSymbol
             Dim eTestPriority As enuSymbolTestPriority = CType(IIf(HasUIReferences, enuSymbolTestPriority.enuPriorityChart, enuSymbolTestPriority.enuPriorityBulk), enuSymbolTestPriority)
-            goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuOpenHandle, Me, CType(-100, enuPeriodicity), -1, Nothing, Nothing, -1, eTestPriority, enuProcessRequire.SameMode, False, False)
+            goOTProcessCallback.CmdRequestAddDataItem(enuCommandId.enuOpenHandle, Me, enuPeriodicity.enuPeriodInvalid, -1, Nothing, Nothing, -1, eTestPriority, enuProcessRequire.SameMode, False, False)
          End If
          If bRequestData Then
             Call RequestMissingData(False)

@@ -291,7 +291,7 @@ Partial Public Class CChart
             If oTempPlotTemplate.ProgID = oSystemPlot.ProgID And _
                     (oTempPlotTemplate.Type = oSystemPlot.PlotType And _
                     (oTempPlotTemplate.PlotArea = oSystemPlot.PlotArea Or _
-                    oTempPlotTemplate.PlotArea = CType(-1, enuPCDChartZone))) Then
+                    oTempPlotTemplate.PlotArea = enuPCDChartZone.enuChartZoneNone)) Then
                 ' A template PlotArea of -1 matches any area. ProgID, type and area are not enough
                 ' on their own: the plottables must also compare equal, and the first such
                 ' template wins.

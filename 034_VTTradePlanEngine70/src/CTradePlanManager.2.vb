@@ -458,7 +458,7 @@ Partial Public Class CTradePlanManager
         Dim oTemplate As ITradePlanTemplate
 
         oTemplate = New CTradePlanTemplate
-        oTemplate.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, CType(-100, enuPeriodicity), 0, "", mcolAllStops, moOTUtility, oBin)
+        oTemplate.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodInvalid, 0, "", mcolAllStops, moOTUtility, oBin)
         Return oTemplate
 
     End Function
@@ -470,7 +470,7 @@ Partial Public Class CTradePlanManager
         Dim oTP As ITradePlan
 
         oTP = New CTradePlan
-        oTP.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, CType(-100, enuPeriodicity), 0, "", mcolAllStops, moOTUtility, oBin)
+        oTP.FromBinary("", "", "", "", enuSymbolType.enuSymbolTypeStock, enuPeriodicity.enuPeriodInvalid, 0, "", mcolAllStops, moOTUtility, oBin)
         Return oTP
 
     End Function
@@ -479,8 +479,8 @@ Partial Public Class CTradePlanManager
             ByVal sVersionFrom As String) As ITradePlan Implements ITradePlanManager.TradePlanFromPriorBinary
 
         Dim oTP As ITradePlan
-        Dim suBaseSymbolType As enuSymbolType = CType(-1, enuSymbolType)
-        Dim nPeriodicity As enuPeriodicity = CType(-100, enuPeriodicity)
+        Dim suBaseSymbolType As enuSymbolType = enuSymbolType.enuSymbolTypeInvalid
+        Dim nPeriodicity As enuPeriodicity = enuPeriodicity.enuPeriodInvalid
 
         oTP = New CTradePlan
         ' The version string is matched after ToUpper, so its case does not matter, but it must

@@ -173,7 +173,7 @@ Partial Friend Module modDBUpdates
                 oTradePlanTemplate.TemplateName = oReader.ReadString()
                 ' This layout holds a single plan. The short plan is then built as a clone of it,
                 ' so both sides start identical.
-                Call TradePlanFromBinary2007PR3D(sBLANK, sBLANK, sBLANK, sBLANK, CType(-1, enuSymbolType), CType(-100, enuPeriodicity), nCOMPRESSION, oOTUtility, oReader, oTradePlan, bUpgraded3A)
+                Call TradePlanFromBinary2007PR3D(sBLANK, sBLANK, sBLANK, sBLANK, enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, nCOMPRESSION, oOTUtility, oReader, oTradePlan, bUpgraded3A)
                 oReader.Close()
                 ' The name stored in the blob is only read to move past it. The caller's template
                 ' name replaces it.
@@ -221,10 +221,10 @@ Partial Friend Module modDBUpdates
                 oTradePlanTemplate.TemplateName = oReader.ReadString()
                 ' The long plan is always stored before the short plan, and they must be read in
                 ' that order.
-                Call TradePlanFromBinary2007PR3E(sBLANK, sBLANK, sBLANK, sBLANK, CType(-1, enuSymbolType), CType(-100, enuPeriodicity), nCOMPRESSION, oOTUtility, oReader, oTradePlanTemplate.LongPlan)
+                Call TradePlanFromBinary2007PR3E(sBLANK, sBLANK, sBLANK, sBLANK, enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, nCOMPRESSION, oOTUtility, oReader, oTradePlanTemplate.LongPlan)
                 ' Template plans carry no account, symbol or exchange, so the same blank values
                 ' are passed for both.
-                Call TradePlanFromBinary2007PR3E(sBLANK, sBLANK, sBLANK, sBLANK, CType(-1, enuSymbolType), CType(-100, enuPeriodicity), nCOMPRESSION, oOTUtility, oReader, oTradePlanTemplate.ShortPlan)
+                Call TradePlanFromBinary2007PR3E(sBLANK, sBLANK, sBLANK, sBLANK, enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, nCOMPRESSION, oOTUtility, oReader, oTradePlanTemplate.ShortPlan)
                 oReader.Close()
                 oMemory = New MemoryStream
                 oWriter = New BinaryWriter(oMemory)
@@ -555,8 +555,8 @@ Partial Friend Module modDBUpdates
                 oTradePlanTemplate.ShortPlan = New CTradePlan
                 oTradePlanTemplate.TemplateName = oReader.ReadString()
                 ' Long then short, in the same order as they are written back below.
-                Call TradePlanFromBinary2007PR3I(sBLANK, sBLANK, sBLANK, sBLANK, CType(-1, enuSymbolType), CType(-100, enuPeriodicity), nCOMPRESSION, oOTUtility, oReader, oTradePlanTemplate.LongPlan)
-                Call TradePlanFromBinary2007PR3I(sBLANK, sBLANK, sBLANK, sBLANK, CType(-1, enuSymbolType), CType(-100, enuPeriodicity), nCOMPRESSION, oOTUtility, oReader, oTradePlanTemplate.ShortPlan)
+                Call TradePlanFromBinary2007PR3I(sBLANK, sBLANK, sBLANK, sBLANK, enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, nCOMPRESSION, oOTUtility, oReader, oTradePlanTemplate.LongPlan)
+                Call TradePlanFromBinary2007PR3I(sBLANK, sBLANK, sBLANK, sBLANK, enuSymbolType.enuSymbolTypeInvalid, enuPeriodicity.enuPeriodInvalid, nCOMPRESSION, oOTUtility, oReader, oTradePlanTemplate.ShortPlan)
                 oReader.Close()
                 oMemory = New MemoryStream
                 oWriter = New BinaryWriter(oMemory)
