@@ -724,11 +724,7 @@ ProcExit:
             ' AccountRemoved checks ContainsAccount before removing, so a server removal event for
             ' this account does not remove it twice.
             Call mcolAccounts.RemoveAccount(oAccount.AccountName)
-            Dim sRemainingNames As String()
-            If oAccount.DefaultAccount AndAlso mcolAccounts.GetAccountNames(sRemainingNames) > 0 Then
-                Call mcolAccounts.SetDefaultAccount(sRemainingNames(0))
-                Call moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.aeSetDefault, mcolAccounts.DefaultAccount)
-            End If
+            If oAccount.DefaultAccount Then Call DefaultToFirstAccount()
             Call moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.aeDelete, oAccount)
         Else
             sError = msLastError
@@ -1174,10 +1170,8 @@ ProcExit:
 
     Private Sub AccountRemoved(ByVal oEliteAccount As SWLiveBase.ISWLiveEliteAccount) Implements SWLiveBase.ISWLiveEliteBrokerAPIClient.AccountRemoved
         Dim oAccount As VTBase70.IAccount
-        Dim oDefaultAccount As VTBase70.IAccount
         Dim oOrder As VTBase70.IOrder
         Dim oPositionManager As VTBase70.IPositionManager
-        Dim sAccountNames As String()
 
         If mcolAccounts Is Nothing Then
             Exit Sub
@@ -1207,16 +1201,26 @@ ProcExit:
         If mcolAccounts.ContainsAccount(oAccount.AccountName) Then
             Call mcolAccounts.RemoveAccount(oAccount.AccountName)
 
-            ' The first remaining name becomes the default, and listeners get aeSetDefault before
-            ' aeDelete. When no account is left, no default is set.
-            If mcolAccounts.GetAccountNames(sAccountNames) > 0 Then
-                Call mcolAccounts.SetDefaultAccount(sAccountNames(0))
-                oDefaultAccount = mcolAccounts.DefaultAccount
-
-                Call moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.aeSetDefault, oDefaultAccount)
-            End If
+            ' Listeners get aeSetDefault before aeDelete.
+            Call DefaultToFirstAccount()
 
             Call moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.aeDelete, oAccount)
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The first remaining name becomes the default, and listeners get aeSetDefault. When no
+    ''' account is left, no default is set.
+    ''' </summary>
+    Private Sub DefaultToFirstAccount()
+        Dim sAccountNames As String()
+        Dim oDefaultAccount As VTBase70.IAccount
+
+        If mcolAccounts.GetAccountNames(sAccountNames) > 0 Then
+            Call mcolAccounts.SetDefaultAccount(sAccountNames(0))
+            oDefaultAccount = mcolAccounts.DefaultAccount
+
+            Call moNotifyManager.NotifyAccountEvent(Broker, CNotificationManager.enuAccountEvent.aeSetDefault, oDefaultAccount)
         End If
     End Sub
 
