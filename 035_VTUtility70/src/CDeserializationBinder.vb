@@ -12,23 +12,10 @@ Friend NotInheritable Class CDeserializationBinder
 
     Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
         Dim typeToDeserialize As Type = Nothing
-        Dim sAssemblyName As String
-
-        sAssemblyName = Assembly.GetExecutingAssembly().FullName
 
         ' Generic type arguments carry their own assembly references inside typeName.
         typeName = Regex.Replace(typeName, "\[([^\[\],]+),\s*([^\[\]]+)\]", AddressOf RebindArgument)
-
-        ' VELVALIA types are rebound by swapping the first namespace part, e.g. "VELVALIA.CFoo"
-        ' becomes "VTUtility70.CFoo"; typeName must contain a dot.
-        If Not (assemblyName.ToUpper.StartsWith("VTUtility70".ToUpper)) AndAlso (assemblyName.ToUpper.StartsWith("VELVALIA".ToUpper)) Then
-            assemblyName = sAssemblyName
-            typeName = typeName.Substring(typeName.IndexOf("."))
-            typeName = "VTUtility70" & typeName
-        ElseIf assemblyName.ToUpper.StartsWith("VTUtility70".ToUpper) Then
-            ' Any saved VTUtility70 version binds to the running version.
-            assemblyName = sAssemblyName
-        End If
+        Rebind(assemblyName, typeName)
 
         'The following line of code returns the type.
         typeToDeserialize = Type.GetType(String.Format("{0}, {1}", _
@@ -40,12 +27,24 @@ Friend NotInheritable Class CDeserializationBinder
     Private Shared Function RebindArgument(ByVal m As Match) As String
         Dim argTypeName As String = m.Groups(1).Value
         Dim argAssemblyName As String = m.Groups(2).Value
-        If Not (argAssemblyName.ToUpper.StartsWith("VTUtility70".ToUpper)) AndAlso (argAssemblyName.ToUpper.StartsWith("VELVALIA".ToUpper)) Then
-            argAssemblyName = Assembly.GetExecutingAssembly().FullName
-            argTypeName = "VTUtility70" & argTypeName.Substring(argTypeName.IndexOf("."))
-        ElseIf argAssemblyName.ToUpper.StartsWith("VTUtility70".ToUpper) Then
-            argAssemblyName = Assembly.GetExecutingAssembly().FullName
-        End If
+        Rebind(argAssemblyName, argTypeName)
         Return "[" & argTypeName & ", " & argAssemblyName & "]"
     End Function
+
+    Private Shared Sub Rebind(ByRef assemblyName As String, ByRef typeName As String)
+        Dim sAssemblyName As String
+
+        sAssemblyName = Assembly.GetExecutingAssembly().FullName
+
+        ' VELVALIA types are rebound by swapping the first namespace part, e.g. "VELVALIA.CFoo"
+        ' becomes "VTUtility70.CFoo"; typeName must contain a dot.
+        If Not (assemblyName.ToUpper.StartsWith("VTUtility70".ToUpper)) AndAlso (assemblyName.ToUpper.StartsWith("VELVALIA".ToUpper)) Then
+            assemblyName = sAssemblyName
+            typeName = typeName.Substring(typeName.IndexOf("."))
+            typeName = "VTUtility70" & typeName
+        ElseIf assemblyName.ToUpper.StartsWith("VTUtility70".ToUpper) Then
+            ' Any saved VTUtility70 version binds to the running version.
+            assemblyName = sAssemblyName
+        End If
+    End Sub
 End Class
