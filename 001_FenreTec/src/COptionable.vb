@@ -368,9 +368,9 @@ Public Class COptionable
 
 		nExpDateIndex = 0
 		' Skips expiry groups that lie within nOffsetToCurrentExpDate days of today. Example:
-		' offset 7 with expiries 3 and 31 days away gives index 1. At least one group must lie
-		' beyond the offset, because Keys has no entry after the last group.
-		While (oChainSortedByDateCalls.Keys(nExpDateIndex) - Now.Date).Days <= nOffsetToCurrentExpDate
+		' offset 7 with expiries 3 and 31 days away gives index 1. When no group lies beyond the
+		' offset, the index stops at the group count and the check below returns Nothing.
+		While nExpDateIndex < oChainSortedByDateCalls.Count() AndAlso (oChainSortedByDateCalls.Keys(nExpDateIndex) - Now.Date).Days <= nOffsetToCurrentExpDate
 			nExpDateIndex = nExpDateIndex + 1
 		End While
 
@@ -551,10 +551,10 @@ Public Class COptionable
 				mbResort = True
 			End If
 
-			' A caller comparer is applied only when it differs from the last one used.
-			' Applying it clears any pending resort.
+			' A caller comparer is applied when it differs from the last one used or the arrays
+			' were just rebuilt. Applying it clears any pending resort.
 			If oComparer IsNot Nothing Then
-				If Not moComparer.Equals(oComparer) Then
+				If mbResort OrElse Not oComparer.Equals(moComparer) Then
 					Array.Sort(Me.moSortedCall, oComparer)
 					Array.Sort(Me.moSortedPut, oComparer)
 					moComparer = oComparer

@@ -69,7 +69,7 @@ Public Module modGUIDs
     Friend Const COS_SymbolListEventID As String = "5499B1F4-B18F-475F-8400-722C6A2EF160"
 
     ''   COS_SymbolListFolder Class
-    Friend Const COS_SymbolListFolderClassId As String = "5499B1F4-B18F-475F-8400-722C6A2EF160"
+    Friend Const COS_SymbolListFolderClassId As String = "E0F05DDC-6C26-4586-9042-62B25F0A8609"
     Friend Const COS_SymbolListFolderInterfaceId As String = "3B91B686-530C-4DD0-B7E4-FA5E165451E6"
     Friend Const COS_SymbolListFolderEventID As String = "91564448-A2A5-47C8-8608-F2041129F9ED"
 

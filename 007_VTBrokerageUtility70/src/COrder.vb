@@ -104,10 +104,9 @@ Public Class COrder
             Dim oSig As IOrder
             oSig = CType(oObject, IOrder)
 
-            ' The other order's string fields must not be Nothing, since CompareTo is called on
-            ' them. The OrderNumber, Route, Token and Message setters store "" in place of
-            ' Nothing.
-            nReturn = oSig.AccountName.CompareTo(Me.msAccountName)
+            ' String fields go through String.Compare, so a field never set (Nothing) sorts
+            ' before any text.
+            nReturn = String.Compare(oSig.AccountName, Me.msAccountName)
             If nReturn <> 0 Then Return nReturn
 
             nReturn = oSig.Acknowledged.CompareTo(Me.mbAcknowledged)
@@ -125,10 +124,10 @@ Public Class COrder
             nReturn = oSig.Compression.CompareTo(Me.mnCompression)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.Country.CompareTo(Me.msCountry)
+            nReturn = String.Compare(oSig.Country, Me.msCountry)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.Exchange.CompareTo(Me.msExchange)
+            nReturn = String.Compare(oSig.Exchange, Me.msExchange)
             If nReturn <> 0 Then Return nReturn
 
             nReturn = oSig.ExecutionDate.CompareTo(Me.mdExecutionDate)
@@ -140,7 +139,7 @@ Public Class COrder
             nReturn = oSig.Margin.CompareTo(Me.mdMargin)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.Message.CompareTo(Me.msMessage)
+            nReturn = String.Compare(oSig.Message, Me.msMessage)
             If nReturn <> 0 Then Return nReturn
 
             nReturn = oSig.OrderClass.CompareTo(Me.mnOrderClass)
@@ -158,7 +157,7 @@ Public Class COrder
             nReturn = oSig.OrderEvent.CompareTo(Me.mnOrderEvent)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.OrderNumber.CompareTo(Me.msOrderNumber)
+            nReturn = String.Compare(oSig.OrderNumber, Me.msOrderNumber)
             If nReturn <> 0 Then Return nReturn
 
             nReturn = oSig.OrderType.CompareTo(Me.mnOrderType)
@@ -191,7 +190,7 @@ Public Class COrder
             nReturn = oSig.Replaceable.CompareTo(Me.mbReplaceable)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.Route.CompareTo(Me.msRoute)
+            nReturn = String.Compare(oSig.Route, Me.msRoute)
             If nReturn <> 0 Then Return nReturn
 
             nReturn = oSig.LimitPrice.CompareTo(Me.mdLimitPrice)
@@ -200,7 +199,7 @@ Public Class COrder
             nReturn = oSig.StopPrice.CompareTo(Me.mdStopPrice)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.Symbol.CompareTo(Me.msSymbol)
+            nReturn = String.Compare(oSig.Symbol, Me.msSymbol)
             If nReturn <> 0 Then Return nReturn
 
             nReturn = oSig.SymbolType.CompareTo(Me.mnSymbolType)
@@ -209,7 +208,7 @@ Public Class COrder
             nReturn = oSig.TimeInForce.CompareTo(Me.mnTimeInForce)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.Token.CompareTo(Me.msToken)
+            nReturn = String.Compare(oSig.Token, Me.msToken)
             If nReturn <> 0 Then Return nReturn
 
             nReturn = oSig.TrailOffset.CompareTo(Me.mdTrailOffset)
@@ -218,13 +217,13 @@ Public Class COrder
             nReturn = oSig.Submitted.CompareTo(Me.mbSubmitted)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.UnderlyerCountry.CompareTo(Me.msUnderlyerCountry)
+            nReturn = String.Compare(oSig.UnderlyerCountry, Me.msUnderlyerCountry)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.UnderlyerExchange.CompareTo(Me.msUnderlyerExchange)
+            nReturn = String.Compare(oSig.UnderlyerExchange, Me.msUnderlyerExchange)
             If nReturn <> 0 Then Return nReturn
 
-            nReturn = oSig.UnderlyerSymbol.CompareTo(Me.msUnderlyerSymbol)
+            nReturn = String.Compare(oSig.UnderlyerSymbol, Me.msUnderlyerSymbol)
             If nReturn <> 0 Then Return nReturn
 
             nReturn = oSig.UnderlyerSymbolType.CompareTo(Me.mnUnderlyerSymbolType)
@@ -238,11 +237,10 @@ Public Class COrder
 
             End If
 
-            ' When exactly one side holds a contract, the result is -1 whichever side it is, so
-            ' A.CompareTo(B) and B.CompareTo(A) both give -1. When neither holds one, the 0 from
-            ' the last field comparison stands.
+            ' When exactly one side holds a contract, the order without one is the smaller. When
+            ' neither holds one, the 0 from the last field comparison stands.
             If oSig.OptionContract IsNot Nothing AndAlso Me.moOption Is Nothing Then
-                nReturn = -1
+                nReturn = 1
             ElseIf Not Me.moOption Is Nothing AndAlso oSig.OptionContract Is Nothing Then
                 nReturn = -1
             End If
@@ -316,6 +314,7 @@ Public Class COrder
             .StopPrice = mdStopPrice
             .TimeInForce = mnTimeInForce
             .Submitted = mbSubmitted
+            .StopLossType = mbStopLossType
 
 
             ' moOption must be set for option orders, since Clone is called on it. The clone
@@ -355,13 +354,15 @@ Public Class COrder
         mdMargin = oOrderSource.Margin
         mnPeriodicity = oOrderSource.Periodicity
         mnCompression = oOrderSource.Compression
-        ' moOption now refers to the source's contract object, not to a copy.
-        moOption = oOrderSource.OptionContract
+        ' Other orders share the source's contract object; an option order keeps its own, which
+        ' takes the source's values below.
+        If mnSymbolType <> enuSymbolType.enuSymbolTypeOption Then moOption = oOrderSource.OptionContract
 
         mbAcknowledged = oOrderSource.Acknowledged
         mdBarExecutedDate = oOrderSource.BarExecutedDate
         mdBarSubmittedDate = oOrderSource.BarSubmittedDate
         mdLastPrice = oOrderSource.LastPrice
+        mdCommission = oOrderSource.Commission
         mdLimitPrice = oOrderSource.LimitPrice
         mdStopPrice = oOrderSource.StopPrice
         mdTrailOffset = oOrderSource.TrailOffset
@@ -386,8 +387,9 @@ Public Class COrder
         mnTimeInForce = oOrderSource.TimeInForce
         msToken = oOrderSource.Token
         mbSubmitted = oOrderSource.Submitted
+        mbStopLossType = oOrderSource.StopLossType
 
-        ' A new COption is created only when the source carries no contract.
+        ' A new COption is created only when this order holds no contract yet.
         If mnSymbolType = enuSymbolType.enuSymbolTypeOption Then
 
 

@@ -79,11 +79,11 @@ Partial Public Class CRTData
 						Else
 							' Non-daily bars only ever widen their range from the quote. If the
 							' mask has neither the high nor the low bit, the bar is left alone.
-							' When the high bit is set, only the high is extended.
 							If (nFieldsMask And (enuField.enuFieldHigh Or enuField.enuFieldLow)) = 0 Then Exit Function
 							If nFieldsMask And enuField.enuFieldHigh Then
 								If mfFieldHigh > fHigh Then fHigh = mfFieldHigh
-							Else
+							End If
+							If nFieldsMask And enuField.enuFieldLow Then
 								If mfFieldLow < fLow Then fLow = mfFieldLow
 							End If
 						End If

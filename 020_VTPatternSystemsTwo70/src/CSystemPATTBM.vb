@@ -175,7 +175,7 @@ Public Class CSystemPATTBM
                 bShortY = nSide = 1 And Math.Abs(nLow(0) - nLower) < fWSense * afATR(nHighPoint(1))
                 bShortY = bShortY And Math.Abs(nLow(1) - nLower) < fWSense * afATR(nHighPoint(1)) And Math.Abs(nLow(2) - nLower) < fWSense * afATR(nHighPoint(1))
                 'check to see if the pattern can be anchored
-                bShortY = bShortY And CAnchor.bGoodLongAnchor(nHighPoint, nLow, nLowPoint, nHigh, afLow(2) + fAnchor * (nHigh(0) - nLow(1)), 100, 2, jjj)
+                bShortY = bShortY And CAnchor.bGoodLongAnchor(nHighPoint, nLow, nLowPoint, nHigh, nLow(2) + fAnchor * (nHigh(0) - nLow(1)), 100, 2, jjj)
                 'the first and second peaks are at about the same price
                 bShortY = bShortY And (Math.Abs(nHigh(0) - nHigh(1)) < fWSense * afATR(nLowPoint(0)))
                 'check the width of the pivots
@@ -186,7 +186,7 @@ Public Class CSystemPATTBM
                 bLongY = nSide = -1 And Math.Abs(nHigh(0) - nHigher) < fWSense * afATR(nHighPoint(1))
                 bLongY = bLongY And Math.Abs(nHigh(1) - nHigher) < fWSense * afATR(nHighPoint(1)) And Math.Abs(nHigh(2) - nHigher) < fWSense * afATR(nHighPoint(1))
                 'check to see if the pattern can be anchored
-                bLongY = bLongY And CAnchor.bGoodShortAnchor(nHighPoint, nLow, nLowPoint, nHigh, afHigh(2) - fAnchor * (nHigh(1) - nLow(0)), 100, 2, jjjShort)
+                bLongY = bLongY And CAnchor.bGoodShortAnchor(nHighPoint, nLow, nLowPoint, nHigh, nHigh(2) - fAnchor * (nHigh(1) - nLow(0)), 100, 2, jjjShort)
                 'the first and second troughs are at about the same price
                 bLongY = bLongY And (Math.Abs(nLow(0) - nLow(1)) < fWSense * afATR(nHighPoint(0)))
                 'check the width of the pivots

@@ -398,7 +398,7 @@ Friend Class CDrawSettingsRegressionChannel
 	Friend bExtendLeft As Boolean
 	Friend bExtendRight As Boolean
 	Sub New()
-		mnStructLen += 22S
+		mnStructLen += 16S
 		mnGraphType = enuGraphType.enuGraphTypeRegressionChannel
 		mnVersion = CURRENT_VERSION
 		lTag = -1

@@ -351,12 +351,16 @@ Public Class CBrokerSettings : Implements IDisposable
         db.Open(moBrokerageDB.Connection.ConnectionString)
 
         ' Every stored broker row is deleted before dtBrokers is written back, so dtBrokers
-        ' must hold the full set. A row missing from it is lost.
-        sSQL = "Delete From [Brokers]"
-        db.ExecuteNonQuery(sSQL)
+        ' must hold the full set. A row missing from it is lost. Both run in one transaction,
+        ' so when the write fails the stored rows stay.
+        Using oTransaction As System.Data.Common.DbTransaction = db.Connection.BeginTransaction()
+            sSQL = "Delete From [Brokers]"
+            db.ExecuteNonQuery(sSQL)
 
-        sSQL = "Select * From [Brokers]"
-        db.Update(CADOConnection.CopyAdd(dtBrokers), sSQL)
+            sSQL = "Select * From [Brokers]"
+            db.Update(CADOConnection.CopyAdd(dtBrokers), sSQL)
+            oTransaction.Commit()
+        End Using
 
         db.Close()
         db.Dispose()

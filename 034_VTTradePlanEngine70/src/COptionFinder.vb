@@ -414,7 +414,7 @@ Partial Friend Class COptionFinder
 						' GetContractFromOrder answers from RunContracts by LegID first, so this
 						' leg's entry must go whenever its strike or expiration changes; otherwise
 						' the previous contract would be priced again. Entries of deeper legs are
-						' dropped when those legs change.
+						' dropped when those legs change, and once they are restored.
 						oFinderData.RunContracts.Remove(oOptionOrder.LegID)
 						
 						' Contract-level filters and leg ordering are checked before positions are
@@ -453,6 +453,7 @@ Partial Friend Class COptionFinder
 				Next
 				'Restore the expiration date...
 				oOptionOrder.OptionExpiration = oOptionOrderCopy.OptionExpiration
+				oFinderData.RunContracts.Remove(oOptionOrder.LegID)
 			Else
 				FindPositionCombos(nStartExpOffset, nStartStrikeOffset, nOrderIndex + 1, oFinderData)
 			End If
@@ -906,10 +907,14 @@ Partial Friend Class COptionFinder
 		End If
 
 		dPosValue = Math.Round(dAverageTotal - oResult.ValueAtEntry, 2)
-		' Gain is recorded only when positive, and the percentage is relative to margin.
+		' Gain is recorded only when positive, and the percentage is relative to margin; else
+		' it is 0.
 		If dPosValue > 0 Then
 			oResult.GainDollar = dPosValue
 			oResult.GainPercent = Math.Round(oResult.GainDollar / oResult.Margin * 100, 2)
+		Else
+			oResult.GainDollar = 0
+			oResult.GainPercent = 0
 		End If
 	End Sub
 	
@@ -1000,10 +1005,14 @@ Partial Friend Class COptionFinder
 		End If
 		
 		' Risk is recorded only as a loss, a negative amount; RiskPercent is relative to margin.
+		' Else it is 0.
 		dCalculatedRisk = Math.Round(dMinPosValue - oResult.ValueAtEntry, 2)
 		If dCalculatedRisk < 0 Then
 			oResult.RiskDollar = dCalculatedRisk
 			oResult.RiskPercent = Math.Round(oResult.RiskDollar / oResult.Margin * 100, 2)
+		Else
+			oResult.RiskDollar = 0
+			oResult.RiskPercent = 0
 		End If
 		
 		' Ratio of absolute gain to absolute risk, e.g. gain 150 and risk -50 give 3; no recorded

@@ -236,12 +236,14 @@ Friend Class frmOptionFinder
         Dim sPath As String = String.Empty
         Try
             Dim nSelRow As Integer
+            Dim sTemplate As String = GetSelectedTemplate()
 
             Me.mdvPlans.Sort = moPlansSort.GetSort(tdbPlans.Splits(0).DisplayColumns(e.ColIndex))
             moPlansSort.SetSort(tdbPlans.Splits(0).DisplayColumns, Me.mdvPlans.Sort)
 
-            ' SelectedRows holds view positions, so after the resort the same position is
-            ' reselected, once it has been checked against the view count.
+            ' SelectedRows holds view positions, so the template selected before the resort is
+            ' reselected at its new position, once the old one has been checked against the view
+            ' count.
             If Me.tdbPlans.SelectedRows.Count > 0 Then
                 nSelRow = Me.tdbPlans.SelectedRows.Item(0)
             Else
@@ -251,7 +253,7 @@ Friend Class frmOptionFinder
             Me.tdbPlans.SelectedRows.Clear()
 
             If ((nSelRow >= 0) AndAlso (nSelRow < Me.mdvPlans.Count)) Then
-                Me.moGridPlans.SelectRow(nSelRow)
+                Call SelectTemplate(sTemplate, False)
             End If
 
         Catch ex As Exception When FilterNativeException(Marshal.GetExceptionPointers(), sPath)
@@ -1763,8 +1765,8 @@ Friend Class frmOptionFinder
                 End If
 
                 ' One unit of the underlying counts as delta 1 with no theta, gamma or vega. Long
-                ' 100 shares add 100 * 1 / 100 = 1 to the net delta.
-                fCurDelta = VTUtility70.modUtility.TIIf(oPos.Quantity > 0, 1, -1)
+                ' 100 shares add 100 * 1 / 100 = 1 to the net delta, short 100 add -1.
+                fCurDelta = 1
                 fCurTheta = 0
                 fCurGamma = 0
                 fCurVega = 0

@@ -599,7 +599,8 @@ Public Class frmOrderEditor
     End Sub
 
     ''' <summary>
-    ''' A LegID match is tried before a class match. If neither matches, the first entry is used.
+    ''' A leg entry's LegID match is tried before a class match. If neither matches, the first
+    ''' entry is used.
     ''' </summary>
     Private Function GetClassIndex(ByVal oTPOrder As ITradePlanOrder) As Integer
 
@@ -608,7 +609,7 @@ Public Class frmOrderEditor
 
         For nIndex = 0 To mlistOrderClasses.Count - 1
             oOrderClass = mlistOrderClasses(nIndex)
-            If oOrderClass.LegID = oTPOrder.LegID Then Return nIndex
+            If oOrderClass.IsLeg AndAlso oOrderClass.LegID = oTPOrder.LegID Then Return nIndex
         Next
 
         For nIndex = 0 To mlistOrderClasses.Count - 1

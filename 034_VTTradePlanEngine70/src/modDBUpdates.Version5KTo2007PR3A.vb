@@ -441,11 +441,12 @@ Partial Module modDBUpdates
     oBin = New BinaryWriter(oOutput)
 
     oBin.Write(oTradePlan.TradePlanBase)
-    oBin.Write(oTradePlan.Started)
-    ' Five fields now sit between the base string and CurrentStep: Started, two False flags and
-    ' two OA dates for 1 Jan 1970. TradePlanFromBinary2007PR3A reads five fields in that gap, so
-    ' the count and sizes must stay in step with it.
+    ' Five fields now sit between the base string and CurrentStep: a False flag the reader
+    ' drops, Started, a False Completed flag and two OA dates for 1 Jan 1970.
+    ' TradePlanFromBinary2007PR3A reads five fields in that gap, so the count, order and sizes
+    ' must stay in step with it.
     oBin.Write(False)
+    oBin.Write(oTradePlan.Started)
     oBin.Write(False)
     oBin.Write(#1/1/1970#.ToOADate)
     oBin.Write(#1/1/1970#.ToOADate)

@@ -131,6 +131,18 @@ Public Class BrokerageTests
             Assert.Equal({7496, 3, 60}, {nPort, nClientID, nTimeout})
             Assert.Equal(50.0F, fMaxLeverage)
             Assert.Equal("Broker A", oSettings.GetDefaultBroker())
+
+            ' A save from the settings dialog whose write fails (a broker without a password)
+            ' leaves the stored brokers in place.
+            Dim dtEdited As DataTable
+            Using oDB As New VTUtility70.CADOConnection
+                oDB.Open("Data Source=" & VTBrokerageUtility70.CDBUtils.BrokerageDBPath)
+                dtEdited = oDB.GetDataTable("Select * From [Brokers]", "Brokers")
+            End Using
+            dtEdited.Rows(0)("Password") = DBNull.Value
+            Assert.Throws(Of Reflection.TargetInvocationException)(
+                Function() GetType(VTBrokerageEngine70.CBrokerSettings).GetMethod("SaveBrokers", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oSettings, New Object() {dtEdited}))
+            Assert.Equal("Broker A", oSettings.GetDefaultBroker())
         End Using
     End Sub
 

@@ -50,6 +50,34 @@ Public Class BrokerageUtilityTests
     End Sub
 
     <Fact>
+    Public Sub CopiedOrderKeepsItsOwnContractAndOrdersSortBothWays()
+        Dim oSource As IOrder = New COrder
+        Dim oCopy As IOrder = New COrder
+        Dim oOwnContract As IOption = New COption
+
+        oSource.SymbolType = enuSymbolType.enuSymbolTypeOption
+        oSource.Commission = 4.95
+        oSource.StopLossType = True
+        oSource.OptionContract = New COption
+        oSource.OptionContract.StrikePrice = 50
+        oCopy.OptionContract = oOwnContract
+        oCopy.CopyProperties(oSource)
+
+        Assert.Equal(4.95, oCopy.Commission)
+        Assert.True(oCopy.StopLossType)
+        Assert.True(oSource.Clone().StopLossType)
+        Assert.Same(oOwnContract, oCopy.OptionContract)
+        Assert.Equal(50.0F, oCopy.OptionContract.StrikePrice)
+
+        ' Orders whose strings were never set, one of them with a contract.
+        Dim oPlain As IOrder = New COrder
+        Dim oWithContract As IOrder = New COrder
+        oWithContract.OptionContract = New COption
+        Assert.NotEqual(0, oPlain.CompareTo(oWithContract))
+        Assert.Equal(-oPlain.CompareTo(oWithContract), oWithContract.CompareTo(oPlain))
+    End Sub
+
+    <Fact>
     Public Sub MarginAndOpenProfitOnKnownPrices()
         ' Two futures contracts with 5000 margin each, bought at 1200.25 with 50 a point, at 1210.5:
         ' 10.25 points * 50 * 2 = 1025 gained, plus the 10000 margin put up.

@@ -71,6 +71,21 @@ Public Class GraphsTests
     End Sub
 
     <Fact>
+    Public Sub RegressionChannelRecordDeclaresTheBytesItHolds()
+        Dim oSaved As New CDrawSettingsRegressionChannel
+        Dim oLoaded As New CDrawSettingsRegressionChannel
+
+        oSaved.lTag = 42
+        oSaved.bExtendRight = True
+        Dim abyData() As Byte = oSaved.WriteToBinary()
+
+        Assert.Equal(abyData.Length, BitConverter.ToInt32(abyData, 0))
+        Assert.True(oLoaded.LoadFromBinary(abyData))
+        Assert.Equal(42, oLoaded.lTag)
+        Assert.True(oLoaded.bExtendRight)
+    End Sub
+
+    <Fact>
     Public Sub Version2TrendlineConvertsToTheCurrentVersionWithoutTemplate()
         Dim oCurrent As New CDrawSettingsTrendline
         Dim oLoaded As New CDrawSettingsTrendline
