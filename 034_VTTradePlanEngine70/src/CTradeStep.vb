@@ -159,9 +159,10 @@ Public Class CTradeStep
                         If bHasStopOrder Then Exit For
                     Next
                 Else
-                    ' Once a stop is found or the step is exempt, the remaining conditions are
-                    ' still validated, but no longer searched for a stop.
+                    ' The Else branch also stops the loop, so once a stop is found or the step is
+                    ' exempt, the remaining conditions are not validated.
                     bHasStopOrder = True
+                    Exit For
                 End If
             Next
 

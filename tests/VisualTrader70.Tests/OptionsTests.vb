@@ -52,6 +52,20 @@ Public Class OptionsTests
         Assert.Equal(oChain(0).Delta, oContract.Delta, 4)
         Assert.True(oContract.Bid <= oContract.Last AndAlso oContract.Last <= oContract.Ask AndAlso oContract.IV > 0)
         Assert.DoesNotContain("Error", sLog)
+
+        ' Every expiration lies within ten years of today, so none is far enough out.
+        Assert.Null(CType(oLoaded, IOptionable).GetContractsByInTheMoney(0, True, IOptionable.enuMoneyOffset.enuStrike, 3650, 0, True, 100, Today, SYMBOL))
+
+        ' A caller's order (strikes high to low) holds, also once the chain has grown since the
+        ' last sort with it.
+        Dim oByStrike As Collections.IComparer = Comparer(Of IOptionContract).Create(Function(a, b) b.Contract.StrikePrice.CompareTo(a.Contract.StrikePrice))
+        oLoaded.ClearChain()
+        For i As Integer = 0 To oChain.Count - 1
+            oLoaded.AddContract(oChain(i))
+            If i = 9 OrElse i = oChain.Count - 1 Then oLoaded.Sort(0, oByStrike, False)
+        Next
+        Dim afStrikes() As Single = oLoaded.Chain(True).Select(Function(o) o.Contract.StrikePrice).ToArray
+        Assert.Equal(afStrikes.OrderByDescending(Function(f) f), afStrikes)
     End Sub
 
     ''' <summary>
